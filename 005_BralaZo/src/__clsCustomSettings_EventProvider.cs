@@ -1,0 +1,125 @@
+using System;
+using System.Runtime.InteropServices;
+using System.Runtime.InteropServices.ComTypes;
+using System.Diagnostics.CodeAnalysis;
+using System.Collections;
+
+namespace BralaZo
+{
+    internal sealed partial class __clsCustomSettings_EventProvider : __clsCustomSettings_Event, IDisposable
+    {
+        private IConnectionPointContainer m_ConnectionPointContainer;
+        private ArrayList m_aEventSinkHelpers;
+        private IConnectionPoint m_ConnectionPoint;
+
+        /// <summary>
+        /// Runs lazily on the first subscription and again after the last one is removed, because
+        /// removal clears both the connection point and the helper list.
+        /// </summary>
+        private void Init()
+        {
+            IConnectionPoint tmp_ConnectionPoint = null;
+Guid tmp_Guid;
+			// Identifies the event interface whose connection point is looked up.
+			tmp_Guid = new System.Guid((new byte[]{197, 140, 26, 90, 246, 8, 202, 78, 191, 200, 213, 9, 222, 238, 224, 155}));
+
+			m_ConnectionPointContainer.FindConnectionPoint(ref tmp_Guid, out tmp_ConnectionPoint);
+			m_ConnectionPoint = (IConnectionPoint) (tmp_ConnectionPoint);
+
+            m_aEventSinkHelpers = new ArrayList();
+
+
+        }
+
+        /// <summary>
+        /// Each call advises a new helper, so adding the same handler twice yields two
+        /// subscriptions and two callbacks.
+        /// </summary>
+        public void add_CustomSettingChanged(BralaZo.__clsCustomSettings_CustomSettingChangedEventHandler handler)
+        {
+            System.Threading.Monitor.Enter(this);
+
+            try
+            {
+                if (m_ConnectionPoint == null)
+                {
+                    Init();
+                }
+
+                
+                BralaZo.__clsCustomSettings_SinkHelper tmp_SinkHelper = new BralaZo.__clsCustomSettings_SinkHelper();
+int tmp_Cookie = 0;
+
+                // The cookie must be kept; Unadvise needs it to detach this helper.
+                m_ConnectionPoint.Advise(tmp_SinkHelper, out tmp_Cookie);
+                tmp_SinkHelper.m_dwCookie = tmp_Cookie;
+                tmp_SinkHelper.m_CustomSettingChangedDelegate = handler;
+                m_aEventSinkHelpers.Add(tmp_SinkHelper);
+            }
+            finally
+            {
+                System.Threading.Monitor.Exit(this);
+            }
+        }
+
+        /// <summary>
+        /// Removes only the first helper whose delegate equals the handler; an unknown handler or
+        /// an empty list does nothing.
+        /// </summary>
+        public void remove_CustomSettingChanged(BralaZo.__clsCustomSettings_CustomSettingChangedEventHandler handler)
+        {
+            System.Threading.Monitor.Enter(this);
+
+                try
+                {
+                    if (m_aEventSinkHelpers != null)
+                    {
+                        int tmp_Count = (int)(m_aEventSinkHelpers.Count);
+int tmp_Ctr = 0;
+if (tmp_Count > tmp_Ctr)
+{
+do
+{
+                            BralaZo.__clsCustomSettings_SinkHelper s = (BralaZo.__clsCustomSettings_SinkHelper) (m_aEventSinkHelpers[tmp_Ctr]);
+                            if (s.m_CustomSettingChangedDelegate != null)
+                            {
+                                if ((Equals(s.m_CustomSettingChangedDelegate, handler) ? 1 : 0) != 0)
+                                {
+                                    m_aEventSinkHelpers.RemoveAt((int)(tmp_Ctr));
+                                    m_ConnectionPoint.Unadvise(s.m_dwCookie);
+                                    // The count was taken before RemoveAt, so 1 means the list is
+                                    // now empty and the connection point is released.
+                                    if (tmp_Count <= 1)
+                                    {
+                                        Marshal.ReleaseComObject(m_ConnectionPoint);
+                                        m_ConnectionPoint = null;
+                                        m_aEventSinkHelpers = null;
+                                    }
+                                    // Leaving at once keeps the loop from reading the shortened
+                                    // list with the old count.
+                                    break;
+                                }
+                            }
+tmp_Ctr = ((int)(tmp_Ctr + 1));
+                } while(tmp_Count > tmp_Ctr);
+}
+                    }
+                }
+                finally
+                {
+                    System.Threading.Monitor.Exit(this);
+                }
+        }
+
+        public __clsCustomSettings_EventProvider(object RCWObject)
+        {
+            m_ConnectionPointContainer = (IConnectionPointContainer) (RCWObject);
+        }
+
+        public void Dispose()
+        {
+            Finalize();
+            System.GC.SuppressFinalize(this);
+        }
+    }
+}

@@ -1,0 +1,12 @@
+Namespace Cashbook.Transaction
+  Public Interface ICashbookTransactionLineList
+    Inherits ICashbookLineList
+
+
+    ''' <summary>
+    ''' Narrows RootParent to the owning cashbook transaction.
+    ''' </summary>
+    ReadOnly Property RootParent() As ICashbookTransaction
+
+  End Interface
+End Namespace

@@ -1,0 +1,51 @@
+Imports Csla
+Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Enumerations
+
+Namespace Common
+
+
+    ''' <summary>
+    ''' Note on a campaign. The Note base class supplies loading, saving and permission checks.
+    ''' </summary>
+    <Serializable()> _
+    Public NotInheritable Class CampaignNote
+        Inherits Note
+
+#Region " Business Properties "
+
+        Public Overrides ReadOnly Property Type() As Enumerations.NoteType
+
+            Get
+                ' Sent as @ObjectType on both fetch and update.
+                Return NoteType.Campaign
+
+            End Get
+        End Property
+
+#End Region
+
+#Region " Constructors "
+
+        Public Sub New()
+
+            ' Use Factory Methods
+
+        End Sub
+
+#End Region
+
+#Region " Factory Methods "
+
+        Public Shared Function GetObject(ByVal Id As Integer) As CampaignNote
+
+            ' Id is the campaign's id. A missing note throws DoesNotExistException.
+            Return DataPortal.Fetch(Of CampaignNote)(New SingleCriteria(Of Note, Integer)(Id))
+
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace

@@ -1,0 +1,136 @@
+Imports System.Reflection
+Imports Csla
+Imports Csla.Rules.CommonRules
+Imports Csla.Data
+Imports Calvefen.Vision.Platform.Security
+Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Data
+
+Namespace Export
+
+    ''' <summary>
+    ''' One row of the product associate export view. It is read-only and is filled only by
+    ''' GetObject from the current reader row.
+    ''' </summary>
+    <Serializable()> _
+    Public Class ProductAssociateExportInfo : Inherits CalvefenReadOnlyBase(Of ProductAssociateExportInfo)
+
+
+#Region " Attributes & Properties "
+
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        ''' <summary>
+        ''' Gets the export info identity
+        ''' </summary>
+        Public Overrides ReadOnly Property Id() As Integer
+            Get
+                Return ReadProperty(_IdProperty)
+            End Get
+
+        End Property
+
+
+        Private Shared ReadOnly _ProductCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProductCode)
+        Public ReadOnly Property ProductCode() As String
+            Get
+                Return ReadProperty(_ProductCodeProperty)
+            End Get
+
+        End Property
+
+        Private Shared ReadOnly _ProductDescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProductDescription)
+        Public ReadOnly Property ProductDescription() As String
+            Get
+                Return ReadProperty(_ProductDescriptionProperty)
+            End Get
+
+        End Property
+
+        ''' <summary>
+        ''' This field holds AssociateProduct, which is loaded from the AssociateProductCode column.
+        ''' Renaming either side breaks the lambda mapping.
+        ''' </summary>
+        Private Shared ReadOnly _AssociateProductCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AssociateProduct)
+        Public ReadOnly Property AssociateProduct() As String
+            Get
+                Return ReadProperty(_AssociateProductCodeProperty)
+            End Get
+
+        End Property
+
+
+
+        Private Shared ReadOnly _AssociateProductDescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AssociateProductDescription)
+        Public ReadOnly Property AssociateProductDescription() As String
+            Get
+                Return ReadProperty(_AssociateProductDescriptionProperty)
+            End Get
+        End Property
+
+        Private Shared ReadOnly _PriorityProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Priority)
+        Public ReadOnly Property Priority() As Integer
+            Get
+                ' Priority and Notes use GetProperty, so CSLA read authorization applies to them.
+                ' The other properties use ReadProperty, which skips that check.
+                Return GetProperty(_PriorityProperty)
+            End Get
+        End Property
+
+        Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
+        Public ReadOnly Property Notes() As String
+            Get
+                Return GetProperty(_NotesProperty)
+            End Get
+        End Property
+
+
+#End Region
+
+#Region " Object Factory "
+
+        Public Sub New()
+
+        End Sub
+
+#End Region
+
+#Region " Data Access "
+
+        ''' <summary>
+        ''' Reads only the row the reader is on now. The caller must call Read first and moves the
+        ''' reader on itself.
+        ''' </summary>
+        Friend Overloads Shared Function GetObject(ByVal dr As ExtendedSafeDataReader) As ProductAssociateExportInfo
+            Dim obj As ProductAssociateExportInfo = Csla.DataPortal.FetchChild(Of ProductAssociateExportInfo)(dr)
+            Return obj
+        End Function
+
+        ''' <summary>
+        ''' Each column name must exist in the view's result set. These loads follow the order in
+        ''' which the properties are registered above, as the note below requires.
+        ''' </summary>
+        Private Overloads Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
+
+            'NOTE: need to register the property in asceding order so that 
+            '      the LoadProperty(Of Type)(PropertyDefinition,value) overload
+            '      is able to return the null value for the types 
+            '      since there is no default INDEX (0,1,2...etc) for Information properties
+            LoadProperty(_IdProperty, edr.GetInteger("ProductAssociateId"))
+            LoadProperty(_ProductCodeProperty, edr.GetString("ProductCode"))
+            LoadProperty(_ProductDescriptionProperty, edr.GetString("ProductDescription"))
+            ' The code column feeds AssociateProduct. A separate property takes the description.
+            LoadProperty(_AssociateProductCodeProperty, edr.GetString("AssociateProductCode"))
+            LoadProperty(_AssociateProductDescriptionProperty, edr.GetString("AssociateProductDescription"))
+            LoadProperty(_PriorityProperty, edr.GetInteger("Priority"))
+            LoadProperty(_NotesProperty, edr.GetString("Notes"))
+
+
+        End Sub
+
+
+#End Region
+
+
+    End Class
+
+End Namespace

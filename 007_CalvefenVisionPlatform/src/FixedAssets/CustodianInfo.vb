@@ -1,0 +1,68 @@
+Imports Calvefen.Vision.Platform.Core
+Imports Csla
+Imports Calvefen.Vision.Platform.Core.Data
+
+Namespace FixedAssets
+<Serializable()> _
+Public NotInheritable Class CustodianInfo
+    Inherits CalvefenReadOnlyBase(Of CustodianInfo)
+
+#Region "Properties"
+
+    Private _Id As Integer
+    Public Overrides ReadOnly Property Id() As Integer
+        Get
+            Return _Id
+        End Get
+    End Property
+
+    Private _Code As String
+    Public ReadOnly Property Code() As String
+        Get
+            Return _Code
+        End Get
+    End Property
+
+    Private _Description As String
+    Public ReadOnly Property Description() As String
+        Get
+            Return _Description
+        End Get
+    End Property
+
+    Private _Active As Boolean
+    Public ReadOnly Property Active() As Boolean
+        Get
+            Return _Active
+        End Get
+    End Property
+
+#End Region
+
+#Region "Factory Methods"
+
+    Private Sub New()
+        'Use factory methods and do not use direct creation
+    End Sub
+
+    Friend Shared Function GetObject(ByVal dr As ExtendedSafeDataReader) As CustodianInfo
+        Return DataPortal.FetchChild(Of CustodianInfo)(dr)
+    End Function
+
+#End Region
+
+#Region "Data Access"
+
+    Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
+        With edr
+            _Id = .GetInteger("CustodianId")
+            _Code = .GetString("Code")
+            _Description = .GetString("Description")
+            _Active = .GetBoolean("IsActive")
+        End With
+    End Sub
+
+#End Region
+
+End Class
+End Namespace

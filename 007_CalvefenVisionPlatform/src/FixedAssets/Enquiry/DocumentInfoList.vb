@@ -1,0 +1,24 @@
+Imports Calvefen.Vision.Platform.Common.Enquiry
+
+Namespace FixedAssets.Enquiry
+
+    ''' <summary>
+    ''' The class passes itself as the base list's type argument.
+    ''' </summary>
+    <Serializable()> _
+    Public NotInheritable Class DocumentInfoList
+        Inherits Calvefen.Vision.Platform.Common.Enquiry.DocumentInfoList(Of DocumentInfoList)
+
+#Region " Factory Methods "
+
+        Public Sub New()
+
+            ' require use of factory methods
+        End Sub
+
+#End Region
+
+
+    End Class
+
+End Namespace

@@ -1,0 +1,22 @@
+Namespace Inventory.Enquiry
+
+    Public Class ProductManufactureOrderHistory
+
+        Inherits ManufactureHistory(Of ProductManufactureOrderHistory)
+
+        ''' <summary>
+        ''' Fixes the shared manufacture enquiry to orders against a product. Both values are set
+        ''' once here.
+        ''' </summary>
+        Public Sub New()
+            Me.ObjectTypeId = Core.Enumerations.ObjectType.Product
+            Me.TransactionTypeId = Core.Enumerations.TransactionType.ManufactureOrder
+        End Sub
+
+        Public Overrides Property ObjectTypeId As Core.Enumerations.ObjectType
+
+        Public Overrides Property TransactionTypeId As Core.Enumerations.TransactionType
+
+    End Class
+
+End Namespace

@@ -1,0 +1,40 @@
+Imports Csla
+Imports Calvefen.Vision.Platform.Core.Transaction
+
+Namespace Inventory.Transaction
+
+  ''' <summary>
+  ''' Used to combine manufacture orders into one.
+  ''' </summary>
+  <Serializable>
+  Partial Public Class ManufactureOrderMigrationCommand
+    Inherits CommandBase
+
+    Private _sourceOrders As List(Of TransactionFinderInfo)
+
+    Private Sub New()
+      ' Prevent Direct Creation
+    End Sub
+
+    Public Shared Function Execute(ByVal orders As List(Of TransactionFinderInfo),
+                               ByVal newOrder As ManufactureOrder) As ManufactureOrder
+
+      ' Checked before the data portal call so a non-empty target fails early; a Nothing newOrder
+      ' also fails here, on Lines.
+      If newOrder.Lines.Any Then Throw New ArgumentException("The new order cannot already contain transaction lines")
+
+      Dim cmd As New ManufactureOrderMigrationCommand With {._newOrder = newOrder,
+                                                          ._sourceOrders = orders}
+      ' Use the command Execute returns, since its _newOrder carries the merged result.
+      cmd = DataPortal.Execute(Of ManufactureOrderMigrationCommand)(cmd)
+      Return cmd._newOrder
+
+    End Function
+
+#Region " Server side processing "
+
+#End Region
+
+  End Class
+
+End Namespace

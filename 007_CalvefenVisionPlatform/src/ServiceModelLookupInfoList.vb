@@ -1,0 +1,3 @@
+Public Class ServiceModelLookupInfoList
+
+End Class
