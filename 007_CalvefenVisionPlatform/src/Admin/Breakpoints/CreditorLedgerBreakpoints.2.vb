@@ -61,6 +61,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event AfterPurchaseRequisitionNew As AfterPurchaseRequisitionNewEventHandler
+    Public Delegate Sub AfterPurchaseRequisitionNewEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
     Public Sub OnAfterPurchaseRequisitionNew(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
         RaiseEvent AfterPurchaseRequisitionNew(transaction, e)
     End Sub
@@ -72,6 +73,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event AfterPurchaseRequisitionLoaded As AfterPurchaseRequisitionLoadedEventHandler
+    Public Delegate Sub AfterPurchaseRequisitionLoadedEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
     Public Sub OnAfterPurchaseRequisitionLoaded(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
         RaiseEvent AfterPurchaseRequisitionLoaded(transaction, e)
     End Sub
@@ -83,6 +85,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event BeforePurchaseRequisitionSave As BeforePurchaseRequisitionSaveEventHandler
+    Public Delegate Sub BeforePurchaseRequisitionSaveEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointCancelEventArgs)
     Public Sub OnBeforePurchaseRequisitionSave(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointCancelEventArgs)
         ' RaiseEvent returns only after every handler has run, and all handlers share this one e.
         ' Nothing here reads e, so a handler's cancel request takes effect only if the caller
@@ -97,6 +100,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event AfterPurchaseRequisitionSave As AfterPurchaseRequisitionSaveEventHandler
+    Public Delegate Sub AfterPurchaseRequisitionSaveEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
     Public Sub OnAfterPurchaseRequisitionSave(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
         ' This pairs with BeforePurchaseRequisitionSave. Whether it fires after a cancelled save
         ' depends on the caller, not on this method.
@@ -111,6 +115,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event BeforePurchaseRequisitionProcess As BeforePurchaseRequisitionProcessEventHandler
+    Public Delegate Sub BeforePurchaseRequisitionProcessEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointCancelEventArgs)
     Public Sub OnBeforePurchaseRequisitionProcess(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointCancelEventArgs)
         ' Same contract as the save check: the caller must check e after this returns and hold
         ' back the conversion to a purchase order. This method itself never stops it.
@@ -125,6 +130,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event AfterPurchaseRequisitionProcess As AfterPurchaseRequisitionProcessEventHandler
+    Public Delegate Sub AfterPurchaseRequisitionProcessEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
     Public Sub OnAfterPurchaseRequisitionProcess(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
         ' This takes plain BreakpointEventArgs rather than the cancel args used before processing.
         ' Handlers therefore run after the conversion and have no cancel argument to set.
@@ -138,6 +144,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint event args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event PurchaseRequisitionSupplierChanged As PurchaseRequisitionSupplierChangedEventHandler
+    Public Delegate Sub PurchaseRequisitionSupplierChangedEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
     Public Sub OnPurchaseRequisitionSupplierChanged(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointEventArgs)
         RaiseEvent PurchaseRequisitionSupplierChanged(transaction, e)
     End Sub
@@ -161,6 +168,7 @@ Partial Public Class CreditorLedgerBreakpoints
     ''' <param name="e">The breakpoint custom ribbon button click event args.</param>
     <BreakpointEventCategory("PurchaseRequisition")>
     Public Event PurchaseRequisitionCustomRibbonButtonClick As PurchaseRequisitionCustomRibbonButtonClickEventHandler
+    Public Delegate Sub PurchaseRequisitionCustomRibbonButtonClickEventHandler(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointCustomRibbonButtonClickEventArgs)
     Public Sub OnPurchaseRequisitionCustomRibbonButtonClick(transaction As Creditors.Transaction.PurchaseRequisition, e As BreakpointCustomRibbonButtonClickEventArgs)
         ' Click handlers receive the requisition itself, unlike the register event above.
         RaiseEvent PurchaseRequisitionCustomRibbonButtonClick(transaction, e)

@@ -11,6 +11,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseRequisition")>
         Public Event PurchaseRequisitionCellValueChanged As PurchaseRequisitionCellValueChangedEventHandler
+        Public Delegate Sub PurchaseRequisitionCellValueChangedEventHandler(transaction As PurchaseRequisition, e As BreakpointCellValueChangedEventArgs(Of PurchaseRequisitionLine))
 
         ''' <summary>
         ''' RaiseEvent does nothing when no add-on has subscribed, so every On method can be called
@@ -25,6 +26,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseRequisition")>
         Public Event PurchaseRequisitionDisableCustomCellRepository As PurchaseRequisitionDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub PurchaseRequisitionDisableCustomCellRepositoryEventHandler(transaction As PurchaseRequisition, e As BreakpointCellRepositoryEventArgs(Of PurchaseRequisitionLine))
 
         ''' <summary>
         ''' This is raised separately from the use event below, and this class does not tie the two
@@ -38,6 +40,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseRequisition")>
         Public Event PurchaseRequisitionUseCustomCellRepository As PurchaseRequisitionUseCustomCellRepositoryEventHandler
+        Public Delegate Sub PurchaseRequisitionUseCustomCellRepositoryEventHandler(transaction As PurchaseRequisition, e As BreakpointCellRepositoryEventArgs(Of PurchaseRequisitionLine))
 
         Public Sub OnPurchaseRequisitionUseCustomCellRepository(transaction As PurchaseRequisition, e As BreakpointCellRepositoryEventArgs(Of PurchaseRequisitionLine))
 
@@ -47,6 +50,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseRequisition")>
         Public Event PurchaseRequisitionUseCustomRepositoryButtonClick As PurchaseRequisitionUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub PurchaseRequisitionUseCustomRepositoryButtonClickEventHandler(transaction As PurchaseRequisition, e As BreakpointCellRepositoryClickEventArgs(Of PurchaseRequisitionLine))
 
         Public Sub OnPurchaseRequisitionUseCustomRepositoryButtonClick(transaction As PurchaseRequisition, e As BreakpointCellRepositoryClickEventArgs(Of PurchaseRequisitionLine))
 
@@ -60,6 +64,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseRequisition")>
         Public Event AfterPurchaseRequisitionOpen As AfterPurchaseRequisitionOpenEventHandler
+        Public Delegate Sub AfterPurchaseRequisitionOpenEventHandler(transaction As PurchaseRequisition, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterPurchaseRequisitionOpen(transaction As PurchaseRequisition, e As BreakpointOpenEventArgs)
 
@@ -76,6 +81,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event AfterPurchaseOrderNew As AfterPurchaseOrderNewEventHandler
+        Public Delegate Sub AfterPurchaseOrderNewEventHandler(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterPurchaseOrderNew(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
@@ -85,6 +91,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event AfterPurchaseOrderLoaded As AfterPurchaseOrderLoadedEventHandler
+        Public Delegate Sub AfterPurchaseOrderLoadedEventHandler(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterPurchaseOrderLoaded(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
@@ -94,6 +101,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event PurchaseOrderSupplierChanged As PurchaseOrderSupplierChangedEventHandler
+        Public Delegate Sub PurchaseOrderSupplierChangedEventHandler(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
         Public Sub OnPurchaseOrderSupplierChanged(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
@@ -103,6 +111,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event BeforePurchaseOrderSave As BeforePurchaseOrderSaveEventHandler
+        Public Delegate Sub BeforePurchaseOrderSaveEventHandler(transaction As PurchaseOrder, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Handlers run synchronously in subscription order and all receive this same e, so a later
@@ -117,6 +126,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event AfterPurchaseOrderSave As AfterPurchaseOrderSaveEventHandler
+        Public Delegate Sub AfterPurchaseOrderSaveEventHandler(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterPurchaseOrderSave(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
@@ -126,6 +136,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event BeforePurchaseOrderProcess As BeforePurchaseOrderProcessEventHandler
+        Public Delegate Sub BeforePurchaseOrderProcessEventHandler(transaction As PurchaseOrder, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' As with the save check, nothing here acts on e, so whether processing goes ahead rests
@@ -139,6 +150,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseOrder")>
         Public Event AfterPurchaseOrderProcess As AfterPurchaseOrderProcessEventHandler
+        Public Delegate Sub AfterPurchaseOrderProcessEventHandler(transaction As PurchaseOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterPurchaseOrderProcess(transaction As PurchaseOrder, e As BreakpointEventArgs)
 

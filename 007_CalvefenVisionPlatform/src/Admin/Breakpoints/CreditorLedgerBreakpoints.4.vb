@@ -17,6 +17,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event PurchaseOrderCustomRibbonButtonClick As PurchaseOrderCustomRibbonButtonClickEventHandler
+    Public Delegate Sub PurchaseOrderCustomRibbonButtonClickEventHandler(transaction As PurchaseOrder, e As BreakpointCustomRibbonButtonClickEventArgs)
 
     Public Sub OnPurchaseOrderCustomRibbonButtonClick(ByVal transaction As PurchaseOrder, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
       ' RaiseEvent does nothing when no add-in has subscribed, so callers need no null check.
@@ -27,6 +28,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event PurchaseOrderCellValueChanged As PurchaseOrderCellValueChangedEventHandler
+    Public Delegate Sub PurchaseOrderCellValueChangedEventHandler(transaction As PurchaseOrder, e As BreakpointCellValueChangedEventArgs(Of PurchaseOrderLine))
 
     Public Sub OnPurchaseOrderCellValueChanged(transaction As PurchaseOrder, e As BreakpointCellValueChangedEventArgs(Of PurchaseOrderLine))
       ' Every handler receives the same e instance, so a value one handler writes to it is visible
@@ -36,6 +38,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event PurchaseOrderDisableCustomCellRepository As PurchaseOrderDisableCustomCellRepositoryEventHandler
+    Public Delegate Sub PurchaseOrderDisableCustomCellRepositoryEventHandler(transaction As PurchaseOrder, e As BreakpointCellRepositoryEventArgs(Of PurchaseOrderLine))
 
     Public Sub OnPurchaseOrderDisableCustomCellRepository(transaction As PurchaseOrder, e As BreakpointCellRepositoryEventArgs(Of PurchaseOrderLine))
       RaiseEvent PurchaseOrderDisableCustomCellRepository(transaction, e)
@@ -43,6 +46,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event PurchaseOrderUseCustomCellRepository As PurchaseOrderUseCustomCellRepositoryEventHandler
+    Public Delegate Sub PurchaseOrderUseCustomCellRepositoryEventHandler(transaction As PurchaseOrder, e As BreakpointCellRepositoryEventArgs(Of PurchaseOrderLine))
 
     Public Sub OnPurchaseOrderUseCustomCellRepository(transaction As PurchaseOrder, e As BreakpointCellRepositoryEventArgs(Of PurchaseOrderLine))
       RaiseEvent PurchaseOrderUseCustomCellRepository(transaction, e)
@@ -50,6 +54,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event PurchaseOrderUseCustomRepositoryButtonClick As PurchaseOrderUseCustomRepositoryButtonClickEventHandler
+    Public Delegate Sub PurchaseOrderUseCustomRepositoryButtonClickEventHandler(transaction As PurchaseOrder, e As BreakpointCellRepositoryClickEventArgs(Of PurchaseOrderLine))
 
     Public Sub OnPurchaseOrderUseCustomRepositoryButtonClick(transaction As PurchaseOrder, e As BreakpointCellRepositoryClickEventArgs(Of PurchaseOrderLine))
       RaiseEvent PurchaseOrderUseCustomRepositoryButtonClick(transaction, e)
@@ -57,6 +62,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event AfterPurchaseOrderOpen As AfterPurchaseOrderOpenEventHandler
+    Public Delegate Sub AfterPurchaseOrderOpenEventHandler(transaction As PurchaseOrder, e As BreakpointOpenEventArgs)
 
     Public Sub OnAfterPurchaseOrderOpen(transaction As PurchaseOrder, e As BreakpointOpenEventArgs)
       RaiseEvent AfterPurchaseOrderOpen(transaction, e)
@@ -64,6 +70,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseOrder")> _
     Public Event AfterPurchaseOrderAdd As AfterPurchaseOrderAddEventHandler
+    Public Delegate Sub AfterPurchaseOrderAddEventHandler(transaction As PurchaseOrder, e As BreakpointAddEventArgs)
 
     Public Sub OnAfterPurchaseOrderAdd(transaction As PurchaseOrder, e As BreakpointAddEventArgs)
       RaiseEvent AfterPurchaseOrderAdd(transaction, e)
@@ -75,6 +82,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseDelivery")> _
     Public Event AfterPurchaseDeliveryNew As AfterPurchaseDeliveryNewEventHandler
+    Public Delegate Sub AfterPurchaseDeliveryNewEventHandler(transaction As PurchaseDelivery, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseDeliveryNew(transaction As PurchaseDelivery, e As BreakpointEventArgs)
       ' Among the delivery hooks, only BeforePurchaseDeliverySave and
@@ -84,6 +92,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseDelivery")> _
     Public Event AfterPurchaseDeliveryLoaded As AfterPurchaseDeliveryLoadedEventHandler
+    Public Delegate Sub AfterPurchaseDeliveryLoadedEventHandler(transaction As PurchaseDelivery, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseDeliveryLoaded(transaction As PurchaseDelivery, e As BreakpointEventArgs)
       RaiseEvent AfterPurchaseDeliveryLoaded(transaction, e)
@@ -91,6 +100,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseDelivery")> _
     Public Event PurchaseDeliverySupplierChanged As PurchaseDeliverySupplierChangedEventHandler
+    Public Delegate Sub PurchaseDeliverySupplierChangedEventHandler(transaction As PurchaseDelivery, e As BreakpointEventArgs)
 
     Public Sub OnPurchaseDeliverySupplierChanged(transaction As PurchaseDelivery, e As BreakpointEventArgs)
       RaiseEvent PurchaseDeliverySupplierChanged(transaction, e)
@@ -98,6 +108,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseDelivery")> _
     Public Event BeforePurchaseDeliverySave As BeforePurchaseDeliverySaveEventHandler
+    Public Delegate Sub BeforePurchaseDeliverySaveEventHandler(transaction As PurchaseDelivery, e As BreakpointCancelEventArgs)
 
     Public Sub OnBeforePurchaseDeliverySave(transaction As PurchaseDelivery, e As BreakpointCancelEventArgs)
       ' This method does not act on a cancel itself. RaiseEvent returns only after every handler
@@ -108,6 +119,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseDelivery")> _
     Public Event AfterPurchaseDeliverySave As AfterPurchaseDeliverySaveEventHandler
+    Public Delegate Sub AfterPurchaseDeliverySaveEventHandler(transaction As PurchaseDelivery, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseDeliverySave(transaction As PurchaseDelivery, e As BreakpointEventArgs)
       RaiseEvent AfterPurchaseDeliverySave(transaction, e)
@@ -115,6 +127,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseDelivery")> _
     Public Event BeforePurchaseDeliveryProcess As BeforePurchaseDeliveryProcessEventHandler
+    Public Delegate Sub BeforePurchaseDeliveryProcessEventHandler(transaction As PurchaseDelivery, e As BreakpointCancelEventArgs)
 
     Public Sub OnBeforePurchaseDeliveryProcess(transaction As PurchaseDelivery, e As BreakpointCancelEventArgs)
       ' Processing works the same way: the caller checks e once this returns and decides whether

@@ -15,6 +15,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Arguments</param>        
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event AfterPurchaseDeliveryProcess As AfterPurchaseDeliveryProcessEventHandler
+        Public Delegate Sub AfterPurchaseDeliveryProcessEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointEventArgs)
 
         Public Sub OnAfterPurchaseDeliveryProcess(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointEventArgs)
             ' RaiseEvent does nothing when no add-on has subscribed, so no null check is needed
@@ -45,6 +46,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event arguments</param>        
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event PurchaseDeliveryCustomRibbonButtonClick As PurchaseDeliveryCustomRibbonButtonClickEventHandler
+        Public Delegate Sub PurchaseDeliveryCustomRibbonButtonClickEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnPurchaseDeliveryCustomRibbonButtonClick(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent PurchaseDeliveryCustomRibbonButtonClick(transaction, e)
@@ -56,6 +58,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event arguments</param>        
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event PurchaseDeliveryCellValueChanged As PurchaseDeliveryCellValueChangedEventHandler
+        Public Delegate Sub PurchaseDeliveryCellValueChangedEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointCellValueChangedEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
 
         Public Sub OnPurchaseDeliveryCellValueChanged(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointCellValueChangedEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
             RaiseEvent PurchaseDeliveryCellValueChanged(transaction, e)
@@ -67,6 +70,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event arguments</param>        
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event PurchaseDeliveryDisableCustomCellRepository As PurchaseDeliveryDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub PurchaseDeliveryDisableCustomCellRepositoryEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
 
         Public Sub OnPurchaseDeliveryDisableCustomCellRepository(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
             RaiseEvent PurchaseDeliveryDisableCustomCellRepository(transaction, e)
@@ -78,6 +82,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event arguments</param>        
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event PurchaseDeliveryUseCustomCellRepository As PurchaseDeliveryUseCustomCellRepositoryEventHandler
+        Public Delegate Sub PurchaseDeliveryUseCustomCellRepositoryEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
 
         Public Sub OnPurchaseDeliveryUseCustomCellRepository(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
             ' This takes the same argument type as the disable event, so only which event fires
@@ -91,6 +96,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event arguments</param>        
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event PurchaseDeliveryUseCustomRepositoryButtonClick As PurchaseDeliveryUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub PurchaseDeliveryUseCustomRepositoryButtonClickEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointCellRepositoryClickEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
 
         Public Sub OnPurchaseDeliveryUseCustomRepositoryButtonClick(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointCellRepositoryClickEventArgs(Of Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDeliveryLine))
             RaiseEvent PurchaseDeliveryUseCustomRepositoryButtonClick(transaction, e)
@@ -101,6 +107,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event AfterPurchaseDeliveryOpen As AfterPurchaseDeliveryOpenEventHandler
+        Public Delegate Sub AfterPurchaseDeliveryOpenEventHandler(transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterPurchaseDeliveryOpen(ByVal transaction As Calvefen.Vision.Platform.Creditors.Transaction.PurchaseDelivery, ByVal e As BreakpointOpenEventArgs)
             RaiseEvent AfterPurchaseDeliveryOpen(transaction, e)
@@ -112,6 +119,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("PurchaseDelivery")>
         Public Event AfterPurchaseDeliveryAdd As AfterPurchaseDeliveryAddEventHandler
+        Public Delegate Sub AfterPurchaseDeliveryAddEventHandler(transaction As PurchaseDelivery, e As BreakpointAddEventArgs)
 
         ''' <summary>
         ''' New purchase delivery object assigned to UI
@@ -127,6 +135,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("PurchaseInvoice")>
         Public Event AfterPurchaseInvoiceNew As AfterPurchaseInvoiceNewEventHandler
+        Public Delegate Sub AfterPurchaseInvoiceNewEventHandler(transaction As PurchaseInvoice, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Only fires for newly created invoices; a handler that must also act on existing invoices
@@ -141,6 +150,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("PurchaseInvoice")>
         Public Event AfterPurchaseInvoiceLoaded As AfterPurchaseInvoiceLoadedEventHandler
+        Public Delegate Sub AfterPurchaseInvoiceLoadedEventHandler(transaction As PurchaseInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterPurchaseInvoiceLoaded(ByVal transaction As PurchaseInvoice, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterPurchaseInvoiceLoaded(transaction, e)
@@ -152,6 +162,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event arguments</param>        
         <BreakpointEventCategory("PurchaseInvoice")>
         Public Event PurchaseInvoiceSupplierChanged As PurchaseInvoiceSupplierChangedEventHandler
+        Public Delegate Sub PurchaseInvoiceSupplierChangedEventHandler(transaction As PurchaseInvoice, e As BreakpointEventArgs)
 
         Public Sub OnPurchaseInvoiceSupplierChanged(ByVal transaction As PurchaseInvoice, ByVal e As BreakpointEventArgs)
             ' New, Loaded and this event all pass BreakpointEventArgs, so a handler shared between

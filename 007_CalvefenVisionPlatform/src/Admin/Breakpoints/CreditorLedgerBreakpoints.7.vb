@@ -18,6 +18,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event AfterPurchaseReturnNew As AfterPurchaseReturnNewEventHandler
+        Public Delegate Sub AfterPurchaseReturnNewEventHandler(transaction As PurchaseReturn, e As BreakpointEventArgs)
         ''' <summary>
         ''' RaiseEvent does nothing when no handler is attached, so these On methods need no null
         ''' check. Handlers run synchronously on the calling thread, in the order they were added.
@@ -28,18 +29,21 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event AfterPurchaseReturnLoaded As AfterPurchaseReturnLoadedEventHandler
+        Public Delegate Sub AfterPurchaseReturnLoadedEventHandler(transaction As PurchaseReturn, e As BreakpointEventArgs)
         Public Sub OnAfterPurchaseReturnLoaded(ByVal transaction As PurchaseReturn, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterPurchaseReturnLoaded(transaction, e)
         End Sub
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event PurchaseReturnSupplierChanged As PurchaseReturnSupplierChangedEventHandler
+        Public Delegate Sub PurchaseReturnSupplierChangedEventHandler(transaction As PurchaseReturn, e As BreakpointEventArgs)
         Public Sub OnPurchaseReturnSupplierChanged(ByVal transaction As PurchaseReturn, ByVal e As BreakpointEventArgs)
             RaiseEvent PurchaseReturnSupplierChanged(transaction, e)
         End Sub
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event BeforePurchaseReturnSave As BeforePurchaseReturnSaveEventHandler
+        Public Delegate Sub BeforePurchaseReturnSaveEventHandler(transaction As PurchaseReturn, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' Every handler gets this same BreakpointCancelEventArgs instance, so each one sees what
         ''' earlier handlers set on it. Whatever it holds when RaiseEvent returns is what the caller
@@ -51,12 +55,14 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event AfterPurchaseReturnSave As AfterPurchaseReturnSaveEventHandler
+        Public Delegate Sub AfterPurchaseReturnSaveEventHandler(transaction As PurchaseReturn, e As BreakpointEventArgs)
         Public Sub OnAfterPurchaseReturnSave(ByVal transaction As PurchaseReturn, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterPurchaseReturnSave(transaction, e)
         End Sub
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event BeforePurchaseReturnProcess As BeforePurchaseReturnProcessEventHandler
+        Public Delegate Sub BeforePurchaseReturnProcessEventHandler(transaction As PurchaseReturn, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' Uses the same shared cancel args as the save hook. A handler that throws stops the
         ''' handlers after it, and the exception reaches whoever called this method.
@@ -67,6 +73,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event AfterPurchaseReturnProcess As AfterPurchaseReturnProcessEventHandler
+        Public Delegate Sub AfterPurchaseReturnProcessEventHandler(transaction As PurchaseReturn, e As BreakpointEventArgs)
         Public Sub OnAfterPurchaseReturnProcess(ByVal transaction As PurchaseReturn, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterPurchaseReturnProcess(transaction, e)
         End Sub
@@ -87,6 +94,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event PurchaseReturnCustomRibbonButtonClick As PurchaseReturnCustomRibbonButtonClickEventHandler
+        Public Delegate Sub PurchaseReturnCustomRibbonButtonClickEventHandler(transaction As PurchaseReturn, e As BreakpointCustomRibbonButtonClickEventArgs)
         Public Sub OnPurchaseReturnCustomRibbonButtonClick(
                 ByVal transaction As PurchaseReturn,
                 ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
@@ -98,6 +106,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event PurchaseReturnCellValueChanged As PurchaseReturnCellValueChangedEventHandler
+        Public Delegate Sub PurchaseReturnCellValueChangedEventHandler(transaction As PurchaseReturn, e As BreakpointCellValueChangedEventArgs(Of PurchaseReturnLine))
         Public Sub OnPurchaseReturnCellValueChanged(
             ByVal transaction As PurchaseReturn,
             ByVal e As BreakpointCellValueChangedEventArgs(Of PurchaseReturnLine))
@@ -106,6 +115,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event PurchaseReturnDisableCustomCellRepository As PurchaseReturnDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub PurchaseReturnDisableCustomCellRepositoryEventHandler(transaction As PurchaseReturn, e As BreakpointCellRepositoryEventArgs(Of PurchaseReturnLine))
         Public Sub OnPurchaseReturnDisableCustomCellRepository(
             ByVal transaction As PurchaseReturn,
             ByVal e As BreakpointCellRepositoryEventArgs(Of PurchaseReturnLine))
@@ -116,6 +126,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event PurchaseReturnUseCustomCellRepository As PurchaseReturnUseCustomCellRepositoryEventHandler
+        Public Delegate Sub PurchaseReturnUseCustomCellRepositoryEventHandler(transaction As PurchaseReturn, e As BreakpointCellRepositoryEventArgs(Of PurchaseReturnLine))
         Public Sub OnPurchaseReturnUseCustomCellRepository(
             ByVal transaction As PurchaseReturn,
             ByVal e As BreakpointCellRepositoryEventArgs(Of PurchaseReturnLine))
@@ -124,6 +135,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PurchaseReturn")>
         Public Event PurchaseReturnUseCustomRepositoryButtonClick As PurchaseReturnUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub PurchaseReturnUseCustomRepositoryButtonClickEventHandler(transaction As PurchaseReturn, e As BreakpointCellRepositoryClickEventArgs(Of PurchaseReturnLine))
         Public Sub OnPurchaseReturnUseCustomRepositoryButtonClick(
             ByVal transaction As PurchaseReturn,
             ByVal e As BreakpointCellRepositoryClickEventArgs(Of PurchaseReturnLine))

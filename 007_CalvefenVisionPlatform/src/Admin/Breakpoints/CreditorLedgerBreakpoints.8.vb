@@ -14,6 +14,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseReturn")>
     Public Event AfterPurchaseReturnOpen As AfterPurchaseReturnOpenEventHandler
+    Public Delegate Sub AfterPurchaseReturnOpenEventHandler(transaction As PurchaseReturn, e As BreakpointOpenEventArgs)
 
     Public Sub OnAfterPurchaseReturnOpen(ByVal transaction As PurchaseReturn, e As BreakpointOpenEventArgs)
       ' RaiseEvent does nothing when no add-in has subscribed, so callers need no null check.
@@ -24,6 +25,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseReturn")>
     Public Event AfterPurchaseReturnAdd As AfterPurchaseReturnAddEventHandler
+    Public Delegate Sub AfterPurchaseReturnAddEventHandler(transaction As PurchaseReturn, e As BreakpointAddEventArgs)
 
     Public Sub OnAfterPurchaseReturnAdd(ByVal transaction As PurchaseReturn, e As BreakpointAddEventArgs)
       RaiseEvent AfterPurchaseReturnAdd(transaction, e)
@@ -35,6 +37,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event AfterPurchaseCreditNew As AfterPurchaseCreditNewEventHandler
+    Public Delegate Sub AfterPurchaseCreditNewEventHandler(transaction As PurchaseCredit, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseCreditNew(ByVal transaction As PurchaseCredit, e As BreakpointEventArgs)
       RaiseEvent AfterPurchaseCreditNew(transaction, e)
@@ -42,6 +45,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event AfterPurchaseCreditLoaded As AfterPurchaseCreditLoadedEventHandler
+    Public Delegate Sub AfterPurchaseCreditLoadedEventHandler(transaction As PurchaseCredit, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseCreditLoaded(ByVal transaction As PurchaseCredit, e As BreakpointEventArgs)
       RaiseEvent AfterPurchaseCreditLoaded(transaction, e)
@@ -49,6 +53,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event PurchaseCreditSupplierChanged As PurchaseCreditSupplierChangedEventHandler
+    Public Delegate Sub PurchaseCreditSupplierChangedEventHandler(transaction As PurchaseCredit, e As BreakpointEventArgs)
 
     Public Sub OnPurchaseCreditSupplierChanged(ByVal transaction As PurchaseCredit, e As BreakpointEventArgs)
       RaiseEvent PurchaseCreditSupplierChanged(transaction, e)
@@ -56,6 +61,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event BeforePurchaseCreditSave As BeforePurchaseCreditSaveEventHandler
+    Public Delegate Sub BeforePurchaseCreditSaveEventHandler(transaction As PurchaseCredit, e As BreakpointCancelEventArgs)
 
     ''' <summary>
     ''' Every handler gets the same BreakpointCancelEventArgs instance, so the caller reads the
@@ -67,6 +73,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event AfterPurchaseCreditSave As AfterPurchaseCreditSaveEventHandler
+    Public Delegate Sub AfterPurchaseCreditSaveEventHandler(transaction As PurchaseCredit, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseCreditSave(ByVal transaction As PurchaseCredit, e As BreakpointEventArgs)
       RaiseEvent AfterPurchaseCreditSave(transaction, e)
@@ -74,6 +81,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event BeforePurchaseCreditProcess As BeforePurchaseCreditProcessEventHandler
+    Public Delegate Sub BeforePurchaseCreditProcessEventHandler(transaction As PurchaseCredit, e As BreakpointCancelEventArgs)
 
     ''' <summary>
     ''' The cancel arguments work as in the save hook: a later handler can overwrite an earlier
@@ -85,6 +93,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event AfterPurchaseCreditProcess As AfterPurchaseCreditProcessEventHandler
+    Public Delegate Sub AfterPurchaseCreditProcessEventHandler(transaction As PurchaseCredit, e As BreakpointEventArgs)
 
     Public Sub OnAfterPurchaseCreditProcess(ByVal transaction As PurchaseCredit, e As BreakpointEventArgs)
       RaiseEvent AfterPurchaseCreditProcess(transaction, e)
@@ -103,6 +112,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event PurchaseCreditCustomRibbonButtonClick As PurchaseCreditCustomRibbonButtonClickEventHandler
+    Public Delegate Sub PurchaseCreditCustomRibbonButtonClickEventHandler(transaction As PurchaseCredit, e As BreakpointCustomRibbonButtonClickEventArgs)
 
     Public Sub OnPurchaseCreditCustomRibbonButtonClick(ByVal transaction As PurchaseCredit, e As BreakpointCustomRibbonButtonClickEventArgs)
       RaiseEvent PurchaseCreditCustomRibbonButtonClick(transaction, e)
@@ -110,6 +120,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event PurchaseCreditCellValueChanged As PurchaseCreditCellValueChangedEventHandler
+    Public Delegate Sub PurchaseCreditCellValueChangedEventHandler(transaction As PurchaseCredit, e As BreakpointCellValueChangedEventArgs(Of PurchaseCreditLine))
 
     ''' <summary>
     ''' The arguments are typed to PurchaseCreditLine, so handlers get the changed line without
@@ -121,6 +132,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("PurchaseCredit")>
     Public Event PurchaseCreditDisableCustomCellRepository As PurchaseCreditDisableCustomCellRepositoryEventHandler
+    Public Delegate Sub PurchaseCreditDisableCustomCellRepositoryEventHandler(transaction As PurchaseCredit, e As BreakpointCellRepositoryEventArgs(Of PurchaseCreditLine))
 
     ''' <summary>
     ''' This uses the same line-typed arguments as the cell-change hook, but it is a separate event,

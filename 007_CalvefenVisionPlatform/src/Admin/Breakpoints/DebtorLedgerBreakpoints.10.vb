@@ -13,6 +13,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesReturn")>
         Public Event BeforeSalesReturnProcess As BeforeSalesReturnProcessEventHandler
+        Public Delegate Sub BeforeSalesReturnProcessEventHandler(transaction As SalesReturn, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Handlers run one after another before RaiseEvent returns, so whatever they leave on e is
@@ -25,6 +26,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event AfterSalesReturnProcess As AfterSalesReturnProcessEventHandler
+        Public Delegate Sub AfterSalesReturnProcessEventHandler(transaction As SalesReturn, e As BreakpointEventArgs)
 
         Public Overloads Sub OnAfterSalesReturnProcess(transaction As SalesReturn, e As BreakpointEventArgs)
             RaiseEvent AfterSalesReturnProcess(transaction, e)
@@ -43,6 +45,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event SalesReturnCustomRibbonButtonClick As SalesReturnCustomRibbonButtonClickEventHandler
+        Public Delegate Sub SalesReturnCustomRibbonButtonClickEventHandler(transaction As SalesReturn, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Overloads Sub OnSalesReturnCustomRibbonButtonClick(transaction As SalesReturn, e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent SalesReturnCustomRibbonButtonClick(transaction, e)
@@ -50,6 +53,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event SalesReturnCellValueChanged As SalesReturnCellValueChangedEventHandler
+        Public Delegate Sub SalesReturnCellValueChangedEventHandler(transaction As SalesReturn, e As BreakpointCellValueChangedEventArgs(Of SalesReturnLine))
 
         ''' <summary>
         ''' Line-level events carry SalesReturnLine as the type argument of their args, so handlers
@@ -61,6 +65,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event SalesReturnDisableCustomCellRepository As SalesReturnDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesReturnDisableCustomCellRepositoryEventHandler(transaction As SalesReturn, e As BreakpointCellRepositoryEventArgs(Of SalesReturnLine))
 
         ''' <summary>
         ''' The Disable and Use events share one argument type, so handlers can tell which request
@@ -72,6 +77,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event SalesReturnUseCustomCellRepository As SalesReturnUseCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesReturnUseCustomCellRepositoryEventHandler(transaction As SalesReturn, e As BreakpointCellRepositoryEventArgs(Of SalesReturnLine))
 
         Public Overloads Sub OnSalesReturnUseCustomCellRepository(transaction As SalesReturn, e As BreakpointCellRepositoryEventArgs(Of SalesReturnLine))
             RaiseEvent SalesReturnUseCustomCellRepository(transaction, e)
@@ -79,6 +85,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event SalesReturnUseCustomRepositoryButtonClick As SalesReturnUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub SalesReturnUseCustomRepositoryButtonClickEventHandler(transaction As SalesReturn, e As BreakpointCellRepositoryClickEventArgs(Of SalesReturnLine))
 
         Public Overloads Sub OnSalesReturnUseCustomRepositoryButtonClick(transaction As SalesReturn, e As BreakpointCellRepositoryClickEventArgs(Of SalesReturnLine))
             RaiseEvent SalesReturnUseCustomRepositoryButtonClick(transaction, e)
@@ -86,6 +93,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event AfterSalesReturnOpen As AfterSalesReturnOpenEventHandler
+        Public Delegate Sub AfterSalesReturnOpenEventHandler(transaction As SalesReturn, e As BreakpointOpenEventArgs)
 
         Public Overloads Sub OnAfterSalesReturnOpen(transaction As SalesReturn, e As BreakpointOpenEventArgs)
             RaiseEvent AfterSalesReturnOpen(transaction, e)
@@ -93,6 +101,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesReturn")>
         Public Event AfterSalesReturnAdd As AfterSalesReturnAddEventHandler
+        Public Delegate Sub AfterSalesReturnAddEventHandler(transaction As SalesReturn, e As BreakpointAddEventArgs)
 
         Public Overloads Sub OnAfterSalesReturnAdd(transaction As SalesReturn, e As BreakpointAddEventArgs)
             RaiseEvent AfterSalesReturnAdd(transaction, e)
@@ -107,6 +116,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event AfterSalesCreditNew As AfterSalesCreditNewEventHandler
+        Public Delegate Sub AfterSalesCreditNewEventHandler(transaction As SalesCredit, e As BreakpointEventArgs)
 
         Public Overloads Sub OnAfterSalesCreditNew(transaction As SalesCredit, e As BreakpointEventArgs)
             RaiseEvent AfterSalesCreditNew(transaction, e)
@@ -114,6 +124,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesCredit")>
         Public Event AfterSalesCreditLoaded As AfterSalesCreditLoadedEventHandler
+        Public Delegate Sub AfterSalesCreditLoadedEventHandler(transaction As SalesCredit, e As BreakpointEventArgs)
 
         Public Overloads Sub OnAfterSalesCreditLoaded(transaction As SalesCredit, e As BreakpointEventArgs)
             RaiseEvent AfterSalesCreditLoaded(transaction, e)
@@ -121,6 +132,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesCredit")>
         Public Event SalesCreditCustomerChanged As SalesCreditCustomerChangedEventHandler
+        Public Delegate Sub SalesCreditCustomerChangedEventHandler(transaction As SalesCredit, e As BreakpointEventArgs)
 
         Public Overloads Sub OnSalesCreditCustomerChanged(transaction As SalesCredit, e As BreakpointEventArgs)
             RaiseEvent SalesCreditCustomerChanged(transaction, e)
@@ -128,6 +140,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesCredit")>
         Public Event BeforeSalesCreditSave As BeforeSalesCreditSaveEventHandler
+        Public Delegate Sub BeforeSalesCreditSaveEventHandler(transaction As SalesCredit, e As BreakpointCancelEventArgs)
 
 #End Region
 

@@ -21,6 +21,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event AfterSalesCreditSave As AfterSalesCreditSaveEventHandler
+        Public Delegate Sub AfterSalesCreditSaveEventHandler(transaction As SalesCredit, e As BreakpointEventArgs)
         ''' <summary>
         ''' The After raisers pass plain BreakpointEventArgs, which carries no cancel type like the
         ''' Before raisers use.
@@ -38,6 +39,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event BeforeSalesCreditProcess As BeforeSalesCreditProcessEventHandler
+        Public Delegate Sub BeforeSalesCreditProcessEventHandler(transaction As SalesCredit, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' This follows the same rule as the save raiser: one shared e for every handler. A handler
         ''' that throws stops the handlers after it, and the exception reaches whoever called this
@@ -52,6 +54,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event AfterSalesCreditProcess As AfterSalesCreditProcessEventHandler
+        Public Delegate Sub AfterSalesCreditProcessEventHandler(transaction As SalesCredit, e As BreakpointEventArgs)
         Public Sub OnAfterSalesCreditProcess(transaction As SalesCredit, e As BreakpointEventArgs)
             RaiseEvent AfterSalesCreditProcess(transaction, e)
         End Sub
@@ -65,6 +68,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event BeforeSalesCreditPayAndProcess As BeforeSalesCreditPayAndProcessEventHandler
+        Public Delegate Sub BeforeSalesCreditPayAndProcessEventHandler(transaction As SalesCredit, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' This passes a BreakpointCancelEventArgs, so any handler can change e before the caller
         ''' resumes, and later handlers see what earlier ones did.
@@ -92,6 +96,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e"></param>
         <BreakpointEventCategory("SalesCredit")>
         Public Event SalesCreditCustomRibbonButtonClick As SalesCreditCustomRibbonButtonClickEventHandler
+        Public Delegate Sub SalesCreditCustomRibbonButtonClickEventHandler(transaction As SalesCredit, e As BreakpointCustomRibbonButtonClickEventArgs)
         Public Sub OnSalesCreditCustomRibbonButtonClick(transaction As SalesCredit, e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent SalesCreditCustomRibbonButtonClick(transaction, e)
         End Sub
@@ -103,6 +108,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event details.</param>
         <BreakpointEventCategory("SalesCredit")>
         Public Event SalesCreditCellValueChanged As SalesCreditCellValueChangedEventHandler
+        Public Delegate Sub SalesCreditCellValueChangedEventHandler(transaction As SalesCredit, e As BreakpointCellValueChangedEventArgs(Of SalesCreditLine))
 
         ''' <summary>
         ''' The argument is typed to SalesCreditLine, so handlers of this event receive line-level
@@ -119,6 +125,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event details.</param>
         <BreakpointEventCategory("SalesCredit")>
         Public Event SalesCreditDisableCustomCellRepository As SalesCreditDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesCreditDisableCustomCellRepositoryEventHandler(transaction As SalesCredit, e As BreakpointCellRepositoryEventArgs(Of SalesCreditLine))
 
         ''' <summary>
         ''' This takes the same argument type as OnSalesCreditUseCustomCellRepository. Only the
@@ -136,6 +143,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event details.</param>
         <BreakpointEventCategory("SalesCredit")>
         Public Event SalesCreditUseCustomCellRepository As SalesCreditUseCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesCreditUseCustomCellRepositoryEventHandler(transaction As SalesCredit, e As BreakpointCellRepositoryEventArgs(Of SalesCreditLine))
 
         Public Sub OnSalesCreditUseCustomCellRepository(transaction As SalesCredit, e As BreakpointCellRepositoryEventArgs(Of SalesCreditLine))
             RaiseEvent SalesCreditUseCustomCellRepository(transaction, e)
@@ -148,6 +156,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">Event details.</param>
         <BreakpointEventCategory("SalesCredit")>
         Public Event SalesCreditUseCustomRepositoryButtonClick As SalesCreditUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub SalesCreditUseCustomRepositoryButtonClickEventHandler(transaction As SalesCredit, e As BreakpointCellRepositoryClickEventArgs(Of SalesCreditLine))
         Public Sub OnSalesCreditUseCustomRepositoryButtonClick(transaction As SalesCredit, e As BreakpointCellRepositoryClickEventArgs(Of SalesCreditLine))
             RaiseEvent SalesCreditUseCustomRepositoryButtonClick(transaction, e)
         End Sub
@@ -157,6 +166,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event AfterSalesCreditOpen As AfterSalesCreditOpenEventHandler
+        Public Delegate Sub AfterSalesCreditOpenEventHandler(transaction As SalesCredit, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterSalesCreditOpen(transaction As SalesCredit, e As BreakpointOpenEventArgs)
             RaiseEvent AfterSalesCreditOpen(transaction, e)
@@ -167,6 +177,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesCredit")>
         Public Event AfterSalesCreditAdd As AfterSalesCreditAddEventHandler
+        Public Delegate Sub AfterSalesCreditAddEventHandler(transaction As SalesCredit, e As BreakpointAddEventArgs)
 
         Public Sub OnAfterSalesCreditAdd(transaction As SalesCredit, e As BreakpointAddEventArgs)
             RaiseEvent AfterSalesCreditAdd(transaction, e)
@@ -181,6 +192,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("CustomerJournal")>
         Public Event AfterCustomerJournalNew As AfterCustomerJournalNewEventHandler
+        Public Delegate Sub AfterCustomerJournalNewEventHandler(transaction As CustomerJournal, e As BreakpointEventArgs)
         ''' <summary>
         ''' This is the only raiser here that takes a CustomerJournal. Its handler type,
         ''' AfterCustomerJournalNewEventHandler, is separate from every SalesCredit handler.

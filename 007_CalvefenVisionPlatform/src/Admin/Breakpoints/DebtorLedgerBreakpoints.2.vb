@@ -7,6 +7,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event AfterPeriodicBillSave As AfterPeriodicBillSaveEventHandler
+        Public Delegate Sub AfterPeriodicBillSaveEventHandler(bill As PeriodicBill, e As BreakpointEventArgs)
         ''' <summary>
         ''' RaiseEvent does nothing when no handler is attached, so callers need no subscriber
         ''' check. If a handler throws, the exception reaches the caller and any handlers after it
@@ -18,6 +19,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event PeriodicBillCustomerChanged As PeriodicBillCustomerChangedEventHandler
+        Public Delegate Sub PeriodicBillCustomerChangedEventHandler(bill As PeriodicBill, e As BreakpointEventArgs)
         Public Sub OnPeriodicBillCustomerChanged(bill As PeriodicBill, e As BreakpointEventArgs)
             RaiseEvent PeriodicBillCustomerChanged(bill, e)
         End Sub
@@ -34,18 +36,21 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event PeriodicBillCustomRibbonButtonClick As PeriodicBillCustomRibbonButtonClickEventHandler
+        Public Delegate Sub PeriodicBillCustomRibbonButtonClickEventHandler(transaction As PeriodicBill, e As BreakpointCustomRibbonButtonClickEventArgs)
         Public Sub OnPeriodicBillCustomRibbonButtonClick(transaction As PeriodicBill, e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent PeriodicBillCustomRibbonButtonClick(transaction, e)
         End Sub
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event PeriodicBillCellValueChanged As PeriodicBillCellValueChangedEventHandler
+        Public Delegate Sub PeriodicBillCellValueChangedEventHandler(transaction As PeriodicBill, e As BreakpointSalesCellValueChangedEventArgs(Of PeriodicBillLine))
         Public Sub OnPeriodicBillCellValueChanged(transaction As PeriodicBill, e As BreakpointSalesCellValueChangedEventArgs(Of PeriodicBillLine))
             RaiseEvent PeriodicBillCellValueChanged(transaction, e)
         End Sub
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event PeriodicBillDisableCustomCellRepository As PeriodicBillDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub PeriodicBillDisableCustomCellRepositoryEventHandler(transaction As PeriodicBill, e As BreakpointCellRepositoryEventArgs(Of PeriodicBillLine))
         ''' <summary>
         ''' The Disable and Use cell repository events take the same args type. The event that fires
         ''' is the only thing that tells a handler which case applies.
@@ -56,12 +61,14 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event PeriodicBillUseCustomCellRepository As PeriodicBillUseCustomCellRepositoryEventHandler
+        Public Delegate Sub PeriodicBillUseCustomCellRepositoryEventHandler(transaction As PeriodicBill, e As BreakpointCellRepositoryEventArgs(Of PeriodicBillLine))
         Public Sub OnPeriodicBillUseCustomCellRepository(transaction As PeriodicBill, e As BreakpointCellRepositoryEventArgs(Of PeriodicBillLine))
             RaiseEvent PeriodicBillUseCustomCellRepository(transaction, e)
         End Sub
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event PeriodicBillUseCustomRepositoryButtonClick As PeriodicBillUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub PeriodicBillUseCustomRepositoryButtonClickEventHandler(transaction As PeriodicBill, e As BreakpointCellRepositoryClickEventArgs(Of PeriodicBillLine))
         Public Sub OnPeriodicBillUseCustomRepositoryButtonClick(transaction As PeriodicBill, e As BreakpointCellRepositoryClickEventArgs(Of PeriodicBillLine))
             RaiseEvent PeriodicBillUseCustomRepositoryButtonClick(transaction, e)
         End Sub

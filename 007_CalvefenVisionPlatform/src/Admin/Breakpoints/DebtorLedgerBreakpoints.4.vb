@@ -19,6 +19,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event BeforeSalesQuoteProcess As BeforeSalesQuoteProcessEventHandler
+        Public Delegate Sub BeforeSalesQuoteProcessEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Nothing here reads e after the handlers run, so a cancel set by a handler only takes
@@ -30,6 +31,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event AfterSalesQuoteProcess As AfterSalesQuoteProcessEventHandler
+        Public Delegate Sub AfterSalesQuoteProcessEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointEventArgs)
 
         Public Sub OnAfterSalesQuoteProcess(transaction As Debtors.Transaction.SalesQuote, e As BreakpointEventArgs)
             RaiseEvent AfterSalesQuoteProcess(transaction, e)
@@ -48,6 +50,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event SalesQuoteCustomRibbonButtonClick As SalesQuoteCustomRibbonButtonClickEventHandler
+        Public Delegate Sub SalesQuoteCustomRibbonButtonClickEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnSalesQuoteCustomRibbonButtonClick(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent SalesQuoteCustomRibbonButtonClick(transaction, e)
@@ -55,6 +58,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event SalesQuoteCellValueChanged As SalesQuoteCellValueChangedEventHandler
+        Public Delegate Sub SalesQuoteCellValueChangedEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointSalesCellValueChangedEventArgs(Of Debtors.Transaction.SalesQuoteLine))
 
         ''' <summary>
         ''' The args are typed to SalesQuoteLine, so handlers get the changed quote line without a
@@ -66,6 +70,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event SalesQuoteDisableCustomCellRepository As SalesQuoteDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesQuoteDisableCustomCellRepositoryEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCellRepositoryEventArgs(Of Debtors.Transaction.SalesQuoteLine))
 
         ''' <summary>
         ''' Disable and Use take the same args type, and nothing here decides which runs first; that
@@ -77,6 +82,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event SalesQuoteUseCustomCellRepository As SalesQuoteUseCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesQuoteUseCustomCellRepositoryEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCellRepositoryEventArgs(Of Debtors.Transaction.SalesQuoteLine))
 
         Public Sub OnSalesQuoteUseCustomCellRepository(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCellRepositoryEventArgs(Of Debtors.Transaction.SalesQuoteLine))
             RaiseEvent SalesQuoteUseCustomCellRepository(transaction, e)
@@ -84,6 +90,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event SalesQuoteUseCustomRepositoryButtonClick As SalesQuoteUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub SalesQuoteUseCustomRepositoryButtonClickEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCellRepositoryClickEventArgs(Of Debtors.Transaction.SalesQuoteLine))
 
         Public Sub OnSalesQuoteUseCustomRepositoryButtonClick(transaction As Debtors.Transaction.SalesQuote, e As BreakpointCellRepositoryClickEventArgs(Of Debtors.Transaction.SalesQuoteLine))
             RaiseEvent SalesQuoteUseCustomRepositoryButtonClick(transaction, e)
@@ -91,6 +98,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event SalesQuoteTotalAdjustmentButtonClick As SalesQuoteTotalAdjustmentButtonClickEventHandler
+        Public Delegate Sub SalesQuoteTotalAdjustmentButtonClickEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointHandleEventArgs)
 
         ''' <summary>
         ''' The args carry a handled state; nothing here reads it after the handlers run.
@@ -109,6 +117,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesQuote")>
         Public Event AfterSalesQuoteOpen As AfterSalesQuoteOpenEventHandler
+        Public Delegate Sub AfterSalesQuoteOpenEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterSalesQuoteOpen(transaction As Debtors.Transaction.SalesQuote, e As BreakpointOpenEventArgs)
             RaiseEvent AfterSalesQuoteOpen(transaction, e)
@@ -116,6 +125,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesQuote")>
         Public Event AfterSalesQuoteAdd As AfterSalesQuoteAddEventHandler
+        Public Delegate Sub AfterSalesQuoteAddEventHandler(transaction As Debtors.Transaction.SalesQuote, e As BreakpointAddEventArgs)
 
         Public Sub OnAfterSalesQuoteAdd(transaction As Debtors.Transaction.SalesQuote, e As BreakpointAddEventArgs)
             RaiseEvent AfterSalesQuoteAdd(transaction, e)
@@ -127,6 +137,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event AfterSalesOrderNew As AfterSalesOrderNewEventHandler
+        Public Delegate Sub AfterSalesOrderNewEventHandler(transaction As Debtors.Transaction.SalesOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterSalesOrderNew(transaction As Debtors.Transaction.SalesOrder, e As BreakpointEventArgs)
             RaiseEvent AfterSalesOrderNew(transaction, e)
@@ -134,6 +145,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event AfterSalesOrderLoaded As AfterSalesOrderLoadedEventHandler
+        Public Delegate Sub AfterSalesOrderLoadedEventHandler(transaction As Debtors.Transaction.SalesOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterSalesOrderLoaded(transaction As Debtors.Transaction.SalesOrder, e As BreakpointEventArgs)
             RaiseEvent AfterSalesOrderLoaded(transaction, e)

@@ -15,6 +15,7 @@ Namespace Admin.Breakpoints
         ' Sales Order Customer Changed
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderCustomerChanged As SalesOrderCustomerChangedEventHandler
+        Public Delegate Sub SalesOrderCustomerChangedEventHandler(transaction As SalesOrder, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' RaiseEvent does nothing when no add-in has subscribed, so every On method here can be
@@ -28,6 +29,7 @@ Namespace Admin.Breakpoints
         ' Sales Order Save
         <BreakpointEventCategory("SalesOrder")>
         Public Event BeforeSalesOrderSave As BeforeSalesOrderSaveEventHandler
+        Public Delegate Sub BeforeSalesOrderSaveEventHandler(transaction As SalesOrder, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Every handler gets the same args object, in subscription order, so a later handler sees
@@ -40,6 +42,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event AfterSalesOrderSave As AfterSalesOrderSaveEventHandler
+        Public Delegate Sub AfterSalesOrderSaveEventHandler(transaction As SalesOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterSalesOrderSave(ByVal transaction As SalesOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterSalesOrderSave(transaction, e)
@@ -48,6 +51,7 @@ Namespace Admin.Breakpoints
         ' Sales Order Process
         <BreakpointEventCategory("SalesOrder")>
         Public Event BeforeSalesOrderProcess As BeforeSalesOrderProcessEventHandler
+        Public Delegate Sub BeforeSalesOrderProcessEventHandler(transaction As SalesOrder, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' This follows the same rule as the save hook. The caller must inspect e after this
@@ -59,6 +63,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event AfterSalesOrderProcess As AfterSalesOrderProcessEventHandler
+        Public Delegate Sub AfterSalesOrderProcessEventHandler(transaction As SalesOrder, e As BreakpointEventArgs)
 
         Public Sub OnAfterSalesOrderProcess(ByVal transaction As SalesOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterSalesOrderProcess(transaction, e)
@@ -79,6 +84,7 @@ Namespace Admin.Breakpoints
         ' Sales Order Custom Ribbon Button Click
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderCustomRibbonButtonClick As SalesOrderCustomRibbonButtonClickEventHandler
+        Public Delegate Sub SalesOrderCustomRibbonButtonClickEventHandler(transaction As SalesOrder, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnSalesOrderCustomRibbonButtonClick(ByVal transaction As SalesOrder, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent SalesOrderCustomRibbonButtonClick(transaction, e)
@@ -91,6 +97,7 @@ Namespace Admin.Breakpoints
         ' Sales Order Account Changed
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderAccountChanged As SalesOrderAccountChangedEventHandler
+        Public Delegate Sub SalesOrderAccountChangedEventHandler(transaction As SalesOrder, e As BreakpointEventArgs)
 
         Public Sub OnSalesOrderAccountChanged(ByVal transaction As SalesOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent SalesOrderAccountChanged(transaction, e)
@@ -101,6 +108,7 @@ Namespace Admin.Breakpoints
 #Region "Detail Events"
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderCellValueChanged As SalesOrderCellValueChangedEventHandler
+        Public Delegate Sub SalesOrderCellValueChangedEventHandler(transaction As SalesOrder, e As BreakpointSalesCellValueChangedEventArgs(Of SalesOrderLine))
 
         ''' <summary>
         ''' The args are typed to SalesOrderLine, so handlers get sales order lines without casting.
@@ -111,6 +119,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderDisableCustomCellRepository As SalesOrderDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesOrderDisableCustomCellRepositoryEventHandler(transaction As SalesOrder, e As BreakpointCellRepositoryEventArgs(Of SalesOrderLine))
 
         ''' <summary>
         ''' The disable and use hooks share one args type. Only the event raised tells a handler
@@ -122,6 +131,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderUseCustomCellRepository As SalesOrderUseCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesOrderUseCustomCellRepositoryEventHandler(transaction As SalesOrder, e As BreakpointCellRepositoryEventArgs(Of SalesOrderLine))
 
         Public Sub OnSalesOrderUseCustomCellRepository(ByVal transaction As SalesOrder, ByVal e As BreakpointCellRepositoryEventArgs(Of SalesOrderLine))
             RaiseEvent SalesOrderUseCustomCellRepository(transaction, e)
@@ -129,6 +139,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderUseCustomRepositoryButtonClick As SalesOrderUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub SalesOrderUseCustomRepositoryButtonClickEventHandler(transaction As SalesOrder, e As BreakpointCellRepositoryClickEventArgs(Of SalesOrderLine))
 
         Public Sub OnSalesOrderUseCustomRepositoryButtonClick(ByVal transaction As SalesOrder, ByVal e As BreakpointCellRepositoryClickEventArgs(Of SalesOrderLine))
             RaiseEvent SalesOrderUseCustomRepositoryButtonClick(transaction, e)
@@ -138,6 +149,7 @@ Namespace Admin.Breakpoints
         ' Sales Order Total Adjustment
         <BreakpointEventCategory("SalesOrder")>
         Public Event SalesOrderTotalAdjustmentButtonClick As SalesOrderTotalAdjustmentButtonClickEventHandler
+        Public Delegate Sub SalesOrderTotalAdjustmentButtonClickEventHandler(transaction As SalesOrder, e As BreakpointHandleEventArgs)
 
         Public Sub OnSalesOrderTotalAdjustmentButtonClick(ByVal transaction As SalesOrder, ByVal e As BreakpointHandleEventArgs)
             RaiseEvent SalesOrderTotalAdjustmentButtonClick(transaction, e)

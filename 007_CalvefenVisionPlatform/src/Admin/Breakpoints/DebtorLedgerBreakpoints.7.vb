@@ -8,6 +8,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesDelivery")>
     Public Event SalesDeliveryUseCustomCellRepository As SalesDeliveryUseCustomCellRepositoryEventHandler
+    Public Delegate Sub SalesDeliveryUseCustomCellRepositoryEventHandler(transaction As SalesDelivery, e As BreakpointCellRepositoryEventArgs(Of SalesDeliveryLine))
 
     ''' <summary>
     ''' Every subscriber gets the same e, so a repository set by one handler can be replaced by a
@@ -19,6 +20,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesDelivery")>
     Public Event SalesDeliveryUseCustomRepositoryButtonClick As SalesDeliveryUseCustomRepositoryButtonClickEventHandler
+    Public Delegate Sub SalesDeliveryUseCustomRepositoryButtonClickEventHandler(transaction As SalesDelivery, e As BreakpointCellRepositoryClickEventArgs(Of SalesDeliveryLine))
 
     ''' <summary>
     ''' Handlers run on the caller's thread before this returns, so anything they change on e or the
@@ -30,6 +32,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesDelivery")>
     Public Event SalesDeliveryTotalAdjustmentButtonClick As SalesDeliveryTotalAdjustmentButtonClickEventHandler
+    Public Delegate Sub SalesDeliveryTotalAdjustmentButtonClickEventHandler(transaction As SalesDelivery, e As BreakpointHandleEventArgs)
 
     Public Sub OnSalesDeliveryTotalAdjustmentButtonClick(transaction As SalesDelivery, ByVal e As BreakpointHandleEventArgs)
         RaiseEvent SalesDeliveryTotalAdjustmentButtonClick(transaction, e)
@@ -37,6 +40,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesDelivery")>
     Public Event AfterSalesDeliveryOpen As AfterSalesDeliveryOpenEventHandler
+    Public Delegate Sub AfterSalesDeliveryOpenEventHandler(transaction As SalesDelivery, e As BreakpointOpenEventArgs)
 
     Public Sub OnAfterSalesDeliveryOpen(transaction As SalesDelivery, ByVal e As BreakpointOpenEventArgs)
         RaiseEvent AfterSalesDeliveryOpen(transaction, e)
@@ -44,6 +48,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesDelivery")>
     Public Event AfterSalesDeliveryAdd As AfterSalesDeliveryAddEventHandler
+    Public Delegate Sub AfterSalesDeliveryAddEventHandler(transaction As SalesDelivery, e As BreakpointAddEventArgs)
 
     Public Sub OnAfterSalesDeliveryAdd(transaction As SalesDelivery, ByVal e As BreakpointAddEventArgs)
         RaiseEvent AfterSalesDeliveryAdd(transaction, e)
@@ -55,6 +60,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event AfterSalesPickNew As AfterSalesPickNewEventHandler
+    Public Delegate Sub AfterSalesPickNewEventHandler(transaction As SalesPick, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesPickNew(transaction As SalesPick, ByVal e As BreakpointEventArgs)
         RaiseEvent AfterSalesPickNew(transaction, e)
@@ -62,6 +68,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event AfterSalesPickLoaded As AfterSalesPickLoadedEventHandler
+    Public Delegate Sub AfterSalesPickLoadedEventHandler(transaction As SalesPick, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesPickLoaded(transaction As SalesPick, ByVal e As BreakpointEventArgs)
         RaiseEvent AfterSalesPickLoaded(transaction, e)
@@ -69,6 +76,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event BeforeSalesPickSave As BeforeSalesPickSaveEventHandler
+    Public Delegate Sub BeforeSalesPickSaveEventHandler(transaction As SalesPick, e As BreakpointCancelEventArgs)
 
     ''' <summary>
     ''' Handlers run synchronously, in subscription order, before this returns, so the caller can
@@ -81,6 +89,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event AfterSalesPickSave As AfterSalesPickSaveEventHandler
+    Public Delegate Sub AfterSalesPickSaveEventHandler(transaction As SalesPick, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesPickSave(transaction As SalesPick, ByVal e As BreakpointEventArgs)
         RaiseEvent AfterSalesPickSave(transaction, e)
@@ -88,6 +97,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event BeforeSalesPickProcess As BeforeSalesPickProcessEventHandler
+    Public Delegate Sub BeforeSalesPickProcessEventHandler(transaction As SalesPick, e As BreakpointCancelEventArgs)
 
     ''' <summary>
     ''' Every handler gets the same e, so a later handler sees, and can overwrite, what an earlier
@@ -99,6 +109,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event AfterSalesPickProcess As AfterSalesPickProcessEventHandler
+    Public Delegate Sub AfterSalesPickProcessEventHandler(transaction As SalesPick, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesPickProcess(transaction As SalesPick, ByVal e As BreakpointEventArgs)
         RaiseEvent AfterSalesPickProcess(transaction, e)
@@ -117,6 +128,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event SalesPickCustomRibbonButtonClick As SalesPickCustomRibbonButtonClickEventHandler
+    Public Delegate Sub SalesPickCustomRibbonButtonClickEventHandler(transaction As SalesPick, e As BreakpointCustomRibbonButtonClickEventArgs)
 
     Public Sub OnSalesPickCustomRibbonButtonClick(transaction As SalesPick, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
         RaiseEvent SalesPickCustomRibbonButtonClick(transaction, e)
@@ -124,6 +136,7 @@ Partial Public Class DebtorLedgerBreakpoints
 
     <BreakpointEventCategory("SalesPick")>
     Public Event SalesPickCellValueChanged As SalesPickCellValueChangedEventHandler
+    Public Delegate Sub SalesPickCellValueChangedEventHandler(transaction As Debtors.Transaction.SalesPick, e As BreakpointCellValueChangedEventArgs(Of Debtors.Transaction.SalesPickLine))
 
 #End Region
 

@@ -22,6 +22,7 @@ Namespace Admin.Breakpoints
     ''' </summary>
     <BreakpointEventCategory("SalesPick")>
     Public Event SalesPickDisableCustomCellRepository As SalesPickDisableCustomCellRepositoryEventHandler
+    Public Delegate Sub SalesPickDisableCustomCellRepositoryEventHandler(transaction As Debtors.Transaction.SalesPick, e As BreakpointCellRepositoryEventArgs(Of Debtors.Transaction.SalesPickLine))
 
     ''' <summary>
     ''' This and the next hook take the same argument type. The summaries give this one the
@@ -39,6 +40,7 @@ Namespace Admin.Breakpoints
     ''' </summary>
     <BreakpointEventCategory("SalesPick")>
     Public Event SalesPickUseCustomCellRepository As SalesPickUseCustomCellRepositoryEventHandler
+    Public Delegate Sub SalesPickUseCustomCellRepositoryEventHandler(transaction As Debtors.Transaction.SalesPick, e As BreakpointCellRepositoryEventArgs(Of Debtors.Transaction.SalesPickLine))
 
     Public Sub OnSalesPickUseCustomCellRepository(transaction As Debtors.Transaction.SalesPick,
                                                   e As BreakpointCellRepositoryEventArgs(Of Debtors.Transaction.SalesPickLine))
@@ -50,6 +52,7 @@ Namespace Admin.Breakpoints
     ''' </summary>
     <BreakpointEventCategory("SalesPick")>
     Public Event SalesPickUseCustomRepositoryButtonClick As SalesPickUseCustomRepositoryButtonClickEventHandler
+    Public Delegate Sub SalesPickUseCustomRepositoryButtonClickEventHandler(transaction As Debtors.Transaction.SalesPick, e As BreakpointCellRepositoryClickEventArgs(Of Debtors.Transaction.SalesPickLine))
 
     Public Sub OnSalesPickUseCustomRepositoryButtonClick(transaction As Debtors.Transaction.SalesPick,
                                                   e As BreakpointCellRepositoryClickEventArgs(Of Debtors.Transaction.SalesPickLine))
@@ -57,6 +60,7 @@ Namespace Admin.Breakpoints
     End Sub
     <BreakpointEventCategory("SalesPick")>
     Public Event AfterSalesPickOpen As AfterSalesPickOpenEventHandler
+    Public Delegate Sub AfterSalesPickOpenEventHandler(transaction As Debtors.Transaction.SalesPick, e As BreakpointOpenEventArgs)
 
     Public Sub OnAfterSalesPickOpen(transaction As Debtors.Transaction.SalesPick,
                                            e As BreakpointOpenEventArgs)
@@ -69,6 +73,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event AfterSalesInvoiceNew As AfterSalesInvoiceNewEventHandler
+    Public Delegate Sub AfterSalesInvoiceNewEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesInvoiceNew(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointEventArgs)
@@ -77,6 +82,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event AfterSalesInvoiceLoaded As AfterSalesInvoiceLoadedEventHandler
+    Public Delegate Sub AfterSalesInvoiceLoadedEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesInvoiceLoaded(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointEventArgs)
@@ -85,6 +91,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event SalesInvoiceCustomerChanged As SalesInvoiceCustomerChangedEventHandler
+    Public Delegate Sub SalesInvoiceCustomerChangedEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointEventArgs)
 
     Public Sub OnSalesInvoiceCustomerChanged(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointEventArgs)
@@ -93,6 +100,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event BeforeSalesInvoiceSave As BeforeSalesInvoiceSaveEventHandler
+    Public Delegate Sub BeforeSalesInvoiceSaveEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointCancelEventArgs)
 
     ''' <summary>
     ''' Only the Before hooks take BreakpointCancelEventArgs. RaiseEvent returns no value, so any
@@ -105,6 +113,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event AfterSalesInvoiceSave As AfterSalesInvoiceSaveEventHandler
+    Public Delegate Sub AfterSalesInvoiceSaveEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesInvoiceSave(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointEventArgs)
@@ -113,6 +122,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event BeforeSalesInvoiceProcess As BeforeSalesInvoiceProcessEventHandler
+    Public Delegate Sub BeforeSalesInvoiceProcessEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointCancelEventArgs)
 
     Public Sub OnBeforeSalesInvoiceProcess(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointCancelEventArgs)
@@ -121,6 +131,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event AfterSalesInvoiceProcess As AfterSalesInvoiceProcessEventHandler
+    Public Delegate Sub AfterSalesInvoiceProcessEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointEventArgs)
 
     Public Sub OnAfterSalesInvoiceProcess(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointEventArgs)
@@ -129,6 +140,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("SalesInvoice")>
     Public Event BeforeSalesInvoicePayAndProcess As BeforeSalesInvoicePayAndProcessEventHandler
+    Public Delegate Sub BeforeSalesInvoicePayAndProcessEventHandler(transaction As Debtors.Transaction.SalesInvoice, e As BreakpointCancelEventArgs)
 
     Public Sub OnBeforeSalesInvoicePayAndProcess(transaction As Debtors.Transaction.SalesInvoice,
                                            e As BreakpointCancelEventArgs)

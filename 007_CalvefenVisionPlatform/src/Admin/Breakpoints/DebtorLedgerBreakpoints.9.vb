@@ -16,6 +16,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event SalesInvoiceCustomRibbonButtonClick As SalesInvoiceCustomRibbonButtonClickEventHandler
+        Public Delegate Sub SalesInvoiceCustomRibbonButtonClickEventHandler(transaction As SalesInvoice, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         ''' <summary>
         ''' Handles firing the SI extra button click event
@@ -37,6 +38,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event SalesInvoiceCellValueChanged As SalesInvoiceCellValueChangedEventHandler
+        Public Delegate Sub SalesInvoiceCellValueChangedEventHandler(transaction As SalesInvoice, e As BreakpointSalesDeliveryInvoiceCellValueChangedEventArgs(Of SalesInvoiceLine))
 
         ''' <summary>
         ''' Handles firing the SI cell value changed event
@@ -57,6 +59,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event SalesInvoiceDisableCustomCellRepository As SalesInvoiceDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesInvoiceDisableCustomCellRepositoryEventHandler(transaction As SalesInvoice, e As BreakpointCellRepositoryEventArgs(Of SalesInvoiceLine))
 
         ''' <summary>
         ''' Raises event to disable a custom cell repository
@@ -78,6 +81,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event SalesInvoiceUseCustomCellRepository As SalesInvoiceUseCustomCellRepositoryEventHandler
+        Public Delegate Sub SalesInvoiceUseCustomCellRepositoryEventHandler(transaction As SalesInvoice, e As BreakpointCellRepositoryEventArgs(Of SalesInvoiceLine))
 
         ''' <summary>
         ''' Raises event to use a custom cell repository
@@ -94,6 +98,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event SalesInvoiceUseCustomRepositoryButtonClick As SalesInvoiceUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub SalesInvoiceUseCustomRepositoryButtonClickEventHandler(transaction As SalesInvoice, e As BreakpointCellRepositoryClickEventArgs(Of SalesInvoiceLine))
 
         ''' <summary>
         ''' Raises event when a custom cell repository button is clicked
@@ -117,6 +122,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event SalesInvoiceTotalAdjustmentButtonClick As SalesInvoiceTotalAdjustmentButtonClickEventHandler
+        Public Delegate Sub SalesInvoiceTotalAdjustmentButtonClickEventHandler(transaction As SalesInvoice, e As BreakpointHandleEventArgs)
 
         ''' <summary>
         ''' Raises event if required to adjust system calculated total is made
@@ -142,6 +148,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event AfterSalesInvoiceOpen As AfterSalesInvoiceOpenEventHandler
+        Public Delegate Sub AfterSalesInvoiceOpenEventHandler(transaction As SalesInvoice, e As BreakpointOpenEventArgs)
 
         ''' <summary>
         ''' Raises event after existing Sales Invoice loaded
@@ -163,6 +170,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesInvoice")>
         Public Event AfterSalesInvoiceAdd As AfterSalesInvoiceAddEventHandler
+        Public Delegate Sub AfterSalesInvoiceAddEventHandler(transaction As SalesInvoice, e As BreakpointAddEventArgs)
 
         ''' <summary>
         ''' Raises event after new Sales Invoice created
@@ -191,6 +199,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesReturn")>
         Public Event AfterSalesReturnNew As AfterSalesReturnNewEventHandler
+        Public Delegate Sub AfterSalesReturnNewEventHandler(transaction As SalesReturn, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raises event after new Sales Return created
@@ -212,6 +221,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesReturn")>
         Public Event AfterSalesReturnLoaded As AfterSalesReturnLoadedEventHandler
+        Public Delegate Sub AfterSalesReturnLoadedEventHandler(transaction As SalesReturn, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raises event after existing Sales Return loaded
@@ -233,6 +243,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesReturn")>
         Public Event SalesReturnCustomerChanged As SalesReturnCustomerChangedEventHandler
+        Public Delegate Sub SalesReturnCustomerChangedEventHandler(transaction As SalesReturn, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raises event after Sales Return customer changed
@@ -254,6 +265,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesReturn")>
         Public Event BeforeSalesReturnSave As BeforeSalesReturnSaveEventHandler
+        Public Delegate Sub BeforeSalesReturnSaveEventHandler(transaction As SalesReturn, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Raises event before Sales Return saved
@@ -279,6 +291,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("SalesReturn")>
         Public Event AfterSalesReturnSave As AfterSalesReturnSaveEventHandler
+        Public Delegate Sub AfterSalesReturnSaveEventHandler(transaction As SalesReturn, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Event raised after existing Sales Return saved

@@ -107,6 +107,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event AfterPeriodicBillNew As AfterPeriodicBillNewEventHandler
+        Public Delegate Sub AfterPeriodicBillNewEventHandler(bill As Calvefen.Vision.Platform.Debtors.Transaction.PeriodicBill, e As BreakpointEventArgs)
 
         Public Sub OnAfterPeriodicBillNew(ByVal bill As Calvefen.Vision.Platform.Debtors.Transaction.PeriodicBill, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterPeriodicBillNew(bill, e)
@@ -114,6 +115,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event AfterPeriodicBillLoaded As AfterPeriodicBillLoadedEventHandler
+        Public Delegate Sub AfterPeriodicBillLoadedEventHandler(bill As Calvefen.Vision.Platform.Debtors.Transaction.PeriodicBill, e As BreakpointEventArgs)
 
         Public Sub OnAfterPeriodicBillLoaded(ByVal bill As Calvefen.Vision.Platform.Debtors.Transaction.PeriodicBill, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterPeriodicBillLoaded(bill, e)
@@ -122,6 +124,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("PeriodicBill")>
         Public Event BeforePeriodicBillSave As BeforePeriodicBillSaveEventHandler
+        Public Delegate Sub BeforePeriodicBillSaveEventHandler(bill As Calvefen.Vision.Platform.Debtors.Transaction.PeriodicBill, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' The same cancel rule as customer saves applies.

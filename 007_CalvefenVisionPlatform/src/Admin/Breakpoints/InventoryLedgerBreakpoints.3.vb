@@ -9,14 +9,19 @@ Namespace Admin.Breakpoints
 #Region "Events"
         <BreakpointEventCategory("Stocktake")>
         Public Event AfterStocktakeLoaded As AfterStocktakeLoadedEventHandler
+        Public Delegate Sub AfterStocktakeLoadedEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointEventArgs)
         <BreakpointEventCategory("Stocktake")>
         Public Event BeforeStocktakeSave As BeforeStocktakeSaveEventHandler
+        Public Delegate Sub BeforeStocktakeSaveEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointCancelEventArgs)
         <BreakpointEventCategory("Stocktake")>
         Public Event AfterStocktakeSave As AfterStocktakeSaveEventHandler
+        Public Delegate Sub AfterStocktakeSaveEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointEventArgs)
         <BreakpointEventCategory("Stocktake")>
         Public Event BeforeStocktakeProcess As BeforeStocktakeProcessEventHandler
+        Public Delegate Sub BeforeStocktakeProcessEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointCancelEventArgs)
         <BreakpointEventCategory("Stocktake")>
         Public Event AfterStocktakeProcess As AfterStocktakeProcessEventHandler
+        Public Delegate Sub AfterStocktakeProcessEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointEventArgs)
 #End Region
 
 #Region "Raisers"
@@ -71,6 +76,7 @@ Namespace Admin.Breakpoints
 #Region "Click"
         <BreakpointEventCategory("Stocktake")>
         Public Event StocktakeCustomRibbonButtonClick As StocktakeCustomRibbonButtonClickEventHandler
+        Public Delegate Sub StocktakeCustomRibbonButtonClickEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         ''' <summary>
         ''' The clicked button arrives in e, so every subscriber receives every click and must check
@@ -85,6 +91,7 @@ Namespace Admin.Breakpoints
 #Region "Open"
         <BreakpointEventCategory("Stocktake")>
         Public Event AfterStocktakeOpen As AfterStocktakeOpenEventHandler
+        Public Delegate Sub AfterStocktakeOpenEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterStocktakeOpen(ByVal transaction As Inventory.Transaction.Stocktake, ByVal e As BreakpointOpenEventArgs)
             RaiseEvent AfterStocktakeOpen(transaction, e)
@@ -94,6 +101,7 @@ Namespace Admin.Breakpoints
 #Region "Add"
         <BreakpointEventCategory("Stocktake")>
         Public Event AfterStocktakeAdd As AfterStocktakeAddEventHandler
+        Public Delegate Sub AfterStocktakeAddEventHandler(transaction As Inventory.Transaction.Stocktake, e As BreakpointAddEventArgs)
 
         Public Sub OnAfterStocktakeAdd(ByVal transaction As Inventory.Transaction.Stocktake, ByVal e As BreakpointAddEventArgs)
             RaiseEvent AfterStocktakeAdd(transaction, e)
@@ -106,18 +114,24 @@ Namespace Admin.Breakpoints
 #Region "Events"
         <BreakpointEventCategory("StockTransfer")>
         Public Event AfterStockTransferNew As AfterStockTransferNewEventHandler
+        Public Delegate Sub AfterStockTransferNewEventHandler(transaction As Inventory.Transaction.StockTransfer, e As BreakpointEventArgs)
         <BreakpointEventCategory("StockTransfer")>
         Public Event AfterStockTransferLoaded As AfterStockTransferLoadedEventHandler
+        Public Delegate Sub AfterStockTransferLoadedEventHandler(transaction As Inventory.Transaction.StockTransfer, e As BreakpointEventArgs)
 
         <BreakpointEventCategory("StockTransfer")>
         Public Event BeforeStockTransferSave As BeforeStockTransferSaveEventHandler
+        Public Delegate Sub BeforeStockTransferSaveEventHandler(transaction As Inventory.Transaction.StockTransfer, e As BreakpointCancelEventArgs)
         <BreakpointEventCategory("StockTransfer")>
         Public Event AfterStockTransferSave As AfterStockTransferSaveEventHandler
+        Public Delegate Sub AfterStockTransferSaveEventHandler(transaction As Inventory.Transaction.StockTransfer, e As BreakpointEventArgs)
 
         <BreakpointEventCategory("StockTransfer")>
         Public Event BeforeStockTransferProcess As BeforeStockTransferProcessEventHandler
+        Public Delegate Sub BeforeStockTransferProcessEventHandler(transaction As Inventory.Transaction.StockTransfer, e As BreakpointCancelEventArgs)
         <BreakpointEventCategory("StockTransfer")>
         Public Event AfterStockTransferProcess As AfterStockTransferProcessEventHandler
+        Public Delegate Sub AfterStockTransferProcessEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointEventArgs)
 
 #End Region
 

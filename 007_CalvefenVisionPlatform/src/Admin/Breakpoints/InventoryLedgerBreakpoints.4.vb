@@ -43,6 +43,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: StockTransferCustomRibbonButtonClick "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event StockTransferCustomRibbonButtonClick As StockTransferCustomRibbonButtonClickEventHandler
+    Public Delegate Sub StockTransferCustomRibbonButtonClickEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointCustomRibbonButtonClickEventArgs)
 
     Public Sub OnStockTransferCustomRibbonButtonClick(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, _
                                 ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
@@ -55,6 +56,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: StockTransferCellValueChanged "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event StockTransferCellValueChanged As StockTransferCellValueChangedEventHandler
+    Public Delegate Sub StockTransferCellValueChangedEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointCellValueChangedEventArgs(Of Calvefen.Vision.Platform.Inventory.Transaction.StockTransferLine))
 
     ''' <summary>
     ''' The arguments are typed to StockTransferLine, so handlers get the line row as that type
@@ -71,6 +73,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: StockTransferDisableCustomCellRepository "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event StockTransferDisableCustomCellRepository As StockTransferDisableCustomCellRepositoryEventHandler
+    Public Delegate Sub StockTransferDisableCustomCellRepositoryEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Inventory.Transaction.StockTransferLine))
 
     ''' <summary>
     ''' Both the disable and the use cell-repository events take the same argument type. Handlers
@@ -88,6 +91,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: StockTransferUseCustomCellRepository "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event StockTransferUseCustomCellRepository As StockTransferUseCustomCellRepositoryEventHandler
+    Public Delegate Sub StockTransferUseCustomCellRepositoryEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Inventory.Transaction.StockTransferLine))
 
     Public Sub OnStockTransferUseCustomCellRepository(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, _
                                 ByVal e As BreakpointCellRepositoryEventArgs(Of Calvefen.Vision.Platform.Inventory.Transaction.StockTransferLine))
@@ -100,6 +104,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: StockTransferUseCustomRepositoryButtonClick "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event StockTransferUseCustomRepositoryButtonClick As StockTransferUseCustomRepositoryButtonClickEventHandler
+    Public Delegate Sub StockTransferUseCustomRepositoryButtonClickEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointCellRepositoryClickEventArgs(Of Calvefen.Vision.Platform.Inventory.Transaction.StockTransferLine))
 
     ''' <summary>
     ''' This click event carries repository-click arguments typed to StockTransferLine, separate
@@ -116,6 +121,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: AfterStockTransferOpen "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event AfterStockTransferOpen As AfterStockTransferOpenEventHandler
+    Public Delegate Sub AfterStockTransferOpenEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointOpenEventArgs)
 
     Public Sub OnAfterStockTransferOpen(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, _
                                 ByVal e As BreakpointOpenEventArgs)
@@ -128,6 +134,7 @@ Partial Public Class InventoryLedgerBreakpoints
 #Region " Event: AfterStockTransferAdd "
     <BreakpointEventCategory("StockTransfer")> _
     Public Event AfterStockTransferAdd As AfterStockTransferAddEventHandler
+    Public Delegate Sub AfterStockTransferAddEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, e As BreakpointAddEventArgs)
 
     Public Sub OnAfterStockTransferAdd(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.StockTransfer, _
                                 ByVal e As BreakpointAddEventArgs)

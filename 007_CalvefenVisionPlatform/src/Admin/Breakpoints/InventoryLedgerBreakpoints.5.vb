@@ -68,18 +68,21 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event AfterManufactureOrderNew As AfterManufactureOrderNewEventHandler
+        Public Delegate Sub AfterManufactureOrderNewEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointEventArgs)
         Public Sub OnAfterManufactureOrderNew(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterManufactureOrderNew(transaction, e)
         End Sub
 
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event AfterManufactureOrderLoaded As AfterManufactureOrderLoadedEventHandler
+        Public Delegate Sub AfterManufactureOrderLoadedEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointEventArgs)
         Public Sub OnAfterManufactureOrderLoaded(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterManufactureOrderLoaded(transaction, e)
         End Sub
 
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event BeforeManufactureOrderSave As BeforeManufactureOrderSaveEventHandler
+        Public Delegate Sub BeforeManufactureOrderSaveEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' This follows the same rule as the assembly save hook. Handlers finish before the save
         ''' continues, and an exception thrown in any handler reaches the caller.
@@ -90,12 +93,14 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event AfterManufactureOrderSave As AfterManufactureOrderSaveEventHandler
+        Public Delegate Sub AfterManufactureOrderSaveEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointEventArgs)
         Public Sub OnAfterManufactureOrderSave(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterManufactureOrderSave(transaction, e)
         End Sub
 
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event BeforeManufactureOrderProcess As BeforeManufactureOrderProcessEventHandler
+        Public Delegate Sub BeforeManufactureOrderProcessEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' Processing is hooked separately from saving, so a handler attached only to the save
         ''' events never runs here.
@@ -106,6 +111,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event AfterManufactureOrderProcess As AfterManufactureOrderProcessEventHandler
+        Public Delegate Sub AfterManufactureOrderProcessEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointEventArgs)
         Public Sub OnAfterManufactureOrderProcess(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterManufactureOrderProcess(transaction, e)
         End Sub
@@ -121,6 +127,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ManufactureOrder")>
         Public Event ManufactureOrderCustomRibbonButtonClick As ManufactureOrderCustomRibbonButtonClickEventHandler
+        Public Delegate Sub ManufactureOrderCustomRibbonButtonClickEventHandler(transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, e As BreakpointCustomRibbonButtonClickEventArgs)
         Public Sub OnManufactureOrderCustomRibbonButtonClick(ByVal transaction As Calvefen.Vision.Platform.Inventory.Transaction.ManufactureOrder, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent ManufactureOrderCustomRibbonButtonClick(transaction, e)
         End Sub

@@ -15,6 +15,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointCellValueChangedEventArgs(Of T)"/> object.</param>
     <BreakpointEventCategory("ManufactureOrder")>
     Public Event ManufactureOrderCellValueChanged As ManufactureOrderCellValueChangedEventHandler
+    Public Delegate Sub ManufactureOrderCellValueChangedEventHandler(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellValueChangedEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
 
     Public Sub OnManufactureOrderCellValueChanged(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellValueChangedEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
         ' With no handler attached, RaiseEvent does nothing, so no check for subscribers is needed
@@ -29,6 +30,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointCellRepositoryEventArgs(Of T)"/> object.</param>
     <BreakpointEventCategory("ManufactureOrder")>
     Public Event ManufactureOrderDisableCustomCellRepository As ManufactureOrderDisableCustomCellRepositoryEventHandler
+    Public Delegate Sub ManufactureOrderDisableCustomCellRepositoryEventHandler(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellRepositoryEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
 
     Public Sub OnManufactureOrderDisableCustomCellRepository(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellRepositoryEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
         ' This event and the use event below take the same args type; only which event is raised
@@ -43,6 +45,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointCellRepositoryEventArgs(Of T)"/> object.</param>
     <BreakpointEventCategory("ManufactureOrder")>
     Public Event ManufactureOrderUseCustomCellRepository As ManufactureOrderUseCustomCellRepositoryEventHandler
+    Public Delegate Sub ManufactureOrderUseCustomCellRepositoryEventHandler(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellRepositoryEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
 
     Public Sub OnManufactureOrderUseCustomCellRepository(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellRepositoryEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
         RaiseEvent ManufactureOrderUseCustomCellRepository(transaction, e)
@@ -55,6 +58,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointCellRepositoryClickEventArgs(Of T)"/> object.</param>
     <BreakpointEventCategory("ManufactureOrder")>
     Public Event ManufactureOrderUseCustomRepositoryButtonClick As ManufactureOrderUseCustomRepositoryButtonClickEventHandler
+    Public Delegate Sub ManufactureOrderUseCustomRepositoryButtonClickEventHandler(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellRepositoryClickEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
 
     Public Sub OnManufactureOrderUseCustomRepositoryButtonClick(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointCellRepositoryClickEventArgs(Of Inventory.Transaction.ManufactureOrderLine))
         ' Handlers are called in the order they were attached with AddHandler, each with the same
@@ -71,6 +75,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointOpenEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureOrder")>
     Public Event AfterManufactureOrderOpen As AfterManufactureOrderOpenEventHandler
+    Public Delegate Sub AfterManufactureOrderOpenEventHandler(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointOpenEventArgs)
 
     Public Sub OnAfterManufactureOrderOpen(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointOpenEventArgs)
         RaiseEvent AfterManufactureOrderOpen(transaction, e)
@@ -83,6 +88,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointAddEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureOrder")>
     Public Event AfterManufactureOrderAdd As AfterManufactureOrderAddEventHandler
+    Public Delegate Sub AfterManufactureOrderAddEventHandler(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointAddEventArgs)
 
     Public Sub OnAfterManufactureOrderAdd(transaction As Inventory.Transaction.ManufactureOrder, e As BreakpointAddEventArgs)
         ' Callers raise this before the order is saved, so handlers must not assume it has been
@@ -101,6 +107,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureIssue")>
     Public Event AfterManufactureIssueNew As AfterManufactureIssueNewEventHandler
+    Public Delegate Sub AfterManufactureIssueNewEventHandler(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
 
     ''' <summary>
     ''' The sender is the new ManufactureIssue, not the ManufactureOrder it was added from.
@@ -116,6 +123,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureIssue")>
     Public Event AfterManufactureIssueLoaded As AfterManufactureIssueLoadedEventHandler
+    Public Delegate Sub AfterManufactureIssueLoadedEventHandler(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
 
     Public Sub OnAfterManufactureIssueLoaded(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
         RaiseEvent AfterManufactureIssueLoaded(transaction, e)
@@ -128,6 +136,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointCancelEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureIssue")>
     Public Event BeforeManufactureIssueSave As BeforeManufactureIssueSaveEventHandler
+    Public Delegate Sub BeforeManufactureIssueSaveEventHandler(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointCancelEventArgs)
 
     Public Sub OnBeforeManufactureIssueSave(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointCancelEventArgs)
         ' This only raises the event and saves nothing. Handlers run one at a time on the calling
@@ -143,6 +152,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureIssue")>
     Public Event AfterManufactureIssueSave As AfterManufactureIssueSaveEventHandler
+    Public Delegate Sub AfterManufactureIssueSaveEventHandler(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
 
     Public Sub OnAfterManufactureIssueSave(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
         ' Callers raise this after the save has finished, so handlers see the transaction as
@@ -157,6 +167,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointCancelEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureIssue")>
     Public Event BeforeManufactureIssueProcess As BeforeManufactureIssueProcessEventHandler
+    Public Delegate Sub BeforeManufactureIssueProcessEventHandler(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointCancelEventArgs)
 
     Public Sub OnBeforeManufactureIssueProcess(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointCancelEventArgs)
         ' This raises the event and processes nothing. The caller must call it before processing,
@@ -171,6 +182,7 @@ Partial Public Class InventoryLedgerBreakpoints
     ''' <param name="e">e is the <see cref="BreakpointEventArgs"/> object.</param>
     <BreakpointEventCategory("ManufactureIssue")>
     Public Event AfterManufactureIssueProcess As AfterManufactureIssueProcessEventHandler
+    Public Delegate Sub AfterManufactureIssueProcessEventHandler(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
 
     Public Sub OnAfterManufactureIssueProcess(transaction As Inventory.Transaction.ManufactureIssue, e As BreakpointEventArgs)
         ' Callers raise this after processing has finished; it pairs with the before event above.

@@ -15,6 +15,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event AfterManufactureReturnLoaded As AfterManufactureReturnLoadedEventHandler
+        Public Delegate Sub AfterManufactureReturnLoadedEventHandler(transaction As ManufactureReturn, e As BreakpointEventArgs)
         ''' <summary>
         ''' With no handler attached, RaiseEvent does nothing, so the load path must not rely on any
         ''' add-in being present.
@@ -28,6 +29,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event BeforeManufactureReturnSave As BeforeManufactureReturnSaveEventHandler
+        Public Delegate Sub BeforeManufactureReturnSaveEventHandler(transaction As ManufactureReturn, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' Handlers run one after another, in the order they were attached, before this call
         ''' returns. A handler that throws stops any later handlers and passes the exception up to
@@ -44,6 +46,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event AfterManufactureReturnSave As AfterManufactureReturnSaveEventHandler
+        Public Delegate Sub AfterManufactureReturnSaveEventHandler(transaction As ManufactureReturn, e As BreakpointEventArgs)
         Public Sub OnAfterManufactureReturnSave(transaction As ManufactureReturn, e As BreakpointEventArgs)
             RaiseEvent AfterManufactureReturnSave(transaction, e)
         End Sub
@@ -53,6 +56,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event BeforeManufactureReturnProcess As BeforeManufactureReturnProcessEventHandler
+        Public Delegate Sub BeforeManufactureReturnProcessEventHandler(transaction As ManufactureReturn, e As BreakpointCancelEventArgs)
         ''' <summary>
         ''' This works like the save hook. The caller has to check e after this returns and before
         ''' it processes the return.
@@ -66,6 +70,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event AfterManufactureReturnProcess As AfterManufactureReturnProcessEventHandler
+        Public Delegate Sub AfterManufactureReturnProcessEventHandler(transaction As ManufactureReturn, e As BreakpointEventArgs)
         ''' <summary>
         ''' This runs only after processing, so a handler cannot stop it here. It can only react to
         ''' the result.
@@ -93,6 +98,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnCustomRibbonButtonClick As ManufactureReturnCustomRibbonButtonClickEventHandler
+        Public Delegate Sub ManufactureReturnCustomRibbonButtonClickEventHandler(transaction As ManufactureReturn, e As BreakpointCustomRibbonButtonClickEventArgs)
         ''' <summary>
         ''' Event to view or change the custom checkbox value.
         ''' </summary>
@@ -107,6 +113,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnCellValueChanged As ManufactureReturnCellValueChangedEventHandler
+        Public Delegate Sub ManufactureReturnCellValueChangedEventHandler(transaction As ManufactureReturn, e As BreakpointCellValueChangedEventArgs(Of ManufactureReturnLine))
         ''' <summary>
         ''' Event to view or change the value of the field.
         ''' </summary>
@@ -122,6 +129,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnDisableCustomCellRepository As ManufactureReturnDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub ManufactureReturnDisableCustomCellRepositoryEventHandler(transaction As ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of ManufactureReturnLine))
         ''' <summary>
         ''' Event to prevent a custom cell / button on a custom cell.
         ''' </summary>
@@ -136,6 +144,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnUseCustomCellRepository As ManufactureReturnUseCustomCellRepositoryEventHandler
+        Public Delegate Sub ManufactureReturnUseCustomCellRepositoryEventHandler(transaction As ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of ManufactureReturnLine))
         ''' <summary>
         ''' Event to use a custom cell / button on a custom cell.
         ''' </summary>
@@ -148,6 +157,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnUseCustomRepositoryButtonClick As ManufactureReturnUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub ManufactureReturnUseCustomRepositoryButtonClickEventHandler(transaction As ManufactureReturn, e As BreakpointCellRepositoryClickEventArgs(Of ManufactureReturnLine))
         ''' <summary>
         ''' Called when an inline button is pressed (within the same window)
         ''' </summary>
@@ -163,6 +173,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnMaterialsCellValueChanged As ManufactureReturnMaterialsCellValueChangedEventHandler
+        Public Delegate Sub ManufactureReturnMaterialsCellValueChangedEventHandler(transaction As ManufactureReturn, e As BreakpointCellValueChangedEventArgs(Of ManufactureMaterialLine))
         ''' <summary>
         ''' Event to view or change the value of the field.
         ''' </summary>
@@ -177,6 +188,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnMaterialsDisableCustomCellRepository As ManufactureReturnMaterialsDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub ManufactureReturnMaterialsDisableCustomCellRepositoryEventHandler(transaction As Transaction.ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of Transaction.ManufactureMaterialLine))
 #End Region
 
     End Class

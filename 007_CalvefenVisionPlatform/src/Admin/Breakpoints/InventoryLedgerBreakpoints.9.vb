@@ -37,6 +37,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("ManufactureReturn")>
     Public Event ManufactureReturnMaterialsUseCustomCellRepository As ManufactureReturnMaterialsUseCustomCellRepositoryEventHandler
+    Public Delegate Sub ManufactureReturnMaterialsUseCustomCellRepositoryEventHandler(transaction As Transaction.ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of Transaction.ManufactureMaterialLine))
 
     Public Sub OnManufactureReturnMaterialsUseCustomCellRepository(transaction As Transaction.ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of Transaction.ManufactureMaterialLine))
       ' This shares its argument type with the Disable breakpoint above. Whatever a handler sets
@@ -50,6 +51,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("ManufactureReturn")>
     Public Event ManufactureReturnMaterialsUseCustomRepositoryButtonClick As ManufactureReturnMaterialsUseCustomRepositoryButtonClickEventHandler
+    Public Delegate Sub ManufactureReturnMaterialsUseCustomRepositoryButtonClickEventHandler(transaction As Transaction.ManufactureReturn, e As BreakpointCellRepositoryClickEventArgs(Of Transaction.ManufactureMaterialLine))
 
     ''' <summary>
     ''' Handlers run to completion before this returns. A slow or throwing handler therefore holds
@@ -67,6 +69,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("ManufactureReturn")>
     Public Event AfterManufactureReturnOpen As AfterManufactureReturnOpenEventHandler
+    Public Delegate Sub AfterManufactureReturnOpenEventHandler(transaction As Transaction.ManufactureReturn, e As BreakpointOpenEventArgs)
 
     ''' <summary>
     ''' This takes BreakpointOpenEventArgs, not BreakpointCancelEventArgs, which the Before*Save
@@ -85,6 +88,7 @@ Namespace Admin.Breakpoints
 
     <BreakpointEventCategory("ManufactureReturn")>
     Public Event AfterManufactureReturnAdd As AfterManufactureReturnAddEventHandler
+    Public Delegate Sub AfterManufactureReturnAddEventHandler(transaction As Transaction.ManufactureReturn, e As BreakpointAddEventArgs)
 
     ''' <summary>
     ''' The argument type is BreakpointAddEventArgs rather than a cancel type. The Manufacture

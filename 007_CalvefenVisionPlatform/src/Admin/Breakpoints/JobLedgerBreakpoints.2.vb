@@ -42,6 +42,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event AfterJobEstimateNew As AfterJobEstimateNewEventHandler
+        Public Delegate Sub AfterJobEstimateNewEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' RaiseEvent does nothing when there are no subscribers, so each of these raisers can be
@@ -53,6 +54,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event AfterJobEstimateLoaded As AfterJobEstimateLoadedEventHandler
+        Public Delegate Sub AfterJobEstimateLoadedEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobEstimateLoaded(ByVal transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobEstimateLoaded(transaction, e)
@@ -60,6 +62,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event BeforeJobEstimateSave As BeforeJobEstimateSaveEventHandler
+        Public Delegate Sub BeforeJobEstimateSaveEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Handlers run synchronously, one after another in subscription order, all sharing this
@@ -72,6 +75,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event AfterJobEstimateSave As AfterJobEstimateSaveEventHandler
+        Public Delegate Sub AfterJobEstimateSaveEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobEstimateSave(ByVal transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobEstimateSave(transaction, e)
@@ -79,6 +83,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event BeforeJobEstimateProcess As BeforeJobEstimateProcessEventHandler
+        Public Delegate Sub BeforeJobEstimateProcessEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Works like the before-save hook. If a handler throws, the exception leaves this call and
@@ -90,6 +95,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event AfterJobEstimateProcess As AfterJobEstimateProcessEventHandler
+        Public Delegate Sub AfterJobEstimateProcessEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobEstimateProcess(ByVal transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobEstimateProcess(transaction, e)
@@ -97,6 +103,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event JobEstimateJobChanged As JobEstimateJobChangedEventHandler
+        Public Delegate Sub JobEstimateJobChangedEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointEventArgs)
 
         Public Sub OnJobEstimateJobChanged(ByVal transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, ByVal e As BreakpointEventArgs)
             RaiseEvent JobEstimateJobChanged(transaction, e)
@@ -114,6 +121,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event JobEstimateCustomRibbonButtonClick As JobEstimateCustomRibbonButtonClickEventHandler
+        Public Delegate Sub JobEstimateCustomRibbonButtonClickEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnJobEstimateCustomRibbonButtonClick(ByVal transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent JobEstimateCustomRibbonButtonClick(transaction, e)
@@ -121,6 +129,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event JobEstimateCellValueChanged As JobEstimateCellValueChangedEventHandler
+        Public Delegate Sub JobEstimateCellValueChangedEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointCellValueChangedEventArgs(Of JobEstimateLine))
 
         ''' <summary>
         ''' e is typed to JobEstimateLine, so handlers get the estimate line whose cell changed, not
@@ -132,6 +141,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobEstimate")>
         Public Event JobEstimateDisableCustomCellRepository As JobEstimateDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub JobEstimateDisableCustomCellRepositoryEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobEstimate, e As BreakpointCellRepositoryEventArgs(Of JobEstimateLine))
 
         ''' <summary>
         ''' Raised per estimate with line-typed args. With no subscribers nothing is set on e.

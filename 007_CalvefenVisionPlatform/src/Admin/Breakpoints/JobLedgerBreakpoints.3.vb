@@ -14,6 +14,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobEstimate")>
         Public Event JobEstimateUseCustomCellRepository As JobEstimateUseCustomCellRepositoryEventHandler
+        Public Delegate Sub JobEstimateUseCustomCellRepositoryEventHandler(transaction As JobEstimate, e As BreakpointCellRepositoryEventArgs(Of JobEstimateLine))
 
         ''' <summary>
         ''' Provides a breakpoint on Transaction allowing a client to alter the list of repositories for a cell before the cell list is displayed to the user. Use
@@ -21,18 +22,21 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobEstimate")>
         Public Event JobEstimateUseCustomRepositoryButtonClick As JobEstimateUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub JobEstimateUseCustomRepositoryButtonClickEventHandler(transaction As JobEstimate, e As BreakpointCellRepositoryClickEventArgs(Of JobEstimateLine))
 
         ''' <summary>
         ''' Provides a breakpoint on Transaction allowing a client to perform actions after a transaction has been opened from the database or is displayed for a new transaction.
         ''' </summary>
         <BreakpointEventCategory("JobEstimate")>
         Public Event AfterJobEstimateOpen As AfterJobEstimateOpenEventHandler
+        Public Delegate Sub AfterJobEstimateOpenEventHandler(transaction As JobEstimate, e As BreakpointOpenEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint on Transaction allowing a client to perform actions after a transaction has been added to the master list of transactions..
         ''' </summary>
         <BreakpointEventCategory("JobEstimate")>
         Public Event AfterJobEstimateAdd As AfterJobEstimateAddEventHandler
+        Public Delegate Sub AfterJobEstimateAddEventHandler(transaction As JobEstimate, e As BreakpointAddEventArgs)
 
         ''' <summary>
         ''' If a handler throws, the exception reaches the caller of this method and the remaining
@@ -68,36 +72,42 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event AfterTimeSheetNew As AfterTimeSheetNewEventHandler
+        Public Delegate Sub AfterTimeSheetNewEventHandler(transaction As Timesheet, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to perform an action after a saved transaction has been loaded and displayed.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event AfterTimeSheetLoaded As AfterTimeSheetLoadedEventHandler
+        Public Delegate Sub AfterTimeSheetLoadedEventHandler(transaction As Timesheet, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to perform an action before a transaction is saved.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event BeforeTimeSheetSave As BeforeTimeSheetSaveEventHandler
+        Public Delegate Sub BeforeTimeSheetSaveEventHandler(transaction As Timesheet, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to perform an action after a transaction is saved.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event AfterTimeSheetSave As AfterTimeSheetSaveEventHandler
+        Public Delegate Sub AfterTimeSheetSaveEventHandler(transaction As Timesheet, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to perform an action before a transaction is processed.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event BeforeTimeSheetProcess As BeforeTimeSheetProcessEventHandler
+        Public Delegate Sub BeforeTimeSheetProcessEventHandler(transaction As Timesheet, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to perform an action after a transaction is processed.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event AfterTimeSheetProcess As AfterTimeSheetProcessEventHandler
+        Public Delegate Sub AfterTimeSheetProcessEventHandler(transaction As Timesheet, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint that allows clients custom ribbon buttons to be added.
@@ -110,18 +120,21 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event TimeSheetCustomRibbonButtonClick As TimeSheetCustomRibbonButtonClickEventHandler
+        Public Delegate Sub TimeSheetCustomRibbonButtonClickEventHandler(transaction As Timesheet, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to perform an action after a cell value has been modified by the user.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event TimesheetCellValueChanged As TimesheetCellValueChangedEventHandler
+        Public Delegate Sub TimesheetCellValueChangedEventHandler(transaction As Timesheet, e As BreakpointCellValueChangedEventArgs(Of TimesheetLine))
 
         ''' <summary>
         ''' Provides a breakpoint allowing a client to suppress the repositories for a controlled cell in the rapeat.
         ''' </summary>
         <BreakpointEventCategory("TimeSheet")>
         Public Event TimesheetDisableCustomCellRepository As TimesheetDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub TimesheetDisableCustomCellRepositoryEventHandler(transaction As Timesheet, e As BreakpointCellRepositoryEventArgs(Of TimesheetLine))
 
         Public Sub OnAfterTimeSheetNew(ByVal transaction As Timesheet, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterTimeSheetNew(transaction, e)

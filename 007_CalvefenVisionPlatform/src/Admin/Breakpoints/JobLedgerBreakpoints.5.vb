@@ -25,6 +25,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCost")>
         Public Event JobCostUseCustomCellRepository As JobCostUseCustomCellRepositoryEventHandler
+        Public Delegate Sub JobCostUseCustomCellRepositoryEventHandler(transaction As JobCost, e As BreakpointCellRepositoryEventArgs(Of JobCostLine))
 
         ''' <summary>
         ''' Several handlers can write to the same e. With more than one add-in subscribed, the last
@@ -36,6 +37,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCost")>
         Public Event JobCostUseCustomRepositoryButtonClick As JobCostUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub JobCostUseCustomRepositoryButtonClickEventHandler(transaction As JobCost, e As BreakpointCellRepositoryClickEventArgs(Of JobCostLine))
 
         Public Sub OnJobCostUseCustomRepositoryButtonClick(transaction As JobCost, e As BreakpointCellRepositoryClickEventArgs(Of JobCostLine))
             RaiseEvent JobCostUseCustomRepositoryButtonClick(transaction, e)
@@ -43,6 +45,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCost")>
         Public Event AfterJobCostOpen As AfterJobCostOpenEventHandler
+        Public Delegate Sub AfterJobCostOpenEventHandler(transaction As JobCost, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterJobCostOpen(transaction As JobCost, e As BreakpointOpenEventArgs)
             RaiseEvent AfterJobCostOpen(transaction, e)
@@ -50,6 +53,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCost")>
         Public Event AfterJobCostAdd As AfterJobCostAddEventHandler
+        Public Delegate Sub AfterJobCostAddEventHandler(transaction As JobCost, e As BreakpointAddEventArgs)
 
         Public Sub OnAfterJobCostAdd(transaction As JobCost, e As BreakpointAddEventArgs)
             RaiseEvent AfterJobCostAdd(transaction, e)
@@ -57,6 +61,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event AfterJobPreInvoiceNew As AfterJobPreInvoiceNewEventHandler
+        Public Delegate Sub AfterJobPreInvoiceNewEventHandler(transaction As JobPreInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobPreInvoiceNew(transaction As JobPreInvoice, e As BreakpointEventArgs)
             RaiseEvent AfterJobPreInvoiceNew(transaction, e)
@@ -64,6 +69,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event AfterJobPreInvoiceLoaded As AfterJobPreInvoiceLoadedEventHandler
+        Public Delegate Sub AfterJobPreInvoiceLoadedEventHandler(transaction As JobPreInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobPreInvoiceLoaded(transaction As JobPreInvoice, e As BreakpointEventArgs)
             RaiseEvent AfterJobPreInvoiceLoaded(transaction, e)
@@ -71,6 +77,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event BeforeJobPreInvoiceSave As BeforeJobPreInvoiceSaveEventHandler
+        Public Delegate Sub BeforeJobPreInvoiceSaveEventHandler(transaction As JobPreInvoice, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Handlers run one after another on the caller's thread, and all of them share the same e,
@@ -83,6 +90,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event AfterJobPreInvoiceSave As AfterJobPreInvoiceSaveEventHandler
+        Public Delegate Sub AfterJobPreInvoiceSaveEventHandler(transaction As JobPreInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobPreInvoiceSave(transaction As JobPreInvoice, e As BreakpointEventArgs)
             RaiseEvent AfterJobPreInvoiceSave(transaction, e)
@@ -90,6 +98,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event BeforeJobPreInvoiceProcess As BeforeJobPreInvoiceProcessEventHandler
+        Public Delegate Sub BeforeJobPreInvoiceProcessEventHandler(transaction As JobPreInvoice, e As BreakpointCancelEventArgs)
 
         Public Sub OnBeforeJobPreInvoiceProcess(transaction As JobPreInvoice, e As BreakpointCancelEventArgs)
             RaiseEvent BeforeJobPreInvoiceProcess(transaction, e)
@@ -97,6 +106,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event AfterJobPreInvoiceProcess As AfterJobPreInvoiceProcessEventHandler
+        Public Delegate Sub AfterJobPreInvoiceProcessEventHandler(transaction As JobPreInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobPreInvoiceProcess(transaction As JobPreInvoice, e As BreakpointEventArgs)
             RaiseEvent AfterJobPreInvoiceProcess(transaction, e)
@@ -104,6 +114,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event JobPreInvoiceJobChanged As JobPreInvoiceJobChangedEventHandler
+        Public Delegate Sub JobPreInvoiceJobChangedEventHandler(transaction As JobPreInvoice, e As BreakpointEventArgs)
 
         Public Sub OnJobPreInvoiceJobChanged(transaction As JobPreInvoice, e As BreakpointEventArgs)
             RaiseEvent JobPreInvoiceJobChanged(transaction, e)
@@ -111,6 +122,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event BeforeJobPreInvoicePayAndProcess As BeforeJobPreInvoicePayAndProcessEventHandler
+        Public Delegate Sub BeforeJobPreInvoicePayAndProcessEventHandler(transaction As JobPreInvoice, e As BreakpointCancelEventArgs)
 
         Public Sub OnBeforeJobPreInvoicePayAndProcess(transaction As JobPreInvoice, e As BreakpointCancelEventArgs)
             RaiseEvent BeforeJobPreInvoicePayAndProcess(transaction, e)

@@ -13,6 +13,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event JobPreInvoiceCustomRibbonButtonClick As JobPreInvoiceCustomRibbonButtonClickEventHandler
+        Public Delegate Sub JobPreInvoiceCustomRibbonButtonClickEventHandler(transaction As JobPreInvoice, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnJobPreInvoiceCustomRibbonButtonClick(ByVal transaction As JobPreInvoice, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             ' RaiseEvent does nothing when no add-in has subscribed. An exception thrown by a
@@ -22,6 +23,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event JobPreInvoiceCellValueChanged As JobPreInvoiceCellValueChangedEventHandler
+        Public Delegate Sub JobPreInvoiceCellValueChangedEventHandler(transaction As JobPreInvoice, e As BreakpointCellValueChangedEventArgs(Of JobPreInvoiceLine))
 
         ''' <summary>
         ''' The args are parameterised on JobPreInvoiceLine, so handlers get the changed cell's line
@@ -33,6 +35,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobPreInvoice")>
         Public Event AfterJobPreInvoiceOpen As AfterJobPreInvoiceOpenEventHandler
+        Public Delegate Sub AfterJobPreInvoiceOpenEventHandler(transaction As JobPreInvoice, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterJobPreInvoiceOpen(ByVal transaction As JobPreInvoice, ByVal e As BreakpointOpenEventArgs)
             RaiseEvent AfterJobPreInvoiceOpen(transaction, e)
@@ -44,6 +47,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event AfterJobCostedInvoiceNew As AfterJobCostedInvoiceNewEventHandler
+        Public Delegate Sub AfterJobCostedInvoiceNewEventHandler(transaction As JobCostedInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobCostedInvoiceNew(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobCostedInvoiceNew(transaction, e)
@@ -51,6 +55,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event AfterJobCostedInvoiceLoaded As AfterJobCostedInvoiceLoadedEventHandler
+        Public Delegate Sub AfterJobCostedInvoiceLoadedEventHandler(transaction As JobCostedInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobCostedInvoiceLoaded(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobCostedInvoiceLoaded(transaction, e)
@@ -58,6 +63,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event BeforeJobCostedInvoiceSave As BeforeJobCostedInvoiceSaveEventHandler
+        Public Delegate Sub BeforeJobCostedInvoiceSaveEventHandler(transaction As JobCostedInvoice, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Handlers run synchronously before this method returns, so anything they set on the
@@ -69,6 +75,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event AfterJobCostedInvoiceSave As AfterJobCostedInvoiceSaveEventHandler
+        Public Delegate Sub AfterJobCostedInvoiceSaveEventHandler(transaction As JobCostedInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobCostedInvoiceSave(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobCostedInvoiceSave(transaction, e)
@@ -76,6 +83,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event BeforeJobCostedInvoiceProcess As BeforeJobCostedInvoiceProcessEventHandler
+        Public Delegate Sub BeforeJobCostedInvoiceProcessEventHandler(transaction As JobCostedInvoice, e As BreakpointCancelEventArgs)
 
         Public Sub OnBeforeJobCostedInvoiceProcess(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointCancelEventArgs)
             RaiseEvent BeforeJobCostedInvoiceProcess(transaction, e)
@@ -83,6 +91,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event AfterJobCostedInvoiceProcess As AfterJobCostedInvoiceProcessEventHandler
+        Public Delegate Sub AfterJobCostedInvoiceProcessEventHandler(transaction As JobCostedInvoice, e As BreakpointEventArgs)
 
         Public Sub OnAfterJobCostedInvoiceProcess(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointEventArgs)
             RaiseEvent AfterJobCostedInvoiceProcess(transaction, e)
@@ -90,6 +99,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event JobCostedInvoiceJobChanged As JobCostedInvoiceJobChangedEventHandler
+        Public Delegate Sub JobCostedInvoiceJobChangedEventHandler(transaction As JobCostedInvoice, e As BreakpointEventArgs)
 
         Public Sub OnJobCostedInvoiceJobChanged(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointEventArgs)
             RaiseEvent JobCostedInvoiceJobChanged(transaction, e)
@@ -97,6 +107,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event BeforeJobCostedInvoicePayAndProcess As BeforeJobCostedInvoicePayAndProcessEventHandler
+        Public Delegate Sub BeforeJobCostedInvoicePayAndProcessEventHandler(transaction As JobCostedInvoice, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' As with the save and process hooks, the caller must inspect e only after this returns,
@@ -119,6 +130,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event JobCostedInvoiceCustomRibbonButtonClick As JobCostedInvoiceCustomRibbonButtonClickEventHandler
+        Public Delegate Sub JobCostedInvoiceCustomRibbonButtonClickEventHandler(transaction As JobCostedInvoice, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnJobCostedInvoiceCustomRibbonButtonClick(ByVal transaction As JobCostedInvoice, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent JobCostedInvoiceCustomRibbonButtonClick(transaction, e)

@@ -13,6 +13,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCostedInvoice")>
         Public Event AfterJobCostedInvoiceOpen As AfterJobCostedInvoiceOpenEventHandler
+        Public Delegate Sub AfterJobCostedInvoiceOpenEventHandler(transaction As JobCostedInvoice, e As BreakpointOpenEventArgs)
 
         ''' <summary>
         ''' Raised just after the J8 form is opened
@@ -34,6 +35,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event AfterJobCreditNew As AfterJobCreditNewEventHandler
+        Public Delegate Sub AfterJobCreditNewEventHandler(transaction As JobCredit, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a new credit is added
@@ -51,6 +53,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event AfterJobCreditLoaded As AfterJobCreditLoadedEventHandler
+        Public Delegate Sub AfterJobCreditLoadedEventHandler(transaction As JobCredit, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a new credit is loaded
@@ -66,6 +69,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event BeforeJobCreditSave As BeforeJobCreditSaveEventHandler
+        Public Delegate Sub BeforeJobCreditSaveEventHandler(transaction As JobCredit, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Raised just before a credit is saved
@@ -83,6 +87,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event AfterJobCreditSave As AfterJobCreditSaveEventHandler
+        Public Delegate Sub AfterJobCreditSaveEventHandler(transaction As JobCredit, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a credit is saved
@@ -98,6 +103,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event BeforeJobCreditProcess As BeforeJobCreditProcessEventHandler
+        Public Delegate Sub BeforeJobCreditProcessEventHandler(transaction As JobCredit, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Raised just before a credit is processed
@@ -115,6 +121,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event AfterJobCreditProcess As AfterJobCreditProcessEventHandler
+        Public Delegate Sub AfterJobCreditProcessEventHandler(transaction As JobCredit, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a credit is processed
@@ -145,6 +152,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event JobCreditCustomRibbonButtonClick As JobCreditCustomRibbonButtonClickEventHandler
+        Public Delegate Sub JobCreditCustomRibbonButtonClickEventHandler(transaction As JobCredit, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         ''' <summary>
         ''' Raised when the menu item is clicked
@@ -160,6 +168,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event AfterJobCreditOpen As AfterJobCreditOpenEventHandler
+        Public Delegate Sub AfterJobCreditOpenEventHandler(transaction As JobCredit, e As BreakpointOpenEventArgs)
 
         ''' <summary>
         ''' Raised just after the J9 form is opened
@@ -175,6 +184,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobCredit")>
         Public Event AfterJobCreditAdd As AfterJobCreditAddEventHandler
+        Public Delegate Sub AfterJobCreditAddEventHandler(transaction As JobCredit, e As BreakpointAddEventArgs)
 
         ''' <summary>
         ''' Raised just after a new credit is added
@@ -196,6 +206,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobJournal")>
         Public Event AfterJobJournalNew As AfterJobJournalNewEventHandler
+        Public Delegate Sub AfterJobJournalNewEventHandler(transaction As JobJournal, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a new journal is added
@@ -211,6 +222,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobJournal")>
         Public Event AfterJobJournalLoaded As AfterJobJournalLoadedEventHandler
+        Public Delegate Sub AfterJobJournalLoadedEventHandler(transaction As JobJournal, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a journal is loaded
@@ -226,6 +238,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobJournal")>
         Public Event BeforeJobJournalSave As BeforeJobJournalSaveEventHandler
+        Public Delegate Sub BeforeJobJournalSaveEventHandler(transaction As JobJournal, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Raised just before a journal is saved
@@ -243,6 +256,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("JobJournal")>
         Public Event AfterJobJournalSave As AfterJobJournalSaveEventHandler
+        Public Delegate Sub AfterJobJournalSaveEventHandler(transaction As JobJournal, e As BreakpointEventArgs)
 
         ''' <summary>
         ''' Raised just after a journal is saved

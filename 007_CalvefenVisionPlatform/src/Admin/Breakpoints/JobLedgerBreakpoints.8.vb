@@ -12,6 +12,7 @@ Partial Public Class JobLedgerBreakpoints
     ''' </summary>
     <BreakpointEventCategory("JobJournal")> _
     Public Event BeforeJobJournalProcess As BeforeJobJournalProcessEventHandler
+    Public Delegate Sub BeforeJobJournalProcessEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobJournal, e As BreakpointCancelEventArgs)
     ''' <summary>
     ''' Handlers run in the order they were attached; with none attached, RaiseEvent does nothing,
     ''' so the journal processes as if no add-in were present.
@@ -25,6 +26,7 @@ Partial Public Class JobLedgerBreakpoints
 
     <BreakpointEventCategory("JobJournal")> _
     Public Event AfterJobJournalProcess As AfterJobJournalProcessEventHandler
+    Public Delegate Sub AfterJobJournalProcessEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobJournal, e As BreakpointEventArgs)
     Public Sub OnAfterJobJournalProcess(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobJournal, e As BreakpointEventArgs)
         RaiseEvent AfterJobJournalProcess(transaction, e)
     End Sub
@@ -41,6 +43,7 @@ Partial Public Class JobLedgerBreakpoints
 
     <BreakpointEventCategory("JobJournal")> _
     Public Event JobJournalCustomRibbonButtonClick As JobJournalCustomRibbonButtonClickEventHandler
+    Public Delegate Sub JobJournalCustomRibbonButtonClickEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobJournal, e As BreakpointCustomRibbonButtonClickEventArgs)
     ''' <summary>
     ''' The click raiser passes the typed journal, so handlers can act on the open transaction
     ''' without casting.
@@ -57,6 +60,7 @@ Partial Public Class JobLedgerBreakpoints
     ''' <param name="e">Event Args</param>
     <BreakpointEventCategory("JobJournal")>
     Public Event AfterJobJournalOpen As AfterJobJournalOpenEventHandler
+    Public Delegate Sub AfterJobJournalOpenEventHandler(transaction As Calvefen.Vision.Platform.JobCosting.Transaction.JobJournal, e As BreakpointOpenEventArgs)
 
     ''' <summary>
     ''' Raised after a journal has been opened, with open-specific arguments instead of the plain or

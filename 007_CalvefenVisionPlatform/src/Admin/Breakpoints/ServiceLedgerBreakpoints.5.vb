@@ -8,6 +8,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceQuote")>
         Public Event ServiceQuoteUseCustomCellRepository As ServiceQuoteUseCustomCellRepositoryEventHandler
+        Public Delegate Sub ServiceQuoteUseCustomCellRepositoryEventHandler(transaction As ServiceQuote, e As BreakpointCellRepositoryEventArgs(Of ServiceQuoteLine))
 
         ''' <summary>
         ''' With no subscribed add-in, RaiseEvent does nothing and e comes back exactly as the
@@ -20,6 +21,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceQuote")>
         Public Event ServiceQuoteUseCustomRepositoryButtonClick As ServiceQuoteUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub ServiceQuoteUseCustomRepositoryButtonClickEventHandler(transaction As ServiceQuote, e As BreakpointCellRepositoryClickEventArgs(Of ServiceQuoteLine))
 
         ''' <summary>
         ''' Handlers get the same ServiceQuoteLine-typed args as the cell repository hook, so both
@@ -31,6 +33,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceQuote")>
         Public Event AfterServiceQuoteOpen As AfterServiceQuoteOpenEventHandler
+        Public Delegate Sub AfterServiceQuoteOpenEventHandler(transaction As ServiceQuote, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterServiceQuoteOpen(transaction As ServiceQuote, e As BreakpointOpenEventArgs)
             RaiseEvent AfterServiceQuoteOpen(transaction, e)
@@ -38,6 +41,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceQuote")>
         Public Event AfterServiceQuoteAdd As AfterServiceQuoteAddEventHandler
+        Public Delegate Sub AfterServiceQuoteAddEventHandler(transaction As ServiceQuote, e As BreakpointAddEventArgs)
 
         Public Sub OnAfterServiceQuoteAdd(transaction As ServiceQuote, e As BreakpointAddEventArgs)
             RaiseEvent AfterServiceQuoteAdd(transaction, e)
@@ -49,6 +53,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event AfterMeterReadingNew As AfterMeterReadingNewEventHandler
+        Public Delegate Sub AfterMeterReadingNewEventHandler(transaction As MeterReading, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterReadingNew(transaction As MeterReading, e As BreakpointEventArgs)
             RaiseEvent AfterMeterReadingNew(transaction, e)
@@ -56,6 +61,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event AfterMeterReadingLoaded As AfterMeterReadingLoadedEventHandler
+        Public Delegate Sub AfterMeterReadingLoadedEventHandler(transaction As MeterReading, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterReadingLoaded(transaction As MeterReading, e As BreakpointEventArgs)
             RaiseEvent AfterMeterReadingLoaded(transaction, e)
@@ -63,6 +69,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event BeforeMeterReadingSave As BeforeMeterReadingSaveEventHandler
+        Public Delegate Sub BeforeMeterReadingSaveEventHandler(transaction As MeterReading, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Every handler gets the same e, so a later handler can overwrite a Cancel set by an
@@ -75,6 +82,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event AfterMeterReadingSave As AfterMeterReadingSaveEventHandler
+        Public Delegate Sub AfterMeterReadingSaveEventHandler(transaction As MeterReading, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterReadingSave(transaction As MeterReading, e As BreakpointEventArgs)
             RaiseEvent AfterMeterReadingSave(transaction, e)
@@ -82,6 +90,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event BeforeMeterReadingProcess As BeforeMeterReadingProcessEventHandler
+        Public Delegate Sub BeforeMeterReadingProcessEventHandler(transaction As MeterReading, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Same shared-args rule as the save check: the last handler to set Cancel wins.
@@ -92,6 +101,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event AfterMeterReadingProcess As AfterMeterReadingProcessEventHandler
+        Public Delegate Sub AfterMeterReadingProcessEventHandler(transaction As MeterReading, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterReadingProcess(transaction As MeterReading, e As BreakpointEventArgs)
             RaiseEvent AfterMeterReadingProcess(transaction, e)
@@ -110,6 +120,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event MeterReadingCustomRibbonButtonClick As MeterReadingCustomRibbonButtonClickEventHandler
+        Public Delegate Sub MeterReadingCustomRibbonButtonClickEventHandler(transaction As MeterReading, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnMeterReadingCustomRibbonButtonClick(transaction As MeterReading, e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent MeterReadingCustomRibbonButtonClick(transaction, e)
@@ -117,6 +128,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event MeterReadingCellValueChanged As MeterReadingCellValueChangedEventHandler
+        Public Delegate Sub MeterReadingCellValueChangedEventHandler(transaction As MeterReading, e As BreakpointCellValueChangedEventArgs(Of MeterReadingLine))
 
         ''' <summary>
         ''' The args are typed to MeterReadingLine, so handlers get the changed line's type without
@@ -128,6 +140,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event MeterReadingDisableCustomCellRepository As MeterReadingDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub MeterReadingDisableCustomCellRepositoryEventHandler(transaction As Transaction.MeterReading, e As BreakpointCellRepositoryEventArgs(Of Transaction.MeterReadingLine))
 
 #End Region
 

@@ -12,6 +12,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterBilling")>
         Public Event MeterBillingUseCustomCellRepository As MeterBillingUseCustomCellRepositoryEventHandler
+        Public Delegate Sub MeterBillingUseCustomCellRepositoryEventHandler(transaction As Service.Transaction.MeterBilling, e As BreakpointCellRepositoryEventArgs(Of Service.Transaction.MeterBillingLine))
 
         ''' <summary>
         ''' The generic argument ties this hook to MeterBillingLine rows. Servicing lines have their
@@ -29,6 +30,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterBilling")>
         Public Event MeterBillingUseCustomRepositoryButtonClick As MeterBillingUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub MeterBillingUseCustomRepositoryButtonClickEventHandler(transaction As Service.Transaction.MeterBilling, e As BreakpointCellRepositoryClickEventArgs(Of Service.Transaction.MeterBillingLine))
 
         ''' <summary>
         ''' Clicks on a custom editor's button come through here, separately from choosing the
@@ -45,6 +47,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterBilling")>
         Public Event AfterMeterBillingOpen As AfterMeterBillingOpenEventHandler
+        Public Delegate Sub AfterMeterBillingOpenEventHandler(transaction As Service.Transaction.MeterBilling, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterMeterBillingOpen(ByVal transaction As Service.Transaction.MeterBilling, ByVal e As BreakpointOpenEventArgs)
 
@@ -60,6 +63,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event AfterMeterServicingNew As AfterMeterServicingNewEventHandler
+        Public Delegate Sub AfterMeterServicingNewEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterServicingNew(ByVal transaction As Service.Transaction.MeterServicing, ByVal e As BreakpointEventArgs)
 
@@ -69,6 +73,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event AfterMeterServicingLoaded As AfterMeterServicingLoadedEventHandler
+        Public Delegate Sub AfterMeterServicingLoadedEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterServicingLoaded(ByVal transaction As Service.Transaction.MeterServicing, ByVal e As BreakpointEventArgs)
 
@@ -78,6 +83,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event BeforeMeterServicingSave As BeforeMeterServicingSaveEventHandler
+        Public Delegate Sub BeforeMeterServicingSaveEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' The arguments here support cancelling. This method only forwards them; what a cancel
@@ -91,6 +97,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event AfterMeterServicingSave As AfterMeterServicingSaveEventHandler
+        Public Delegate Sub AfterMeterServicingSaveEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterServicingSave(ByVal transaction As Service.Transaction.MeterServicing, ByVal e As BreakpointEventArgs)
 
@@ -100,6 +107,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event BeforeMeterServicingProcess As BeforeMeterServicingProcessEventHandler
+        Public Delegate Sub BeforeMeterServicingProcessEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' This uses the same cancellable arguments as the save hook, raised before processing and
@@ -113,6 +121,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event AfterMeterServicingProcess As AfterMeterServicingProcessEventHandler
+        Public Delegate Sub AfterMeterServicingProcessEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointEventArgs)
 
         Public Sub OnAfterMeterServicingProcess(ByVal transaction As Service.Transaction.MeterServicing, ByVal e As BreakpointEventArgs)
 
@@ -139,6 +148,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event MeterServicingCustomRibbonButtonClick As MeterServicingCustomRibbonButtonClickEventHandler
+        Public Delegate Sub MeterServicingCustomRibbonButtonClickEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         Public Sub OnMeterServicingCustomRibbonButtonClick(ByVal transaction As Service.Transaction.MeterServicing, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
 
@@ -152,6 +162,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event MeterServicingCellValueChanged As MeterServicingCellValueChangedEventHandler
+        Public Delegate Sub MeterServicingCellValueChangedEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointCellValueChangedEventArgs(Of Service.Transaction.MeterServicingLine))
 
         ''' <summary>
         ''' The arguments are typed to MeterServicingLine, so a handler gets the changed row without
@@ -166,6 +177,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event MeterServicingDisableCustomCellRepository As MeterServicingDisableCustomCellRepositoryEventHandler
+        Public Delegate Sub MeterServicingDisableCustomCellRepositoryEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointCellRepositoryEventArgs(Of Service.Transaction.MeterServicingLine))
 
         ''' <summary>
         ''' This shares the argument type with the billing use-custom-editor hook, but is typed to
@@ -182,6 +194,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event MeterServicingUseCustomCellRepository As MeterServicingUseCustomCellRepositoryEventHandler
+        Public Delegate Sub MeterServicingUseCustomCellRepositoryEventHandler(transaction As Transaction.MeterServicing, e As BreakpointCellRepositoryEventArgs(Of Transaction.MeterServicingLine))
 
 #End Region
 

@@ -31,6 +31,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("MeterServicing")>
         Public Event MeterServicingUseCustomRepositoryButtonClick As MeterServicingUseCustomRepositoryButtonClickEventHandler
+        Public Delegate Sub MeterServicingUseCustomRepositoryButtonClickEventHandler(transaction As Transaction.MeterServicing, e As BreakpointCellRepositoryClickEventArgs(Of Transaction.MeterServicingLine))
 
         ''' <summary>
         ''' The button-click counterpart of the cell hook above, typed on the same
@@ -44,6 +45,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event AfterMeterServicingOpen As AfterMeterServicingOpenEventHandler
+        Public Delegate Sub AfterMeterServicingOpenEventHandler(transaction As Transaction.MeterServicing, e As BreakpointOpenEventArgs)
 
         Public Sub OnAfterMeterServicingOpen(transaction As Transaction.MeterServicing, e As BreakpointOpenEventArgs)
 
@@ -60,6 +62,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ServiceJournal")>
         Public Event AfterServiceJournalNew As AfterServiceJournalNewEventHandler
+        Public Delegate Sub AfterServiceJournalNewEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
 
         Public Sub OnAfterServiceJournalNew(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
             RaiseEvent AfterServiceJournalNew(transaction, e)
@@ -67,6 +70,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event AfterServiceJournalLoaded As AfterServiceJournalLoadedEventHandler
+        Public Delegate Sub AfterServiceJournalLoadedEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
         Public Sub OnAfterServiceJournalLoaded(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
             RaiseEvent AfterServiceJournalLoaded(transaction, e)
         End Sub
@@ -74,6 +78,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event BeforeServiceJournalSave As BeforeServiceJournalSaveEventHandler
+        Public Delegate Sub BeforeServiceJournalSaveEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' The save has not happened yet when this is raised. Every handler has finished before
@@ -85,6 +90,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event AfterServiceJournalSave As AfterServiceJournalSaveEventHandler
+        Public Delegate Sub AfterServiceJournalSaveEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
 
         Public Sub OnAfterServiceJournalSave(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
             RaiseEvent AfterServiceJournalSave(transaction, e)
@@ -92,6 +98,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event BeforeServiceJournalProcess As BeforeServiceJournalProcessEventHandler
+        Public Delegate Sub BeforeServiceJournalProcessEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointCancelEventArgs)
 
         ''' <summary>
         ''' Same pattern as the save hook: this is raised before processing, and all handlers
@@ -103,6 +110,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event AfterServiceJournalProcess As AfterServiceJournalProcessEventHandler
+        Public Delegate Sub AfterServiceJournalProcessEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
 
         Public Sub OnAfterServiceJournalProcess(transaction As DomainModel.ServiceJournal, e As BreakpointEventArgs)
             RaiseEvent AfterServiceJournalProcess(transaction, e)
@@ -122,6 +130,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event ServiceJournalCustomRibbonButtonClick As ServiceJournalCustomRibbonButtonClickEventHandler
+        Public Delegate Sub ServiceJournalCustomRibbonButtonClickEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointCustomRibbonButtonClickEventArgs)
 
         ''' <summary>
         ''' Unlike registration, the click hook passes the journal itself, so handlers can act on
@@ -133,6 +142,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("ServiceJournal")>
         Public Event AfterServiceJournalOpen As AfterServiceJournalOpenEventHandler
+        Public Delegate Sub AfterServiceJournalOpenEventHandler(transaction As DomainModel.ServiceJournal, e As BreakpointOpenEventArgs)
         Public Sub OnAfterServiceJournalOpen(transaction As DomainModel.ServiceJournal, e As BreakpointOpenEventArgs)
             RaiseEvent AfterServiceJournalOpen(transaction, e)
         End Sub

@@ -1,0 +1,143 @@
+using System;
+using System.Collections.Generic;
+using System.Configuration;
+using System.Net;
+using System.Threading;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+
+namespace FenviVel
+{
+    /// <summary>
+    /// Fetches the pending tasks from the task host, hands each to its type's handler and polls
+    /// again after a pause until stopped. Handlers post their replies through SendResponse.
+    /// </summary>
+    public partial class Poller
+    {
+        private readonly string host;
+        private readonly string key;
+        private readonly int pause;
+        private readonly Dictionary<string, Action<JObject>> routes = new Dictionary<string, Action<JObject>>();
+        private volatile bool running;
+
+        public Poller()
+            : this(ConfigurationManager.AppSettings["TaskHost"], ConfigurationManager.AppSettings["TaskHostKey"],
+                   int.Parse(ConfigurationManager.AppSettings["PollPause"]))
+        {
+        }
+
+        /// <summary>
+        /// host is the task host's base address ending in a slash; pause is in milliseconds.
+        /// </summary>
+        public Poller(string host, string key, int pause)
+        {
+            this.host = host;
+            this.key = key;
+            this.pause = pause;
+
+            Route<Odbc.ListTask>("odbcList", Odbc.Handler.ProcessListTasks);
+            Route<Odbc.WriteTask>("odbcWrite", Odbc.Handler.ProcessWriteTasks);
+            Route<Odbc.ComplexTask>("odbcComplex", Odbc.Handler.ProcessComplexTasks);
+            Route<OleDb.ListTask>("oleDbList", OleDb.Handler.ProcessListTasks);
+            Route<QuickBooks.QbxmlTask>("qbxml", QuickBooks.Handler.ProcessQbxmlTasks);
+            Route<SapBusinessOne.CreateSalesOrderTask>("sapBusinessOneCreateSalesOrder", SapBusinessOne.Handler.ProcessCreateSalesOrderTasks);
+            Route<Infusion.ListTask>("infusionList", Infusion.Handler.ProcessListTasks);
+            Route<Infusion.CreateCustomerTask>("infusionCreateCustomer", Infusion.Handler.ProcessCreateCustomerTasks);
+            Route<Infusion.CreateInvoiceTask>("infusionCreateInvoice", Infusion.Handler.ProcessCreateInvoiceTasks);
+            Route<Ostendo.ApiTask>("ostendoApi", Ostendo.Handler.ProcessApiTasks);
+            RouteCalvefen();
+        }
+
+        partial void RouteCalvefen();
+
+        /// <summary>
+        /// Each task goes to its handler as its own array, so a handler that stops affects only that task.
+        /// </summary>
+        private void Route<T>(string type, Action<T[], string, string> handler) where T : Task
+        {
+            routes[type] = task => handler(new[] { task.ToObject<T>() }, host, key);
+        }
+
+        public void Start()
+        {
+            running = true;
+            Logger.Log("Polling " + host);
+            while (running)
+            {
+                Poll();
+                Thread.Sleep(pause);
+            }
+        }
+
+        public void Stop()
+        {
+            running = false;
+        }
+
+        /// <summary>
+        /// One round, in the host's order. A failure to reach the host is logged and the next round
+        /// tries again; a task with no handler, or whose handler stopped, is answered with the error.
+        /// </summary>
+        public void Poll()
+        {
+            JArray tasks;
+            try
+            {
+                using (WebClient client = new WebClient())
+                {
+                    tasks = JArray.Parse(client.DownloadString(host + "tasks?key=" + Uri.EscapeDataString(key)));
+                }
+            }
+            catch (Exception ex)
+            {
+                Logger.Log("Fetching tasks from " + host + " failed\r\n" + ex.Message);
+                return;
+            }
+
+            foreach (JObject task in tasks)
+            {
+                Action<JObject> route;
+                string error;
+                if (!routes.TryGetValue((string)task["type"] ?? "", out route))
+                {
+                    error = "No handler for task type " + task["type"];
+                }
+                else
+                {
+                    try
+                    {
+                        route(task);
+                        continue;
+                    }
+                    catch (Exception ex)
+                    {
+                        error = ex.Message;
+                        Logger.Log("Task " + task["id"] + " stopped\r\n" + ex);
+                    }
+                }
+
+                try
+                {
+                    Task failed = task.ToObject<Task>();
+                    SendResponse(failed, new TaskResponse { id = failed.ID, type = failed.Type, error = error }, host, key);
+                }
+                catch (Exception ex)
+                {
+                    Logger.Log("Answering task " + task["id"] + " failed\r\n" + ex.Message);
+                }
+            }
+        }
+
+        /// <summary>
+        /// Posts one reply as JSON; a failure throws to the handler that sent it.
+        /// </summary>
+        public static void SendResponse(Task task, TaskResponse response, string host, string key)
+        {
+            using (WebClient client = new WebClient())
+            {
+                client.Headers[HttpRequestHeader.ContentType] = "application/json";
+                client.UploadString(host + "responses?key=" + Uri.EscapeDataString(key), JsonConvert.SerializeObject(response));
+            }
+        }
+    }
+}
