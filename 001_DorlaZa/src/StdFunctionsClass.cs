@@ -160,5 +160,9 @@ namespace DorlaZa
         public virtual extern void set_StartUpTop([In, Out] ref int p0);
         [DispId(0x68030013), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         public virtual extern int get_StartUpTop();
+        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
+        public virtual extern void add_CurrentActivity(__StdFunctions_CurrentActivityEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
+        public virtual extern void remove_CurrentActivity(__StdFunctions_CurrentActivityEventHandler handler);
     }
 }

@@ -135,6 +135,10 @@ namespace ZenroDex
       [MethodImpl(MethodImplOptions.InternalCall)]
       [DispId(1610809371)]
       public virtual extern ZenroDex.ImportQueueItemReturnCodes ReadRecord([In, MarshalAs(UnmanagedType.BStr)] string ItemNo, [In, MarshalAs(UnmanagedType.BStr)] string BatchNo);
+      
+      public virtual extern event __clsImportQueueItem_ImportQueueItemSaveCompletedEventHandler ImportQueueItemSaveCompleted;
+      
+      public virtual extern event __clsImportQueueItem_ImportQueueItemProcessCompletedEventHandler ImportQueueItemProcessCompleted;
    }
    
    /// <summary>
@@ -197,5 +201,13 @@ namespace ZenroDex
       [MethodImpl(MethodImplOptions.InternalCall)]
       [DispId(1610809371)]
       public virtual extern ZenroDex.ImportQueueItemsReturnCodes ProcessQueue([In, Optional, MarshalAs(UnmanagedType.BStr)] string FilterString);
+      
+      public virtual extern event __clsImportQueueItems_ImportQueueItemProcessCompletedEventHandler ImportQueueItemProcessCompleted;
+      
+      public virtual extern event __clsImportQueueItems_ImportQueueItemsReadCompletedEventHandler ImportQueueItemsReadCompleted;
+      
+      public virtual extern event __clsImportQueueItems_ImportQueueItemsReadBeforeEventHandler ImportQueueItemsReadBefore;
+      
+      public virtual extern event __clsImportQueueItems_ImportQueueItemsSaveCompletedEventHandler ImportQueueItemsSaveCompleted;
    }
 }

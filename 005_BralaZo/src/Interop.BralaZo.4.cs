@@ -100,6 +100,10 @@ namespace BralaZo
 		/// </summary>
 		[DispId(0x68030001), MethodImpl(MethodImplOptions.InternalCall)]
 		public virtual extern void set_SupressEvents([In, Out] ref bool p0);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void add_CustomSettingChanged(__clsCustomSettings_CustomSettingChangedEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void remove_CustomSettingChanged(__clsCustomSettings_CustomSettingChangedEventHandler handler);
 	}
 	
 	/// <summary>
@@ -156,6 +160,10 @@ namespace BralaZo
 		/// </summary>
 		[DispId(0x60030017), MethodImpl(MethodImplOptions.InternalCall)]
 		public virtual extern void CleanUp();
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void add_Changed(__clsDocument_ChangedEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void remove_Changed(__clsDocument_ChangedEventHandler handler);
 	}
 
 	[ComImport,
@@ -202,6 +210,18 @@ namespace BralaZo
 		/// </summary>
 		[DispId(0x6003000D), MethodImpl(MethodImplOptions.InternalCall)]
 		public virtual extern void ClearError();
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void add_DocumentTypesReadBefore(__clsDocumentTypes_DocumentTypesReadBeforeEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void remove_DocumentTypesReadBefore(__clsDocumentTypes_DocumentTypesReadBeforeEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void add_DocumentTypesReadCompleted(__clsDocumentTypes_DocumentTypesReadCompletedEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void remove_DocumentTypesReadCompleted(__clsDocumentTypes_DocumentTypesReadCompletedEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void add_DocumentTypeChanged(__clsDocumentTypes_DocumentTypeChangedEventHandler handler);
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		public virtual extern void remove_DocumentTypeChanged(__clsDocumentTypes_DocumentTypeChangedEventHandler handler);
 	}
 
 	[ComImport,

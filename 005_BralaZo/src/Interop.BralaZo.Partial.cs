@@ -395,4 +395,8 @@ public class clsPorderLinesClass : _clsPorderLines, clsPorderLines, __clsPorderL
     [MethodImpl(MethodImplOptions.InternalCall)]
     [DispId(1610809355)]
     public virtual extern bool Exists([In][MarshalAs(UnmanagedType.BStr)] string Key);
+    [MethodImpl(MethodImplOptions.InternalCall)]
+    public virtual extern void add_LineChanged(__clsPorderLines_LineChangedEventHandler handler);
+    [MethodImpl(MethodImplOptions.InternalCall)]
+    public virtual extern void remove_LineChanged(__clsPorderLines_LineChangedEventHandler handler);
 }

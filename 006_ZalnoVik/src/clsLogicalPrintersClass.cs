@@ -61,5 +61,25 @@ namespace ZalnoVik
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(1610809361)]
         public virtual extern LogicalPrintersReturnCodes RemoveLogicalPrinter([In, MarshalAs(UnmanagedType.BStr)] string Key);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_Changed(__clsLogicalPrinters_ChangedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_Changed(__clsLogicalPrinters_ChangedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_BeforeRemoved(__clsLogicalPrinters_BeforeRemovedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_BeforeRemoved(__clsLogicalPrinters_BeforeRemovedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_Removed(__clsLogicalPrinters_RemovedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_Removed(__clsLogicalPrinters_RemovedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_BeforeAdded(__clsLogicalPrinters_BeforeAddedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_BeforeAdded(__clsLogicalPrinters_BeforeAddedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_Added(__clsLogicalPrinters_AddedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_Added(__clsLogicalPrinters_AddedEventHandler handler);
     }
 }
