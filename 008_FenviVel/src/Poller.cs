@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Configuration;
 using System.Net;
+using System.Text;
 using System.Threading;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
@@ -83,7 +84,7 @@ namespace FenviVel
             JArray tasks;
             try
             {
-                using (WebClient client = new WebClient())
+                using (WebClient client = new WebClient { Encoding = Encoding.UTF8 })
                 {
                     tasks = JArray.Parse(client.DownloadString(host + "tasks?key=" + Uri.EscapeDataString(key)));
                 }
@@ -97,34 +98,33 @@ namespace FenviVel
             foreach (JObject task in tasks)
             {
                 Action<JObject> route;
-                string error;
                 if (!routes.TryGetValue((string)task["type"] ?? "", out route))
                 {
-                    error = "No handler for task type " + task["type"];
+                    Answer(task, "No handler for task type " + task["type"]);
+                    continue;
                 }
-                else
-                {
-                    try
-                    {
-                        route(task);
-                        continue;
-                    }
-                    catch (Exception ex)
-                    {
-                        error = ex.Message;
-                        Logger.Log("Task " + task["id"] + " stopped\r\n" + ex);
-                    }
-                }
-
                 try
                 {
-                    Task failed = task.ToObject<Task>();
-                    SendResponse(failed, new TaskResponse { id = failed.ID, type = failed.Type, error = error }, host, key);
+                    route(task);
                 }
                 catch (Exception ex)
                 {
-                    Logger.Log("Answering task " + task["id"] + " failed\r\n" + ex.Message);
+                    Logger.Log("Task " + task["id"] + " stopped\r\n" + ex);
+                    Answer(task, ex.Message);
                 }
+            }
+        }
+
+        private void Answer(JObject task, string error)
+        {
+            try
+            {
+                Task failed = task.ToObject<Task>();
+                SendResponse(failed, new TaskResponse { id = failed.ID, type = failed.Type, error = error }, host, key);
+            }
+            catch (Exception ex)
+            {
+                Logger.Log("Answering task " + task["id"] + " failed\r\n" + ex.Message);
             }
         }
 
@@ -133,7 +133,7 @@ namespace FenviVel
         /// </summary>
         public static void SendResponse(Task task, TaskResponse response, string host, string key)
         {
-            using (WebClient client = new WebClient())
+            using (WebClient client = new WebClient { Encoding = Encoding.UTF8 })
             {
                 client.Headers[HttpRequestHeader.ContentType] = "application/json";
                 client.UploadString(host + "responses?key=" + Uri.EscapeDataString(key), JsonConvert.SerializeObject(response));

@@ -2,7 +2,7 @@ Namespace Common
 
   <Serializable()> _
     Public NotInheritable Class DeliveryMethodInfoList
-    Inherits Core.CalvefenReadOnlyListBase(Of DeliveryMethodInfoList, DeliveryMethodInfo)
+    Inherits Core.CalvefenReadOnlyListBase(Of DeliveryMethodInfoList, DeliveryMethodLookupInfo)
 
 #Region " Factory Methods "
 
@@ -43,7 +43,7 @@ Namespace Common
 
           Using edr As New Core.Data.ExtendedSafeDataReader(cm.ExecuteReader)
             Do While edr.Read
-              Me.Add(DeliveryMethodInfo.GetObject(edr))
+              Me.Add(DeliveryMethodLookupInfo.GetObject(edr))
             Loop
           End Using
         End Using

@@ -7,27 +7,27 @@ Namespace Common
   <Serializable()> _
     Public NotInheritable Class DeliveryMethodLookupInfo
     Inherits Core.CalvefenReadOnlyBase(Of DeliveryMethodLookupInfo)
-    Implements Common.ILookupInfo
+    Implements ILookupInfo
 
 #Region " Properties "
 
     Private _Id As Integer
 
-    Public Overloads Overrides ReadOnly Property Id() As Integer
+    Public Overloads Overrides ReadOnly Property Id() As Integer Implements ILookupInfo.Id
       Get
         Return _Id
       End Get
     End Property
 
     Private _Code As String
-    Public ReadOnly Property Code() As String Implements Common.ILookupInfo.Code
+    Public ReadOnly Property Code() As String Implements ILookupInfo.Code
       Get
         Return _Code
       End Get
     End Property
 
     Private _Description As String
-    Public ReadOnly Property Description() As String Implements Common.ILookupInfo.Description
+    Public ReadOnly Property Description() As String Implements ILookupInfo.Description
       Get
         Return _Description
       End Get

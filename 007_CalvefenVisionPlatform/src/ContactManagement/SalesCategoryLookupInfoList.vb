@@ -7,7 +7,7 @@ Namespace ContactManagement
 
 <Serializable()> _
 Public NotInheritable Class SalesCategoryLookupInfoList
-    Inherits CalvefenReadOnlyListBase(Of SalesCategoryLookupInfoList, SalesCategoryLookupInfo)
+    Inherits CalvefenReadOnlyListBase(Of SalesCategoryLookupInfoList, Reporting.ContactManagement.SalesCategoryLookupInfo)
 
 #Region "Constructors"
     Private Sub New()
@@ -45,7 +45,7 @@ Public NotInheritable Class SalesCategoryLookupInfoList
 
                 Using edr = New Data.ExtendedSafeDataReader(cmd.ExecuteReader)
                     While edr.Read
-                        Me.Add(SalesCategoryLookupInfo.GetObject(edr))
+                        Me.Add(Reporting.ContactManagement.SalesCategoryLookupInfo.GetObject(edr))
                     End While
                 End Using
             End Using

@@ -58,7 +58,7 @@ Namespace Core
         ''' Nothing means the list is not cached. RefreshList then refetches everything, and
         ''' AllowUICaching reports False.
         ''' </summary>
-        Friend Overridable ReadOnly Property CacheProperities As CacheRepository Implements ICachedLookupDictionary.CacheProperities
+        Friend Overridable ReadOnly Property CacheProperities As CacheRepository
             Get
                 Return Nothing
             End Get

@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports Csla
 Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Reporting
 Namespace Core
 
     ''' <summary>

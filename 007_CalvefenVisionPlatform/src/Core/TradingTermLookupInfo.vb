@@ -1,5 +1,6 @@
 Imports Csla
 Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Reporting
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports System.Data.SqlClient
 

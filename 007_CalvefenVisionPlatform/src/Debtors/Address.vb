@@ -34,7 +34,7 @@ Public Class Address
 
     Private Shared ReadOnly _StreetProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.Street)
     <StringLength(255)>
-    Public Property Street As String
+    Public Property Street As String Implements IAddress.Street
         Get
             Return GetProperty(_StreetProperty)
         End Get
@@ -45,7 +45,7 @@ Public Class Address
 
     Private Shared ReadOnly _SuburbProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.Suburb)
     <StringLength(100)>
-    Public Property Suburb As String
+    Public Property Suburb As String Implements IAddress.Suburb
         Get
             Return GetProperty(_SuburbProperty)
         End Get
@@ -56,7 +56,7 @@ Public Class Address
 
     Private Shared ReadOnly _StateProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.State)
     <StringLength(50)>
-    Public Property State As String
+    Public Property State As String Implements IAddress.State
         Get
             Return GetProperty(_StateProperty)
         End Get
@@ -67,7 +67,7 @@ Public Class Address
 
     Private Shared ReadOnly _PostCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.PostCode)
     <StringLength(25)>
-    Public Property PostCode As String
+    Public Property PostCode As String Implements IAddress.PostCode
         Get
             Return GetProperty(_PostCodeProperty)
         End Get
@@ -78,7 +78,7 @@ Public Class Address
 
     Private Shared ReadOnly _CountryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.Country)
     <StringLength(50)>
-    Public Property Country As String
+    Public Property Country As String Implements IAddress.Country
         Get
             Return GetProperty(_CountryProperty)
         End Get
@@ -88,7 +88,7 @@ Public Class Address
     End Property
 
     Private Shared ReadOnly _AddressTypeProperty As PropertyInfo(Of AddressType) = RegisterProperty(Of AddressType)(Function(e) e.AddressType)
-    Public ReadOnly Property AddressType As AddressType
+    Public ReadOnly Property AddressType As AddressType Implements IAddress.AddressType
         Get
             Return GetProperty(_AddressTypeProperty)
         End Get

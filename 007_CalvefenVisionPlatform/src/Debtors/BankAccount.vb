@@ -31,7 +31,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _BankNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.BankName)
     <StringLength(50)>
-    Public Property BankName As String
+    Public Property BankName As String Implements IBankAccount.BankName
         Get
             Return GetProperty(_BankNameProperty)
         End Get
@@ -42,7 +42,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _BranchNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.BranchName)
     <StringLength(50)>
-    Public Property BranchName As String
+    Public Property BranchName As String Implements IBankAccount.BranchName
         Get
             Return GetProperty(_BranchNameProperty)
         End Get
@@ -53,7 +53,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _BankBranchNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.BankBranchNumber)
     <StringLength(25)>
-    Public Property BankBranchNumber As String
+    Public Property BankBranchNumber As String Implements IBankAccount.BankBranchNumber
         Get
             Return GetProperty(_BankBranchNumberProperty)
         End Get
@@ -65,7 +65,7 @@ Public Class BankAccount
     Private Shared ReadOnly _AccountNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.AccountNumber)
     <StringLength(25)>
     <RegularExpression(RegExPatterns.AccountNumber)>
-    Public Property AccountNumber As String
+    Public Property AccountNumber As String Implements IBankAccount.AccountNumber
         Get
             Return GetProperty(_AccountNumberProperty)
         End Get
@@ -76,7 +76,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _AccountNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(e) e.AccountName)
     <StringLength(50)>
-    Public Property AccountName As String
+    Public Property AccountName As String Implements IBankAccount.AccountName
         Get
             Return GetProperty(_AccountNameProperty)
         End Get

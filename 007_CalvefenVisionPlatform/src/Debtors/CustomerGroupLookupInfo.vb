@@ -34,7 +34,7 @@ Public NotInheritable Class CustomerGroupLookupInfo
         End Get
     End Property
     Private _active As Boolean
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
         Get
             Return _active
         End Get

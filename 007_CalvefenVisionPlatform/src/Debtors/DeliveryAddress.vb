@@ -52,7 +52,7 @@ Public Class DeliveryAddress
 
     Private Shared ReadOnly _StreetProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Street", "Street"))
     <Validation.StringLength(255)>
-    Public Property Street() As String
+    Public Property Street() As String Implements IAddress.Street
         Get
             Return GetProperty(_StreetProperty)
         End Get
@@ -63,7 +63,7 @@ Public Class DeliveryAddress
 
     Private Shared ReadOnly _SuburbProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Suburb", "Suburb"))
     <Validation.StringLength(100)>
-    Public Property Suburb() As String
+    Public Property Suburb() As String Implements IAddress.Suburb
         Get
             Return GetProperty(_SuburbProperty)
         End Get
@@ -74,7 +74,7 @@ Public Class DeliveryAddress
 
     Private Shared ReadOnly _StateProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("State", "State"))
     <Validation.StringLength(50)>
-    Public Property State() As String
+    Public Property State() As String Implements IAddress.State
         Get
             Return GetProperty(_StateProperty)
         End Get
@@ -85,7 +85,7 @@ Public Class DeliveryAddress
 
     Private Shared ReadOnly _PostCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("PostCode", "PostCode"))
     <Validation.StringLength(25)>
-    Public Property PostCode() As String
+    Public Property PostCode() As String Implements IAddress.PostCode
         Get
             Return GetProperty(_PostCodeProperty)
         End Get
@@ -96,7 +96,7 @@ Public Class DeliveryAddress
 
     Private Shared ReadOnly _CountryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Country", "Country"))
     <Validation.StringLength(50)>
-    Public Property Country() As String
+    Public Property Country() As String Implements IAddress.Country
         Get
             Return GetProperty(_CountryProperty)
         End Get

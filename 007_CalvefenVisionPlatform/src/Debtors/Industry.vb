@@ -389,7 +389,7 @@ Namespace Debtors
         End Property
 
         Private _isActive As Boolean
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements Core.IWebLookupInfo.Active
             Get
                 Return _isActive
             End Get

@@ -18,7 +18,7 @@ Namespace Debtors
 #Region "Properties"
 
         Private _Id As Integer
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ILookupInfo.Id
             Get
                 Return Me._Id
             End Get
@@ -53,7 +53,7 @@ Namespace Debtors
         ''' This is private, so Code is reachable only through ILookupInfo, where it returns the
         ''' Description.
         ''' </summary>
-        Private ReadOnly Property Code() As String Implements Core.ILookupInfo.Code
+        Private ReadOnly Property Code() As String Implements ILookupInfo.Code
             Get
                 Return Description
             End Get

@@ -369,7 +369,7 @@ Namespace Debtors
 
 #End Region
 
-        Public ReadOnly Property Description As String
+        Public ReadOnly Property Description As String Implements ILockableObject.Description
             Get
                 Return Name
             End Get

@@ -32,7 +32,7 @@ Namespace Debtors
         Private Shared ReadOnly _StreetProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Street)
 
         <StringLength(255)>
-        Public Property Street As String
+        Public Property Street As String Implements IAddress.Street
             Get
                 Return GetProperty(_StreetProperty)
             End Get
@@ -44,7 +44,7 @@ Namespace Debtors
         Private Shared ReadOnly _SuburbProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Suburb)
 
         <StringLength(100)>
-        Public Property Suburb As String
+        Public Property Suburb As String Implements IAddress.Suburb
             Get
                 Return GetProperty(_SuburbProperty)
             End Get
@@ -56,7 +56,7 @@ Namespace Debtors
         Private Shared ReadOnly _StateProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.State)
 
         <StringLength(50)>
-        Public Property State As String
+        Public Property State As String Implements IAddress.State
             Get
                 Return GetProperty(_StateProperty)
             End Get
@@ -68,7 +68,7 @@ Namespace Debtors
         Private Shared ReadOnly _PostCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.PostCode)
 
         <StringLength(25)>
-        Public Property PostCode As String
+        Public Property PostCode As String Implements IAddress.PostCode
             Get
                 Return GetProperty(_PostCodeProperty)
             End Get
@@ -80,7 +80,7 @@ Namespace Debtors
         Private Shared ReadOnly _CountryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Country)
 
         <StringLength(50)>
-        Public Property Country As String
+        Public Property Country As String Implements IAddress.Country
             Get
                 Return GetProperty(_CountryProperty)
             End Get
@@ -91,7 +91,7 @@ Namespace Debtors
 
         Private Shared ReadOnly _AddressTypeProperty As PropertyInfo(Of AddressType) = RegisterProperty(Of AddressType)(Function(c) c.AddressType)
 
-        Public ReadOnly Property AddressType As AddressType
+        Public ReadOnly Property AddressType As AddressType Implements IAddress.AddressType
             Get
                 Return GetProperty(_AddressTypeProperty)
             End Get

@@ -44,7 +44,7 @@ Namespace Debtors
     ''' <summary>
     ''' Exposed as Active although the column and field are IsActive.
     ''' </summary>
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
       Get
         Return _IsActive
       End Get

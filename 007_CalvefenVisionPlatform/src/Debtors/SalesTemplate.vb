@@ -364,7 +364,7 @@ Namespace Debtors
                 SetProperty(_IsActiveProperty, value)
             End Set
         End Property
-        Public Property IsAutomatic() As Boolean Implements ICloneAsNew.IsAutomatic
+        Public Property IsAutomatic() As Boolean Implements IAutoNoOverride.IsAutomatic
             Get
                 Return GetProperty(_IsAutomaticProperty)
             End Get

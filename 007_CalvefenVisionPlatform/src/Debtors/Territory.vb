@@ -33,7 +33,7 @@ Namespace Debtors
         ''' </summary>
         ''' <remarks></remarks>
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ILockableObject.Id
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -58,7 +58,7 @@ Namespace Debtors
             End Get
         End Property
 
-        Public ReadOnly Property Active As Boolean
+        Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _isActive
             End Get

@@ -42,7 +42,7 @@ Namespace Export
                                                "ObjectId")
                 ' Sets up the project custom field definitions once, before ProjectExportInfo
                 ' reads any row.
-                Common.Enquiry.CustomFields(Of GeneralLedger.ProjectInfo).InitFields(GetType(Project).Name)
+                Common.Enquiry.CustomFields(Of GeneralLedger.ProjectInfo).InitFields(GetType(GeneralLedger.Project).Name)
 
                 Using dr As New ExtendedSafeDataReader(cm.ExecuteReader)
                     While dr.Read

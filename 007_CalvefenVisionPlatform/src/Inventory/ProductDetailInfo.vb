@@ -907,9 +907,9 @@ ORDER BY {4}, {5}",
                                       ByVal pricePrecision As Integer,
                                       ByVal alwaysUseSpecialPrice As Boolean,
                                       ByVal TransactionExchangeRate As Decimal,
-                                      ByVal TaxCodeId As Integer) As Transaction.PricingEngine.PriceInfo
+                                      ByVal TaxCodeId As Integer) As Core.Transaction.PricingEngine.PriceInfo
 
-            Return Transaction.PricingEngine.GetSalesPrice(customer,
+            Return Core.Transaction.PricingEngine.GetSalesPrice(customer,
                                                            Me,
                                                            transactionDate,
                                                            quantity,
@@ -927,9 +927,9 @@ ORDER BY {4}, {5}",
                                       ByVal pricePrecision As Integer,
                                       ByVal alwaysUseSpecialPrice As Boolean,
                                       ByVal TransactionExchangeRate As Decimal,
-                                      ByVal TaxCodeId As Integer, ByVal ignoreSpecialPricing As Boolean) As Transaction.PricingEngine.PriceInfo
+                                      ByVal TaxCodeId As Integer, ByVal ignoreSpecialPricing As Boolean) As Core.Transaction.PricingEngine.PriceInfo
 
-            Return Transaction.PricingEngine.GetSalesPrice(job,
+            Return Core.Transaction.PricingEngine.GetSalesPrice(job,
                                                            Me,
                                                            transactionDate,
                                                            quantity,
@@ -954,9 +954,9 @@ ORDER BY {4}, {5}",
                                       ByVal pricePrecision As Integer,
                                       ByVal alwaysUseSpecialPrice As Boolean,
                                       ByVal TransactionExchangeRate As Decimal,
-                                      ByVal TaxCodeId As Integer) As Transaction.PricingEngine.PriceInfo
+                                      ByVal TaxCodeId As Integer) As Core.Transaction.PricingEngine.PriceInfo
 
-            Return Transaction.PricingEngine.GetSalesPrice(serviceItem,
+            Return Core.Transaction.PricingEngine.GetSalesPrice(serviceItem,
                                                            customer,
                                                            Me,
                                                            priority,
@@ -985,7 +985,7 @@ ORDER BY {4}, {5}",
                                  ByVal pricePrecision As Integer,
                                  ByVal TransactionExchangeRate As Decimal,
                                  ByVal TaxCodeId As Integer,
-                                 Optional ByVal IgnoreSpecialPricing As Boolean = False) As Transaction.PricingEngine.PriceInfo
+                                 Optional ByVal IgnoreSpecialPricing As Boolean = False) As Core.Transaction.PricingEngine.PriceInfo
 
             ' Nothing for the Integer locationId is passed as 0.
             Return GetPurchasePrice(supplier,
@@ -1013,9 +1013,9 @@ ORDER BY {4}, {5}",
                                          ByVal transactionExchangeRate As Decimal,
                                          ByVal taxCodeId As Integer,
                                          ByVal ignoreSpecialPricing As Boolean,
-                                         ByVal locationId As Integer) As Transaction.PricingEngine.PriceInfo
+                                         ByVal locationId As Integer) As Core.Transaction.PricingEngine.PriceInfo
 
-            Return Transaction.PricingEngine.GetPurchasePrice(supplier,
+            Return Core.Transaction.PricingEngine.GetPurchasePrice(supplier,
                                                                 Me,
                                                                 transactionDate,
                                                                 quantity,
@@ -1029,8 +1029,8 @@ ORDER BY {4}, {5}",
 
 #End Region
 
-        Public Shared Function GetProductDetailsViaBarcode(ByVal barcode As String) As Transaction.BarcodeFinder.ProductBarcodeInfo
-            Return Transaction.BarcodeFinder.FindProduct(barcode)
+        Public Shared Function GetProductDetailsViaBarcode(ByVal barcode As String) As Core.Transaction.BarcodeFinder.ProductBarcodeInfo
+            Return Core.Transaction.BarcodeFinder.FindProduct(barcode)
         End Function
 
 #Region " Unit Cost Methods "
@@ -1043,7 +1043,7 @@ ORDER BY {4}, {5}",
 
             ' Only the net quantity In − Out reaches the engine, with no sign handling here. In 0
             ' and out 3 passes −3.
-            Return Transaction.CostingEngine.GetUnitCost(Me, Location, QuantityIn - QuantityOut, TransactionUnitCost, SerialNumberIds)
+            Return Core.Transaction.CostingEngine.GetUnitCost(Me, Location, QuantityIn - QuantityOut, TransactionUnitCost, SerialNumberIds)
 
         End Function
 
@@ -1055,7 +1055,7 @@ ORDER BY {4}, {5}",
 
             ' A net quantity of zero takes this branch, the same as a net inflow.
             If QuantityIn - QuantityOut >= 0 Then
-                Return Transaction.CostingEngine.GetCost(Me, Location, QuantityIn - QuantityOut, TransactionUnitCost, SerialNumberIds)
+                Return Core.Transaction.CostingEngine.GetCost(Me, Location, QuantityIn - QuantityOut, TransactionUnitCost, SerialNumberIds)
             Else
                 ' For a net outflow the engine is still given the negative net quantity, and its
                 ' result is sign-flipped. For example, in 2 and out 5 calls the engine with −3 and

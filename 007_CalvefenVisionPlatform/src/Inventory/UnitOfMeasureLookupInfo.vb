@@ -8,14 +8,14 @@ Namespace Inventory
     <Serializable()> _
     Public NotInheritable Class UnitOfMeasureLookupInfo
         Inherits Core.CalvefenReadOnlyBase(Of UnitOfMeasureLookupInfo)
-        Implements Core.ILookupInfo
+        Implements ILookupInfo
 
 #Region " Properties "
-        Public Overrides ReadOnly Property Id As Integer Implements Core.ILookupInfo.Id
+        Public Overrides ReadOnly Property Id As Integer Implements ILookupInfo.Id
         ''' <summary>
         ''' ILookupInfo.Description is served by Code, not by the Description property below.
         ''' </summary>
-        Public ReadOnly Property Code As String Implements Core.ILookupInfo.Description
+        Public ReadOnly Property Code As String Implements ILookupInfo.Code, ILookupInfo.Description
         Public ReadOnly Property Description As String
         Public ReadOnly Property Active As Boolean
         Public ReadOnly Property BaseUnitOfMeasure As Integer

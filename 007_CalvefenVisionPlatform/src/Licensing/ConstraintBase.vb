@@ -98,6 +98,15 @@ Namespace Licensing
 
         ''' <exclude /> 
         Public MustOverride ReadOnly Property InvalidConstraintInfo() As InvalidSiteLicenseConstraint Implements IConstraint.InvalidConstraintInfo
+
+        ''' <exclude /> 
+        Friend MustOverride Function Validate() As Boolean Implements IConstraint.Validate
+
+        ''' <exclude /> 
+        Friend MustOverride Sub FromXml(ByVal XmlData As String)
+
+        ''' <exclude /> 
+        Friend MustOverride Sub FromXml(ByVal ItemNode As System.Xml.XmlNode)
 #End Region
 
     End Class

@@ -90,6 +90,12 @@ Namespace Licensing
             MyBase.Saved()
         End Sub
 
+        ''' <exclude /> 
+        Friend MustOverride Sub FromXml(ByVal XmlData As String)
+
+        ''' <exclude /> 
+        Friend MustOverride Sub FromXml(ByVal ItemNode As System.Xml.XmlNode)
+
 #End Region
 
     End Class

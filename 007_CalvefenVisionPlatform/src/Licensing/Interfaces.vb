@@ -50,9 +50,21 @@ Namespace Licensing
 
     End Interface
 
+    ''' <summary>
+    ''' Licence data that checks itself and, when the check fails, says why.
+    ''' </summary>
+    Friend Interface IValidate
+
+        Function Validate() As Boolean
+        ReadOnly Property InValidMessage As String
+
+    End Interface
+
     Friend Interface ISiteLicenseData
 
         Sub Saved()
+
+        Sub ToXmlString(ByRef xmlWriter As System.Xml.XmlTextWriter)
 
     End Interface
 

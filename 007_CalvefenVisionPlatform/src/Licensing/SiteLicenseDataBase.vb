@@ -39,7 +39,7 @@ Namespace Licensing
         ''' </summary>
         ''' <param name="xmlWriter"></param>
         ''' <remarks></remarks>
-        Friend MustOverride Sub ToXmlString(ByRef xmlWriter As XmlTextWriter)
+        Friend MustOverride Sub ToXmlString(ByRef xmlWriter As XmlTextWriter) Implements ISiteLicenseData.ToXmlString
 
 #End Region
 

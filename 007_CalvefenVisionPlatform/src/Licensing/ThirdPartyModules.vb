@@ -104,7 +104,7 @@ Namespace Licensing
         ''' <param name="xmlWriter"></param>
         ''' <remarks></remarks>
         '''
-        Friend Sub ToXmlString(ByRef xmlWriter As System.Xml.XmlTextWriter)
+        Friend Sub ToXmlString(ByRef xmlWriter As System.Xml.XmlTextWriter) Implements ISiteLicenseData.ToXmlString
             With xmlWriter
                 ' An empty list still writes the ThirdPartyModules element. That element reads
                 ' back as an empty list, not Nothing.

@@ -1,11 +1,6 @@
 using System;
 using System.Data;
 
-using Csla;
-using Csla.Core;
-
-using Calvefen.Vision.Platform;
-
 using Newtonsoft.Json;
 
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Calvefen.Vision.Platform;
 
 namespace FenviVel.Infusion
 {
@@ -78,7 +77,7 @@ namespace FenviVel.Infusion
                 throw new Exception("A registered gateway could not be found");
             }
 
-            dynamic gw = Activator.CreateInstance(Type.GetTypeFromProgID(gateway));
+            dynamic gw = Microsoft.VisualBasic.Interaction.CreateObject(gateway);
 
             // This only appends to the local copy of the parameter; the caller's string does not
             // change.

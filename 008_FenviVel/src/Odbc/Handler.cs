@@ -67,7 +67,7 @@ namespace FenviVel.Odbc
                                 // instead of failing the whole row.
                                 row[f] = r[odbcListTask.ResponseFields[f]].ToString();
                             }
-                            catch (ArgumentOutOfRangeException)
+                            catch (IndexOutOfRangeException)
                             {
                                 row[f] = "";
                             }

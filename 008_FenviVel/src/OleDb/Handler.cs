@@ -55,7 +55,7 @@ namespace FenviVel.OleDb
                             {
                                 fields[j] = reader.GetValue(j).ToString();
                             }
-                            catch (ArgumentOutOfRangeException)
+                            catch (IndexOutOfRangeException)
                             {
                                 // Requesting more fields than the query returns yields empty
                                 // strings instead of failing.

@@ -331,9 +331,7 @@ namespace FenviVel.SapBusinessOne
                         if (expense.BaseDocEntry.Length > 0) { sapBusinessOneSalesOrder.Expenses.BaseDocEntry = int.Parse(expense.BaseDocEntry); }
                         if (expense.BaseDocLine.Length > 0) { sapBusinessOneSalesOrder.Expenses.BaseDocLine = int.Parse(expense.BaseDocLine); }
                         if (expense.BaseDocType.Length > 0) { sapBusinessOneSalesOrder.Expenses.BaseDocType = int.Parse(expense.BaseDocType); }
-                        // DeductibleTaxSum is fed from the BaseDocType text, with the same Length
-                        // test as the line above, so it only changes when BaseDocType is sent.
-                        if (expense.BaseDocType.Length > 0) { sapBusinessOneSalesOrder.Expenses.DeductibleTaxSum = double.Parse(expense.BaseDocType); }
+                        if (expense.DeductibleTaxSum.Length > 0) { sapBusinessOneSalesOrder.Expenses.DeductibleTaxSum = double.Parse(expense.DeductibleTaxSum); }
                         if (expense.DistributionMethod.Length > 0) { sapBusinessOneSalesOrder.Expenses.DistributionMethod = (SAPbobsCOM.BoAdEpnsDistribMethods)int.Parse(expense.DistributionMethod); }
                         if (expense.DistributionRule.Length > 0) { sapBusinessOneSalesOrder.Expenses.DistributionRule = expense.DistributionRule; }
                         if (expense.DistributionRule2.Length > 0) { sapBusinessOneSalesOrder.Expenses.DistributionRule2 = expense.DistributionRule2; }

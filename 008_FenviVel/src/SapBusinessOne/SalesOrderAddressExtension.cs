@@ -1,10 +1,5 @@
 using System.Reflection.Emit;
 using System.Runtime.Serialization;
-using Csla;
-using Csla.Rules;
-using Calvefen.Vision.Platform;
-using Calvefen.Vision.Platform.Attributes;
-using Calvefen.Vision.Platform.Enumerations;
 using SAPbobsCOM;
 
 namespace FenviVel.SapBusinessOne

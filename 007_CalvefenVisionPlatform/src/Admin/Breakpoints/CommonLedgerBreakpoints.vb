@@ -91,8 +91,8 @@ Namespace Admin.Breakpoints
 
 #Region "User "
         <BreakpointEventCategory("User")>
-        Public Event AfterUserSave(user As VB.User, e As BreakpointEventArgs)
-        Public Sub OnAfterUserSave(user As VB.User, e As BreakpointEventArgs)
+        Public Event AfterUserSave(user As Admin.User, e As BreakpointEventArgs)
+        Public Sub OnAfterUserSave(user As Admin.User, e As BreakpointEventArgs)
             RaiseEvent AfterUserSave(user, e)
         End Sub
 #End Region

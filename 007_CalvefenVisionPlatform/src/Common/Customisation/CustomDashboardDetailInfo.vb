@@ -20,8 +20,8 @@ Namespace Common.Customisation
         Private _Title As String
         Private _Caption As String
         Private _Tooltip As String
-        Private _Image As Image
-        Private _LargeImage As Image
+        Private _Image As Drawing.Image
+        Private _LargeImage As Drawing.Image
         Private _RibbonPage As Enumerations.ApplicationRibbonPage
 
         Private _AutoRefresh As Boolean
@@ -58,13 +58,13 @@ Namespace Common.Customisation
             End Get
         End Property
 
-        Public ReadOnly Property Image() As Image
+        Public ReadOnly Property Image() As Drawing.Image
             Get
                 Return _Image
             End Get
         End Property
 
-        Public ReadOnly Property LargeImage() As Image
+        Public ReadOnly Property LargeImage() As Drawing.Image
             Get
                 Return _LargeImage
             End Get
@@ -173,7 +173,7 @@ Namespace Common.Customisation
                                         ' The MemoryStream is left open because GDI+ needs the
                                         ' source stream for the whole life of a Bitmap loaded from
                                         ' it.
-                                        Dim img As Image = Drawing.Bitmap.FromStream(New MemoryStream(.GetValue("Icon")))
+                                        Dim img As Drawing.Image = Drawing.Bitmap.FromStream(New MemoryStream(.GetValue("Icon")))
 
                                         ' An icon already at the target size is used as is. Any
                                         ' other size is stretched into a new bitmap, ignoring
@@ -268,8 +268,8 @@ Namespace Common.Customisation
         Private _Path As String
         Private _Parameters As String
         Private _IncludeSystemParameters As Boolean
-        Private _Image As Image
-        Private _LargeImage As Image
+        Private _Image As Drawing.Image
+        Private _LargeImage As Drawing.Image
 
 #End Region
 
@@ -311,13 +311,13 @@ Namespace Common.Customisation
             End Get
         End Property
 
-        Public ReadOnly Property Image() As Image
+        Public ReadOnly Property Image() As Drawing.Image
             Get
                 Return _Image
             End Get
         End Property
 
-        Public ReadOnly Property LargeImage() As Image
+        Public ReadOnly Property LargeImage() As Drawing.Image
             Get
                 Return _LargeImage
             End Get
@@ -418,7 +418,7 @@ Namespace Common.Customisation
                             ' reused only at exactly 16x16 or 32x32, and is stretched otherwise.
                             If Not dr.IsDBNull("Icon") Then
 
-                                Dim img As Image = Drawing.Bitmap.FromStream(New MemoryStream(dr.GetValue("Icon")))
+                                Dim img As Drawing.Image = Drawing.Bitmap.FromStream(New MemoryStream(dr.GetValue("Icon")))
 
                                 _LargeImage = If(img.Width = 32 AndAlso img.Height = 32, img, New Drawing.Bitmap(img, 32, 32))
                                 _Image = If(img.Width = 16 AndAlso img.Height = 16, img, New Drawing.Bitmap(img, 16, 16))

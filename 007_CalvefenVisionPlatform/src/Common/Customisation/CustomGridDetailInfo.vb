@@ -146,8 +146,7 @@ Namespace Common.Customisation
             End Get
         End Property
 
-        Public ReadOnly Property CanAddItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanAddItem
-            Get
+        Public Function CanAddItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanAddItem
 
                 ' ObjectType.None always returns False without asking the principal. The same
                 ' applies to the edit, delete and access checks below.
@@ -157,11 +156,9 @@ Namespace Common.Customisation
 
                 Return False
 
-            End Get
-        End Property
+        End Function
 
-        Public ReadOnly Property CanEditItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanEditItem
-            Get
+        Public Function CanEditItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanEditItem
 
                 If ObjectType <> ObjectType.None Then
                     Return CurrentPrincipal.CanEditObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
@@ -169,11 +166,9 @@ Namespace Common.Customisation
 
                 Return False
 
-            End Get
-        End Property
+        End Function
 
-        Public ReadOnly Property CanDeleteItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanDeleteItem
-            Get
+        Public Function CanDeleteItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanDeleteItem
 
                 If ObjectType <> ObjectType.None Then
                     Return CurrentPrincipal.CanDeleteObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
@@ -181,11 +176,9 @@ Namespace Common.Customisation
 
                 Return False
 
-            End Get
-        End Property
+        End Function
 
-        Public ReadOnly Property CanAccessItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanAccessItem
-            Get
+        Public Function CanAccessItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanAccessItem
 
                 If ObjectType <> ObjectType.None Then
                     Return CurrentPrincipal.CanAccessObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
@@ -193,8 +186,7 @@ Namespace Common.Customisation
 
                 Return False
 
-            End Get
-        End Property
+        End Function
 
         Public ReadOnly Property CanAddTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean
             Get
@@ -204,23 +196,17 @@ Namespace Common.Customisation
             End Get
         End Property
 
-        Public ReadOnly Property CanEditTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanEditTransaction
-            Get
+        Public Function CanEditTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanEditTransaction
                 Return CurrentPrincipal.CanEditObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
-            End Get
-        End Property
+        End Function
 
-        Public ReadOnly Property CanDeleteTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanDeleteTransaction
-            Get
+        Public Function CanDeleteTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanDeleteTransaction
                 Return CurrentPrincipal.CanDeleteObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
-            End Get
-        End Property
+        End Function
 
-        Public ReadOnly Property CanAccessTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanAccessTransaction
-            Get
+        Public Function CanAccessTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanAccessTransaction
                 Return CurrentPrincipal.CanAccessObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
-            End Get
-        End Property
+        End Function
 
 #End Region
 

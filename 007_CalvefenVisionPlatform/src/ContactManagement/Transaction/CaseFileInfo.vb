@@ -214,7 +214,7 @@ Namespace ContactManagement.Transaction
         ''' Holds the custom extended properties of the Case file entity.
         ''' </summary>
         ''' 
-        Public ReadOnly Property ExtendedProperties As ICustomFields Implements Enquiry.IExtendedPropertyInfoList.ExtendedProperties
+        Public ReadOnly Property ExtendedProperties As ICustomFields Implements Common.Enquiry.IExtendedPropertyInfoList.ExtendedProperties
             Get
                 Return GetProperty(_ExtendedPropertiesProperty)
             End Get

@@ -142,7 +142,7 @@ Namespace Core.Data
                 ElseIf Not String.IsNullOrWhiteSpace(CommonConnectionString) Then
                     Return CommonConnectionString
                 Else
-                    Dim config As Configuration.Configuration = UserSettings
+                    Dim config As System.Configuration.Configuration = UserSettings
                     If config.ConnectionStrings.ConnectionStrings.Item("VisionCommon") IsNot Nothing Then
                         Return EncryptDecrypt(config.ConnectionStrings.ConnectionStrings.Item("VisionCommon").ConnectionString)
                     ElseIf (ConfigurationManager.ConnectionStrings.Item("VisionCommon") IsNot Nothing) Then
@@ -156,7 +156,7 @@ Namespace Core.Data
 
         Public Sub SetCommonConnection(connectionString As String, Optional cloudMode As Boolean = False)
             If Not cloudMode Then
-                Dim config As Configuration.Configuration = UserSettings
+                Dim config As System.Configuration.Configuration = UserSettings
                 If config.ConnectionStrings.ConnectionStrings.Item("VisionCommon") Is Nothing Then
                     config.ConnectionStrings.ConnectionStrings.Add(New ConnectionStringSettings("VisionCommon", connectionString))
                 Else
@@ -197,7 +197,7 @@ Namespace Core.Data
             End Get
         End Property
 
-        Public ReadOnly Property UserSettings As Configuration.Configuration
+        Public ReadOnly Property UserSettings As System.Configuration.Configuration
             Get
                 Dim cFileMap As New ExeConfigurationFileMap With {.ExeConfigFilename = UserSettingFilePath}
                 Return ConfigurationManager.OpenMappedExeConfiguration(cFileMap, ConfigurationUserLevel.None)
@@ -228,7 +228,7 @@ Namespace Core.Data
                         Directory.CreateDirectory(directoryPath)
                     End If
                     Dim cFileMap As New ExeConfigurationFileMap With {.ExeConfigFilename = Path.Combine(Path.GetDirectoryName(exePath), "userTemplate.config")}
-                    Dim prgConfig As Configuration.Configuration = ConfigurationManager.OpenMappedExeConfiguration(cFileMap, ConfigurationUserLevel.None)
+                    Dim prgConfig As System.Configuration.Configuration = ConfigurationManager.OpenMappedExeConfiguration(cFileMap, ConfigurationUserLevel.None)
                     prgConfig.SaveAs(userConfigFilePath)
                 End If
 

@@ -132,6 +132,13 @@ Namespace Core.Transaction
 	#Region " IPostGLTransactionLine "
 
 	Public Interface IPostGLTransactionLine
+		ReadOnly Property Account() As Integer
+		ReadOnly Property Debit() As Decimal
+		ReadOnly Property Credit() As Decimal
+		ReadOnly Property Description() As String
+		ReadOnly Property Reference() As String
+		ReadOnly Property TransactionDate() As Date
+		ReadOnly Property Project() As Integer
 		ReadOnly Property ExternalReference As String
 		ReadOnly Property TransactionType() As Enumerations.TransactionType
 	End Interface

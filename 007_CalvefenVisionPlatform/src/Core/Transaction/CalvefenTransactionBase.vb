@@ -692,7 +692,7 @@ Namespace Core.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property CreatedOn() As DateTime
+        Public ReadOnly Property CreatedOn() As DateTime Implements ICreationAudit.CreatedOn
             Get
                 Return _CreationDateTime
             End Get
@@ -704,12 +704,17 @@ Namespace Core.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property LastModifiedOn() As DateTime
+        Public ReadOnly Property LastModifiedOn() As DateTime Implements ICreationAudit.LastModifiedOn
             Get
                 Return _LastModifiedDateTime
             End Get
         End Property
 
+
+        Public MustOverride ReadOnly Property Id() As Integer Implements IHasId.Id
+        Public MustOverride ReadOnly Property TransactionType() As TransactionType Implements ITransaction.TransactionType
+        Protected MustOverride ReadOnly Property TransactionDatesToCheck() As IEnumerable(Of Date) Implements ITransaction.TransactionDatesToCheck
+        Protected MustOverride Sub DoProcess() Implements ITransaction.DoProcess
 
         Public Overridable Function CanCreateTransactionFrom(transactionType As TransactionType) As Boolean Implements ITransaction.CanCreateTransactionFrom
             Return False

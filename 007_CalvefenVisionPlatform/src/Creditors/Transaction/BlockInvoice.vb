@@ -75,10 +75,10 @@ Public Class BlockInvoice
 		Get
 			If MyBase.IsSavable Then
 
-				' Savable only when at least one line's payment state differs from its original,
-				' compared by reference with IsNot. No lines gives False.
+				' Savable only when at least one line's payment state differs from its original.
+				' No lines gives False.
 				Return (From obj In Lines
-						Where obj.BlockInvoicePayment IsNot obj.OriginalBlockInvoicePayment).Any()
+						Where obj.BlockInvoicePayment <> obj.OriginalBlockInvoicePayment).Any()
 
 			End If
 			Return False

@@ -136,7 +136,7 @@ Namespace Creditors.Transaction
         ''' The enum is qualified as Enumerations.TransactionType, the same type imported elsewhere
         ''' in this file.
         ''' </summary>
-        Sub DeleteOldTrackingDetails(ByVal transactionType As Enumerations.TransactionType, ByVal transactionLineId As Integer)
+        Sub DeleteOldTrackingDetails(ByVal transactionType As TransactionType, ByVal transactionLineId As Integer)
 
         ''' <summary>
         ''' The parameter is another line of the same interface, named Order.
@@ -206,7 +206,7 @@ Namespace Creditors.Transaction
         ''' <summary>
         ''' runLineValidationRules defaults to True when omitted.
         ''' </summary>
-        Function AddNew(ByVal type As Enumerations.PurchaseLineType, Optional ByVal runLineValidationRules As Boolean = True) As IPurchaseTransactionLine
+        Function AddNew(ByVal type As PurchaseLineType, Optional ByVal runLineValidationRules As Boolean = True) As IPurchaseTransactionLine
 
     End Interface
 

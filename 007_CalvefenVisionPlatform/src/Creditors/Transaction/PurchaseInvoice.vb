@@ -15,6 +15,7 @@ Imports Calvefen.Vision.Platform.Licensing
 Imports Calvefen.Vision.Platform.Security
 Imports Calvefen.Vision.Platform.Validation.CommonRules
 Imports Calvefen.Vision.Platform.Admin
+Imports InvoiceUpdateType = Calvefen.Vision.Platform.Debtors.Transaction.SalesInvoice.InvoiceUpdateType
 
 Namespace Creditors.Transaction
 

@@ -1,7 +1,6 @@
 Imports Calvefen.Vision.Platform.Core
 Namespace Creditors.Transaction
 
-  <Serializable>
   Partial Public NotInheritable Class PurchaseOrderSuggest
     Inherits CalvefenGeneralBusinessBase(Of PurchaseOrderSuggest)
 

@@ -8,7 +8,7 @@ Imports Calvefen.Vision.Platform.Data
 Namespace Creditors.Transaction
 
     <Serializable()> _
-    Public NotInheritable Class PurchaseOrderSuggest
+    Partial Public NotInheritable Class PurchaseOrderSuggest
         Inherits CalvefenGeneralBusinessBase(Of PurchaseOrderSuggest)
 
         Public Enum SalesHistoryType

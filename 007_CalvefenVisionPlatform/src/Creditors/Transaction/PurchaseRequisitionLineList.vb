@@ -6,7 +6,7 @@ Namespace Creditors.Transaction
 ''' </remarks>
 <Serializable()> _
 Public Class PurchaseRequisitionLineList
-    Inherits CalvefenBusinessListBase(Of PurchaseRequisitionLineList, PurchaseRequisitionLine)
+    Inherits Core.CalvefenBusinessListBase(Of PurchaseRequisitionLineList, PurchaseRequisitionLine)
     Implements IPurchaseTransactionLineList
 
 #Region " Business Methods "

@@ -22,7 +22,7 @@ Namespace Creditors.Transaction
         ''' The owning object must implement IPurchaseTransaction. Header defaults, supplier details
         ''' and new-line values all come from it, so the list cannot work on its own.
         ''' </summary>
-        Public ReadOnly Property RootParent() As IPurchaseTransaction Implements Core.Transaction.IPurchaseTransactionLineList.RootParent
+        Public ReadOnly Property RootParent() As IPurchaseTransaction Implements IPurchaseTransactionLineList.RootParent
             Get
                 Return CType(MyBase.Parent, IPurchaseTransaction)
             End Get
@@ -57,7 +57,7 @@ Namespace Creditors.Transaction
         ''' <summary>
         ''' Throws for any type outside the seven handled here.
         ''' </summary>
-        Public Function AddNew(ByVal type As PurchaseLineType, Optional ByVal runLineValidationRules As Boolean = True) As IPurchaseTransactionLine Implements Core.Transaction.IPurchaseTransactionLineList.AddNew
+        Public Function AddNew(ByVal type As PurchaseLineType, Optional ByVal runLineValidationRules As Boolean = True) As IPurchaseTransactionLine Implements IPurchaseTransactionLineList.AddNew
             Dim value As PurchaseReturnLine
 
             Select Case type

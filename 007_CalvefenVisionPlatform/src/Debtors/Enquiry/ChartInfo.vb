@@ -2,6 +2,7 @@ Imports Csla
 Imports Csla.Data
 Imports Calvefen.Vision.Platform.Security
 Imports Calvefen.Vision.Platform.Common
+Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 
 Namespace Debtors.Enquiry

@@ -27,7 +27,7 @@ Namespace Debtors.Enquiry
 
 #Region "Data Methods"
 
-        Friend Shared Function GetList(ObjectId As Integer) As ExtendedPropertyInfoList
+        Friend Shared Shadows Function GetList(ObjectId As Integer) As ExtendedPropertyInfoList
             Return DataPortal.Fetch(Of ExtendedPropertyInfoList)(New ExtendedPropertyInfoCriteria(GetType(Customer).Name, ObjectId))
         End Function
 

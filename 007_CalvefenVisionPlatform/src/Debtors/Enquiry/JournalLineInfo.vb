@@ -21,14 +21,14 @@ Namespace Debtors.Enquiry
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Int32) = RegisterProperty(Of Int32)(Function(c) c.Id)
 
-        Public Overrides ReadOnly Property Id() As Int32
+        Public Overrides ReadOnly Property Id() As Int32 Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Int32) = RegisterProperty(Of Int32)(Function(c) c.TransactionId)
-        Public ReadOnly Property TransactionId() As Int32
+        Public ReadOnly Property TransactionId() As Int32 Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -42,7 +42,7 @@ Namespace Debtors.Enquiry
         End Property
 
         Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of Enumerations.TransactionType) = RegisterProperty(Of Enumerations.TransactionType)(Function(c) c.TransactionType)
-        Public ReadOnly Property TransactionType() As Enumerations.TransactionType
+        Public ReadOnly Property TransactionType() As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -149,7 +149,7 @@ Namespace Debtors.Enquiry
         ''' displayed text. Child_Fetch always sets CustomerJournal, so this is the same for every
         ''' line.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return TransactionType.ToString().ToFriendlyName()
             End Get

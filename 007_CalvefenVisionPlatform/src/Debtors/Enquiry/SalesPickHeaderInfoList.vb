@@ -1,6 +1,7 @@
 Imports Csla
 Imports Csla.Data
 
+Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.Common.Enumerations

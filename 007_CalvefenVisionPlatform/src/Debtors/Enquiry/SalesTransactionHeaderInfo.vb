@@ -24,9 +24,9 @@ Namespace Debtors.Enquiry
         ''' </summary>
         Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
         ''' <summary>
-        ''' Overrides the base Id and also serves as IEnquiryDetail.Id.
+        ''' Overrides the base Id.
         ''' </summary>
-        Public Overrides ReadOnly Property Id() As Integer Implements IEnquiryDetail.Id
+        Public Overrides ReadOnly Property Id() As Integer
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -206,6 +206,12 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
+        Private ReadOnly Property Offsets() As IEnumerable(Of ITransactionOffset) Implements ITransactionLineOffsets.Offsets
+            Get
+                Return OffsetLines.Cast(Of ITransactionOffset)()
+            End Get
+        End Property
+
         ''' <summary>
         ''' The sign is flipped for deposits, so a credit line with 70 outstanding gives -70 here.
         ''' The validation and gain calculations rely on this signed value.

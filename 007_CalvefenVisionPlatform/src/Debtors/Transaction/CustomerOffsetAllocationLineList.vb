@@ -31,7 +31,7 @@ Public NotInheritable Class CustomerOffsetAllocationLineList
 
     End Function
 
-    Public Overloads Function HasBrokenRules() As Boolean Implements ICustomerOffsetAllocationTransactionLineList.HasBrokenRules
+    Public Overloads Function HasBrokenRules() As Boolean
         ' True when any line has at least one entry, whatever its severity.
         Return Me.Any(Function(obj) obj.BrokenRulesCollection.Count > 0)
     End Function

@@ -24,19 +24,19 @@ Public NotInheritable Class ICPeriodicBillLine
         End Get
     End Property
 
-    Public ReadOnly Property LocationDetails As LocationDetailInfo Implements IProductDetail.LocationDetails
+    Public ReadOnly Property LocationDetails As LocationDetailInfo
         Get
             Return Core.DetailInfoCache.GetCache.GetObject(Of LocationDetailInfo)(Me.Location)
         End Get
     End Property
 
-    Public ReadOnly Property UnitOfMeasureDetails As UnitOfMeasureDetailInfo Implements IProductDetail.UnitOfMeasureDetails
+    Public ReadOnly Property UnitOfMeasureDetails As UnitOfMeasureDetailInfo
         Get
             Return Core.DetailInfoCache.GetCache.GetObject(Of UnitOfMeasureDetailInfo)(Me.UnitOfMeasure)
         End Get
     End Property
 
-    Public Overrides ReadOnly Property UnitOfMeasureFactor() As Decimal Implements IProductDetail.UnitOfMeasureFactor
+    Public Overrides ReadOnly Property UnitOfMeasureFactor() As Decimal
         Get
             ' The factor comes from the product's own unit of measure list.
             Return Me.ProductDetails.ProductUnitOfMeasures.GetProductUnitOfMeasureFactor(Me.UnitOfMeasure)
@@ -75,7 +75,7 @@ Public NotInheritable Class ICPeriodicBillLine
 
     End Property
 
-    Public Overrides ReadOnly Property ExtendedDescription As String Implements IProductDetail.ExtendedDescription
+    Public Overrides ReadOnly Property ExtendedDescription As String
         Get
             Return Me.ProductDetails.ExtendedDescription
         End Get

@@ -26,7 +26,7 @@ Namespace Debtors.Transaction
       Inherits SalesCreditLine
       Implements ITrackingTransactionLine
 
-      Public Shadows ReadOnly Property ProductDetails() As ProductDetailInfo
+      Public Shadows ReadOnly Property ProductDetails() As ProductDetailInfo Implements IProductDetail.ProductDetails
          Get
             Return DetailInfoCache.GetCache.GetObject(Of ProductDetailInfo)(Account)
          End Get
@@ -57,7 +57,7 @@ Namespace Debtors.Transaction
 
       Private Shared ReadOnly _TrackingProperty As PropertyInfo(Of TransactionLineTracking) = _
           RegisterProperty(Of TransactionLineTracking)(GetType(ICSalesCreditLine), New PropertyInfo(Of TransactionLineTracking)("Tracking"))
-      Public Property Tracking() As TransactionLineTracking
+      Public Property Tracking() As TransactionLineTracking Implements ITrackingTransactionLine.Tracking
          Get
             Return GetProperty(Of TransactionLineTracking)(_TrackingProperty)
          End Get

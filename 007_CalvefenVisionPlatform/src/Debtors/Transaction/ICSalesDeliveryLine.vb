@@ -31,11 +31,17 @@ Namespace Debtors.Transaction
 
         Implements ITrackingTransactionLine, IMFTransactionLine
 
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                Return MaterialInventoryLines
+            End Get
+        End Property
+
 #Region " Business Properties & Methods "
 
 #Region " Properties "
 
-        Public ReadOnly Property ProductDetails() As ProductDetailInfo
+        Public ReadOnly Property ProductDetails() As ProductDetailInfo Implements IProductDetail.ProductDetails
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of ProductDetailInfo)(Account)
             End Get

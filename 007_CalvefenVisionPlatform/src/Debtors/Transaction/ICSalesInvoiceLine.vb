@@ -23,7 +23,7 @@ Namespace Debtors.Transaction
     <Serializable()> Public NotInheritable Class ICSalesInvoiceLine : Inherits SalesInvoiceLine : Implements ITrackingTransactionLine
 
 #Region "Attributes & Properties"
-        Public ReadOnly Property ProductDetails As ProductDetailInfo
+        Public ReadOnly Property ProductDetails As ProductDetailInfo Implements IProductDetail.ProductDetails
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of ProductDetailInfo)(Account)
             End Get

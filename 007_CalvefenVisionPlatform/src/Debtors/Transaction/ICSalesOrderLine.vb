@@ -21,13 +21,13 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property LocationDetails As Inventory.LocationDetailInfo Implements Inventory.Transaction.IProductDetail.LocationDetails
+        Public ReadOnly Property LocationDetails As Inventory.LocationDetailInfo
             Get
                 Return Core.DetailInfoCache.GetCache(Of Inventory.LocationDetailInfo)(Me.Location)
             End Get
         End Property
 
-        Public ReadOnly Property UnitOfMeasureDetails As Inventory.UnitOfMeasureDetailInfo Implements Inventory.Transaction.IProductDetail.UnitOfMeasureDetails
+        Public ReadOnly Property UnitOfMeasureDetails As Inventory.UnitOfMeasureDetailInfo
             Get
                 Return Core.DetailInfoCache.GetCache(Of Inventory.UnitOfMeasureDetailInfo)(Me.UnitOfMeasure)
             End Get

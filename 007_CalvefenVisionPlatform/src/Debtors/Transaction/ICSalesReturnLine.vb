@@ -8,6 +8,7 @@ Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Extensions
+Imports Calvefen.Vision.Platform.Inventory.Transaction
 
 Namespace Debtors.Transaction
 
@@ -18,6 +19,12 @@ Namespace Debtors.Transaction
     Inherits SalesReturnLine
     Implements ITrackingTransactionLine, IMFTransactionLine
 
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                Return MaterialInventoryLines
+            End Get
+        End Property
+
 #Region " Business Properties and Methods "
 
 #Region " Detail Members "
@@ -26,7 +33,7 @@ Namespace Debtors.Transaction
     ''' Each access looks up the cache by Account. Location, unit and assembly details are looked up
     ''' the same way by their own keys.
     ''' </summary>
-    Public ReadOnly Property ProductDetails() As Inventory.ProductDetailInfo
+    Public ReadOnly Property ProductDetails() As Inventory.ProductDetailInfo Implements IProductDetail.ProductDetails
       Get
         Return DetailInfoCache.GetCache().GetObject(Of Inventory.ProductDetailInfo)(Me.Account)
       End Get
@@ -49,7 +56,7 @@ Namespace Debtors.Transaction
 #Region " Business Properties and Methods "
 
     <ComponentModel.DataObjectField(False, True)>
-    Public Shadows Property Tracking() As TransactionLineTracking
+    Public Shadows Property Tracking() As TransactionLineTracking Implements ITrackingTransactionLine.Tracking
       Get
         Return GetProperty(_TrackingProperty)
       End Get

@@ -38,7 +38,7 @@ Namespace Debtors.Transaction
         ''' <summary>
         ''' Preferred Location Details details specific for selected account
         ''' </summary>
-        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements IProductDetail.LocationDetails
+        Public ReadOnly Property LocationDetails As LocationDetailInfo
             Get
                 Return DetailInfoCache.GetCache.GetObject(Of LocationDetailInfo)(Location)
             End Get
@@ -47,7 +47,7 @@ Namespace Debtors.Transaction
         ''' <summary>
         ''' Preferred Unit Of Measure Details details specific for selected account
         ''' </summary>
-        Public ReadOnly Property UnitOfMeasureDetails As UnitOfMeasureDetailInfo Implements IProductDetail.UnitOfMeasureDetails
+        Public ReadOnly Property UnitOfMeasureDetails As UnitOfMeasureDetailInfo
             Get
                 Return DetailInfoCache.GetCache.GetObject(Of UnitOfMeasureDetailInfo)(UnitOfMeasure)
             End Get

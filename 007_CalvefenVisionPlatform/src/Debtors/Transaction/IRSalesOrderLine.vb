@@ -33,13 +33,13 @@ Namespace Debtors.Transaction
         End Get
     End Property
 
-    Public ReadOnly Property LocationDetails() As LocationDetailInfo Implements IProductDetail.LocationDetails
+    Public ReadOnly Property LocationDetails() As LocationDetailInfo
         Get
             Return DetailInfoCache.GetCache.GetObject(Of LocationDetailInfo)(Me.Location)
         End Get
     End Property
 
-    Public ReadOnly Property UnitOfMeasureDetails() As UnitOfMeasureDetailInfo Implements IProductDetail.UnitOfMeasureDetails
+    Public ReadOnly Property UnitOfMeasureDetails() As UnitOfMeasureDetailInfo
         Get
             Return DetailInfoCache.GetCache.GetObject(Of UnitOfMeasureDetailInfo)(Me.UnitOfMeasure)
         End Get

@@ -38,7 +38,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _CreateAsOrderProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(p) p.CreateAsOrder)
 
-        Public Property CreateAsOrder As Boolean
+        Public Property CreateAsOrder As Boolean Implements IPeriodicBill.CreateAsOrder
             Get
                 Return Me.GetProperty(_CreateAsOrderProperty)
             End Get
@@ -51,7 +51,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _IsFixedPriceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(p) p.IsFixedPrice)
 
-        Public Property IsFixedPrice As Boolean
+        Public Property IsFixedPrice As Boolean Implements IPeriodicBill.IsFixedPrice
             Get
                 Return Me.GetProperty(_IsFixedPriceProperty)
             End Get
@@ -62,7 +62,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _ExpiryDateProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(p) p.ExpiryDate)
 
-        Public Property ExpiryDate As Date
+        Public Property ExpiryDate As Date Implements IPeriodicBill.ExpiryDate
             Get
                 Return Me.GetProperty(_ExpiryDateProperty)
             End Get
@@ -73,7 +73,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _ExpiryMethodProperty As PropertyInfo(Of ExpiryMethod) = RegisterProperty(Of ExpiryMethod)(Function(p) p.ExpiryMethod)
 
-        Public Property ExpiryMethod As ExpiryMethod
+        Public Property ExpiryMethod As ExpiryMethod Implements IPeriodicBill.ExpiryMethod
             Get
                 Return Me.GetProperty(_ExpiryMethodProperty)
             End Get
@@ -84,7 +84,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _NextDueOnProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(p) p.NextDueOn)
 
-        Public Property NextDueOn As DateTime
+        Public Property NextDueOn As DateTime Implements IPeriodicBill.NextDueOn
             Get
                 Return GetProperty(_NextDueOnProperty)
             End Get
@@ -99,7 +99,7 @@ Namespace Debtors.Transaction
         ''' Values outside 0 to 100000 break the Range rule.
         ''' </summary>
         <Range(0, 100000)> _
-        Public Property Occurenences As Integer
+        Public Property Occurenences As Integer Implements IPeriodicBill.Occurenences
             Get
                 Return GetProperty(_OccurencesProperty)
             End Get
@@ -110,7 +110,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _RemainingOccurenecesProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.RemainingOccureneces)
 
-        Public Property RemainingOccureneces As Integer
+        Public Property RemainingOccureneces As Integer Implements IPeriodicBill.RemainingOccureneces
             Get
                 Return Me.GetProperty(_RemainingOccurenecesProperty)
             End Get
@@ -121,7 +121,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _StartDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(p) p.StartDate)
 
-        Public Property StartDate As Date
+        Public Property StartDate As Date Implements IPeriodicBill.StartDate
             Get
                 Return GetProperty(_StartDateProperty)
             End Get
@@ -132,7 +132,7 @@ Namespace Debtors.Transaction
 
         Public Shared ReadOnly _ScheduleProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Schedule)
 
-        Public Property Schedule As Integer
+        Public Property Schedule As Integer Implements IPeriodicBill.Schedule
             Get
                 Return Me.GetProperty(_ScheduleProperty)
             End Get

@@ -14,6 +14,7 @@ Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Tax.Transaction
 Imports Calvefen.Vision.Platform.Validation
 Imports Calvefen.Vision.Platform.Extensions
+Imports Calvefen.Vision.Platform.GeneralLedger.Transaction
 
 Namespace Debtors.Transaction
 

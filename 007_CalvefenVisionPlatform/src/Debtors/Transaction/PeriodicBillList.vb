@@ -26,6 +26,14 @@ Namespace Debtors.Transaction
         End Property
         Private _total As Decimal
 
+        ''' <summary>
+        ''' The numbering of the invoices the periodic bills create
+        ''' </summary>
+        Public Enum TransactionNumbering
+            AutomaticPeriodicBillNumbering
+            AutomaticDocumentNumbering
+        End Enum
+
 #End Region
 
 #Region " Factory Methods "

@@ -780,6 +780,16 @@ Partial Public Class ReceiptLine
   End Sub
 
   ''' <summary>
+  ''' A new line with its own id and the same payment details.
+  ''' </summary>
+  Public Function Copy() As ITransactionLine Implements ITransactionLine.Copy
+    Dim lineCopy = Clone()
+    lineCopy.LoadProperty(_IdProperty, GetNextId())
+    lineCopy.MarkNew()
+    Return lineCopy
+  End Function
+
+  ''' <summary>
   ''' Marks as dirty.
   ''' </summary>
   Public Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty

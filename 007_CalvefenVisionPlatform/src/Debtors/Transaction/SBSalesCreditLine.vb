@@ -18,7 +18,7 @@ Namespace Debtors.Transaction
 
 #Region " Business Properties & Methods "
 
-    Public ReadOnly Property ServiceItemDetails() As ServiceItemDetailInfo Implements IMeterBillingDetail.ServiceItemDetails
+    Public ReadOnly Property ServiceItemDetails() As ServiceItemDetailInfo
       Get
         Return DetailInfoCache.GetCache.GetObject(Of ServiceItemDetailInfo)(Me.Account2)
       End Get

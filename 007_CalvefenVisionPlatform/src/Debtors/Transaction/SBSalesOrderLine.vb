@@ -23,7 +23,7 @@ Namespace Debtors.Transaction
 
 #Region "Service Item"
 
-        Public ReadOnly Property ServiceItemDetails() As Service.ServiceItemDetailInfo Implements IMeterBillingDetail.ServiceItemDetails
+        Public ReadOnly Property ServiceItemDetails() As Service.ServiceItemDetailInfo
             Get
                 ' The service item is keyed on Account2, while the meter billing record below is
                 ' keyed on Account.

@@ -37,7 +37,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property ProductDetails As ProductDetailInfo Implements IStructuredProductDetail.ProductDetails
+        Public ReadOnly Property ProductDetails As ProductDetailInfo Implements IProductDetail.ProductDetails
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of ProductDetailInfo)(Me.Account2)
             End Get
@@ -49,19 +49,19 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property AssemblyDetails As AssemblyDetailInfo Implements IStructuredProductDetail.AssemblyDetails
+        Public ReadOnly Property AssemblyDetails As AssemblyDetailInfo
             Get
                 Return DetailInfoCache.GetCache.GetObject(Of AssemblyDetailInfo)(Assembly)
             End Get
         End Property
 
-        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements IStructuredProductDetail.LocationDetails
+        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements ITrackingTransactionLine.LocationDetails
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of LocationDetailInfo)(Location)
             End Get
         End Property
 
-        Public Shadows ReadOnly Property UnitOfMeasureDetails As UnitOfMeasureDetailInfo Implements IStructuredProductDetail.UnitOfMeasureDetails
+        Public Shadows ReadOnly Property UnitOfMeasureDetails As UnitOfMeasureDetailInfo
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of UnitOfMeasureDetailInfo)(UnitOfMeasure)
             End Get

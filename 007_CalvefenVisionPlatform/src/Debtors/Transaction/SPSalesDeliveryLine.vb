@@ -24,6 +24,12 @@ Namespace Debtors.Transaction
         Inherits SalesDeliveryLine
         Implements ITrackingTransactionLine, IStructuredProductDetail, IMFTransactionLine
 
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                Return MaterialInventoryLines
+            End Get
+        End Property
+
 #Region " Properties & Fields"
 
         Public ReadOnly Property StructuredProductDetails As StructuredProductDetailInfo Implements IStructuredProductDetail.StructuredProductDetails
@@ -38,7 +44,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements ILocationDetail.LocationDetails
+        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements ITrackingTransactionLine.LocationDetails
             Get
                 Return DetailInfoCache.GetCache.GetObject(Of LocationDetailInfo)(Location)
             End Get
@@ -74,7 +80,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public Overrides ReadOnly Property UnitOfMeasureFactor As Decimal Implements IUnitOfMeasure.UnitOfMeasureFactor
+        Public Overrides ReadOnly Property UnitOfMeasureFactor As Decimal
             Get
                 Return ProductDetails.ProductUnitOfMeasures.GetProductUnitOfMeasureFactor(UnitOfMeasure)
             End Get
@@ -122,7 +128,7 @@ Namespace Debtors.Transaction
 
     
 #Region "IMFTransactionLine"
-        Public Overrides ReadOnly Property ExtendedDescription As String Implements IMFTransactionLine.ExtendedDescription
+        Public Overrides ReadOnly Property ExtendedDescription As String
             Get
                 Return ProductDetails.ExtendedDescription
             End Get

@@ -45,7 +45,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements ILocationDetail.LocationDetails
+        Public ReadOnly Property LocationDetails As LocationDetailInfo Implements ITrackingTransactionLine.LocationDetails
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of LocationDetailInfo)(Me.Location)
             End Get

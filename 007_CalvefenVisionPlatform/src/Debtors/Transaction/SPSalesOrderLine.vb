@@ -60,7 +60,7 @@ Namespace Debtors.Transaction
 
         End Property
 
-        Public ReadOnly Property LocationDetails() As LocationDetailInfo Implements IProductDetail.LocationDetails
+        Public ReadOnly Property LocationDetails() As LocationDetailInfo
 
             Get
                 Return _
@@ -70,7 +70,7 @@ Namespace Debtors.Transaction
         End Property
 
         Public ReadOnly Property UnitOfMeasureDetails() As UnitOfMeasureDetailInfo _
-          Implements IProductDetail.UnitOfMeasureDetails
+
 
             Get
                 Return _
@@ -130,7 +130,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ExtendedDescription() As String Implements IProductDetail.ExtendedDescription
+        Public Overrides ReadOnly Property ExtendedDescription() As String
             Get
                 Return Me.ProductDetails.ExtendedDescription
             End Get

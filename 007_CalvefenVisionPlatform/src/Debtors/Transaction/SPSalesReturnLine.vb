@@ -24,6 +24,12 @@ Namespace Debtors.Transaction
         Inherits SalesReturnLine
         Implements ITrackingTransactionLine, IStructuredProductDetail, IMFTransactionLine
 
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                Return MaterialInventoryLines
+            End Get
+        End Property
+
 #Region "Members"
 
         ' Is currently changing flag
@@ -34,7 +40,7 @@ Namespace Debtors.Transaction
         ''' <summary>
         ''' Retrieves the Transaction Line Tracking Details object
         ''' </summary>
-        Public Property Tracking() As TransactionLineTracking
+        Public Property Tracking() As TransactionLineTracking Implements ITrackingTransactionLine.Tracking
             Get
                 Return GetProperty(_TrackingProperty)
             End Get
@@ -74,13 +80,13 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property UnitOfMeasureDetails() As UnitOfMeasureDetailInfo Implements IInventoryTransactionLine.UnitOfMeasureDetails
+        Public ReadOnly Property UnitOfMeasureDetails() As UnitOfMeasureDetailInfo
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of UnitOfMeasureDetailInfo)(UnitOfMeasure)
             End Get
         End Property
 
-        Public ReadOnly Property AssemblyDetails() As AssemblyDetailInfo Implements IAssemblyTransactionLine.AssemblyDetails
+        Public ReadOnly Property AssemblyDetails() As AssemblyDetailInfo
             Get
                 Return DetailInfoCache.GetCache().GetObject(Of AssemblyDetailInfo)(Assembly)
             End Get
@@ -94,7 +100,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property BaseCostDifference As Decimal Implements IMFTransactionLine.BaseCostDifference
+        Public ReadOnly Property BaseCostDifference As Decimal
             Get
                 Return GetProperty(_BaseCostDifferenceProperty)
             End Get

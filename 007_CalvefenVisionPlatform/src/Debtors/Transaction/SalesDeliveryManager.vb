@@ -740,6 +740,12 @@ Namespace Debtors.Transaction
 
         End Function
 
+        Public Enum DeliveryUpdateType
+            DeliverAll
+            DeliverAllInvoiced
+            DeliverAllPacked
+        End Enum
+
 #End Region
 
 #Region " Data Access "

@@ -1,4 +1,5 @@
 Imports Csla
+Imports RuleArgs = Csla.Validation.RuleArgs
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations

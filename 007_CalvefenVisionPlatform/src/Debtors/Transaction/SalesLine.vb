@@ -88,7 +88,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Description)
-    Public Property Description As String Implements ISalesTransactionLine.Description, IMaterialsLine.Description
+    Public Property Description As String Implements ISalesTransactionLine.Description
         Get
             Return GetProperty(_DescriptionProperty)
         End Get
@@ -117,7 +117,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.AnalysisCode)
-    Public Property AnalysisCode As Integer Implements ISalesTransactionLine.AnalysisCode, IMaterialsLine.AnalysisCode
+    Public Property AnalysisCode As Integer Implements ISalesTransactionLine.AnalysisCode
         Get
             Return GetProperty(_AnalysisCodeProperty)
         End Get
@@ -136,19 +136,19 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
         End Set
     End Property
 
-    Public MustOverride Property Quantity As Decimal Implements ISalesTransactionLine.Quantity, IMaterialsLine.Quantity
+    Public MustOverride Property Quantity As Decimal Implements ISalesTransactionLine.Quantity
 
     ''' <summary>
     ''' The default factor of 1 makes every base quantity equal its entered quantity unless a
     ''' derived line overrides this.
     ''' </summary>
-    Public Overridable ReadOnly Property UnitOfMeasureFactor As Decimal Implements ISalesTransactionLine.UnitOfMeasureFactor, IMaterialsLine.UnitOfMeasureFactor
+    Public Overridable ReadOnly Property UnitOfMeasureFactor As Decimal Implements ISalesTransactionLine.UnitOfMeasureFactor
         Get
             Return Decimal.One
         End Get
     End Property
 
-    Public ReadOnly Property BaseQuantity As Decimal Implements ISalesTransactionLine.BaseQuantity, IMaterialsLine.BaseQuantity
+    Public ReadOnly Property BaseQuantity As Decimal Implements ISalesTransactionLine.BaseQuantity
         Get
             ' Entered quantity converted to base units and kept to 4 decimals. Example: 3 × 12
             ' gives 36.0000. 2 × 0.33335 gives 0.6667 (AwayFromZero).
@@ -361,7 +361,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _ReserveDateProperty As PropertyInfo(Of Date?) = RegisterProperty(Of Date?)(Function(p) p.ReserveDate)
-    Public Property ReserveDate As Date? Implements ISalesTransactionLine.ReserveDate, IMaterialsLine.ReserveDate
+    Public Property ReserveDate As Date? Implements ISalesTransactionLine.ReserveDate
         Get
             Return GetProperty(_ReserveDateProperty)
         End Get
@@ -438,7 +438,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     ''' Charge always maps to the exclusive charge, whatever PriceEntryMode the header uses. Reads
     ''' and writes go through the ChargeExclusive rounding.
     ''' </summary>
-    Public Property Charge As Decimal Implements ISalesTransactionLine.Charge, IMaterialsLine.Charge
+    Public Property Charge As Decimal Implements ISalesTransactionLine.Charge
         Get
             Return ChargeExclusive
         End Get
@@ -528,7 +528,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
 #End Region
 
     Protected Shared ReadOnly _DeliveryDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(p) p.DeliveryDate)
-    Public Overridable Property DeliveryDate As Date Implements ISalesTransactionLine.DeliveryDate, IMaterialsLine.DeliveryDate
+    Public Overridable Property DeliveryDate As Date Implements ISalesTransactionLine.DeliveryDate
         Get
             Return GetProperty(_DeliveryDateProperty)
         End Get
@@ -548,7 +548,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _SourceDocumentIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.SourceDocumentId)
-    Public Property SourceDocumentId As Integer Implements ISalesTransactionLine.SourceDocumentId, IMaterialsLine.SourceDocumentId
+    Public Property SourceDocumentId As Integer Implements ISalesTransactionLine.SourceDocumentId
         Get
             Return GetProperty(_SourceDocumentIdProperty)
         End Get
@@ -558,7 +558,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _SourceDocumentTypeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.SourceDocumentType)
-    Public Property SourceDocumentType As String Implements ISalesTransactionLine.SourceDocumentType, IMaterialsLine.SourceDocumentType
+    Public Property SourceDocumentType As String Implements ISalesTransactionLine.SourceDocumentType
         Get
             Return GetProperty(_SourceDocumentTypeProperty)
         End Get
@@ -568,7 +568,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _SourceDocumentNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.SourceDocumentNumber)
-    Public Property SourceDocumentNumber As String Implements ISalesTransactionLine.SourceDocumentNumber, IMaterialsLine.SourceDocumentNumber
+    Public Property SourceDocumentNumber As String Implements ISalesTransactionLine.SourceDocumentNumber
         Get
             Return GetProperty(_SourceDocumentNumberProperty)
         End Get
@@ -578,7 +578,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _SourceLineIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.SourceLineId)
-    Public Property SourceLineId As Integer Implements ISalesTransactionLine.SourceLineId, IMaterialsLine.SourceLineId
+    Public Property SourceLineId As Integer Implements ISalesTransactionLine.SourceLineId
         Get
             Return GetProperty(_SourceLineIdProperty)
         End Get
@@ -588,7 +588,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _SourceOrderIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.SourceOrderId)
-    Public Property SourceOrderId As Integer Implements ISalesTransactionLine.SourceOrderId, IMaterialsLine.SourceOrderId
+    Public Property SourceOrderId As Integer Implements ISalesTransactionLine.SourceOrderId
         Get
             Return GetProperty(_SourceOrderIdProperty)
         End Get
@@ -598,7 +598,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _SourceOrderLineIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.SourceOrderLineId)
-    Public Property SourceOrderLineId As Integer Implements ISalesTransactionLine.SourceOrderLineId, IMaterialsLine.SourceOrderLineId
+    Public Property SourceOrderLineId As Integer Implements ISalesTransactionLine.SourceOrderLineId
         Get
             Return GetProperty(_SourceOrderLineIdProperty)
         End Get
@@ -618,7 +618,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _UnitOfMeasureProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.UnitOfMeasure)
-    Public Property UnitOfMeasure As Integer Implements ISalesTransactionLine.UnitOfMeasure, IMaterialsLine.UnitOfMeasure
+    Public Property UnitOfMeasure As Integer Implements ISalesTransactionLine.UnitOfMeasure
         Get
             Return GetProperty(_UnitOfMeasureProperty)
         End Get
@@ -628,7 +628,7 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
     End Property
 
     Protected Shared ReadOnly _PricingMethodProperty As PropertyInfo(Of Enumerations.PricingMethod) = RegisterProperty(Of Enumerations.PricingMethod)(Function(p) p.PricingMethod)
-    Public Property PricingMethod As Enumerations.PricingMethod Implements ISalesTransactionLine.PricingMethod, IMaterialsLine.PricingMethod
+    Public Property PricingMethod As Enumerations.PricingMethod Implements ISalesTransactionLine.PricingMethod
         Get
             Return GetProperty(_PricingMethodProperty)
         End Get

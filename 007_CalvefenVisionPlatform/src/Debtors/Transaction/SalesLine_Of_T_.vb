@@ -331,7 +331,7 @@ Namespace Debtors.Transaction
         ''' <summary>Boolean flag to set/get if the line has been marked as a priority</summary>
         <AlwaysClean>
         <DisplayOrder(1)>
-        <Display(ResourceType:=GetType(Resources), Name:="PriorityTransactionFlag")>
+        <Display(ResourceType:=GetType(My.Resources.Resources), Name:="PriorityTransactionFlag")>
         <Browsable(True)>
         Public Property Priority As Boolean Implements ISalesTransactionLine.Priority
             Get
@@ -573,6 +573,55 @@ Namespace Debtors.Transaction
             ' instead of testing BaseCost first.
             Return Decimal.Round(GetRealGrossMargin().SafeDivide(BaseCost, 1) * 100, 2, MidpointRounding.AwayFromZero)
         End Function
+
+#End Region
+
+#Region " Inventory Posting "
+
+        ''' <summary>
+        ''' Stock lines (IC, and SP through Account2) take stock out of their location for what a
+        ''' delivery or invoice delivers, and put it back for what a return or credit returns, at
+        ''' the line's base unit cost.
+        ''' </summary>
+        Protected Overridable ReadOnly Property InventoryPosting As IEnumerable(Of IPostICTransactionLine) Implements IICTransactionLine.InventoryPosting
+            Get
+                Dim result As New List(Of IPostICTransactionLine)
+                If AccountType <> SalesLineType.IC AndAlso AccountType <> SalesLineType.SP Then Return result
+
+                Dim trans = DirectCast(Parent, ISalesTransactionLineList).RootParent
+                Dim product As Integer = If(AccountType = SalesLineType.SP, Account2, Account)
+                Select Case trans.TransactionType
+                    Case TransactionType.SalesDelivery, TransactionType.SalesInvoice
+                        If BaseQuantityDeliver <> 0 Then
+                            Dim value = Decimal.Round(BaseQuantityDeliver * BaseUnitCost, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
+                            result.Add(ICPosting.NewObject(product, Location, 0, value, 0, value, 0, BaseQuantityDeliver,
+                                                           Description, trans.TransactionNumber, trans.Reference, trans.TransactionDate, trans.TransactionType, Id))
+                        End If
+                    Case TransactionType.SalesReturn, TransactionType.SalesCredit
+                        If BaseQuantityReturn <> 0 Then
+                            Dim value = Decimal.Round(BaseQuantityReturn * BaseUnitCost, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
+                            result.Add(ICPosting.NewObject(product, Location, value, 0, value, 0, BaseQuantityReturn, 0,
+                                                           Description, trans.TransactionNumber, trans.Reference, trans.TransactionDate, trans.TransactionType, Id))
+                        End If
+                End Select
+                Return result
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' What a line that builds or sources its product posts before its own stock moves: the
+        ''' transfer from the sourced-from product and the materials generated for this line.
+        ''' </summary>
+        Protected ReadOnly Property MaterialInventoryLines As IEnumerable(Of IICTransactionLine)
+            Get
+                Dim result As New List(Of IICTransactionLine)
+                If SourcedFrom IsNot Nothing Then result.Add(SourcedFrom)
+                If RootParent IsNot Nothing Then
+                    result.AddRange(RootParent.Materials.Where(Function(m) m.TransactionLineId = Id).OfType(Of IICTransactionLine)())
+                End If
+                Return result
+            End Get
+        End Property
 
 #End Region
 

@@ -391,7 +391,7 @@ Namespace Debtors.Transaction
         ''' These ITransaction members do nothing and return empty or default values. No processing,
         ''' importing, numbering or ledger postings happen through this object.
         ''' </summary>
-        Public Sub CheckLineRules() Implements ITransaction.CheckLineRules
+        Public Sub CheckLineRules() Implements Platform.Common.Transaction.IMaterials.CheckLineRules
         End Sub
 
         Public Sub DoProcess() Implements ITransaction.DoProcess
@@ -434,7 +434,7 @@ Namespace Debtors.Transaction
         Private Sub ITransaction_CheckRules(state As Validation.ValidationRuleState, propertyInfo As Csla.Core.IPropertyInfo) Implements ITransaction.CheckRules
         End Sub
 
-        Public Function CanCreateTransactionFrom(transactionType As Enumerations.TransactionType) As Boolean
+        Public Function CanCreateTransactionFrom(transactionType As Enumerations.TransactionType) As Boolean Implements ITransaction.CanCreateTransactionFrom
             Return False
         End Function
 

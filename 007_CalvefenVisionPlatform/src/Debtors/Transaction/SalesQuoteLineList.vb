@@ -20,7 +20,7 @@ Namespace Debtors.Transaction
 
 #Region " Properties "
 
-        Public ReadOnly Property RootParent() As ISalesTransaction
+        Public ReadOnly Property RootParent() As ISalesTransaction Implements ISalesTransactionLineList.RootParent
             Get
                 ' Returns Nothing when the list has no parent, and throws when the parent is not
                 ' an ISalesTransaction. AddNew and the item-added defaults both need a parent to

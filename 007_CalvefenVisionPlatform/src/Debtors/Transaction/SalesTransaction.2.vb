@@ -23,7 +23,7 @@ Namespace Debtors.Transaction
 #Region " General Properties "
 
 
-        Public Property ExtendedProperties As ExtendedPropertyList Implements IExtendedProperty.ExtendedProperties
+        Public Property ExtendedProperties As ExtendedPropertyList Implements IExtendedProperty.ExtendedProperties, ISalesTransaction.ExtendedProperties
             Get
                 Return GetProperty(Of ExtendedPropertyList)(_ExtendedPropertiesProperty)
             End Get
@@ -32,7 +32,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public ReadOnly Property LinesExtendedProperties As ExtendedPropertyTemplateItemInfoList
+        Public ReadOnly Property LinesExtendedProperties As ExtendedPropertyTemplateItemInfoList Implements ISalesTransaction.LinesExtendedProperties
             Get
                 ' Loaded once per object on first read. The template name is the transaction
                 ' type's enum name plus "Line", e.g. SalesInvoice gives "SalesInvoiceLine".
@@ -49,7 +49,7 @@ Namespace Debtors.Transaction
 
 #Region " Totals "
 
-        Public ReadOnly Property Total As Decimal
+        Public ReadOnly Property Total As Decimal Implements ISalesTransaction.Total
             Get
                 ' MI lines add nothing to Total. Tax below still sums every line, MI included.
                 Return (From ln In Lines Let lineValue = If(ln.AccountType = SalesLineType.MI, 0, ln.Total) Select lineValue).Sum()
@@ -57,7 +57,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property BaseTotal As Decimal
+        Public ReadOnly Property BaseTotal As Decimal Implements ISalesTransaction.BaseTotal
             Get
                 ' Divides by ExchangeRate, so a zero rate throws. For example, Total 110 at rate 2
                 ' with 2 base decimals gives 55.00, and midpoints such as 0.125 round to 0.13.
@@ -71,7 +71,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property BaseTax As Decimal
+        Public ReadOnly Property BaseTax As Decimal Implements ISalesTransaction.BaseTax
             Get
                 ' The tax is summed first and rounded once, so the result can differ from adding
                 ' up each line's rounded BaseTax.
@@ -83,7 +83,7 @@ Namespace Debtors.Transaction
 
 #Region " Customer Details "
 
-        Public Property CustomerName As String
+        Public Property CustomerName As String Implements ISalesTransaction.CustomerName
             Get
                 Return GetProperty(Of String)(_CustomerNameProperty)
             End Get
@@ -92,7 +92,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property Street As String
+        Public Property Street As String Implements ISalesTransaction.Street
             Get
                 Return GetProperty(Of String)(_StreetProperty)
             End Get
@@ -101,7 +101,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property Suburb As String
+        Public Property Suburb As String Implements ISalesTransaction.Suburb
             Get
                 Return GetProperty(Of String)(_SuburbProperty)
             End Get
@@ -110,7 +110,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property State As String
+        Public Property State As String Implements ISalesTransaction.State
             Get
                 Return GetProperty(Of String)(_StateProperty)
             End Get
@@ -119,7 +119,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property PostCode As String
+        Public Property PostCode As String Implements ISalesTransaction.PostCode
             Get
                 Return GetProperty(Of String)(_PostCodeProperty)
             End Get
@@ -128,7 +128,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property Country As String
+        Public Property Country As String Implements ISalesTransaction.Country
             Get
                 Return GetProperty(Of String)(_CountryProperty)
             End Get
@@ -137,7 +137,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property TaxNumber As String
+        Public Property TaxNumber As String Implements ISalesTransaction.TaxNumber
             Get
                 Return GetProperty(Of String)(_TaxNumberProperty)
             End Get
@@ -195,7 +195,7 @@ Namespace Debtors.Transaction
 
 #Region " Back to back ordering "
 
-        Friend ReadOnly Property UsingBackToBackOrdering As Boolean
+        Friend ReadOnly Property UsingBackToBackOrdering As Boolean Implements ISalesTransaction.UsingBackToBackOrdering
             Get
                 Return Me.ReadProperty(Of Boolean)(_UsingBackToBackOrderingProperty)
             End Get
@@ -237,7 +237,7 @@ Namespace Debtors.Transaction
 
 #Region " Head Office "
 
-        Public Property HeadBranchOfficeSetting As HeadBranchOfficeSetting
+        Public Property HeadBranchOfficeSetting As HeadBranchOfficeSetting Implements ISalesTransaction.HeadBranchOfficeSetting
             Get
                 Return GetProperty(Of HeadBranchOfficeSetting)(_HeadBranchOfficeSettingProperty)
             End Get
@@ -340,7 +340,7 @@ Namespace Debtors.Transaction
 
 #Region " Margining Calculations "
 
-        Public ReadOnly Property SalesMargin As Decimal
+        Public ReadOnly Property SalesMargin As Decimal Implements ISalesTransaction.SalesMargin
             Get
                 ' Without margin access the result is 0, which cannot be told apart from a real
                 ' zero margin.
@@ -368,7 +368,7 @@ Namespace Debtors.Transaction
 #End Region
 
 #Region " Signatures "
-        Public Property Signature As Byte()
+        Public Property Signature As Byte() Implements ISalesTransaction.Signature
             Get
                 Return GetProperty(Of Byte())(_SignatureProperty)
             End Get
@@ -418,7 +418,7 @@ Namespace Debtors.Transaction
         ''' This should be called from the application layer when this transaction requires its inclusive lines to update 
         ''' themselves based on potential changes in the discount percentage.  Set the IsDirty to true at this point.
         ''' </summary>
-        Public Sub RefreshCharges()
+        Public Sub RefreshCharges() Implements ISalesTransaction.RefreshCharges
 
             ' Pricing is no longer treated as coming from NewFrom once charges are refreshed, and
             ' this is cleared before the discount rule is rechecked.

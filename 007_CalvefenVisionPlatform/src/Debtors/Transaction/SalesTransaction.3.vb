@@ -16,8 +16,7 @@ Imports Csla.Core
 
 Namespace Debtors.Transaction
 
-    <Serializable()>
-    Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), L As BusinessListBase(Of L, C), C As {ISalesTransactionLine, ICheckRules})
+    Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), L As BusinessListBase(Of L, C), C As {ISalesTransactionLine, ICheckRules})
         Inherits CalvefenTransactionBase(Of T, L, C)
         Implements ISalesTransaction, IExtendedProperty, IForeignExchange, ITransactionDocument, ICloneAsNew, IMaterials
 
@@ -54,7 +53,7 @@ Namespace Debtors.Transaction
             End If
         End Sub
 
-        Public Overloads Sub AddSourceDocument(documents As List(Of TransactionFinderInfo))
+        Public Overloads Sub AddSourceDocument(documents As List(Of TransactionFinderInfo)) Implements ISalesTransaction.AddSourceDocument
             ' All documents must share one transaction type and one customer account. An empty
             ' list passes both checks and adds nothing.
             If (From doc In documents Select doc.TransactionType).Distinct.Count > 1 Then Throw New ArgumentOutOfRangeException("Only a single transaction type can be passed to this routine")
@@ -120,7 +119,7 @@ Namespace Debtors.Transaction
 
         End Sub
 
-        Public Function SourceDocumentExists() As Boolean Implements ISalesTransaction.SourceDocumentExists
+        Public Function SourceDocumentExists() As Boolean
             ' True when at least one line came from a source document. A source id of 0 means
             ' none.
             Return (From p In Lines Where p.SourceDocumentId <> 0).Count > 0

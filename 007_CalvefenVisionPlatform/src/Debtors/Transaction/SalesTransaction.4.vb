@@ -9,7 +9,7 @@ Imports Calvefen.Vision.Platform.Extensions
 Imports Calvefen.Vision.Platform.Validation
 
 Namespace Debtors.Transaction
-<Serializable()> Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), L As BusinessListBase(Of L, C), C As {ISalesTransactionLine, ICheckRules})
+Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), L As BusinessListBase(Of L, C), C As {ISalesTransactionLine, ICheckRules})
     Inherits CalvefenTransactionBase(Of T, L, C)
     Implements ISalesTransaction, Core.ExtendedProperties.IExtendedProperty, Core.Transaction.IForeignExchange, Core.Transaction.ITransactionDocument, ICloneAsNew, Common.Transaction.IMaterials
 

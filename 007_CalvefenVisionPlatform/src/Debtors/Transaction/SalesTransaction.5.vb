@@ -12,7 +12,6 @@ Namespace Debtors.Transaction
     ''' <typeparam name="L">The transaction line list type.</typeparam>
     ''' <typeparam name="C">The transaction line object type.</typeparam>
     ''' <remarks></remarks>
-    <Serializable()> _
 Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), _
                                                   L As BusinessListBase(Of L, C), _
                                                   C As {ISalesTransactionLine, Core.Transaction.ICheckRules}) _
@@ -596,7 +595,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
 	    ''' The first read creates an empty list when the field does not exist yet, so this property
 	    ''' never returns a list that was never loaded.
 	    ''' </summary>
-	    Public ReadOnly Property Materials As Common.Transaction.ManufactureMaterialLineList Implements Common.Transaction.IMaterials.Materials
+	    Public ReadOnly Property Materials As Common.Transaction.ManufactureMaterialLineList Implements Common.Transaction.IMaterials.Materials, ISalesTransaction.Materials
 	        Get
 
                 ' Lazy load the materials.

@@ -11,7 +11,6 @@ Imports Calvefen.Vision.Platform.General.Transaction
 
 Namespace Debtors.Transaction
 
-  <Serializable()> _
   Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), L As BusinessListBase(Of L, C), C As {ISalesTransactionLine, ICheckRules})
     Inherits CalvefenTransactionBase(Of T, L, C)
     Implements ISalesTransaction, IExtendedProperty, IForeignExchange, ITransactionDocument, ICloneAsNew, IMaterials

@@ -7,6 +7,9 @@ Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.Core.ExtendedProperties
 Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Extensions
+Imports Calvefen.Vision.Platform.Sales.Transaction
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.UnitManagement
 
 Namespace Debtors.Transaction
 
@@ -14,8 +17,7 @@ Namespace Debtors.Transaction
     ''' <typeparam name="T">Concrete type of the Transaction being defined</typeparam>
     ''' <typeparam name="L">Concrete type of the List being defined</typeparam>
     ''' <typeparam name="C">Concrete type of of the ChildList Items whose parent is the Transaction</typeparam>
-    <Serializable()>
-    Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C),
+    Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C),
                                                   L As BusinessListBase(Of L, C),
                                                   C As {ISalesTransactionLine, ICheckRules})
         Inherits CalvefenTransactionBase(Of T, L, C)
@@ -28,7 +30,7 @@ Namespace Debtors.Transaction
 
 #Region " Properties "
 
-        Public Overrides ReadOnly Property Id As Integer Implements ITransaction.Id
+        Public Overrides ReadOnly Property Id As Integer Implements IExtendedProperty.ParentID
             Get
                 Return MyBase.Id
             End Get
@@ -64,7 +66,7 @@ Namespace Debtors.Transaction
         ''' <summary>Order Customer Id</summary>
         ''' <value>Numeric Identification of the Customer</value>
         ''' <returns>Numeric Identification of the Customer</returns>
-        Public Overridable Property Customer As Integer Implements ITransaction.Customer, ISalesTransaction.Customer
+        Public Overridable Property Customer As Integer Implements ISalesTransaction.Customer
             Get
                 ' Customer is an alias for OrderCustomer, so setting it changes the order
                 ' customer.
@@ -78,7 +80,7 @@ Namespace Debtors.Transaction
         ''' <summary>Customers Purchase Order/Reference</summary>
         ''' <value>Character based User created transaction identifier</value>
         ''' <returns>Character based User created transaction identifier</returns>
-        Public Property Reference As String Implements ITransaction.Reference, ISalesTransaction.Reference
+        Public Property Reference As String Implements ISalesTransaction.Reference
             Get
                 Return GetProperty(_ReferenceProperty)
             End Get
@@ -88,7 +90,7 @@ Namespace Debtors.Transaction
         End Property
 
         ''' <summary>Transaction Date</summary>
-        Public Property TransactionDate As DateTime Implements ITransaction.TransactionDate, ISalesTransaction.TransactionDate
+        Public Property TransactionDate As DateTime Implements ISalesTransaction.TransactionDate
             Get
                 Return GetProperty(_TransactionDateProperty)
             End Get
@@ -178,20 +180,20 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Protected ReadOnly Property OrderCustomerDetails As CustomerDetailInfo
+        Protected ReadOnly Property OrderCustomerDetails As CustomerDetailInfo Implements ISalesTransaction.OrderCustomerDetails
             Get
                 ' Looked up on every access, so the result follows the current OrderCustomer Id.
                 Return DetailInfoCache.GetCache.GetObject(Of CustomerDetailInfo)(Me.OrderCustomer)
             End Get
         End Property
 
-        Protected ReadOnly Property DeliveryCustomerDetails As CustomerDetailInfo
+        Protected ReadOnly Property DeliveryCustomerDetails As CustomerDetailInfo Implements ISalesTransaction.DeliveryCustomerDetails
             Get
                 Return DetailInfoCache.GetCache.GetObject(Of CustomerDetailInfo)(Me.DeliveryCustomer)
             End Get
         End Property
 
-        Protected ReadOnly Property InvoiceCustomerDetails As CustomerDetailInfo
+        Protected ReadOnly Property InvoiceCustomerDetails As CustomerDetailInfo Implements ISalesTransaction.InvoiceCustomerDetails
             Get
                 Return DetailInfoCache.GetCache.GetObject(Of CustomerDetailInfo)(Me.InvoiceCustomer)
             End Get
@@ -295,7 +297,7 @@ Namespace Debtors.Transaction
         ''' The currency comes from the group of CustomerDetails, which is the order customer unless
         ''' a subclass overrides it.
         ''' </summary>
-        Public ReadOnly Property CurrencyDetails As CurrencyDetailInfo Implements ITransaction.CurrencyDetails
+        Public ReadOnly Property CurrencyDetails As CurrencyDetailInfo Implements ISalesTransaction.CurrencyDetails, IForeignExchange.CurrencyDetails
             Get
                 Return Me.CustomerDetails.Group.Currency
             End Get
@@ -358,7 +360,7 @@ Namespace Debtors.Transaction
 
 #End Region 'ISalesTransaction
 
-        Public Property PriceEntryMode As TransactionPriceMode Implements ITransaction.PriceEntryMode
+        Public Property PriceEntryMode As TransactionPriceMode Implements ISalesTransaction.PriceEntryMode
             Get
                 Return GetProperty(_PriceEntryModeProperty)
             End Get
@@ -367,7 +369,7 @@ Namespace Debtors.Transaction
             End Set
         End Property
 
-        Public Property Notes As String Implements ITransaction.Notes
+        Public Property Notes As String Implements ISalesTransaction.Notes
             Get
                 Return GetProperty(_NotesProperty)
             End Get
@@ -379,7 +381,7 @@ Namespace Debtors.Transaction
         ''' <summary>Is the Exchange Rate on the Transaction Fixed?</summary>
         ''' <value>True if the Exchange Rate is fixed</value>
         ''' <returns>True if the Exchange Rate is fixed</returns>
-        Public Property ExchangeRateIsFixed As Boolean Implements ITransaction.ExchangeRateIsFixed
+        Public Property ExchangeRateIsFixed As Boolean Implements ISalesTransaction.ExchangeRateIsFixed, IForeignExchange.ExchangeRateIsFixed
             Get
                 Return GetProperty(_ExchangeRateIsFixedProperty)
             End Get
@@ -391,7 +393,7 @@ Namespace Debtors.Transaction
         ''' <summary>Foreign Exchange Rate to Apply to the Transaction</summary>
         ''' <value>Exchange Rate</value>
         ''' <returns>Exchange Rate</returns>
-        Public Property ExchangeRate As Decimal Implements ITransaction.ExchangeRate, Core.Transaction.IForeignExchange.ExchangeRate
+        Public Property ExchangeRate As Decimal Implements Core.Transaction.IForeignExchange.ExchangeRate, ISalesTransaction.ExchangeRate
             Get
                 Return GetProperty(_ExchangeRateProperty)
             End Get
@@ -425,14 +427,14 @@ Namespace Debtors.Transaction
 
 #Region " ITransactionDocument "
 
-        Protected ReadOnly Property HasSourceDocument As Boolean Implements ITransactionDocument.HasSourceDocument
+        Protected ReadOnly Property HasSourceDocument As Boolean Implements ISalesTransaction.HasSourceDocument
             Get
                 ' Any line with a positive SourceDocumentId counts as having a source document.
                 Return Me.Lines.Any(Function(obj As C) obj.SourceDocumentId > 0)
             End Get
         End Property
 
-        Protected ReadOnly Property CanAddSourceDocument As Boolean Implements ITransactionDocument.CanAddSourceDocument
+        Protected ReadOnly Property CanAddSourceDocument As Boolean Implements ISalesTransaction.CanAddSourceDocument
             Get
                 ' With no allowed source types, nothing can be added. Otherwise only one source
                 ' may be attached, so this is False once any line has a source.
@@ -444,7 +446,7 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property HasOrder As Boolean Implements ITransactionDocument.HasOrder
+        Public ReadOnly Property HasOrder As Boolean Implements ISalesTransaction.HasOrder
             Get
                 ' True as soon as any line has a positive SourceOrderId.
                 If Me.Lines.FirstOrDefault(Function(obj As C) obj.SourceOrderId > 0) IsNot Nothing Then
@@ -589,6 +591,100 @@ Namespace Debtors.Transaction
 #End Region
 
 #End Region 'Generate Ledger Postings
+
+#Region " Document Members "
+
+        ''' <summary>
+        ''' The document types each kind of sales transaction can be raised from.
+        ''' </summary>
+        Public MustOverride ReadOnly Property AllowedSourceTransactionTypes As List(Of TransactionType) Implements ISalesTransaction.AllowedSourceTransactionTypes
+
+        ''' <summary>
+        ''' The short name of the quantity this document transacts, e.g. "Invoice".
+        ''' </summary>
+        Protected MustOverride Function GetShortTransactionName() As String
+
+        ''' <summary>
+        ''' The transaction whose document is produced for this one: itself, unless a type says
+        ''' otherwise.
+        ''' </summary>
+        Protected Overridable ReadOnly Property ProduceDocumentTransactionId As Integer
+            Get
+                Return Id
+            End Get
+        End Property
+
+        Protected Overridable ReadOnly Property ProduceDocumentTransactionType As TransactionType
+            Get
+                Return TransactionType
+            End Get
+        End Property
+
+        Private Function ISalesTransaction_GetShortTransactionName() As String Implements ISalesTransaction.GetShortTransactionName
+            Return GetShortTransactionName()
+        End Function
+
+        Public Function GetClonedForeignExchangeObject() As ForeignExchange Implements ISalesTransaction.GetClonedForeignExchangeObject
+            Return ForeignExchange.GetObject(Me)
+        End Function
+
+        Public Sub ChangeDeliveryAddress(ByVal Address As DeliveryAddressDetailInfo) Implements ISalesTransaction.ChangeDeliveryAddress
+            If Address Is Nothing Then
+                SetProperty(_DeliveryAddressIdProperty, 0)
+                SetProperty(_DeliveryAddressProperty, String.Empty)
+            Else
+                SetProperty(_DeliveryAddressIdProperty, Address.Id)
+                SetProperty(_DeliveryAddressProperty, Address.ToString)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Adds a stock line for the product that carries the barcode.
+        ''' </summary>
+        Public Function AddICLine(ByVal barcode As String) As ISalesTransactionLine Implements ISalesTransaction.AddICLine
+            Dim productId = ScalarCommand.Execute(Of Integer?)("SELECT TOP 1 ProductId FROM [ic].[ProductBarcode] WHERE Barcode = @Barcode", "@Barcode", barcode)
+            If Not productId.HasValue Then Throw New Core.Exception.DoesNotExistException(GetType(Inventory.Product))
+            Dim line = DirectCast(Lines, ISalesTransactionLineList).AddNew(SalesLineType.IC)
+            line.Account = productId.Value
+            Return line
+        End Function
+
+        ''' <summary>
+        ''' Sets the header discount so that the document totals NewTotal, e.g. a total of 200 at
+        ''' no discount brought to 150 gives a discount of 25%.
+        ''' </summary>
+        Public Sub CalclulateTotalAdjustment(ByVal NewTotal As Decimal) Implements ISalesTransaction.CalclulateTotalAdjustment
+            If DiscountPercentage >= 100D Then Return
+            Dim undiscounted As Decimal = Total / (1D - DiscountPercentage / 100D)
+            If undiscounted = 0D Then Return
+            DiscountPercentage = Decimal.Round((1D - NewTotal / undiscounted) * 100D, 2, MidpointRounding.AwayFromZero)
+        End Sub
+
+        Public ReadOnly Property TotalWeight As Mass Implements ISalesTransaction.TotalWeight
+            Get
+                Dim result As New Mass With {.Value = 0, .Measure = Defaults.IC.MassUnit}
+                For Each line As ISalesTransactionLine In Lines
+                    Dim weight = DirectCast(line.TotalWeight.Copy(), Mass)
+                    weight.Convert(result.Measure)
+                    result.Value += weight.Value
+                Next
+                Return result
+            End Get
+        End Property
+
+        Public ReadOnly Property TotalVolume As Volume Implements ISalesTransaction.TotalVolume
+            Get
+                Dim result As New Volume With {.Value = 0, .Measure = Defaults.IC.VolumeUnit}
+                For Each line As ISalesTransactionLine In Lines
+                    Dim volume = DirectCast(line.TotalVolume.Copy(), Volume)
+                    volume.Convert(result.Measure)
+                    result.Value += volume.Value
+                Next
+                Return result
+            End Get
+        End Property
+
+#End Region
 
     End Class
 

@@ -10,7 +10,6 @@ Imports Calvefen.Vision.Platform.Debtors
 
 Namespace Debtors.Transaction
 
-    <Serializable()> _
     Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T, L, C), L As BusinessListBase(Of L, C), C As {ISalesTransactionLine, Core.Transaction.ICheckRules})
         Inherits Core.Transaction.CalvefenTransactionBase(Of T, L, C)
         Implements ISalesTransaction
@@ -169,7 +168,7 @@ Namespace Debtors.Transaction
             Return Not BrokenRulesCollection.Any(Function(obj) obj.Property = _OrderCustomerProperty.Name)
         End Function
 
-        Public Sub UpdateAllEmptyLocations()
+        Public Sub UpdateAllEmptyLocations() Implements ISalesTransaction.UpdateAllEmptyLocations
 
             ' With no document location there is nothing to copy onto the lines.
             If Location <= 0 Then Exit Sub
@@ -204,7 +203,7 @@ Namespace Debtors.Transaction
             End Try
         End Sub
 
-        Public Sub UpdateAllInvalidLocations()
+        Public Sub UpdateAllInvalidLocations() Implements ISalesTransaction.UpdateAllInvalidLocations
 
             If Location <= 0 Then Exit Sub
 
@@ -234,7 +233,7 @@ Namespace Debtors.Transaction
 
         End Sub
 
-        Public Sub UpdateAllDeliveryDates()
+        Public Sub UpdateAllDeliveryDates() Implements ISalesTransaction.UpdateAllDeliveryDates
 
             Dim rlConcludeState As Boolean = Lines.RaiseListChangedEvents
             Try
@@ -258,7 +257,7 @@ Namespace Debtors.Transaction
         ''' <summary>
         ''' Indicates wether or not to customer of the transaction can be changed
         ''' </summary>
-        Public Function CanChangeCustomer() As Boolean
+        Public Function CanChangeCustomer() As Boolean Implements ISalesTransaction.CanChangeCustomer
 
             ' The customer is locked on a processed document unless write-after-process is
             ' allowed. It is also locked when the document has a source document or the current
@@ -285,7 +284,7 @@ Namespace Debtors.Transaction
         ''' Changes the customer of the transaction
         ''' </summary>
         ''' <param name="customer">ID of the customer to change</param>
-        Public Sub ChangeCustomer(ByVal customer As Integer)
+        Public Sub ChangeCustomer(ByVal customer As Integer) Implements ISalesTransaction.ChangeCustomer
 
             If Not CanChangeCustomer() Then Throw New InvalidOperationException("Customer change is not allowed")
 

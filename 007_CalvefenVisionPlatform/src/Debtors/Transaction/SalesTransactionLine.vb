@@ -4,6 +4,7 @@ Imports Calvefen.Vision.Platform.Core.Common
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.Licensing
 Imports Calvefen.Vision.Platform.Core.Base
+Imports Calvefen.Vision.Platform.Sales.Transaction
 
 Namespace Debtors.Transaction
 

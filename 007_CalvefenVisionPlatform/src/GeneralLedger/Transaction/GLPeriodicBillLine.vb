@@ -9,6 +9,7 @@ Imports Calvefen.Vision.Platform.GeneralLedger
 Imports Csla
 Imports System.ComponentModel.DataAnnotations
 Imports Calvefen.Vision.Platform.Core.SourceLinks
+Imports Calvefen.Vision.Platform.Debtors.Transaction
 
 Namespace GeneralLedger.Transaction
 

@@ -27,7 +27,7 @@ Namespace Inventory.Enquiry
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) =
             RegisterCalvefenProperty(Of Integer)(Function(x) x.Id, "InvoiceLineId", "Line Id")
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -96,7 +96,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get the LineId
         ''' </summary>
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 ' This is the order line id, taken from SalesOrderLineId or PurchaseOrderLineId,
                 ' and not the order header id.
@@ -107,7 +107,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get the TransactionId
         ''' </summary>
-        Public ReadOnly Property TransactionId() As Integer
+        Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 ' This is the order header id, taken from SalesOrderId or PurchaseOrderId.
                 Return GetProperty(_TransactionIdProperty)
@@ -117,7 +117,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Transaction Type
         ''' </summary>
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -126,7 +126,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Transaction Number
         ''' </summary>
-        Public ReadOnly Property TransactionNumber() As String Implements ITransactionLineViewerInfo.TransactionNumber
+        Public ReadOnly Property TransactionNumber() As String
             Get
                 Return GetProperty(_TransactionNumberProperty)
             End Get
@@ -135,7 +135,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Transaction Date
         ''' </summary>
-        Public ReadOnly Property TransactionDate() As Date Implements ITransactionLineViewerInfo.TransactionDate
+        Public ReadOnly Property TransactionDate() As Date
             Get
                 Return GetProperty(_TransactionDateProperty)
             End Get
@@ -144,7 +144,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Transaction Quantity
         ''' </summary>
-        Public ReadOnly Property Quantity() As Decimal Implements ITransactionLineViewerInfo.Quantity
+        Public ReadOnly Property Quantity() As Decimal
             Get
                 ' This is negative for sales lines and positive for purchase lines, with the sign
                 ' taken from the fetch.
@@ -155,7 +155,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Quantity in base unit of measure
         ''' </summary>
-        Public ReadOnly Property BaseQuantity() As Decimal Implements ITransactionLineViewerInfo.BaseQuantity
+        Public ReadOnly Property BaseQuantity() As Decimal
             Get
                 ' This is Quantity multiplied by the unit of measure factor and rounded to 4
                 ' places, so it carries the same sign as Quantity.
@@ -166,7 +166,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Due In Quantity
         ''' </summary>
-        Public ReadOnly Property DueIn() As Decimal Implements ITransactionLineViewerInfo.DueIn
+        Public ReadOnly Property DueIn() As Decimal
             Get
                 ' This is non-zero only for purchase lines. Sales lines always load it as 0.
                 Return GetProperty(_DueInProperty)
@@ -176,7 +176,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Due in quantity in base unit of measure
         ''' </summary>
-        Public ReadOnly Property BaseDueIn() As Decimal Implements ITransactionLineViewerInfo.BaseDueIn
+        Public ReadOnly Property BaseDueIn() As Decimal
             Get
                 Return GetProperty(_BaseDueInProperty)
             End Get
@@ -185,7 +185,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Due Out Quantity
         ''' </summary>
-        Public ReadOnly Property DueOut() As Decimal Implements ITransactionLineViewerInfo.DueOut
+        Public ReadOnly Property DueOut() As Decimal
             Get
                 ' This is non-zero only for sales lines, and it is positive even though sales
                 ' Quantity is negative.
@@ -196,7 +196,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' due out quantity in base unit of measure
         ''' </summary>
-        Public ReadOnly Property BaseDueOut() As Decimal Implements ITransactionLineViewerInfo.BaseDueOut
+        Public ReadOnly Property BaseDueOut() As Decimal
             Get
                 Return GetProperty(_BaseDueOutProperty)
             End Get
@@ -275,7 +275,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the line number
         ''' </summary>
-        Public ReadOnly Property LineNumber() As Integer Implements ITransactionLineViewerInfo.LineNumber
+        Public ReadOnly Property LineNumber() As Integer
             Get
                 Return GetProperty(_LineNumberProperty)
             End Get
@@ -284,7 +284,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the Description
         ''' </summary>
-        Public ReadOnly Property Description() As String Implements ITransactionLineViewerInfo.Description
+        Public ReadOnly Property Description() As String
             Get
                 Return GetProperty(_DescriptionProperty)
             End Get
@@ -302,7 +302,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Created By
         ''' </summary>
-        Public ReadOnly Property CreatedBy() As String Implements ITransactionLineViewerInfo.CreatedBy
+        Public ReadOnly Property CreatedBy() As String
             Get
                 Return GetProperty(_CreatedByProperty)
             End Get
@@ -311,7 +311,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Created On
         ''' </summary>
-        Public ReadOnly Property CreatedOn() As Date Implements ITransactionLineViewerInfo.CreatedOn
+        Public ReadOnly Property CreatedOn() As Date
             Get
                 Return GetProperty(_CreatedOnProperty)
             End Get
@@ -320,7 +320,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get DeliveryDate
         ''' </summary>
-        Public ReadOnly Property DeliveryDate() As Date Implements ITransactionLineViewerInfo.DeliveryDate
+        Public ReadOnly Property DeliveryDate() As Date
             Get
                 Return GetProperty(_DeliveryDateProperty)
             End Get
@@ -393,7 +393,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Get Reference
         ''' </summary>
-        Public ReadOnly Property Reference() As String Implements ITransactionLineViewerInfo.Reference
+        Public ReadOnly Property Reference() As String
             Get
                 Return GetProperty(_ReferenceProperty)
             End Get
@@ -439,7 +439,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' gets the transaction type name
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' This is derived from the TransactionType enum name each time it is read, and
                 ' nothing is stored.
@@ -459,7 +459,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the party code
         ''' </summary>
-        Public ReadOnly Property PartyCode() As String Implements ITransactionLineViewerInfo.PartyCode
+        Public ReadOnly Property PartyCode() As String
             Get
                 Return GetProperty(_PartyCodeProperty)
             End Get
@@ -468,7 +468,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the party description
         ''' </summary>
-        Public ReadOnly Property PartyDescription() As String Implements ITransactionLineViewerInfo.PartyDescription
+        Public ReadOnly Property PartyDescription() As String
             Get
                 Return GetProperty(_PartyDescriptionProperty)
             End Get
@@ -477,7 +477,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the Tax code code
         ''' </summary>
-        Public ReadOnly Property TaxCodeCode() As String Implements ITransactionLineViewerInfo.TaxCodeCode
+        Public ReadOnly Property TaxCodeCode() As String
             Get
                 Return GetProperty(_TaxCodeCodeProperty)
             End Get
@@ -486,7 +486,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the Tax code description
         ''' </summary>
-        Public ReadOnly Property TaxCodeDescription() As String Implements ITransactionLineViewerInfo.TaxCodeDescription
+        Public ReadOnly Property TaxCodeDescription() As String
             Get
                 Return GetProperty(_TaxCodeDescriptionProperty)
             End Get
@@ -513,7 +513,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the sales rep code
         ''' </summary>
-        Public ReadOnly Property SalesRepresentativeCode() As String Implements ITransactionLineViewerInfo.SalesRepresentativeCode
+        Public ReadOnly Property SalesRepresentativeCode() As String
             Get
                 Return GetProperty(_SalesRepresentativeCodeProperty)
             End Get
@@ -522,7 +522,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the sales rep description
         ''' </summary>
-        Public ReadOnly Property SalesRepresentativeDescription() As String Implements ITransactionLineViewerInfo.SalesRepresentativeName
+        Public ReadOnly Property SalesRepresentativeDescription() As String
             Get
                 Return GetProperty(_SalesRepresentativeDescriptionProperty)
             End Get
@@ -531,7 +531,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the project code
         ''' </summary>
-        Public ReadOnly Property ProjectCode() As String Implements ITransactionLineViewerInfo.ProjectCode
+        Public ReadOnly Property ProjectCode() As String
             Get
                 Return GetProperty(_ProjectCodeProperty)
             End Get
@@ -540,7 +540,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the project description
         ''' </summary>
-        Public ReadOnly Property ProjectDescription() As String Implements ITransactionLineViewerInfo.ProjectDescription
+        Public ReadOnly Property ProjectDescription() As String
             Get
                 Return GetProperty(_ProjectDescriptionProperty)
             End Get
@@ -549,7 +549,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the location code of the transaction
         ''' </summary>
-        Public ReadOnly Property LocationCode() As String Implements ITransactionLineViewerInfo.LocationCode
+        Public ReadOnly Property LocationCode() As String
             Get
                 Return GetProperty(_LocationCodeProperty)
             End Get
@@ -558,7 +558,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' get the location description of the transaction
         ''' </summary>
-        Public ReadOnly Property LocationDescription() As String Implements ITransactionLineViewerInfo.LocationDescription
+        Public ReadOnly Property LocationDescription() As String
             Get
                 Return GetProperty(_LocationDescriptionProperty)
             End Get
@@ -567,7 +567,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the unit of measure
         ''' </summary>
-        Public ReadOnly Property UnitOfMeasureCode() As String Implements ITransactionLineViewerInfo.UnitOfMeasureCode
+        Public ReadOnly Property UnitOfMeasureCode() As String
             Get
                 Return GetProperty(_UnitOfMeasureCodeProperty)
             End Get
@@ -576,7 +576,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the unit of measure
         ''' </summary>
-        Public ReadOnly Property UnitOfMeasureDescription() As String Implements ITransactionLineViewerInfo.UnitOfMeasureDescription
+        Public ReadOnly Property UnitOfMeasureDescription() As String
             Get
                 Return GetProperty(_UnitOfMeasureDescriptionProperty)
             End Get
@@ -609,7 +609,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Gets the Account Type Name
         ''' </summary>
-        Public ReadOnly Property AccountTypeName() As String Implements ITransactionLineViewerInfo.AccountTypeName
+        Public ReadOnly Property AccountTypeName() As String
             Get
                 Return GetProperty(_AccountTypeNameProperty)
             End Get
@@ -618,7 +618,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' does the order have a document
         ''' </summary>
-        Public ReadOnly Property HasDocument() As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument() As Boolean
             Get
                 Return GetProperty(_HasDocumentProperty)
             End Get

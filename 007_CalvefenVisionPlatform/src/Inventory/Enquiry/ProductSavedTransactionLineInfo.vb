@@ -27,7 +27,7 @@ Namespace Inventory.Enquiry
     ''' Marks Id as the primary key and identity field for data binding.
     ''' </summary>
     <System.ComponentModel.DataObjectField(True, True)>
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
       Get
         Return GetProperty(_IdProperty)
       End Get
@@ -39,14 +39,14 @@ Namespace Inventory.Enquiry
     ''' key fields. This holds the id of the transaction the line belongs to.
     ''' </summary>
     <System.ComponentModel.DataObjectField(True, True)>
-    Public ReadOnly Property TransactionId() As Integer
+    Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
       Get
         Return GetProperty(_TransactionIdProperty)
       End Get
     End Property
 
     Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(p) p.TransactionType, "TransactionType")
-    Public ReadOnly Property TransactionType() As TransactionType
+    Public ReadOnly Property TransactionType() As TransactionType Implements ITransactionLineViewerInfo.TransactionType
       Get
         Return GetProperty(_TransactionTypeProperty)
       End Get
@@ -64,7 +64,7 @@ Namespace Inventory.Enquiry
     End Property
 
     Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(p) p.TransactionDate, "Transaction Date")
-    Public ReadOnly Property TransactionDate() As DateTime Implements ITransactionLineViewerInfo.TransactionDate
+    Public ReadOnly Property TransactionDate() As DateTime
       Get
         Return GetProperty(_TransactionDateProperty)
       End Get
@@ -106,7 +106,7 @@ Namespace Inventory.Enquiry
     End Property
 
     Private Shared ReadOnly _PartyTypeProperty As PropertyInfo(Of PartyType) = RegisterProperty(Of PartyType)(Function(p) p.PartyType, "PartyType")
-    Public ReadOnly Property PartyType() As PartyType Implements ITransactionLineViewerInfo.PartyType
+    Public ReadOnly Property PartyType() As PartyType
       Get
         Return GetProperty(_PartyTypeProperty)
       End Get
@@ -116,7 +116,7 @@ Namespace Inventory.Enquiry
     ''' Built from the PartyType member name, so renaming an enum member changes the text shown
     ''' here.
     ''' </summary>
-    Public ReadOnly Property PartyTypeName() As String Implements ITransactionLineViewerInfo.PartyTypeName
+    Public ReadOnly Property PartyTypeName() As String
       Get
         Return PartyType.ToString.ToFriendlyName
       End Get
@@ -147,7 +147,7 @@ Namespace Inventory.Enquiry
     End Property
 
     Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Description, "Description")
-    Public ReadOnly Property Description() As String Implements ITransactionLineViewerInfo.Description
+    Public ReadOnly Property Description() As String
       Get
         Return GetProperty(_DescriptionProperty)
       End Get
@@ -290,7 +290,7 @@ Namespace Inventory.Enquiry
     End Property
 
     Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Reference, "Reference")
-    Public ReadOnly Property Reference() As String Implements ITransactionLineViewerInfo.Reference
+    Public ReadOnly Property Reference() As String
       Get
         Return GetProperty(_ReferenceProperty)
       End Get

@@ -22,14 +22,14 @@ Namespace Inventory.Enquiry
 #Region " Properties "
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.TransactionId)
-        Public ReadOnly Property TransactionId() As Integer
+        Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -45,7 +45,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _TransactionNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.TransactionNumber)
-        Public ReadOnly Property TransactionNumber() As String Implements ITransactionLineViewerInfo.TransactionNumber
+        Public ReadOnly Property TransactionNumber() As String
             Get
                 Return GetProperty(_TransactionNumberProperty)
             End Get
@@ -105,7 +105,7 @@ Namespace Inventory.Enquiry
         ''' The enquiry interface reaches this through IEnquiryDetail_LineNumber, and the viewer
         ''' interface through LineNo.
         ''' </summary>
-        Public ReadOnly Property LineNumber() As Integer Implements ITransactionLineViewerInfo.LineNo
+        Public ReadOnly Property LineNumber() As Integer
             Get
                 Return GetProperty(_LineNumberProperty)
             End Get
@@ -126,14 +126,14 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _CreatedByProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.CreatedBy)
-        Public ReadOnly Property CreatedBy() As String Implements ITransactionLineViewerInfo.CreatedBy
+        Public ReadOnly Property CreatedBy() As String
             Get
                 Return GetProperty(_CreatedByProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _CreatedOnProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(p) p.CreatedOn)
-        Public ReadOnly Property CreatedOn() As DateTime Implements ITransactionLineViewerInfo.CreatedOn
+        Public ReadOnly Property CreatedOn() As DateTime
             Get
                 Return GetProperty(_CreatedOnProperty)
             End Get
@@ -161,14 +161,14 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _LastModifiedByProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.LastModifiedBy)
-        Public ReadOnly Property LastModifiedBy() As String Implements ITransactionLineViewerInfo.LastModifiedBy
+        Public ReadOnly Property LastModifiedBy() As String
             Get
                 Return GetProperty(_LastModifiedByProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _LastModifiedOnProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(p) p.LastModifiedOn)
-        Public ReadOnly Property LastModifiedOn() As DateTime Implements ITransactionLineViewerInfo.LastModifiedOn
+        Public ReadOnly Property LastModifiedOn() As DateTime
             Get
                 Return GetProperty(_LastModifiedOnProperty)
             End Get
@@ -196,7 +196,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Reference)
-        Public ReadOnly Property Reference() As String Implements ITransactionLineViewerInfo.Reference
+        Public ReadOnly Property Reference() As String
             Get
                 Return GetProperty(_ReferenceProperty)
             End Get
@@ -209,7 +209,7 @@ Namespace Inventory.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' This is the friendly text of the fixed PurchaseRequisition type.
                 Return Me.TransactionType.ToString.ToFriendlyName
@@ -294,7 +294,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _UnitOfMeasureCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.UnitOfMeasureCode)
-        Public ReadOnly Property UnitOfMeasureCode() As String Implements ITransactionLineViewerInfo.UnitOfMeasureCode
+        Public ReadOnly Property UnitOfMeasureCode() As String
             Get
                 Return GetProperty(_UnitOfMeasureCodeProperty)
             End Get
@@ -308,7 +308,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Notes)
-        Public ReadOnly Property Notes() As String Implements ITransactionLineViewerInfo.Notes
+        Public ReadOnly Property Notes() As String
             Get
                 Return GetProperty(_NotesProperty)
             End Get
@@ -344,7 +344,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _HasDocumentProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(p) p.HasDocument)
-        Public ReadOnly Property HasDocument() As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument() As Boolean
             Get
                 Return GetProperty(_HasDocumentProperty)
             End Get
@@ -370,7 +370,7 @@ Namespace Inventory.Enquiry
         ''' returns the Supplier value loaded from SupplierId. _ObjectIdProperty is registered but
         ''' never loaded.
         ''' </summary>
-        Private ReadOnly Property ObjectId() As Integer Implements ITransactionLineViewerInfo.ObjectId, IEnquiryDetail.ObjectId
+        Private ReadOnly Property ObjectId() As Integer Implements IEnquiryDetail.ObjectId
             Get
                 Return Me.Supplier
             End Get
@@ -380,7 +380,7 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' This always reports Supplier, to pair with ObjectId above.
         ''' </summary>
-        Private ReadOnly Property ObjectType() As Core.Enumerations.ObjectType Implements ITransactionLineViewerInfo.ObjectType, IEnquiryDetail.ObjectType
+        Private ReadOnly Property ObjectType() As Core.Enumerations.ObjectType Implements IEnquiryDetail.ObjectType
             Get
                 Return Core.Enumerations.ObjectType.Supplier
             End Get

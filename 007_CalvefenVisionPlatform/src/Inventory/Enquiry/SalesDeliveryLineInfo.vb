@@ -26,21 +26,21 @@ Namespace Inventory.Enquiry
         ''' The id comes from a different line id column for each transaction type. Read it together
         ''' with TransactionType to know which line table it refers to.
         ''' </summary>
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
-        Public ReadOnly Property TransactionId() As Integer
+        Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(c) c.TransactionType)
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -279,7 +279,7 @@ Namespace Inventory.Enquiry
         ''' Built from the enum member name like PartyTypeName, so renaming a TransactionType member
         ''' changes the display text.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return TransactionType.ToString.ToFriendlyName
             End Get
@@ -471,14 +471,14 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Filled from SalesLineType or PurchaseLineType depending on the transaction type.
         ''' </summary>
-        ReadOnly Property AccountTypeName() As String Implements ITransactionLineViewerInfo.AccountTypeName
+        ReadOnly Property AccountTypeName() As String
             Get
                 Return GetProperty(_AccountTypeNameProperty)
             End Get
         End Property
 
         Protected Shared ReadOnly _HasDocumentProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.HasDocument)
-        Public ReadOnly Property HasDocument() As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument() As Boolean
             Get
                 Return GetProperty(_HasDocumentProperty)
             End Get
@@ -571,7 +571,7 @@ Namespace Inventory.Enquiry
         ''' Filled from the sales order or purchase order number column depending on the transaction
         ''' type.
         ''' </summary>
-        ReadOnly Property SourceOrderNumber() As String Implements IEnquiryDetail.SourceOrderNumber
+        ReadOnly Property SourceOrderNumber() As String
             Get
                 Return GetProperty(_SourceOrderNumberProperty)
             End Get
@@ -582,7 +582,7 @@ Namespace Inventory.Enquiry
         ''' Filled from the sales order or purchase order reference column depending on the
         ''' transaction type.
         ''' </summary>
-        Public ReadOnly Property SourceOrderReference() As String Implements IEnquiryDetail.SourceOrderReference
+        Public ReadOnly Property SourceOrderReference() As String
             Get
                 Return GetProperty(_SourceOrderReferenceProperty)
             End Get

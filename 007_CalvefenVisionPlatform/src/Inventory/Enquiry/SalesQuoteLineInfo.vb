@@ -27,7 +27,7 @@ Namespace Inventory.Enquiry
         ''' key is in TransactionId.
         ''' </summary>
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
-        Public Overrides ReadOnly Property Id() As integer
+        Public Overrides ReadOnly Property Id() As integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -38,7 +38,7 @@ Namespace Inventory.Enquiry
         ''' which skips the per-property read authorisation that GetProperty applies.
         ''' </summary>
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
-        Public ReadOnly Property TransactionId() As Integer
+        Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return ReadProperty(_TransactionIdProperty)
             End Get
@@ -49,21 +49,21 @@ Namespace Inventory.Enquiry
         ''' TransactionTypeName and the IEnquiryDetail member both depend on it.
         ''' </summary>
         Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(c) c.TransactionType)
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return ReadProperty(_TransactionTypeProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionNumberProperty As PropertyInfo(Of string) = RegisterProperty(Of string)(Function(c) c.TransactionNumber)
-        Public ReadOnly Property TransactionNumber() As string Implements ITransactionLineViewerInfo.TransactionNumber
+        Public ReadOnly Property TransactionNumber() As string
             Get
                 Return GetProperty(_TransactionNumberProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
-        Public ReadOnly Property TransactionDate() As Date Implements ITransactionLineViewerInfo.TransactionDate
+        Public ReadOnly Property TransactionDate() As Date
             Get
                 Return GetProperty(_TransactionDateProperty)
             End Get
@@ -73,7 +73,7 @@ Namespace Inventory.Enquiry
         ''' Holds the stored quantity with its sign reversed; see Child_Fetch.
         ''' </summary>
         Private Shared ReadOnly _QuantityProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Quantity)
-        Public ReadOnly Property Quantity() As Decimal Implements ITransactionLineViewerInfo.Quantity
+        Public ReadOnly Property Quantity() As Decimal
             Get
                 Return GetProperty(_QuantityProperty)
             End Get
@@ -83,28 +83,28 @@ Namespace Inventory.Enquiry
         ''' Quantity converted by the unit of measure factor and rounded to four places.
         ''' </summary>
         Private Shared ReadOnly _BaseQuantityProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.BaseQuantity)
-        Public ReadOnly Property BaseQuantity() As decimal Implements ITransactionLineViewerInfo.BaseQuantity
+        Public ReadOnly Property BaseQuantity() As decimal
             Get
                 Return GetProperty(_BaseQuantityProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _UnitPriceExclusiveProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.UnitPriceExclusive)
-        Public ReadOnly Property UnitPriceExclusive() As Decimal Implements ITransactionLineViewerInfo.UnitPriceExclusive
+        Public ReadOnly Property UnitPriceExclusive() As Decimal
             Get
                 Return GetProperty(_UnitPriceExclusiveProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _ExtendedPriceProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.ExtendedPrice)
-        Public ReadOnly Property ExtendedPrice() As Decimal Implements ITransactionLineViewerInfo.ExtendedPrice
+        Public ReadOnly Property ExtendedPrice() As Decimal
             Get
                 Return GetProperty(_ExtendedPriceProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TotalProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Total)
-        Public ReadOnly Property Total() As Decimal Implements ITransactionLineViewerInfo.Total
+        Public ReadOnly Property Total() As Decimal
             Get
                 Return GetProperty(_TotalProperty)
             End Get
@@ -115,7 +115,7 @@ Namespace Inventory.Enquiry
         ''' Always Customer for quote lines. It is set in Child_Fetch, not read from the data.
         ''' </summary>
         Private Shared ReadOnly _PartyTypeProperty As PropertyInfo(Of PartyType) = RegisterProperty(Of PartyType)(Function(c) c.PartyType)
-        Public ReadOnly Property PartyType() As PartyType Implements IEnquiryDetail.PartyType
+        Public ReadOnly Property PartyType() As PartyType
             Get
                 Return GetProperty(_PartyTypeProperty)
             End Get
@@ -125,14 +125,14 @@ Namespace Inventory.Enquiry
         ''' Computed on each read from PartyType, so it is never loaded and cannot fall out of step
         ''' with it.
         ''' </summary>
-        Public ReadOnly Property PartyTypeName() As String Implements IEnquiryDetail.PartyTypeName
+        Public ReadOnly Property PartyTypeName() As String
             Get
                 Return Me.PartyType().ToString.ToFriendlyName
             End Get
         End Property
 
         Private Shared ReadOnly _PartyIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.PartyId)
-        Public ReadOnly Property PartyId() As Integer Implements IEnquiryDetail.PartyId
+        Public ReadOnly Property PartyId() As Integer
             Get
                 Return GetProperty(_PartyIdProperty)
             End Get
@@ -146,7 +146,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
-        Public ReadOnly Property Description() As String Implements IEnquiryDetail.Description
+        Public ReadOnly Property Description() As String
             Get
                 Return GetProperty(_DescriptionProperty)
             End Get
@@ -161,14 +161,14 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _CreatedByProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.CreatedBy)
-        Public ReadOnly Property CreatedBy() As String Implements IEnquiryDetail.CreatedBy
+        Public ReadOnly Property CreatedBy() As String
             Get
                 Return GetProperty(_CreatedByProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _CreatedOnProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.CreatedOn)
-        Public ReadOnly Property CreatedOn() As Date Implements IEnquiryDetail.CreatedOn
+        Public ReadOnly Property CreatedOn() As Date
             Get
                 Return GetProperty(_CreatedOnProperty)
             End Get
@@ -213,7 +213,7 @@ Namespace Inventory.Enquiry
         ''' Loaded as stored, like UnitPriceExclusive; neither unit price has its sign reversed.
         ''' </summary>
         Private Shared ReadOnly _UnitPriceInclusiveProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.UnitPriceInclusive)
-        Public ReadOnly Property UnitPriceInclusive() As Decimal Implements ITransactionLineViewerInfo.UnitPriceInclusive
+        Public ReadOnly Property UnitPriceInclusive() As Decimal
             Get
                 Return GetProperty(_UnitPriceInclusiveProperty)
             End Get
@@ -227,7 +227,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _ProjectProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Project)
-        Public ReadOnly Property Project() As Integer Implements ITransactionLineViewerInfo.Project
+        Public ReadOnly Property Project() As Integer
             Get
                 Return GetProperty(_ProjectProperty)
             End Get
@@ -249,7 +249,7 @@ Namespace Inventory.Enquiry
         End Property
 
         Private Shared ReadOnly _TaxProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Tax)
-        Public ReadOnly Property Tax() As Decimal Implements ITransactionLineViewerInfo.Tax
+        Public ReadOnly Property Tax() As Decimal
             Get
                 Return GetProperty(_TaxProperty)
             End Get
@@ -272,14 +272,14 @@ Namespace Inventory.Enquiry
         ''' <summary>
         ''' Derived from TransactionType on every read, like PartyTypeName.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName() As String Implements IEnquiryDetail.TransactionTypeName
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return Me.TransactionType().ToString.ToFriendlyName
             End Get
         End Property
 
         Private Shared ReadOnly _DiscountAmountProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.DiscountAmount)
-        Public ReadOnly Property DiscountAmount() As Decimal Implements ITransactionLineViewerInfo.DiscountAmount
+        Public ReadOnly Property DiscountAmount() As Decimal
             Get
                 Return GetProperty(_DiscountAmountProperty)
             End Get
@@ -355,14 +355,14 @@ Namespace Inventory.Enquiry
 
 
         Private Shared ReadOnly _ProjectCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProjectCode)
-        Public ReadOnly Property ProjectCode() As String Implements ITransactionLineViewerInfo.ProjectCode
+        Public ReadOnly Property ProjectCode() As String
             Get
                 Return GetProperty(_ProjectCodeProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _ProjectDescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProjectDescription)
-        Public ReadOnly Property ProjectDescription() As String Implements ITransactionLineViewerInfo.ProjectDescription
+        Public ReadOnly Property ProjectDescription() As String
             Get
                 Return GetProperty(_ProjectDescriptionProperty)
             End Get

@@ -331,25 +331,25 @@ Namespace Inventory.Enquiry
 
 #Region " Properties "
 
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
       Get
         Return _Id
       End Get
     End Property
 
-    Public ReadOnly Property TransactionId() As Integer Implements ITransactionViewerInfo.TransactionId
+    Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
       Get
         Return _TransactionId
       End Get
     End Property
 
-    Public ReadOnly Property TransactionType() As Enumerations.TransactionType Implements ITransactionViewerInfo.TransactionType
+    Public ReadOnly Property TransactionType() As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
       Get
         Return Enumerations.TransactionType.Stocktake
       End Get
     End Property
 
-    Public ReadOnly Property TransactionTypeName() As String
+    Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
       Get
         Return Me.TransactionType.ToString.ToFriendlyName
       End Get

@@ -14,7 +14,7 @@ Namespace Inventory.Transaction
     <Serializable()>
     Public NotInheritable Class AllocateStock
         Inherits Calvefen.Vision.Platform.Core.CalvefenBusinessBase(Of AllocateStock)
-        Implements Enquiry.IInvalidateViewData
+        Implements Platform.Enquiry.IInvalidateViewData
 
 #Region " Business Methods "
 
@@ -442,7 +442,7 @@ Namespace Inventory.Transaction
 
 #End Region
 
-        Public Sub InvalidateData() Implements Enquiry.IInvalidateViewData.InvalidateData
+        Public Sub InvalidateData() Implements Platform.Enquiry.IInvalidateViewData.InvalidateData
             ' Reloading discards any unsaved allocations on the current lines.
             SetProperty(_LineListProperty, Nothing)
             ' LoadProperty leaves the object clean, so a fresh list does not count as a change.

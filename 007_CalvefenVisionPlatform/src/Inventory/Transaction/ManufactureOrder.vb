@@ -17,8 +17,8 @@ Namespace Inventory.Transaction
 
 #Region "Property Definitions"
 
-        Private Shared ReadOnly _SalesOrderIdProperty As Core.PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.SalesOrderId)
-        Private Shared ReadOnly _AllowWriteAfterProcessProperty As Core.PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.AllowWriteAfterProcess)
+        Private Shared ReadOnly _SalesOrderIdProperty As Csla.PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.SalesOrderId)
+        Private Shared ReadOnly _AllowWriteAfterProcessProperty As Csla.PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.AllowWriteAfterProcess)
 
 #End Region
 

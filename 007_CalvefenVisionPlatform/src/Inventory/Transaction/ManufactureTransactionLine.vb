@@ -1,4 +1,3 @@
-Imports System.ComponentModel.DataAnnotations
 Imports Csla
 Imports Csla.Validation
 Imports Calvefen.Vision.Platform.Common
@@ -36,7 +35,7 @@ Namespace Inventory.Transaction
             End Get
         End Property
 
-        <Mandatory("An assembly must be entered")>
+        <Required(ErrorMessage:="An assembly must be entered")>
         Public Property Assembly() As Integer Implements IManufactureTransactionLine.Assembly
             Get
                 Return GetProperty(_AssemblyProperty)
@@ -52,7 +51,7 @@ Namespace Inventory.Transaction
             End Get
         End Property
 
-        <Mandatory("A product must be entered")>
+        <Required(ErrorMessage:="A product must be entered")>
         Public Property Product() As Integer Implements IManufactureTransactionLine.Product
             Get
                 ' When no product is stored yet, it is loaded from the assembly's product without
@@ -77,7 +76,7 @@ Namespace Inventory.Transaction
             End Set
         End Property
 
-        <ValueRequired("A quantity must be entered")>
+        <Required(ErrorMessage:="A quantity must be entered")>
         Public Overridable Property Quantity() As Decimal Implements IManufactureTransactionLine.Quantity, ITrackingTransactionLine.Quantity
             Get
                 Return GetProperty(_QuantityProperty)
@@ -98,7 +97,7 @@ Namespace Inventory.Transaction
             End Set
         End Property
 
-        <Mandatory("A unit cost must be entered")>
+        <Required(ErrorMessage:="A unit cost must be entered")>
         Public Overridable ReadOnly Property UnitCost() As Decimal Implements IManufactureTransactionLine.UnitCost
             Get
                 Return GetProperty(_UnitCostProperty)
@@ -395,7 +394,7 @@ Namespace Inventory.Transaction
 
 #Region " Setup and Teardown "
 
-        <EnforceMaximumLength(4)> _
+        <StringLength(4)> _
         Public Overridable Property SetupAndTeardownUnitCost As Decimal? Implements IManufactureTransactionLine.SetupAndTeardownUnitCost
             Get
                 Return Me.GetProperty(_SetupAndTeardownUnitCostProperty)
@@ -406,7 +405,7 @@ Namespace Inventory.Transaction
         End Property
 
 
-        <EnforceMaximumLength(4)> _
+        <StringLength(4)> _
         Public Overridable Property SetupAndTeardownCost As Decimal? Implements IManufactureTransactionLine.SetupAndTeardownCost
             Get
                 Return Me.GetProperty(_SetupAndTeardownCostProperty)

@@ -1,5 +1,6 @@
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Reporting
 Imports Calvefen.Vision.Platform.Core.Cache
 Imports Csla
 

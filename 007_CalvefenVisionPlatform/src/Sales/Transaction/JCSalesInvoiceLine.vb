@@ -5,6 +5,7 @@ Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.JobCosting.Transaction
 Imports Calvefen.Vision.Platform.JobCosting
+Imports Calvefen.Vision.Platform.Debtors.Transaction
 
 Namespace Sales.Transaction
 

@@ -1,0 +1,552 @@
+// Stands in for CSLA .NET (not served by any registry): written from the platform's callers.
+// Csla.Core.BusinessBase and Csla.BusinessBase(Of T): managed properties, edit state, rules, undo.
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Linq;
+using System.Linq.Expressions;
+using System.Runtime.Serialization;
+using Csla.Core.FieldManager;
+using Csla.Security;
+using Csla.Validation;
+
+namespace Csla.Core
+{
+    /// <summary>What the data portal needs from the objects it creates, fetches and saves.</summary>
+    internal interface IDataPortalTarget
+    {
+        void MarkAsChild();
+        void MarkNew();
+        void MarkOld();
+        void Invoke(DataPortalEventArgs e);
+        void InvokeComplete(DataPortalEventArgs e);
+        void InvokeError(DataPortalEventArgs e, Exception ex);
+    }
+
+    /// <summary>Registered-property storage shared by editable and read-only objects.</summary>
+    [Serializable]
+    public abstract class ManagedObjectBase
+    {
+        private FieldDataManager _fieldManager;
+
+        protected FieldDataManager FieldManager
+        {
+            get { return _fieldManager ?? (_fieldManager = new FieldDataManager(GetType())); }
+        }
+
+        internal static string PropertyName(LambdaExpression expression)
+        {
+            Expression body = expression.Body;
+            while (body is UnaryExpression) body = ((UnaryExpression)body).Operand;
+            var member = body as MemberExpression;
+            if (member != null) return member.Member.Name;
+            var call = body as MethodCallExpression;
+            if (call != null) return call.Method.Name.StartsWith("get_") ? call.Method.Name.Substring(4) : call.Method.Name;
+            throw new ArgumentException("The expression does not name a property", "expression");
+        }
+
+        /// <summary>Converts a stored or given value to the property's type.</summary>
+        internal static object Coerce(IPropertyInfo propertyInfo, object value)
+        {
+            if (value != null && propertyInfo.Type.IsInstanceOfType(value)) return value;
+            return Utilities.CoerceValue(propertyInfo.Type, value == null ? null : value.GetType(), null, value);
+        }
+
+        /// <summary>Called whenever a field takes a new value, so children can be linked.</summary>
+        internal virtual void OnFieldStored(object oldValue, object newValue) { }
+
+        protected P ReadProperty<P>(PropertyInfo<P> propertyInfo)
+        {
+            bool found;
+            var value = FieldManager.GetValue(propertyInfo, out found);
+            if (!found) return propertyInfo.DefaultValue;
+            return value == null ? default(P) : (P)Coerce(propertyInfo, value);
+        }
+
+        protected object ReadProperty(IPropertyInfo propertyInfo)
+        {
+            bool found;
+            var value = FieldManager.GetValue(propertyInfo, out found);
+            return found ? value : propertyInfo.DefaultValue;
+        }
+
+        public virtual bool CanReadProperty(string propertyName) { return true; }
+
+        protected P GetProperty<P>(PropertyInfo<P> propertyInfo) { return GetProperty(propertyInfo, NoAccessBehavior.ThrowException); }
+
+        protected P GetProperty<P>(PropertyInfo<P> propertyInfo, NoAccessBehavior noAccess)
+        {
+            if (!CanReadProperty(propertyInfo.Name))
+            {
+                if (noAccess == NoAccessBehavior.ThrowException) throw new System.Security.SecurityException("Property get not allowed");
+                return propertyInfo.DefaultValue;
+            }
+            return ReadProperty(propertyInfo);
+        }
+
+        protected object GetProperty(IPropertyInfo propertyInfo) { return ReadProperty(propertyInfo); }
+
+        protected F GetPropertyConvert<P, F>(PropertyInfo<P> propertyInfo)
+        {
+            return (F)Utilities.CoerceValue(typeof(F), typeof(P), null, GetProperty(propertyInfo));
+        }
+
+        /// <summary>Stores a value without marking the object dirty or running rules.</summary>
+        protected void LoadProperty<P>(PropertyInfo<P> propertyInfo, P newValue) { LoadProperty((IPropertyInfo)propertyInfo, newValue); }
+
+        protected void LoadProperty(IPropertyInfo propertyInfo, object newValue)
+        {
+            bool found;
+            var old = FieldManager.GetValue(propertyInfo, out found);
+            var value = Coerce(propertyInfo, newValue);
+            FieldManager.SetValue(propertyInfo, value, false);
+            if (!ReferenceEquals(old, value)) OnFieldStored(old, value);
+        }
+
+        protected void LoadPropertyConvert<P, F>(PropertyInfo<P> propertyInfo, F newValue)
+        {
+            LoadProperty(propertyInfo, (P)Utilities.CoerceValue(typeof(P), typeof(F), null, newValue));
+        }
+
+        internal void StoreChanged(IPropertyInfo propertyInfo, object value)
+        {
+            bool found;
+            var old = FieldManager.GetValue(propertyInfo, out found);
+            FieldManager.SetValue(propertyInfo, value, true);
+            if (!ReferenceEquals(old, value)) OnFieldStored(old, value);
+        }
+
+        protected virtual object GetIdValue() { return null; }
+    }
+
+    /// <summary>An editable business object: state, rules, children and n-level undo.</summary>
+    [Serializable]
+    public abstract class BusinessBase : ManagedObjectBase, IEditableBusinessObject, IParent, IDataPortalTarget, IUndoable,
+        INotifyPropertyChanging, IDataErrorInfo, IEditableObject, ICloneable, ISavable
+    {
+        private bool _isNew = true;
+        private bool _isDirty = true;
+        private bool _isDeleted;
+        private bool _isChild;
+        private bool _disableIEditableObject;
+        private bool _bindingEdit;
+        private readonly BrokenRulesCollection _brokenRules = new BrokenRulesCollection();
+        private readonly Stack<object[]> _undoStates = new Stack<object[]>();
+        [NonSerialized] private ValidationRules _validationRules;
+        [NonSerialized] private IParent _parent;
+        [NonSerialized] private PropertyChangedEventHandler _propertyChanged;
+        [NonSerialized] private PropertyChangingEventHandler _propertyChanging;
+        [NonSerialized] private EventHandler<ChildChangedEventArgs> _childChanged;
+
+        protected BusinessBase() { }
+
+        #region Properties and rules
+
+        /// <summary>The object's rules; built on first use by AddBusinessRules.</summary>
+        protected ValidationRules ValidationRules
+        {
+            get
+            {
+                if (_validationRules == null)
+                {
+                    _validationRules = new ValidationRules(this, _brokenRules);
+                    AddBusinessRules();
+                }
+                return _validationRules;
+            }
+        }
+
+        protected virtual void AddBusinessRules() { }
+
+        [Browsable(false)]
+        public virtual BrokenRulesCollection BrokenRulesCollection { get { return _brokenRules; } }
+
+        public virtual bool CanWriteProperty(string propertyName) { return true; }
+
+        /// <summary>Sets a value: write access is checked, and a real change marks the object dirty and runs the property's rules.</summary>
+        protected void SetProperty<P>(PropertyInfo<P> propertyInfo, P newValue) { SetProperty(propertyInfo, newValue, NoAccessBehavior.ThrowException); }
+
+        protected void SetProperty<P>(PropertyInfo<P> propertyInfo, P newValue, NoAccessBehavior noAccess)
+        {
+            SetPropertyValue(propertyInfo, newValue, noAccess);
+        }
+
+        protected void SetProperty(IPropertyInfo propertyInfo, object newValue) { SetPropertyValue(propertyInfo, newValue, NoAccessBehavior.ThrowException); }
+
+        protected void SetPropertyConvert<P, F>(PropertyInfo<P> propertyInfo, F newValue)
+        {
+            SetProperty(propertyInfo, (P)Utilities.CoerceValue(typeof(P), typeof(F), null, newValue));
+        }
+
+        private void SetPropertyValue(IPropertyInfo propertyInfo, object newValue, NoAccessBehavior noAccess)
+        {
+            if (!CanWriteProperty(propertyInfo.Name))
+            {
+                if (noAccess == NoAccessBehavior.ThrowException) throw new System.Security.SecurityException("Property set not allowed");
+                return;
+            }
+            if (newValue == null && propertyInfo.Type == typeof(string)) newValue = string.Empty;
+            newValue = Coerce(propertyInfo, newValue);
+            var oldValue = ReadProperty(propertyInfo);
+            if (oldValue == null ? newValue == null : oldValue.Equals(newValue)) return;
+            OnPropertyChanging(propertyInfo.Name);
+            StoreChanged(propertyInfo, newValue);
+            PropertyHasChanged(propertyInfo.Name);
+        }
+
+        /// <summary>Marks the object dirty, runs the property's (and dependent properties') rules and raises PropertyChanged.</summary>
+        protected virtual void PropertyHasChanged(string propertyName)
+        {
+            MarkDirty(true);
+            foreach (var name in ValidationRules.CheckRules(propertyName)) OnPropertyChanged(name);
+        }
+
+        protected void PropertyHasChanged(IPropertyInfo propertyInfo) { PropertyHasChanged(propertyInfo.Name); }
+
+        #endregion
+
+        #region State
+
+        public virtual bool IsNew { get { return _isNew; } }
+        public virtual bool IsDeleted { get { return _isDeleted; } }
+        public bool IsChild { get { return _isChild; } }
+        public virtual bool IsSelfDirty { get { return _isDirty; } }
+        public virtual bool IsDirty { get { return IsSelfDirty || FieldManager.ChildrenDirty(); } }
+        public virtual bool IsSelfValid { get { return ValidationRules.IsValid; } }
+        public virtual bool IsValid { get { return IsSelfValid && FieldManager.ChildrenValid(); } }
+        public virtual bool IsBusy { get { return false; } }
+        public virtual bool IsSavable { get { return IsDirty && IsValid && !IsBusy; } }
+
+        protected int EditLevel { get { return _undoStates.Count; } }
+
+        protected IParent Parent { get { return _parent; } }
+
+        protected bool DisableIEditableObject
+        {
+            get { return _disableIEditableObject; }
+            set { _disableIEditableObject = value; }
+        }
+
+        protected void MarkAsChild() { _isChild = true; }
+
+        protected virtual void MarkNew()
+        {
+            _isNew = true;
+            _isDeleted = false;
+            MarkDirty();
+        }
+
+        protected virtual void MarkOld()
+        {
+            _isNew = false;
+            MarkClean();
+        }
+
+        protected void MarkDeleted()
+        {
+            _isDeleted = true;
+            MarkDirty();
+        }
+
+        protected void MarkDirty() { MarkDirty(false); }
+
+        protected void MarkDirty(bool suppressEvent)
+        {
+            _isDirty = true;
+            if (!suppressEvent) OnUnknownPropertyChanged();
+        }
+
+        protected void MarkClean()
+        {
+            _isDirty = false;
+            FieldManager.MarkClean();
+            OnUnknownPropertyChanged();
+        }
+
+        /// <summary>Marks a root object for deletion; the next Save deletes it.</summary>
+        public virtual void Delete()
+        {
+            if (IsChild) throw new NotSupportedException("Can not directly mark a child object for deletion - use its parent collection");
+            MarkDeleted();
+        }
+
+        void IEditableBusinessObject.DeleteChild() { MarkDeleted(); }
+
+        void IEditableBusinessObject.SetParent(IParent parent) { _parent = parent; }
+
+        void IDataPortalTarget.MarkAsChild() { MarkAsChild(); }
+        void IDataPortalTarget.MarkNew() { MarkNew(); }
+        void IDataPortalTarget.MarkOld() { MarkOld(); }
+
+        void IDataPortalTarget.Invoke(DataPortalEventArgs e)
+        {
+            if (IsChild) Child_OnDataPortalInvoke(e); else DataPortal_OnDataPortalInvoke(e);
+        }
+
+        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e)
+        {
+            if (IsChild) Child_OnDataPortalInvokeComplete(e); else DataPortal_OnDataPortalInvokeComplete(e);
+        }
+
+        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex)
+        {
+            if (IsChild) Child_OnDataPortalException(e, ex); else DataPortal_OnDataPortalException(e, ex);
+        }
+
+        #endregion
+
+        #region Events and children
+
+        public event PropertyChangedEventHandler PropertyChanged
+        {
+            add { _propertyChanged = (PropertyChangedEventHandler)Delegate.Combine(_propertyChanged, value); }
+            remove { _propertyChanged = (PropertyChangedEventHandler)Delegate.Remove(_propertyChanged, value); }
+        }
+
+        public event PropertyChangingEventHandler PropertyChanging
+        {
+            add { _propertyChanging = (PropertyChangingEventHandler)Delegate.Combine(_propertyChanging, value); }
+            remove { _propertyChanging = (PropertyChangingEventHandler)Delegate.Remove(_propertyChanging, value); }
+        }
+
+        public event EventHandler<ChildChangedEventArgs> ChildChanged
+        {
+            add { _childChanged = (EventHandler<ChildChangedEventArgs>)Delegate.Combine(_childChanged, value); }
+            remove { _childChanged = (EventHandler<ChildChangedEventArgs>)Delegate.Remove(_childChanged, value); }
+        }
+
+        protected virtual void OnPropertyChanged(string propertyName)
+        {
+            _propertyChanged?.Invoke(this, new PropertyChangedEventArgs(propertyName));
+        }
+
+        protected virtual void OnPropertyChanging(string propertyName)
+        {
+            _propertyChanging?.Invoke(this, new PropertyChangingEventArgs(propertyName));
+        }
+
+        protected virtual void OnUnknownPropertyChanged() { OnPropertyChanged(string.Empty); }
+
+        protected virtual void OnChildChanged(ChildChangedEventArgs e) { _childChanged?.Invoke(this, e); }
+
+        internal override void OnFieldStored(object oldValue, object newValue)
+        {
+            Unhook(oldValue);
+            Hook(newValue);
+        }
+
+        private void Hook(object child)
+        {
+            var bo = child as IEditableBusinessObject;
+            if (bo != null)
+            {
+                bo.SetParent(this);
+                bo.PropertyChanged += Child_PropertyChanged;
+                bo.ChildChanged += Child_ChildChanged;
+            }
+            var list = child as IEditableCollection;
+            if (list != null)
+            {
+                list.SetParent(this);
+                list.ListChanged += Child_ListChanged;
+                list.ChildChanged += Child_ChildChanged;
+            }
+        }
+
+        private void Unhook(object child)
+        {
+            var bo = child as IEditableBusinessObject;
+            if (bo != null)
+            {
+                bo.PropertyChanged -= Child_PropertyChanged;
+                bo.ChildChanged -= Child_ChildChanged;
+            }
+            var list = child as IEditableCollection;
+            if (list != null)
+            {
+                list.ListChanged -= Child_ListChanged;
+                list.ChildChanged -= Child_ChildChanged;
+            }
+        }
+
+        private void Child_PropertyChanged(object sender, PropertyChangedEventArgs e) { OnChildChanged(new ChildChangedEventArgs(sender, e, null)); }
+
+        private void Child_ListChanged(object sender, ListChangedEventArgs e)
+        {
+            // Item changes arrive through the collection's own ChildChanged event.
+            if (e.ListChangedType != ListChangedType.ItemChanged) OnChildChanged(new ChildChangedEventArgs(sender, null, e));
+        }
+
+        private void Child_ChildChanged(object sender, ChildChangedEventArgs e) { OnChildChanged(e); }
+
+        [OnDeserialized]
+        private void RelinkChildren(StreamingContext context)
+        {
+            foreach (var child in FieldManager.GetChildren()) Hook(child);
+        }
+
+        void IParent.RemoveChild(IEditableBusinessObject child) { }
+
+        void IParent.ApplyEditChild(IEditableBusinessObject child) { }
+
+        #endregion
+
+        #region n-level undo
+
+        void IUndoable.CopyState()
+        {
+            _undoStates.Push(new object[] { _isNew, _isDeleted, _isDirty, _brokenRules.ToList() });
+            FieldManager.CopyState();
+        }
+
+        void IUndoable.UndoChanges()
+        {
+            if (_undoStates.Count == 0) return;
+            var state = _undoStates.Pop();
+            _isNew = (bool)state[0];
+            _isDeleted = (bool)state[1];
+            _isDirty = (bool)state[2];
+            _brokenRules.Clear();
+            foreach (var rule in (List<BrokenRule>)state[3]) _brokenRules.Set(rule.RuleName, rule.Description, rule.Property, rule.Severity);
+            FieldManager.UndoChanges();
+            foreach (var child in FieldManager.GetChildren()) Hook(child);
+            OnUnknownPropertyChanged();
+        }
+
+        void IUndoable.AcceptChanges()
+        {
+            if (_undoStates.Count == 0) return;
+            _undoStates.Pop();
+            FieldManager.AcceptChanges();
+        }
+
+        /// <summary>Starts an edit level: CancelEdit returns the object and its children to this point.</summary>
+        public void BeginEdit() { ((IUndoable)this).CopyState(); }
+
+        public void CancelEdit() { ((IUndoable)this).UndoChanges(); }
+
+        public void ApplyEdit() { ((IUndoable)this).AcceptChanges(); }
+
+        void IEditableObject.BeginEdit()
+        {
+            if (DisableIEditableObject || _bindingEdit) return;
+            _bindingEdit = true;
+            BeginEdit();
+        }
+
+        void IEditableObject.CancelEdit()
+        {
+            if (DisableIEditableObject || !_bindingEdit) return;
+            _bindingEdit = false;
+            CancelEdit();
+        }
+
+        void IEditableObject.EndEdit()
+        {
+            if (DisableIEditableObject || !_bindingEdit) return;
+            _bindingEdit = false;
+            ApplyEdit();
+        }
+
+        #endregion
+
+        #region Data portal methods
+
+        protected virtual void DataPortal_Create() { ValidationRules.CheckRules(); }
+        protected virtual void DataPortal_Insert() { throw new NotSupportedException("Insert is not supported by this object"); }
+        protected virtual void DataPortal_Update() { throw new NotSupportedException("Update is not supported by this object"); }
+        protected virtual void DataPortal_DeleteSelf() { throw new NotSupportedException("Delete is not supported by this object"); }
+        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
+        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
+        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
+        protected virtual void Child_Create() { ValidationRules.CheckRules(); }
+        protected virtual void Child_Insert() { }
+        protected virtual void Child_Update() { }
+        protected virtual void Child_DeleteSelf() { }
+        protected virtual void Child_OnDataPortalInvoke(DataPortalEventArgs e) { }
+        protected virtual void Child_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
+        protected virtual void Child_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
+
+        object ISavable.Save() { return SaveObject(); }
+
+        internal abstract object SaveObject();
+
+        public object Clone() { return ObjectCloner.Clone(this); }
+
+        #endregion
+
+        #region IDataErrorInfo
+
+        string IDataErrorInfo.Error
+        {
+            get { return IsSelfValid ? string.Empty : string.Join(Environment.NewLine, _brokenRules.Where(r => r.Severity == RuleSeverity.Error).Select(r => r.Description)); }
+        }
+
+        string IDataErrorInfo.this[string columnName]
+        {
+            get
+            {
+                var rule = _brokenRules.GetFirstBrokenRule(columnName);
+                return rule == null ? string.Empty : rule.Description;
+            }
+        }
+
+        #endregion
+
+        /// <summary>Registers a property for objectType (callers outside the type's own class).</summary>
+        public static PropertyInfo<P> RegisterProperty<P>(Type objectType, PropertyInfo<P> info)
+        {
+            return PropertyInfoManager.RegisterProperty(objectType, info);
+        }
+    }
+}
+
+namespace Csla
+{
+    /// <summary>An editable root or child business object of type T.</summary>
+    [Serializable]
+    public abstract class BusinessBase<T> : Core.BusinessBase where T : BusinessBase<T>
+    {
+        protected static PropertyInfo<P> RegisterProperty<P>(PropertyInfo<P> info) { return PropertyInfoManager.RegisterProperty(typeof(T), info); }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property)));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, P defaultValue)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue));
+        }
+
+        /// <summary>Saves a root object through the data portal: insert, update or delete by its state.</summary>
+        public virtual T Save()
+        {
+            if (IsChild) throw new NotSupportedException("Can not directly save a child object");
+            if (EditLevel > 0) throw new ValidationException("Object is still being edited and can not be saved");
+            if (!IsValid && !IsDeleted) throw new ValidationException("Object is not valid and can not be saved");
+            if (IsBusy) throw new ValidationException("Object is busy and can not be saved");
+            return IsDirty ? DataPortal.Update((T)this) : (T)this;
+        }
+
+        /// <summary>With forceUpdate, a new object is saved as an update of an existing one.</summary>
+        public T Save(bool forceUpdate)
+        {
+            if (forceUpdate && IsNew)
+            {
+                MarkOld();
+                MarkDirty(true);
+            }
+            return Save();
+        }
+
+        internal override object SaveObject() { return Save(); }
+
+        public new T Clone() { return (T)Core.ObjectCloner.Clone(this); }
+    }
+}

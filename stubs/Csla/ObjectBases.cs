@@ -1,0 +1,83 @@
+// Stands in for CSLA .NET (not served by any registry): written from the platform's callers.
+// ReadOnlyBase(Of T), CommandBase, CriteriaBase and SingleCriteria.
+using System;
+using System.Linq.Expressions;
+using Csla.Core;
+using Csla.Core.FieldManager;
+
+namespace Csla
+{
+    /// <summary>A read-only business object: managed properties that only its own code loads.</summary>
+    [Serializable]
+    public abstract class ReadOnlyBase<T> : ManagedObjectBase, IReadOnlyObject, IDataPortalTarget, ICloneable where T : ReadOnlyBase<T>
+    {
+        protected static PropertyInfo<P> RegisterProperty<P>(PropertyInfo<P> info) { return PropertyInfoManager.RegisterProperty(typeof(T), info); }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property)));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, P defaultValue)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue));
+        }
+
+        public T Clone() { return (T)ObjectCloner.Clone(this); }
+
+        object ICloneable.Clone() { return Clone(); }
+
+        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
+        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
+        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
+
+        void IDataPortalTarget.MarkAsChild() { }
+        void IDataPortalTarget.MarkNew() { }
+        void IDataPortalTarget.MarkOld() { }
+        void IDataPortalTarget.Invoke(DataPortalEventArgs e) { DataPortal_OnDataPortalInvoke(e); }
+        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e) { DataPortal_OnDataPortalInvokeComplete(e); }
+        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex) { DataPortal_OnDataPortalException(e, ex); }
+    }
+
+    /// <summary>A command run through the data portal's DataPortal_Execute.</summary>
+    [Serializable]
+    public abstract class CommandBase : IDataPortalTarget
+    {
+        protected virtual void DataPortal_Execute() { throw new NotSupportedException("Execute is not supported by this command"); }
+        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
+        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
+        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
+
+        void IDataPortalTarget.MarkAsChild() { }
+        void IDataPortalTarget.MarkNew() { }
+        void IDataPortalTarget.MarkOld() { }
+        void IDataPortalTarget.Invoke(DataPortalEventArgs e) { DataPortal_OnDataPortalInvoke(e); }
+        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e) { DataPortal_OnDataPortalInvokeComplete(e); }
+        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex) { DataPortal_OnDataPortalException(e, ex); }
+    }
+
+    /// <summary>Criteria passed to the data portal; ObjectType names the business type when known.</summary>
+    [Serializable]
+    public abstract class CriteriaBase
+    {
+        protected CriteriaBase() { }
+
+        protected CriteriaBase(Type type) { ObjectType = type; }
+
+        public Type ObjectType { get; protected set; }
+    }
+
+    /// <summary>Criteria made of a single value for business type B.</summary>
+    [Serializable]
+    public class SingleCriteria<B, C> : CriteriaBase
+    {
+        public SingleCriteria(C value) : base(typeof(B)) { Value = value; }
+
+        public C Value { get; }
+    }
+}
