@@ -107,7 +107,7 @@ Public Class ThirdPartyProduct
                 .Parameters.AddWithValue("@Status", 2)
             End If
             .Parameters.AddWithValue("@Version", version)
-            .Parameters.AddWithValue("@CalvefenPlatformVersion", VersionDetails.ApplicationAssemblyVersion)
+            .Parameters.AddWithValue("@CalvefenPlatformVersion", Security.VersionDetails.ApplicationAssemblyVersion)
             ' Records the machine name, not the logged-in user name.
             .Parameters.AddWithValue("@LastModifiedBy", Environment.MachineName)
 

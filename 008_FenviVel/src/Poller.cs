@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Configuration;
+using System.Linq;
 using System.Net;
 using System.Text;
 using System.Threading;
@@ -11,15 +12,14 @@ namespace FenviVel
 {
     /// <summary>
     /// Fetches the pending tasks from the task host, hands each to its type's handler and polls
-    /// again after a pause until stopped. Handlers post their replies through SendResponse.
+    /// again after a pause until the program is stopped. Handlers post their replies through SendResponse.
     /// </summary>
     public partial class Poller
     {
         private readonly string host;
         private readonly string key;
         private readonly int pause;
-        private readonly Dictionary<string, Action<JObject>> routes = new Dictionary<string, Action<JObject>>();
-        private volatile bool running;
+        private readonly Dictionary<string, Action<List<JObject>>> routes = new Dictionary<string, Action<List<JObject>>>();
 
         public Poller()
             : this(ConfigurationManager.AppSettings["TaskHost"], ConfigurationManager.AppSettings["TaskHostKey"],
@@ -52,32 +52,29 @@ namespace FenviVel
         partial void RouteCalvefen();
 
         /// <summary>
-        /// Each task goes to its handler as its own array, so a handler that stops affects only that task.
+        /// The tasks of one type go to their handler together, as one array.
         /// </summary>
         private void Route<T>(string type, Action<T[], string, string> handler) where T : Task
         {
-            routes[type] = task => handler(new[] { task.ToObject<T>() }, host, key);
+            routes[type] = tasks => handler(tasks.Select(task => task.ToObject<T>()).ToArray(), host, key);
         }
 
+        /// <summary>
+        /// Polls until the program is stopped (Ctrl+C).
+        /// </summary>
         public void Start()
         {
-            running = true;
             Logger.Log("Polling " + host);
-            while (running)
+            while (true)
             {
                 Poll();
                 Thread.Sleep(pause);
             }
         }
 
-        public void Stop()
-        {
-            running = false;
-        }
-
         /// <summary>
         /// One round, in the host's order. A failure to reach the host is logged and the next round
-        /// tries again; a task with no handler, or whose handler stopped, is answered with the error.
+        /// tries again; tasks with no handler, or whose handler stopped, are answered with the error.
         /// </summary>
         public void Poll()
         {
@@ -95,22 +92,22 @@ namespace FenviVel
                 return;
             }
 
-            foreach (JObject task in tasks)
+            foreach (IGrouping<string, JObject> group in tasks.Cast<JObject>().GroupBy(task => (string)task["type"] ?? ""))
             {
-                Action<JObject> route;
-                if (!routes.TryGetValue((string)task["type"] ?? "", out route))
+                Action<List<JObject>> route;
+                if (!routes.TryGetValue(group.Key, out route))
                 {
-                    Answer(task, "No handler for task type " + task["type"]);
+                    foreach (JObject task in group) Answer(task, "No handler for task type " + group.Key);
                     continue;
                 }
                 try
                 {
-                    route(task);
+                    route(group.ToList());
                 }
                 catch (Exception ex)
                 {
-                    Logger.Log("Task " + task["id"] + " stopped\r\n" + ex);
-                    Answer(task, ex.Message);
+                    Logger.Log("Tasks of type " + group.Key + " stopped\r\n" + ex);
+                    foreach (JObject task in group) Answer(task, ex.Message);
                 }
             }
         }

@@ -1,5 +1,3 @@
-using System;
-
 namespace FenviVel
 {
     public class Program
@@ -15,9 +13,7 @@ namespace FenviVel
                 return;
             }
 
-            Poller poller = new Poller();
-            Console.CancelKeyPress += (sender, e) => { e.Cancel = true; poller.Stop(); };
-            poller.Start();
+            new Poller().Start();
         }
     }
 }

@@ -69,7 +69,8 @@ namespace Csla
     [AttributeUsage(AttributeTargets.Field)]
     public sealed class NotUndoableAttribute : Attribute { }
 
-    public enum CallType { Get, Let, Method, Set }
+    /// <summary>Same values as Microsoft.VisualBasic.CallType, so either converts to the other.</summary>
+    public enum CallType { Method = 1, Get = 2, Let = 4, Set = 8 }
 
     public static class Utilities
     {

@@ -149,12 +149,14 @@ namespace Csla.Core
             {
                 if (_validationRules == null)
                 {
-                    _validationRules = new ValidationRules(this, _brokenRules);
+                    _validationRules = CreateValidationRules(_brokenRules);
                     AddBusinessRules();
                 }
                 return _validationRules;
             }
         }
+
+        internal virtual ValidationRules CreateValidationRules(BrokenRulesCollection brokenRules) { return new ValidationRules(this, brokenRules); }
 
         protected virtual void AddBusinessRules() { }
 
@@ -178,8 +180,39 @@ namespace Csla.Core
             SetProperty(propertyInfo, (P)Utilities.CoerceValue(typeof(P), typeof(F), null, newValue));
         }
 
+        private int _bypassPropertyChecks;
+
+        /// <summary>Inside a Using block, property setters store values as LoadProperty does:
+        /// no access check, no rules, no dirty marking.</summary>
+        protected IDisposable BypassPropertyChecks
+        {
+            get
+            {
+                _bypassPropertyChecks++;
+                return new BypassScope(this);
+            }
+        }
+
+        private sealed class BypassScope : IDisposable
+        {
+            private BusinessBase _owner;
+
+            public BypassScope(BusinessBase owner) { _owner = owner; }
+
+            public void Dispose()
+            {
+                if (_owner != null) _owner._bypassPropertyChecks--;
+                _owner = null;
+            }
+        }
+
         private void SetPropertyValue(IPropertyInfo propertyInfo, object newValue, NoAccessBehavior noAccess)
         {
+            if (_bypassPropertyChecks > 0)
+            {
+                LoadProperty(propertyInfo, newValue);
+                return;
+            }
             if (!CanWriteProperty(propertyInfo.Name))
             {
                 if (noAccess == NoAccessBehavior.ThrowException) throw new System.Security.SecurityException("Property set not allowed");
@@ -219,7 +252,8 @@ namespace Csla.Core
 
         protected int EditLevel { get { return _undoStates.Count; } }
 
-        protected IParent Parent { get { return _parent; } }
+        [Browsable(false)]
+        public IParent Parent { get { return _parent; } }
 
         protected bool DisableIEditableObject
         {
@@ -407,7 +441,7 @@ namespace Csla.Core
             _isDeleted = (bool)state[1];
             _isDirty = (bool)state[2];
             _brokenRules.Clear();
-            foreach (var rule in (List<BrokenRule>)state[3]) _brokenRules.Set(rule.RuleName, rule.Description, rule.Property, rule.Severity);
+            foreach (var rule in (List<BrokenRule>)state[3]) _brokenRules.Set(rule.RuleName, rule.Description, rule.Property, rule.Severity, rule.Rule);
             FieldManager.UndoChanges();
             foreach (var child in FieldManager.GetChildren()) Hook(child);
             OnUnknownPropertyChanged();
@@ -523,6 +557,26 @@ namespace Csla
         {
             return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue));
         }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, RelationshipTypes relationship)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), relationship));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, RelationshipTypes relationship)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, relationship));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, P defaultValue, RelationshipTypes relationship)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue, relationship));
+        }
+
+        /// <summary>The object's rules, whose handlers may take the target as T.</summary>
+        protected new ValidationRules<T> ValidationRules { get { return (ValidationRules<T>)base.ValidationRules; } }
+
+        internal override ValidationRules CreateValidationRules(BrokenRulesCollection brokenRules) { return new ValidationRules<T>(this, brokenRules); }
 
         /// <summary>Saves a root object through the data portal: insert, update or delete by its state.</summary>
         public virtual T Save()

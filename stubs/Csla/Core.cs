@@ -122,6 +122,10 @@ namespace Csla.Core
 
 namespace Csla
 {
+    /// <summary>How a registered property relates to its value (informational here).</summary>
+    [Flags]
+    public enum RelationshipTypes { None = 0, Child = 1, LazyLoad = 2, PrivateField = 4 }
+
     /// <summary>A registered property of type T.</summary>
     [Serializable]
     public class PropertyInfo<T> : Core.IPropertyInfo
@@ -145,6 +149,14 @@ namespace Csla
             _friendlyName = friendlyName;
             _defaultValue = defaultValue;
         }
+
+        public PropertyInfo(string name, RelationshipTypes relationship) : this(name, null) { RelationshipType = relationship; }
+
+        public PropertyInfo(string name, string friendlyName, RelationshipTypes relationship) : this(name, friendlyName) { RelationshipType = relationship; }
+
+        public PropertyInfo(string name, string friendlyName, T defaultValue, RelationshipTypes relationship) : this(name, friendlyName, defaultValue) { RelationshipType = relationship; }
+
+        public RelationshipTypes RelationshipType { get; }
 
         public string Name { get; }
 

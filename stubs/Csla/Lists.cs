@@ -198,7 +198,8 @@ namespace Csla
         public virtual bool IsValid { get { return this.All(c => c.IsValid); } }
         public virtual bool IsSavable { get { return IsDirty && IsValid; } }
 
-        protected IParent Parent { get { return _parent; } }
+        [Browsable(false)]
+        public IParent Parent { get { return _parent; } }
 
         protected void MarkAsChild() { _isChild = true; }
 

@@ -28,6 +28,21 @@ namespace Csla
             return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue));
         }
 
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, RelationshipTypes relationship)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), relationship));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, RelationshipTypes relationship)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, relationship));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, P defaultValue, RelationshipTypes relationship)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue, relationship));
+        }
+
         public T Clone() { return (T)ObjectCloner.Clone(this); }
 
         object ICloneable.Clone() { return Clone(); }

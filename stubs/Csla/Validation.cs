@@ -50,16 +50,30 @@ namespace Csla.Validation
         public override string ToString() { return PropertyName; }
     }
 
+    /// <summary>A rule as added to an object's rules: its name, arguments and priority.</summary>
+    public interface IRuleMethod
+    {
+        string RuleName { get; }
+        RuleArgs RuleArgs { get; }
+        int Priority { get; }
+    }
+
     [Serializable]
     public class BrokenRule
     {
-        internal BrokenRule(string ruleName, string description, string property, RuleSeverity severity)
+        [NonSerialized] private readonly IRuleMethod _rule;
+
+        internal BrokenRule(string ruleName, string description, string property, RuleSeverity severity, IRuleMethod rule = null)
         {
             RuleName = ruleName;
             Description = description;
             Property = property;
             Severity = severity;
+            _rule = rule;
         }
+
+        /// <summary>The rule that broke (Nothing after the object was copied).</summary>
+        public IRuleMethod Rule { get { return _rule; } }
 
         public string RuleName { get; }
         public string Description { get; }
@@ -91,10 +105,10 @@ namespace Csla.Validation
 
         public override string ToString() { return string.Join(Environment.NewLine, ToArray()); }
 
-        internal void Set(string ruleName, string description, string property, RuleSeverity severity)
+        internal void Set(string ruleName, string description, string property, RuleSeverity severity, IRuleMethod rule = null)
         {
             Remove(ruleName);
-            Items.Add(new BrokenRule(ruleName, description, property, severity));
+            Items.Add(new BrokenRule(ruleName, description, property, severity, rule));
         }
 
         internal void Remove(string ruleName)
@@ -118,13 +132,17 @@ namespace Csla.Validation
     /// <summary>The rules of one business object: added by AddBusinessRules, run on change and on CheckRules.</summary>
     public class ValidationRules
     {
-        private sealed class Rule
+        private sealed class Rule : IRuleMethod
         {
             public string Name;
             public Func<object, RuleArgs, bool> Invoke;
             public RuleArgs Args;
             public int Priority;
             public int Order;
+
+            string IRuleMethod.RuleName { get { return Name; } }
+            RuleArgs IRuleMethod.RuleArgs { get { return Args; } }
+            int IRuleMethod.Priority { get { return Priority; } }
         }
 
         private readonly object _target;
@@ -160,6 +178,9 @@ namespace Csla.Validation
         public void AddRule<T>(RuleHandler<T, RuleArgs> handler, IPropertyInfo propertyInfo, int priority) { AddRule(handler, new RuleArgs(propertyInfo), priority); }
         public void AddRule<T>(RuleHandler<T, RuleArgs> handler, RuleArgs args) { AddRule(handler, args, 0); }
         public void AddRule<T>(RuleHandler<T, RuleArgs> handler, RuleArgs args, int priority) { Add(handler, (t, e) => handler((T)t, e), args, priority); }
+
+        public void AddRule<R>(RuleHandler<object, R> handler, R args) where R : RuleArgs { AddRule(handler, args, 0); }
+        public void AddRule<R>(RuleHandler<object, R> handler, R args, int priority) where R : RuleArgs { Add(handler, (t, e) => handler(t, (R)e), args, priority); }
 
         public void AddRule<T, R>(RuleHandler<T, R> handler, R args) where R : RuleArgs { AddRule(handler, args, 0); }
         public void AddRule<T, R>(RuleHandler<T, R> handler, R args, int priority) where R : RuleArgs { Add(handler, (t, e) => handler((T)t, (R)e), args, priority); }
@@ -234,7 +255,7 @@ namespace Csla.Validation
                 if (ok) _broken.Remove(rule.Name);
                 else
                 {
-                    _broken.Set(rule.Name, rule.Args.Description, rule.Args.PropertyName, rule.Args.Severity);
+                    _broken.Set(rule.Name, rule.Args.Description, rule.Args.PropertyName, rule.Args.Severity, rule);
                     if (rule.Args.Severity == RuleSeverity.Error) errorBroken = true;
                 }
                 if (rule.Args.StopProcessing)
@@ -253,6 +274,21 @@ namespace Csla.Validation
         {
             return _rules.Select(r => r.Name).ToArray();
         }
+    }
+
+    /// <summary>The rules of a business object of type T: handlers may take the target as T.</summary>
+    public class ValidationRules<T> : ValidationRules
+    {
+        internal ValidationRules(object target, BrokenRulesCollection broken) : base(target, broken) { }
+
+        public void AddRule(RuleHandler<T, RuleArgs> handler, string propertyName) { AddRule<T>(handler, propertyName); }
+        public void AddRule(RuleHandler<T, RuleArgs> handler, string propertyName, int priority) { AddRule<T>(handler, propertyName, priority); }
+        public void AddRule(RuleHandler<T, RuleArgs> handler, IPropertyInfo propertyInfo) { AddRule<T>(handler, propertyInfo); }
+        public void AddRule(RuleHandler<T, RuleArgs> handler, IPropertyInfo propertyInfo, int priority) { AddRule<T>(handler, propertyInfo, priority); }
+        public void AddRule(RuleHandler<T, RuleArgs> handler, RuleArgs args) { AddRule<T>(handler, args); }
+        public void AddRule(RuleHandler<T, RuleArgs> handler, RuleArgs args, int priority) { AddRule<T>(handler, args, priority); }
+        public void AddRule<R>(RuleHandler<T, R> handler, R args) where R : RuleArgs { AddRule<T, R>(handler, args); }
+        public void AddRule<R>(RuleHandler<T, R> handler, R args, int priority) where R : RuleArgs { AddRule<T, R>(handler, args, priority); }
     }
 
     /// <summary>Ready-made rules that read the property by name from the target.</summary>

@@ -78,7 +78,7 @@ Namespace Commands
                     SB.AppendLine(String.Format("'{0}' column not found {1}", Column, sMsg))
                 End If
                 Exit Try
-            Catch ex As Exception
+            Catch ex As System.Exception
                 SB.AppendLine(String.Format("Error with {0}", Column.ToFriendlyName))
                 Exit Try
             End Try
@@ -154,12 +154,12 @@ Namespace Commands
                             Else
                                 Return x
                             End If
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             SB.AppendLine(String.Format("{0} '{1}' could not be converted to a {2} ", sourceColumnName.ToFriendlyName, edr.ParseString(sourceColumnName), destinationType.Name))
                         End Try
                     End If
                 End If
-            Catch ex As Exception
+            Catch ex As System.Exception
                 SB.AppendLine(String.Format("Unexpected error for {0} : {1}", sourceColumnName, ex.Message))
             End Try
             ' Reached for unsupported destination types, and after any logged failure.
@@ -582,7 +582,7 @@ Namespace Commands
                 params.Add("@TransactionId", transactionId)
 
                 Return Core.Data.ScalarCommand.Execute(Of String)(sql, params)
-            Catch ex As Exception
+            Catch ex As System.Exception
                 Return ""
             End Try
         End Function
@@ -744,7 +744,7 @@ Namespace Commands
                     ' longer than an Integer can hold still add correctly.
                     currentReferenceNumber = String.Format("{0}{1}", currentReferenceNumber.Substring(0, currentReferenceNumber.Length - lastNumber.Length), (Convert.ToDecimal(lastNumber) + incrementAmount).ToString.PadLeft(lastNumber.Length, Convert.ToChar("0")))
                 End If
-            Catch ex As Exception
+            Catch ex As System.Exception
             End Try
 
             Return currentReferenceNumber

@@ -16,21 +16,21 @@ Namespace Common
 #Region "Business Properties and Methods"
 
         Private _Id As Integer
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ILookupInfo.Id
             Get
                 Return _Id
             End Get
         End Property
 
         Private _Code As String
-        Public ReadOnly Property Code() As String 
+        Public ReadOnly Property Code() As String Implements ILookupInfo.Code
             Get
                 Return _Code
             End Get
         End Property
 
         Private _Description As String
-        Public ReadOnly Property Description() As String 
+        Public ReadOnly Property Description() As String Implements ILookupInfo.Description
             Get
                 Return _Description
             End Get

@@ -133,15 +133,15 @@ Namespace Common
     ''' Each subclass decides how to tell whether stored data changed after LastRead for the loaded
     ''' date range.
     ''' </summary>
-    Public MustOverride Function NeedDataRefresh() As Boolean
+    Public MustOverride Function NeedDataRefresh() As Boolean Implements IAppointmentScheduler.NeedDataRefresh
 
-    Protected MustOverride Function CanAddAppointment() As Boolean
+    Protected MustOverride Function CanAddAppointment() As Boolean Implements IAppointmentSecurity.CanAdd
 
-    Protected MustOverride Function CanEditAppointment() As Boolean
+    Protected MustOverride Function CanEditAppointment() As Boolean Implements IAppointmentSecurity.CanEdit
 
-    Protected MustOverride Function CanDeleteAppointment() As Boolean
+    Protected MustOverride Function CanDeleteAppointment() As Boolean Implements IAppointmentSecurity.CanDelete
 
-    Protected MustOverride Function GetParentType() As Type
+    Protected MustOverride Function GetParentType() As Type Implements IAppointmentSecurity.GetParentType
 
 #End Region
 

@@ -115,7 +115,7 @@ Public Class CompanyAddress
     ''' Gets the company's address type.
     ''' </summary>
     ''' <hidden>True</hidden>
-    Public ReadOnly Property AddressType() As AddressType
+    Public ReadOnly Property AddressType() As AddressType Implements IAddress.AddressType
         Get
             Return GetProperty(_AddressTypeProperty)
         End Get

@@ -39,7 +39,7 @@ Namespace Common
     End Property
     Private _Description As String
 
-    Public ReadOnly Property Active As Boolean
+    Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
       Get
         Return _Active
       End Get

@@ -52,7 +52,7 @@ Namespace Common
         ''' Not exposed through ILookupInfo or IWebLookupInfo, so only callers that hold this type
         ''' can read it.
         ''' </summary>
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _active
             End Get

@@ -14,7 +14,7 @@ Namespace Common
 #Region "Properties "
 
     Private _Id As Integer
-    Public Overloads Overrides ReadOnly Property Id() As Integer
+    Public Overloads Overrides ReadOnly Property Id() As Integer Implements Core.IWebLookupInfo.Id
       Get
         Return _Id
       End Get

@@ -42,7 +42,7 @@ Namespace Common
         End Property
 
         Private _Active As Boolean
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _Active
             End Get

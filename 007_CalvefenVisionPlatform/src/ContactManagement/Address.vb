@@ -77,7 +77,7 @@ Public Class Address
         End Set
     End Property
 
-    Public ReadOnly Property AddressType() As Enumerations.AddressType
+    Public ReadOnly Property AddressType() As Enumerations.AddressType Implements IAddress.AddressType
         Get
             Return GetProperty(_AddressTypeProperty)
         End Get

@@ -661,7 +661,7 @@ Public Class Defaults
     ''' <summary>
     ''' A fixed display name, the same for every instance.
     ''' </summary>
-    Public ReadOnly Property Description As String
+    Public ReadOnly Property Description As String Implements ILockableObject.Description
         Get
             Return "Contact Management Defaults"
         End Get

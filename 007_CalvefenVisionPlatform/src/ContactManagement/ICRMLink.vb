@@ -10,6 +10,11 @@ Namespace ContactManagement
     ''' </summary>
     ReadOnly Property TransactionType As TransactionType?
     ReadOnly Property ParentId As Integer
+    ReadOnly Property ParentType As Type
+    ReadOnly Property ObjectTypeName As String
+    ReadOnly Property TransactionTypeName As String
+    ReadOnly Property Code As String
+    ReadOnly Property Description As String
     Function CanEdit() As Boolean
     Function CanAccess() As Boolean
 

@@ -34,7 +34,7 @@ Namespace ContactManagement
     ''' <summary>
     ''' Represents the id of the <see cref="Lead"/> or <see cref="ContactManagement.Opportunity"/> that the related item is linked to.
     ''' </summary>
-    Public ReadOnly Property ParentId As Integer
+    Public ReadOnly Property ParentId As Integer Implements ICRMLink.ParentId
       Get
         Return GetProperty(_ParentIdProperty)
       End Get
@@ -44,7 +44,7 @@ Namespace ContactManagement
     ''' <summary>
     ''' Represents the full type name of the <see cref="Lead"/> or <see cref="ContactManagement.Opportunity"/> that the related item is linked to.
     ''' </summary>
-    Public ReadOnly Property ParentType As Type
+    Public ReadOnly Property ParentType As Type Implements ICRMLink.ParentType
       Get
         Return GetProperty(_ParentTypeProperty)
       End Get
@@ -54,7 +54,7 @@ Namespace ContactManagement
     ''' <summary>
     ''' Represents the friendly name of the object type being linked.
     ''' </summary>
-    Public ReadOnly Property ObjectTypeName As String
+    Public ReadOnly Property ObjectTypeName As String Implements ICRMLink.ObjectTypeName
       Get
         ' A link to a transaction has ObjectType None, so the friendly transaction type name is
         ' shown instead.
@@ -84,7 +84,7 @@ Namespace ContactManagement
     End Property
     Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType?) = RegisterProperty(Of TransactionType?)(Function(c) c.TransactionType)
 
-    Public ReadOnly Property TransactionTypeName As String
+    Public ReadOnly Property TransactionTypeName As String Implements ICRMLink.TransactionTypeName
       Get
         ' This is empty when the link is to an object rather than a transaction.
         Return If(TransactionType Is Nothing,
@@ -164,13 +164,13 @@ Namespace ContactManagement
 
 #Region " Authorisation Rules "
 
-    Public Function CanEdit() As Boolean
+    Public Function CanEdit() As Boolean Implements ICRMLink.CanEdit
       ' Permission is checked against the linked item's type name. ParentType must be set, or this
       ' throws.
       Return Principal.CurrentPrincipal.CanEditObject(ParentType.FullName)
     End Function
 
-    Public Function CanAccess() As Boolean
+    Public Function CanAccess() As Boolean Implements ICRMLink.CanAccess
       Return Principal.CurrentPrincipal.CanAccessObject(ParentType.FullName)
     End Function
 

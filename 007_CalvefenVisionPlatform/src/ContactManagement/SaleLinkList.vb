@@ -16,7 +16,7 @@ Namespace ContactManagement
 
 #Region " Properties "
 
-    Public Overloads Overrides ReadOnly Property IsValid As Boolean
+    Public Overloads Overrides ReadOnly Property IsValid As Boolean Implements ICRMLinkList.IsValid
       Get
         Return MyBase.IsValid
       End Get

@@ -38,7 +38,7 @@ Public NotInheritable Class SalesProcessLookupInfo
     End Property
 
     Private _Active As Boolean
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements Core.IWebLookupInfo.Active
         Get
             Return Me._Active
         End Get

@@ -42,7 +42,7 @@ Namespace ContactManagement
     End Property
 
 
-    Public ReadOnly Property Active As Boolean
+    Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
       Get
         Return _Active
       End Get

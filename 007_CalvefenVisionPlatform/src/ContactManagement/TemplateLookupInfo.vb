@@ -13,7 +13,7 @@ Public NotInheritable Class TemplateLookupInfo
 
 #Region " Properties "
 
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements ILookupInfo.Id
         Get
             Return _Id
         End Get

@@ -82,9 +82,9 @@ Public MustInherit Class CalvefenGeneralBusinessBase(Of T As CalvefenGeneralBusi
         If Not BypassSecurityChecks Then
             ' The rights needed depend on state: new needs Add, existing and not deleted needs
             ' Edit, deleted needs Delete. A new record marked deleted needs both Add and Delete.
-            If IsNew AndAlso Not CanAdd() Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Add", GetType(T).Name))
-            If Not IsNew And Not IsDeleted AndAlso Not CanEdit() Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(T).Name))
-            If IsDeleted AndAlso Not CanDelete() Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Delete", GetType(T).Name))
+            If IsNew AndAlso Not CanAdd() Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Add", GetType(T).Name))
+            If Not IsNew And Not IsDeleted AndAlso Not CanEdit() Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(T).Name))
+            If IsDeleted AndAlso Not CanDelete() Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Delete", GetType(T).Name))
         End If
 
         ' Runs on this instance before the data portal saves it.
@@ -113,13 +113,13 @@ Public MustInherit Class CalvefenGeneralBusinessBase(Of T As CalvefenGeneralBusi
 
         If Id <= 0 Then
 
-            If CanAdd() = False Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Add", GetType(T).Name))
+            If CanAdd() = False Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Add", GetType(T).Name))
 
             obj = Csla.DataPortal.Create(Of T)()
 
         Else
 
-            If CanEdit() = False AndAlso CanAccess() = False Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(T).Name))
+            If CanEdit() = False AndAlso CanAccess() = False Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(T).Name))
 
             obj = Csla.DataPortal.Fetch(Of T)(New Csla.SingleCriteria(Of T, Integer)(Id))
 
@@ -145,7 +145,7 @@ Public MustInherit Class CalvefenGeneralBusinessBase(Of T As CalvefenGeneralBusi
     ''' </summary>
     Public Overloads Shared Sub DeleteObject(Id As Integer)
 
-        If CanDelete() = False Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Delete", GetType(T).Name))
+        If CanDelete() = False Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Delete", GetType(T).Name))
 
         Dim LockedBy As String = ""
 

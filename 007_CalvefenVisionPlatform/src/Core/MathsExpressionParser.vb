@@ -28,7 +28,7 @@ Namespace Core
                     ' one entry.
                     _mathMembersMap(member.Name.ToUpper()) = member.Name
                 Next
-            Catch ex As Exception
+            Catch ex As System.Exception
                 Console.WriteLine("Error:  An exception occurred while executing the script", ex)
             End Try
 
@@ -123,7 +123,7 @@ Namespace Core
                 Me._error = String.Format("Expression Error:{0}{1}", vbCrLf, cf.ErrorMessages())
                 Me._result = 0
 
-            Catch ex As Exception
+            Catch ex As System.Exception
 
                 ' Failures while running also return 0, with the exception message in Error.
                 Me._error = ex.Message

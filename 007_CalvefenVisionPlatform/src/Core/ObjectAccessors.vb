@@ -115,7 +115,7 @@ Namespace Core
 
         Return CType(_Method.Invoke(Nothing, Parameters), T)
 
-      Catch ex As Exception
+      Catch ex As System.Exception
         ' Invoke wraps the real exception in a TargetInvocationException; the inner one is
         ' rethrown so callers see the original.
         Throw ex.InnerException
@@ -154,7 +154,7 @@ Namespace Core
           ' Invoke the private method making sure the code has criteria to create
           ' the object
           Return CType(_Method.Invoke(Nothing, Parameters), T)
-        Catch ex As Exception
+        Catch ex As System.Exception
           ' Important! invocation hides the real exception, so
           ' unravel it and throw the real thing
           Throw ex.InnerException
@@ -194,7 +194,7 @@ Namespace Core
           ' Invoke the private method making sure the code has criteria to create
           ' the object
           Return CType(_ConstructorInfo.Invoke(Parameters), T)
-        Catch ex As Exception
+        Catch ex As System.Exception
           ' Important! invocation hides the real exception, so
           ' unravel it and throw the real thing
           Throw ex.InnerException
@@ -214,7 +214,7 @@ Namespace Core
 
       Try
         Return _MethodInfo.Invoke(Instance, Parameters)
-      Catch ex As Exception
+      Catch ex As System.Exception
         Throw ex.InnerException
       End Try
     End Function
@@ -228,7 +228,7 @@ Namespace Core
 
       Try
         Return _MethodInfo.Invoke(Nothing, Parameters)
-      Catch ex As Exception
+      Catch ex As System.Exception
         Throw ex.InnerException
       End Try
 
@@ -279,7 +279,7 @@ Namespace Core
 
         End If
 
-      Catch ex As Exception
+      Catch ex As System.Exception
         Throw ex.InnerException
       End Try
 
@@ -309,7 +309,7 @@ Namespace Core
 
       Try
         Return _GetMethodInfo.Invoke(Instance, Nothing)
-      Catch ex As Exception
+      Catch ex As System.Exception
         Throw ex.InnerException
       End Try
 
@@ -339,7 +339,7 @@ Namespace Core
 
       Try
         _SetMethodInfo.Invoke(Instance, Parameters)
-      Catch ex As Exception
+      Catch ex As System.Exception
         Throw ex.InnerException
       End Try
 

@@ -97,7 +97,7 @@ Namespace Creditors
         End Property
 
         Private Shared ReadOnly _AddressTypeProperty As PropertyInfo(Of AddressType) = RegisterProperty(Of AddressType)(Function(p) p.AddressType)
-        Public ReadOnly Property AddressType() As AddressType
+        Public ReadOnly Property AddressType() As AddressType Implements Calvefen.Vision.Platform.Common.IAddress.AddressType
             Get
                 Return GetProperty(_AddressTypeProperty)
             End Get

@@ -34,7 +34,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _BankNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("BankName"))
     <Validation.StringLength(50)>
-    Public Property BankName() As String
+    Public Property BankName() As String Implements IBankAccount.BankName
         Get
             Return GetProperty(_BankNameProperty)
         End Get
@@ -45,7 +45,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _BranchNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("BranchName"))
     <Validation.StringLength(50)>
-    Public Property BranchName() As String
+    Public Property BranchName() As String Implements IBankAccount.BranchName
         Get
             Return GetProperty(_BranchNameProperty)
         End Get
@@ -56,7 +56,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _BankBranchNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("BankBranchNumber"))
     <Validation.StringLength(25)>
-    Public Property BankBranchNumber() As String
+    Public Property BankBranchNumber() As String Implements IBankAccount.BankBranchNumber
         Get
             Return GetProperty(_BankBranchNumberProperty)
         End Get
@@ -68,7 +68,7 @@ Public Class BankAccount
     Private Shared ReadOnly _AccountNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("AccountNumber"))
     <Validation.StringLength(25),
      Validation.RegularExpression(Validation.RegExPatterns.AccountNumber)>
-    Public Property AccountNumber() As String
+    Public Property AccountNumber() As String Implements IBankAccount.AccountNumber
         Get
             Return GetProperty(_AccountNumberProperty)
         End Get
@@ -79,7 +79,7 @@ Public Class BankAccount
 
     Private Shared ReadOnly _AccountNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("AccountName"))
     <Validation.StringLength(50)>
-    Public Property AccountName() As String
+    Public Property AccountName() As String Implements IBankAccount.AccountName
         Get
             Return GetProperty(_AccountNameProperty)
         End Get

@@ -1252,7 +1252,7 @@ Namespace Creditors
             End Get
         End Property
 
-        Public ReadOnly Property BankBranchNumber As String
+        Public ReadOnly Property BankBranchNumber As String Implements ISupplierRules.BankBranchNumber
             Get
                 Return Me.Bank.BankBranchNumber
             End Get

@@ -33,7 +33,7 @@ Public NotInheritable Class SupplierGroupLookupInfo : Inherits CalvefenReadOnlyB
         End Get
     End Property
 
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
         Get
             Return _active
         End Get

@@ -1,5 +1,6 @@
 Imports Csla
 Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.FixedAssets.Enquiry
 
 Namespace FixedAssets
 

@@ -29,7 +29,7 @@ Namespace GeneralLedger
 
 #Region " Properties and Methods "
 
-    Public Overrides ReadOnly Property Id As Integer Implements IBaseEntity.Id
+    Public Overrides ReadOnly Property Id As Integer Implements IHasId.Id
         Get
             Return 0
         End Get
@@ -39,7 +39,7 @@ Namespace GeneralLedger
     ''' The Bank name
     ''' </summary>
     <StringLength(50)>
-    Public Property BankName() As String
+    Public Property BankName() As String Implements IBankAccount.BankName
         Get
             Return GetProperty(_BankNameProperty)
         End Get
@@ -54,7 +54,7 @@ Namespace GeneralLedger
     ''' The Branch name
     ''' </summary>
     <StringLength(50)>
-    Public Property BranchName() As String
+    Public Property BranchName() As String Implements IBankAccount.BranchName
         Get
             Return GetProperty(_BranchNameProperty)
         End Get
@@ -69,7 +69,7 @@ Namespace GeneralLedger
     ''' The Bank branch number
     ''' </summary>
     <StringLength(25)>
-    Public Property BankBranchNumber() As String
+    Public Property BankBranchNumber() As String Implements IBankAccount.BankBranchNumber
         Get
             Return GetProperty(_BankBranchNumberProperty)
         End Get
@@ -85,7 +85,7 @@ Namespace GeneralLedger
     ''' </summary>
     <RegularExpression(RegExPatterns.AccountNumber)>
     <StringLength(25)>
-    Public Property AccountNumber() As String
+    Public Property AccountNumber() As String Implements IBankAccount.AccountNumber
         Get
             Return GetProperty(_AccountNumberProperty)
         End Get
@@ -100,7 +100,7 @@ Namespace GeneralLedger
     ''' The Account name
     ''' </summary>
     <StringLength(50)>
-    Public Property AccountName() As String
+    Public Property AccountName() As String Implements IBankAccount.AccountName
         Get
             Return GetProperty(_AccountNameProperty)
         End Get

@@ -247,7 +247,7 @@ Namespace Inventory
         End Property
 
         Private Shared ReadOnly _DocumentsExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c As Assembly) c.DocumentsExist, "DocumentsExist")
-        Public ReadOnly Property DocumentsExist() As Boolean
+        Public ReadOnly Property DocumentsExist() As Boolean Implements IDocumentStoreList.DocumentsExist
             Get
                 ' When the full list is loaded, the answer comes from it and reflects unsaved
                 ' edits. Otherwise a single Exists query is cached and never refreshed.
@@ -262,7 +262,7 @@ Namespace Inventory
             End Get
         End Property
         Private Shared ReadOnly _ActivitiesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c As Assembly) c.ActivitiesExist, "ActivitiesExist")
-        Public ReadOnly Property ActivitiesExist() As Boolean
+        Public ReadOnly Property ActivitiesExist() As Boolean Implements IActivityStoreList.ActivitiesExist
             Get
                 If FieldManager.FieldExists(_ActivitiesProperty) Then
                     ' Reading Activities here also refreshes that list from the database.
@@ -276,7 +276,7 @@ Namespace Inventory
             End Get
         End Property
         Private Shared ReadOnly _CaseFilesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c As Assembly) c.CaseFilesExist, "CaseFilesExist")
-        Public ReadOnly Property CaseFilesExist() As Boolean
+        Public ReadOnly Property CaseFilesExist() As Boolean Implements ICaseFileStoreList.CaseFilesExist
             Get
                 If FieldManager.FieldExists(_CaseFilesProperty) Then
                     Return Me.CaseFiles?.Any()
@@ -289,7 +289,7 @@ Namespace Inventory
             End Get
         End Property
         Private Shared ReadOnly _PicturesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c As Assembly) c.PicturesExist, "PicturesExist")
-        Public ReadOnly Property PicturesExist() As Boolean
+        Public ReadOnly Property PicturesExist() As Boolean Implements IPictureList.PicturesExist
             Get
                 If FieldManager.FieldExists(_PicturesProperty) Then
                     Return Me.Pictures?.Any()

@@ -47,7 +47,7 @@ Namespace Inventory
         End Property
         Private _Description As String
 
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _Active
             End Get

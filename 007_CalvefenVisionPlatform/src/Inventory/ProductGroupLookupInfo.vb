@@ -33,7 +33,7 @@ Namespace Inventory
                 Return _description
             End Get
         End Property
-        Public ReadOnly Property Active As Boolean
+        Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _isActive
             End Get

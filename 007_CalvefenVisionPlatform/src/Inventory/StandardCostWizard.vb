@@ -281,6 +281,11 @@ Partial Public Class StandardCostWizard
 
     End Sub
 
+    Private Sub DoCheckRulesWithLocking() Implements ITransaction.DoCheckRulesWithLocking
+        ' Nothing is numbered or locked here, so only the save rules are checked.
+        CheckRules(ValidationRuleState.OnUpdate)
+    End Sub
+
     Public ReadOnly Property BaseCurrencyDetails As Common.CurrencyDetailInfo Implements ITransaction.BaseCurrencyDetails
         Get
             Return UserDefaultManager.GetManager.CM.Currency

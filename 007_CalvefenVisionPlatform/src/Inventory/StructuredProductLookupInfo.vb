@@ -20,25 +20,25 @@ Namespace Inventory
     Private _description As String
     Private _isActive As Boolean
 
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements IWebLookupInfo.Id
       Get
         Return _Id
       End Get
     End Property
 
-    Public ReadOnly Property Code As String
+    Public ReadOnly Property Code As String Implements IWebLookupInfo.Code
       Get
         Return _code
       End Get
     End Property
 
-    Public ReadOnly Property Description As String
+    Public ReadOnly Property Description As String Implements IWebLookupInfo.Description
       Get
         Return _description
       End Get
     End Property
 
-    Public ReadOnly Property Active As Boolean
+    Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
       Get
         Return _isActive
       End Get

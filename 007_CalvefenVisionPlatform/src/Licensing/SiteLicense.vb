@@ -457,7 +457,7 @@ Namespace Licensing
                 .ShortName = "Calvefen Vision"
                 .LongName = "Calvefen Vision"
                 .AssemblyName = "Vision.exe"
-                .Version = VersionDetails.ApplicationFileVersion()
+                .Version = Security.VersionDetails.ApplicationFileVersion()
                 .Developer = "Calvefen Operations Pty Ltd"
                 .Description = "Calvefen Vision Accounting Solution"
                 .SerialNumber = "DEMONSTRATION"

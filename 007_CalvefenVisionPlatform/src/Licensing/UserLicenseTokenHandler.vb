@@ -185,7 +185,7 @@ Namespace Licensing
           End If
 
           _SiteLicense = SiteLicense.GetSiteLicense()
-          _SiteLicense.Product.Version = VersionDetails.ApplicationFileVersion
+          _SiteLicense.Product.Version = Security.VersionDetails.ApplicationFileVersion
           _SiteLicense.Statistics.IncrementStatistics()
           _SiteLicense = _SiteLicense.SaveForced
 

@@ -5,6 +5,10 @@ Namespace Validation
 
     <Flags()> _
     Public Enum ValidationRuleState
+        ''' <summary>
+        ''' The state outside the CheckRules(state) overloads: the default, equal to PropertyHasChanged.
+        ''' </summary>
+        Unknown = 0
         PropertyHasChanged = 0
         OnFetch = 1
         OnUpdate = 2

@@ -33,10 +33,10 @@ Namespace Admin.Breakpoints
     ''' </summary>
     Public Delegate Sub SupplierEnquiryCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
     ''' <summary>
-    ''' This takes Enquiry.Supplier, a different type from the Supplier used by the editing screen's
+    ''' This takes Creditors.Enquiry.Supplier, a different type from the Supplier used by the editing screen's
     ''' click handler.
     ''' </summary>
-    Public Delegate Sub SupplierEnquiryCustomRibbonButtonClickEventHandler(ByVal supplier As Enquiry.Supplier, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
+    Public Delegate Sub SupplierEnquiryCustomRibbonButtonClickEventHandler(ByVal supplier As Creditors.Enquiry.Supplier, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
 
     Public Delegate Sub SupplierCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
     Public Delegate Sub SupplierCustomRibbonButtonClickEventHandler(ByVal supplier As Supplier, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
@@ -48,7 +48,6 @@ Namespace Admin.Breakpoints
     Public Delegate Sub PurchaseRequisitionCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
     Public Delegate Sub PurchaseOrderCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
     Public Delegate Sub PurchaseDeliveryCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
-    Public Delegate Sub PurchaseInvoiceCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
     Public Delegate Sub PurchaseReturnCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
     Public Delegate Sub PurchaseCreditCustomRibbonButtonRegisterEventHandler(ByVal sender As Object, ByVal e As BreakpointCustomRibbonButtonRegisterEventArgs)
 

@@ -97,10 +97,10 @@ Namespace Admin.Breakpoints
 		Public Event SupplierEnquiryCustomRibbonButtonClick As SupplierEnquiryCustomRibbonButtonClickEventHandler
 
 		''' <summary>
-		''' Takes the enquiry screen's Enquiry.Supplier type, not the Supplier record passed to the
+		''' Takes the enquiry screen's Creditors.Enquiry.Supplier type, not the Supplier record passed to the
 		''' supplier-screen button click.
 		''' </summary>
-		Public Overloads Sub OnSupplierEnquiryCustomRibbonButtonClick(supplier As Enquiry.Supplier, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
+		Public Overloads Sub OnSupplierEnquiryCustomRibbonButtonClick(supplier As Creditors.Enquiry.Supplier, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
 			RaiseEvent SupplierEnquiryCustomRibbonButtonClick(supplier, e)
 		End Sub
 		#End Region

@@ -17,7 +17,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e"></param>
         ''' <remarks></remarks>
         <BreakpointEventCategory("SalesTemplate")>
-        Public Event SalesTemplateCustomRibbonButtonRegister(sender As Object, e As BreakpointCustomRibbonButtonRegisterEventArgs)
+        Public Event SalesTemplateCustomRibbonButtonRegister As SalesTemplateCustomRibbonButtonRegisterEventHandler
         ''' <summary>
         ''' sender is typed Object and passed through unchanged, so handlers get no type guarantee
         ''' from this signature. The click event, by contrast, receives the SalesTemplate itself.
@@ -33,7 +33,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e">The event arguments, including the button id, title of the clicked button and the cancel flag to reveal the default user interface</param>
         ''' <remarks></remarks>
         <BreakpointEventCategory("SalesTemplate")>
-        Public Event SalesTemplateCustomRibbonButtonClick(transaction As SalesTemplate, e As BreakpointCustomRibbonButtonClickEventArgs)
+        Public Event SalesTemplateCustomRibbonButtonClick As SalesTemplateCustomRibbonButtonClickEventHandler
         ''' <summary>
         ''' Handlers receive the same SalesTemplate reference the caller holds, so changes made here
         ''' are visible to the caller afterwards.
@@ -122,7 +122,7 @@ Namespace Admin.Breakpoints
         ''' <param name="e"></param>
         ''' <remarks></remarks>
         <BreakpointEventCategory("QuickReceipt")>
-        Public Event QuickReceiptCustomRibbonButtonRegister(sender As Object, e As BreakpointCustomRibbonButtonRegisterEventArgs)
+        Public Event QuickReceiptCustomRibbonButtonRegister As QuickReceiptCustomRibbonButtonRegisterEventHandler
         ''' <summary>
         ''' As with the sales template hook, sender is passed through untyped. Buttons registered
         ''' here surface later through QuickReceiptCustomRibbonButtonClick.

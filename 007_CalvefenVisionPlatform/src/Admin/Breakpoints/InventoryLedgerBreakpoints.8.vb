@@ -188,7 +188,7 @@ Namespace Admin.Breakpoints
         ''' </summary>
         <BreakpointEventCategory("ManufactureReturn")>
         Public Event ManufactureReturnMaterialsDisableCustomCellRepository As ManufactureReturnMaterialsDisableCustomCellRepositoryEventHandler
-        Public Delegate Sub ManufactureReturnMaterialsDisableCustomCellRepositoryEventHandler(transaction As Transaction.ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of Transaction.ManufactureMaterialLine))
+        Public Delegate Sub ManufactureReturnMaterialsDisableCustomCellRepositoryEventHandler(transaction As Inventory.Transaction.ManufactureReturn, e As BreakpointCellRepositoryEventArgs(Of Inventory.Transaction.ManufactureMaterialLine))
 #End Region
 
     End Class

@@ -140,7 +140,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterReading")>
         Public Event MeterReadingDisableCustomCellRepository As MeterReadingDisableCustomCellRepositoryEventHandler
-        Public Delegate Sub MeterReadingDisableCustomCellRepositoryEventHandler(transaction As Transaction.MeterReading, e As BreakpointCellRepositoryEventArgs(Of Transaction.MeterReadingLine))
+        Public Delegate Sub MeterReadingDisableCustomCellRepositoryEventHandler(transaction As Service.Transaction.MeterReading, e As BreakpointCellRepositoryEventArgs(Of Service.Transaction.MeterReadingLine))
 
 #End Region
 

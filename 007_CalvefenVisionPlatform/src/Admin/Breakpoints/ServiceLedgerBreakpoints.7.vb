@@ -194,7 +194,7 @@ Namespace Admin.Breakpoints
 
         <BreakpointEventCategory("MeterServicing")>
         Public Event MeterServicingUseCustomCellRepository As MeterServicingUseCustomCellRepositoryEventHandler
-        Public Delegate Sub MeterServicingUseCustomCellRepositoryEventHandler(transaction As Transaction.MeterServicing, e As BreakpointCellRepositoryEventArgs(Of Transaction.MeterServicingLine))
+        Public Delegate Sub MeterServicingUseCustomCellRepositoryEventHandler(transaction As Service.Transaction.MeterServicing, e As BreakpointCellRepositoryEventArgs(Of Service.Transaction.MeterServicingLine))
 
 #End Region
 

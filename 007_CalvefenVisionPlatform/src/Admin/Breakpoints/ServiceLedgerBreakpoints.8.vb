@@ -182,7 +182,6 @@ Namespace Admin.Breakpoints
         Public Delegate Sub ServiceModelCustomRibbonButtonRegisterEventHandler(sender As Object, e As BreakpointCustomRibbonButtonRegisterEventArgs)
         Public Delegate Sub ServiceModelEnquiryCustomRibbonButtonClickEventHandler(model As Calvefen.Vision.Platform.Service.Enquiry.ServiceModel, e As BreakpointCustomRibbonButtonClickEventArgs)
         Public Delegate Sub ServiceModelEnquiryCustomRibbonButtonRegisterEventHandler(sender As Object, e As BreakpointCustomRibbonButtonRegisterEventArgs)
-        Public Delegate Sub ServiceQuoteCustomRibbonButtonRegisterEventHandler(sender As Object, e As BreakpointCustomRibbonButtonRegisterEventArgs)
         Public Delegate Sub ServiceRequestCustomRibbonButtonClickEventHandler(serviceRequest As Calvefen.Vision.Platform.Service.ServiceRequest, e As BreakpointCustomRibbonButtonClickEventArgs)
         Public Delegate Sub ServiceRequestCustomRibbonButtonRegisterEventHandler(sender As Object, e As BreakpointCustomRibbonButtonRegisterEventArgs)
         Public Delegate Sub ServiceRequestEnquiryCustomRibbonButtonClickEventHandler(request As Calvefen.Vision.Platform.Service.Enquiry.ServiceRequest, e As BreakpointCustomRibbonButtonClickEventArgs)

@@ -119,10 +119,10 @@ Namespace Admin.Breakpoints
         Public Event ServiceItemEnquiryCustomRibbonButtonClick As ServiceItemEnquiryCustomRibbonButtonClickEventHandler
 
         ''' <summary>
-        ''' This takes Enquiry.ServiceItem, which is a different type from the ServiceItem used by
+        ''' This takes Service.Enquiry.ServiceItem, which is a different type from the ServiceItem used by
         ''' the ServiceItem region events.
         ''' </summary>
-        Public Sub OnServiceItemEnquiryCustomRibbonButtonClick(ByVal item As Enquiry.ServiceItem, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
+        Public Sub OnServiceItemEnquiryCustomRibbonButtonClick(ByVal item As Service.Enquiry.ServiceItem, ByVal e As BreakpointCustomRibbonButtonClickEventArgs)
             RaiseEvent ServiceItemEnquiryCustomRibbonButtonClick(item, e)
         End Sub
 

@@ -17,21 +17,21 @@ Namespace BusinessActivity.Enquiry
     End Property
 
     Private _Id As Integer
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements Transaction.ITaxBox.Id
       Get
         Return _Id
       End Get
     End Property
 
     Private _Code As String
-    Public ReadOnly Property Code As String
+    Public ReadOnly Property Code As String Implements Transaction.ITaxBox.Code
       Get
         Return _Code
       End Get
     End Property
 
     Private _Description As String
-    Public ReadOnly Property Description As String
+    Public ReadOnly Property Description As String Implements Transaction.ITaxBox.Description
       Get
         Return _Description
       End Get
@@ -66,14 +66,14 @@ Namespace BusinessActivity.Enquiry
     End Property
 
     Private _isCalculateable As Boolean
-    Public ReadOnly Property IsCalculateable As Boolean
+    Public ReadOnly Property IsCalculateable As Boolean Implements Transaction.ITaxBox.IsCalculateable
       Get
         Return _isCalculateable
       End Get
     End Property
 
     Private _isComparable As Boolean
-    Public ReadOnly Property IsComparable As Boolean
+    Public ReadOnly Property IsComparable As Boolean Implements Transaction.ITaxBox.IsComparable
       Get
         Return _isComparable
       End Get
@@ -81,7 +81,7 @@ Namespace BusinessActivity.Enquiry
     End Property
 
     Private _AmountProperty As Decimal
-    Public ReadOnly Property Amount As Decimal
+    Public ReadOnly Property Amount As Decimal Implements Transaction.ITaxBox.Amount
       Get
         Return _AmountProperty
       End Get
@@ -94,7 +94,7 @@ Namespace BusinessActivity.Enquiry
       End Get
     End Property
 
-    Public Function GetTaxBoxTransactions() As List(Of Transaction.ITaxPeriodTransactionInfo)
+    Public Function GetTaxBoxTransactions() As List(Of Transaction.ITaxPeriodTransactionInfo) Implements Transaction.ITaxBox.GetTaxBoxTransactions
       Return TaxPeriodTransactionInfoList.GetList(Me).Cast(Of Transaction.ITaxPeriodTransactionInfo).ToList()
     End Function
 

@@ -247,7 +247,7 @@ Namespace BusinessActivity.Enquiry
     Private _accountName As String
     Private _accountType As String
 
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements Transaction.ITaxPeriodTransactionInfo.Id
       Get
         Return _Id
       End Get
@@ -295,25 +295,25 @@ Namespace BusinessActivity.Enquiry
       End Get
     End Property
 
-    Public ReadOnly Property TransactionTypeId() As Core.Enumerations.TransactionType
+    Public ReadOnly Property TransactionTypeId() As Core.Enumerations.TransactionType Implements Transaction.ITaxPeriodTransactionInfo.TransactionTypeId
       Get
         Return _transactionTypeId
       End Get
     End Property
 
-    Public ReadOnly Property AuditNo() As String
+    Public ReadOnly Property AuditNo() As String Implements Transaction.ITaxPeriodTransactionInfo.AuditNo
       Get
         Return _auditNo
       End Get
     End Property
 
-    Public ReadOnly Property TaxBoxId() As Integer
+    Public ReadOnly Property TaxBoxId() As Integer Implements Transaction.ITaxPeriodTransactionInfo.TaxBoxId
       Get
         Return _taxBoxId
       End Get
     End Property
 
-    Public ReadOnly Property TaxBoxCode() As String
+    Public ReadOnly Property TaxBoxCode() As String Implements Transaction.ITaxPeriodTransactionInfo.TaxBoxCode
       Get
         Return _taxBoxCode
       End Get

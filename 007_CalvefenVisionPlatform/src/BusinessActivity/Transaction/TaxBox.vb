@@ -25,21 +25,21 @@ Namespace BusinessActivity.Transaction
     End Property
 
     Private _Id As Integer
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements ITaxBox.Id
       Get
         Return _Id
       End Get
     End Property
 
     Private _Code As String
-    Public ReadOnly Property Code() As String
+    Public ReadOnly Property Code() As String Implements ITaxBox.Code
       Get
         Return _Code
       End Get
     End Property
 
     Private _Description As String
-    Public ReadOnly Property Description() As String
+    Public ReadOnly Property Description() As String Implements ITaxBox.Description
       Get
         Return _Description
       End Get
@@ -76,14 +76,14 @@ Namespace BusinessActivity.Transaction
     End Property
 
     Private _isCalculateable As Boolean
-    Public ReadOnly Property IsCalculateable As Boolean
+    Public ReadOnly Property IsCalculateable As Boolean Implements ITaxBox.IsCalculateable
       Get
         Return _isCalculateable
       End Get
     End Property
 
     Private _isComparable As Boolean
-    Public ReadOnly Property IsComparable As Boolean
+    Public ReadOnly Property IsComparable As Boolean Implements ITaxBox.IsComparable
       Get
         Return _isComparable
       End Get
@@ -112,7 +112,7 @@ Namespace BusinessActivity.Transaction
       End Get
     End Property
 
-    Public Function GetTaxBoxTransactions() As List(Of ITaxPeriodTransactionInfo)
+    Public Function GetTaxBoxTransactions() As List(Of ITaxPeriodTransactionInfo) Implements ITaxBox.GetTaxBoxTransactions
       Dim transIds = GetTaxBoxIDList(Nothing, Me)
 
       Return CType(Parent, TaxBoxList).TaxPeriodTransactions.Cast(Of ITaxPeriodTransactionInfo)().Where(Function(obj) transIds.Contains(obj.TaxBoxId)).ToList

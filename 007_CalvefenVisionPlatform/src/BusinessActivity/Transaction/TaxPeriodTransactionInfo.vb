@@ -32,7 +32,7 @@ Namespace BusinessActivity.Transaction
     ''' <summary>
     ''' Gets id of the Transaction Entity.
     ''' </summary>
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements ITaxPeriodTransactionInfo.Id
       Get
         Return _Id
       End Get
@@ -62,7 +62,7 @@ Namespace BusinessActivity.Transaction
     ''' <summary>
     ''' Gets external reference of the Transaction.
     ''' </summary>
-    Public ReadOnly Property ExternalReference As String
+    Public ReadOnly Property ExternalReference As String Implements ITaxPeriodTransactionInfo.ExternalReference
       Get
         Return _externalReference
       End Get
@@ -82,7 +82,7 @@ Namespace BusinessActivity.Transaction
     ''' <summary>
     ''' Gets Exclusive Amount of the Transaction.
     ''' </summary>
-    Public ReadOnly Property ExclusiveAmount As Decimal
+    Public ReadOnly Property ExclusiveAmount As Decimal Implements ITaxPeriodTransactionInfo.ExclusiveAmount
 
       Get
         Return _exclusiveAmount
@@ -123,7 +123,7 @@ Namespace BusinessActivity.Transaction
     ''' <summary>
     ''' Gets the audit number of the Transaction.
     ''' </summary>
-    Public ReadOnly Property AuditNo As String
+    Public ReadOnly Property AuditNo As String Implements ITaxPeriodTransactionInfo.AuditNo
       Get
         Return _auditNo
       End Get
@@ -164,7 +164,7 @@ Namespace BusinessActivity.Transaction
     ''' <summary>
     ''' Gets the Tax Description of the Transaction.
     ''' </summary>
-    Public ReadOnly Property TaxDescription As String
+    Public ReadOnly Property TaxDescription As String Implements ITaxPeriodTransactionInfo.TaxDescription
       Get
         Return _taxDescription
       End Get
@@ -174,7 +174,7 @@ Namespace BusinessActivity.Transaction
     ''' <summary>
     ''' Gets the string representation for the TransactionTypeId such as 'Bank Rec', etc.
     ''' </summary>
-    Public ReadOnly Property TransactionType As String
+    Public ReadOnly Property TransactionType As String Implements ITaxPeriodTransactionInfo.TransactionType
       Get
         Return _transactionType
       End Get
@@ -183,21 +183,21 @@ Namespace BusinessActivity.Transaction
 #Region " Bank Account Info "
 
     Private _accountCode As String
-    Public ReadOnly Property AccountCode() As String
+    Public ReadOnly Property AccountCode() As String Implements ITaxPeriodTransactionInfo.AccountCode
       Get
         Return _accountCode
       End Get
     End Property
 
     Private _accountName As String
-    Public ReadOnly Property AccountName() As String
+    Public ReadOnly Property AccountName() As String Implements ITaxPeriodTransactionInfo.AccountName
       Get
         Return _accountName
       End Get
     End Property
 
     Private _accountType As String
-    Public ReadOnly Property AccountType() As String
+    Public ReadOnly Property AccountType() As String Implements ITaxPeriodTransactionInfo.AccountType
       Get
         Return _accountType
       End Get

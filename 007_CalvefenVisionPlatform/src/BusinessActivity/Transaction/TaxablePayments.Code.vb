@@ -115,7 +115,7 @@ Namespace BusinessActivity.Transaction
             End Set
         End Property
 
-        Public Sub GetData()
+        Public Sub GetData() Implements ITaxablePayment.GetData
 
             Using cn = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 ' Names are assigned by position, so the procedure must return exactly these five
@@ -157,7 +157,7 @@ Namespace BusinessActivity.Transaction
             Return ds
         End Function
 
-        Public Sub ProduceExportFile()
+        Public Sub ProduceExportFile() Implements ITaxablePayment.ProduceExportFile
             ' Overwrites any existing file. Widths are counted in characters, and File.CreateText
             ' writes UTF-8, so a non-ASCII character takes more than one byte on disk.
             Using writer As StreamWriter = File.CreateText(FullFilePath)

@@ -746,7 +746,7 @@ Namespace BusinessActivity.Transaction
             Throw New NotImplementedException("DataPortal_Fetch not implemented for Taxable Payments")
         End Sub
 
-        Protected Overrides Sub OnChildChanged(e As ChildChangedEventArgs)
+        Protected Overrides Sub OnChildChanged(e As Csla.Core.ChildChangedEventArgs)
             ' Only line changes take this path. The flag must be set before PropertyHasChanged,
             ' because that call runs FilterChanged, which reads and clears it.
             If e.ChildObject IsNot Nothing AndAlso TypeOf (e.ChildObject) Is TaxablePaymentsLine Then

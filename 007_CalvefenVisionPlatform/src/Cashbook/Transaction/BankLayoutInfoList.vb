@@ -9,6 +9,7 @@ Imports System.CodeDom.Compiler
 Imports System.Text.RegularExpressions
 Imports System.Reflection
 Imports Calvefen.Vision.Platform.Cashbook.Transaction
+Imports Calvefen.Vision.Platform.Cashbook.Reference
 
 Namespace Cashbook.Transaction
 

@@ -676,7 +676,7 @@ Namespace Cashbook.Transaction
 #Region " ICalvefenCoreObject Impementation "
 
 
-        Public ReadOnly Property Description As String Implements ICalvefenCoreObject.Description
+        Public ReadOnly Property Description As String Implements ILockableObject.Description
             Get
                 Return BankAccountDetails.AccountName
             End Get

@@ -8,7 +8,6 @@ Namespace Cashbook.Transaction
     <Serializable()>
     Public Class BankReconciliationDetailLine
         Inherits CalvefenGeneralBusinessBase(Of BankReconciliationDetailLine)
-        Implements IBankReconciliationLine
 
 #Region " Business Properties & Methods "
 

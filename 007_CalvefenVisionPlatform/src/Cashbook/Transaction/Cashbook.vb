@@ -21,6 +21,17 @@ Namespace Cashbook.Transaction
         Implements ICloneAsNew
 
 #Region " Business Properties "
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _BankAccountProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.BankAccount)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _OffsetMethodProperty As PropertyInfo(Of OffsetMethod) = RegisterProperty(Of OffsetMethod)(Function(c) c.OffsetMethod)
+        Private Shared ReadOnly _CopyPreviousLinesDateProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDate)
+        Private Shared ReadOnly _CopyPreviousLinesDescriptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDescription)
+        Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesReference)
+        Private Shared ReadOnly _IncrementReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncrementReference)
+        Private Shared ReadOnly _DefaultGroupReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.DefaultGroupReference)
+        Private Shared ReadOnly _ExcludeGroupReferenceOnPaymentsProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.ExcludeGroupReferenceOnPayments)
+        Private Shared ReadOnly _CurrencyDetailsProperty As PropertyInfo(Of CurrencyDetailInfo) = RegisterProperty(Of CurrencyDetailInfo)(Function(c) c.CurrencyDetails)
         Public Overrides ReadOnly Property Id() As Integer
             Get
                 Return GetProperty(_IdProperty)

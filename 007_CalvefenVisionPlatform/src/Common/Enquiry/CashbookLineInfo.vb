@@ -26,7 +26,7 @@ Namespace Common.Enquiry
         ''' TransactionId holds the header key.
         ''' </summary>
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -37,7 +37,7 @@ Namespace Common.Enquiry
         ''' it, so an enquiry opens the whole cashbook transaction rather than the single line.
         ''' </summary>
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.TransactionId)
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -94,7 +94,7 @@ Namespace Common.Enquiry
         ''' Shared by ITransactionLineViewerInfo and, through IEnquiryDetail_LineNumber, by
         ''' IEnquiryDetail, so both viewers see the same line number.
         ''' </summary>
-        Public ReadOnly Property LineNumber As Integer Implements ITransactionLineViewerInfo.LineNumber
+        Public ReadOnly Property LineNumber As Integer
             Get
                 Return GetProperty(_LineNumberProperty)
             End Get
@@ -110,7 +110,7 @@ Namespace Common.Enquiry
         End Property
 
         Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Description)
-        Public ReadOnly Property Description As String Implements ITransactionLineViewerInfo.Description
+        Public ReadOnly Property Description As String
             Get
                 Return GetProperty(_DescriptionProperty)
             End Get
@@ -185,7 +185,7 @@ Namespace Common.Enquiry
         ''' Not a registered property. It is worked out on each read from the constant Cashbook
         ''' type, so it is the same for every instance.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return TransactionType.ToString.ToFriendlyName
             End Get

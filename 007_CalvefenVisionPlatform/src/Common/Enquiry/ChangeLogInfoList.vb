@@ -38,7 +38,7 @@ Namespace Common.Enquiry
         ''' <summary>
         ''' Selects which stored procedure DataPortal_Fetch runs.
         ''' </summary>
-        Protected MustOverride ReadOnly Property LogType() As ChangeLogTypes Implements IChangeLogHistory.LogType
+        Protected MustOverride ReadOnly Property LogType() As ChangeLogTypes
 
         Public Const ChangeTypeConversion As String = "C"
         Public Const ChangeTypeSystem As String = "S"
@@ -80,7 +80,7 @@ Namespace Common.Enquiry
             Return DataPortal.Fetch(Of T)(New Csla.SingleCriteria(Of T, Integer)(Id))
         End Function
 
-        Public Function GetLog(Order As ChangeLogOrder) As String Implements IChangeLogHistory.GetLog
+        Public Function GetLog(Order As ChangeLogOrder) As String
             Dim LogStrings As New List(Of String)
             Dim sbTmp As StringBuilder
             Dim s As Stack(Of ChangeLogInfo)

@@ -112,7 +112,7 @@ Public Class CustomFields(Of T)
     ''' InitFields must have run first. An unknown name gives Nothing, and a known field with no
     ''' stored override gives the definition's default.
     ''' </summary>
-    Public Function GetCustomField(name As String) As Object
+    Public Function GetCustomField(name As String) As Object Implements ICustomFields.GetCustomField
         If SharedPropertyInfo.ContainsKey(name) Then
             Dim PropInfo = SharedPropertyInfo(name)
 
@@ -125,7 +125,7 @@ Public Class CustomFields(Of T)
         End If
         Return Nothing
     End Function
-    Public Function GetCustomFields() As IEnumerable(Of KeyValuePair(Of String, Core.ExtendedProperties.ExtendedPropertyType))
+    Public Function GetCustomFields() As IEnumerable(Of KeyValuePair(Of String, Core.ExtendedProperties.ExtendedPropertyType)) Implements ICustomFields.GetCustomFields
         Return SharedPropertyTypes
     End Function
 

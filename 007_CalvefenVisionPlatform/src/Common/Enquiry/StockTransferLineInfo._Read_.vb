@@ -18,7 +18,7 @@ Namespace Common.Enquiry
 #Region " Properties "
 
         Private _Id As Integer
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return _Id
             End Get
@@ -49,14 +49,14 @@ Namespace Common.Enquiry
         End Property
 
         Private _TransactionNumber As String
-        Public ReadOnly Property TransactionNumber() As String Implements ITransactionLineViewerInfo.TransactionNumber
+        Public ReadOnly Property TransactionNumber() As String
             Get
                 Return _TransactionNumber
             End Get
         End Property
 
         Private _TransactionDate As DateTime
-        Public ReadOnly Property TransactionDate() As DateTime Implements ITransactionLineViewerInfo.TransactionDate
+        Public ReadOnly Property TransactionDate() As DateTime
             Get
                 Return _TransactionDate
             End Get
@@ -70,105 +70,105 @@ Namespace Common.Enquiry
         End Property
 
         Private _Description As String
-        Public ReadOnly Property Description() As String Implements ITransactionLineViewerInfo.Description
+        Public ReadOnly Property Description() As String
             Get
                 Return _Description
             End Get
         End Property
 
         Private _AuditNo As String
-        Public ReadOnly Property AuditNo() As String Implements ITransactionLineViewerInfo.AuditNo
+        Public ReadOnly Property AuditNo() As String
             Get
                 Return _AuditNo
             End Get
         End Property
 
         Private _HasDocument As Boolean
-        Public ReadOnly Property HasDocument() As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument() As Boolean
             Get
                 Return _HasDocument
             End Get
         End Property
 
         Private _LineNo As Integer
-        Public ReadOnly Property LineNo() As Integer Implements ITransactionLineViewerInfo.LineNumber
+        Public ReadOnly Property LineNo() As Integer
             Get
                 Return _LineNo
             End Get
         End Property
 
         Private _ProductCode As String
-        Public ReadOnly Property ProductCode() As String Implements ITransactionLineViewerInfo.ProductCode
+        Public ReadOnly Property ProductCode() As String
             Get
                 Return _ProductCode
             End Get
         End Property
 
         Private _ProductDescription As String
-        Public ReadOnly Property ProductDescription() As String Implements ITransactionLineViewerInfo.ProductDescription
+        Public ReadOnly Property ProductDescription() As String
             Get
                 Return _ProductDescription
             End Get
         End Property
 
         Private _UnitOfMeasureCode As String
-        Public ReadOnly Property UnitOfMeasureCode() As String Implements ITransactionLineViewerInfo.UnitOfMeasureCode
+        Public ReadOnly Property UnitOfMeasureCode() As String
             Get
                 Return _UnitOfMeasureCode
             End Get
         End Property
 
         Private _UnitOfMeasureDescription As String
-        Public ReadOnly Property UnitOfMeasureDescription() As String Implements ITransactionLineViewerInfo.UnitOfMeasureDescription
+        Public ReadOnly Property UnitOfMeasureDescription() As String
             Get
                 Return _UnitOfMeasureDescription
             End Get
         End Property
 
         Private _CostCategoryCode As String
-        Public ReadOnly Property CostCategoryCode() As String Implements ITransactionLineViewerInfo.CostCategoryCode
+        Public ReadOnly Property CostCategoryCode() As String
             Get
                 Return _CostCategoryCode
             End Get
         End Property
 
         Private _CostCategoryDescription As String
-        Public ReadOnly Property CostCategoryDescription() As String Implements ITransactionLineViewerInfo.CostCategoryDescription
+        Public ReadOnly Property CostCategoryDescription() As String
             Get
                 Return _CostCategoryDescription
             End Get
         End Property
 
         Private _CostCentreCode As String
-        Public ReadOnly Property CostCentreCode() As String Implements ITransactionLineViewerInfo.CostCentreCode
+        Public ReadOnly Property CostCentreCode() As String
             Get
                 Return _CostCentreCode
             End Get
         End Property
 
         Private _CostCentreDescription As String
-        Public ReadOnly Property CostCentreDescription() As String Implements ITransactionLineViewerInfo.CostCentreDescription
+        Public ReadOnly Property CostCentreDescription() As String
             Get
                 Return _CostCentreDescription
             End Get
         End Property
 
         Private _StageCode As String
-        Public ReadOnly Property StageCode() As String Implements ITransactionLineViewerInfo.StageCode
+        Public ReadOnly Property StageCode() As String
             Get
                 Return _StageCode
             End Get
         End Property
 
         Private _StageDescription As String
-        Public ReadOnly Property StageDescription() As String Implements ITransactionLineViewerInfo.StageDescription
+        Public ReadOnly Property StageDescription() As String
             Get
                 Return _StageDescription
             End Get
         End Property
 
         Private _Quantity As Decimal
-        Public ReadOnly Property Quantity() As Decimal Implements ITransactionLineViewerInfo.Quantity
+        Public ReadOnly Property Quantity() As Decimal
             Get
                 Return _Quantity
             End Get
@@ -179,7 +179,7 @@ Namespace Common.Enquiry
         ''' Child_Fetch.
         ''' </summary>
         Private _BaseQuantity As Decimal
-        Public ReadOnly Property BaseQuantity() As Decimal Implements ITransactionLineViewerInfo.BaseQuantity
+        Public ReadOnly Property BaseQuantity() As Decimal
             Get
                 Return _BaseQuantity
             End Get
@@ -263,35 +263,35 @@ Namespace Common.Enquiry
         End Property
 
         Private _LastModifiedBy As String
-        Public ReadOnly Property LastModifiedBy() As String Implements ITransactionLineViewerInfo.LastModifiedBy
+        Public ReadOnly Property LastModifiedBy() As String
             Get
                 Return _LastModifiedBy
             End Get
         End Property
 
         Private _LastModifiedOn As DateTime
-        Public ReadOnly Property LastModifiedOn() As DateTime Implements ITransactionLineViewerInfo.LastModifiedOn
+        Public ReadOnly Property LastModifiedOn() As DateTime
             Get
                 Return _LastModifiedOn
             End Get
         End Property
 
         Private _CreatedBy As String
-        Public ReadOnly Property CreatedBy() As String Implements ITransactionLineViewerInfo.CreatedBy
+        Public ReadOnly Property CreatedBy() As String
             Get
                 Return _CreatedBy
             End Get
         End Property
 
         Private _CreatedOn As DateTime
-        Public ReadOnly Property CreatedOn() As DateTime Implements ITransactionLineViewerInfo.CreatedOn
+        Public ReadOnly Property CreatedOn() As DateTime
             Get
                 Return _CreatedOn
             End Get
         End Property
 
         Private _Notes As String
-        Public ReadOnly Property Notes() As String Implements ITransactionLineViewerInfo.Notes
+        Public ReadOnly Property Notes() As String
             Get
                 Return _Notes
             End Get

@@ -48,35 +48,35 @@ Namespace Common.Enquiry
         ''' <summary>
         ''' Read from the TimeSheetLineTypeId column and exposed to the viewer as LineTypeId.
         ''' </summary>
-        Public ReadOnly Property TimeSheetLineType As TimesheetLineType Implements ITransactionLineViewerInfo.LineTypeId
+        Public ReadOnly Property TimeSheetLineType As TimesheetLineType
             Get
                 Return _TimeSheetLineType
             End Get
         End Property
         Private _TimeSheetLineType As TimesheetLineType
 
-        Public ReadOnly Property LineNo As Integer Implements ITransactionLineViewerInfo.LineNumber
+        Public ReadOnly Property LineNo As Integer
             Get
                 Return _LineNo
             End Get
         End Property
         Private _LineNo As Integer
 
-        Public ReadOnly Property TransactionNumber As String Implements ITransactionLineViewerInfo.TransactionNo
+        Public ReadOnly Property TransactionNumber As String
             Get
                 Return _TransactionNumber
             End Get
         End Property
         Private _TransactionNumber As String
 
-        Public ReadOnly Property TransactionDate As System.DateTime Implements ITransactionLineViewerInfo.TransactionDate
+        Public ReadOnly Property TransactionDate As System.DateTime
             Get
                 Return _TransactionDate
             End Get
         End Property
         Private _TransactionDate As System.DateTime
 
-        Public ReadOnly Property AuditNo As String Implements ITransactionLineViewerInfo.AuditNo
+        Public ReadOnly Property AuditNo As String
             Get
                 Return _AuditNo
             End Get
@@ -84,14 +84,14 @@ Namespace Common.Enquiry
         Private _AuditNo As String
 
         '' LINE INFO '' 
-        Public ReadOnly Property Reference As String Implements ITransactionLineViewerInfo.Reference
+        Public ReadOnly Property Reference As String
             Get
                 Return _Reference
             End Get
         End Property
         Private _Reference As String
 
-        Public ReadOnly Property Description As String Implements ITransactionLineViewerInfo.Description
+        Public ReadOnly Property Description As String
             Get
                 Return _Description
             End Get
@@ -99,21 +99,21 @@ Namespace Common.Enquiry
         Private _Description As String
 
         '' STAFF INFO '' 
-        Public ReadOnly Property StaffId As Integer Implements ITransactionLineViewerInfo.StaffId
+        Public ReadOnly Property StaffId As Integer
             Get
                 Return _StaffId
             End Get
         End Property
         Private _StaffId As Integer
 
-        Public ReadOnly Property StaffCode As String Implements ITransactionLineViewerInfo.StaffCode
+        Public ReadOnly Property StaffCode As String
             Get
                 Return _StaffCode
             End Get
         End Property
         Private _StaffCode As String
 
-        Public ReadOnly Property StaffName As String Implements ITransactionLineViewerInfo.StaffName
+        Public ReadOnly Property StaffName As String
             Get
                 Return _StaffName
             End Get
@@ -121,21 +121,21 @@ Namespace Common.Enquiry
         Private _StaffName As String
 
         '' Labour Type INFO '' 
-        Public ReadOnly Property LabourTypeId As Integer Implements ITransactionLineViewerInfo.LabourTypeId
+        Public ReadOnly Property LabourTypeId As Integer
             Get
                 Return _LabourTypeId
             End Get
         End Property
         Private _LabourTypeId As Integer
 
-        Public ReadOnly Property LabourTypeCode As String Implements ITransactionLineViewerInfo.LabourTypeCode
+        Public ReadOnly Property LabourTypeCode As String
             Get
                 Return _LabourTypeCode
             End Get
         End Property
         Private _LabourTypeCode As String
 
-        Public ReadOnly Property LabourTypeDescription As String Implements ITransactionLineViewerInfo.LabourTypeDescription
+        Public ReadOnly Property LabourTypeDescription As String
             Get
                 Return _LabourTypeDescription
             End Get
@@ -143,21 +143,21 @@ Namespace Common.Enquiry
         Private _LabourTypeDescription As String
 
         '' ACCOUNT INFO '' 
-        Public ReadOnly Property AccountId As Integer Implements ITransactionLineViewerInfo.AccountId
+        Public ReadOnly Property AccountId As Integer
             Get
                 Return _AccountId
             End Get
         End Property
         Private _AccountId As Integer
 
-        Public ReadOnly Property AccountCode As String Implements ITransactionLineViewerInfo.AccountCode
+        Public ReadOnly Property AccountCode As String
             Get
                 Return _AccountCode
             End Get
         End Property
         Private _AccountCode As String
 
-        Public ReadOnly Property AccountDescription As String Implements ITransactionLineViewerInfo.AccountDescription
+        Public ReadOnly Property AccountDescription As String
             Get
                 Return _AccountDescription
             End Get
@@ -165,21 +165,21 @@ Namespace Common.Enquiry
         Private _AccountDescription As String
 
         '' PROJECT INFO '' 
-        Public ReadOnly Property ProjectId As Integer Implements ITransactionLineViewerInfo.ProjectId
+        Public ReadOnly Property ProjectId As Integer
             Get
                 Return _ProjectId
             End Get
         End Property
         Private _ProjectId As Integer
 
-        Public ReadOnly Property ProjectCode As String Implements ITransactionLineViewerInfo.ProjectCode
+        Public ReadOnly Property ProjectCode As String
             Get
                 Return _ProjectCode
             End Get
         End Property
         Private _ProjectCode As String
 
-        Public ReadOnly Property ProjectDescription As String Implements ITransactionLineViewerInfo.ProjectDescription
+        Public ReadOnly Property ProjectDescription As String
             Get
                 Return _ProjectDescription
             End Get
@@ -187,21 +187,21 @@ Namespace Common.Enquiry
         Private _ProjectDescription As String
 
         '' LABOUR RATE INFO '' 
-        Public ReadOnly Property LabourRateId As Integer Implements ITransactionLineViewerInfo.LabourRateId
+        Public ReadOnly Property LabourRateId As Integer
             Get
                 Return _LabourRateId
             End Get
         End Property
         Private _LabourRateId As Integer
 
-        Public ReadOnly Property LabourRateCode As String Implements ITransactionLineViewerInfo.LabourRateCode
+        Public ReadOnly Property LabourRateCode As String
             Get
                 Return _LabourRateCode
             End Get
         End Property
         Private _LabourRateCode As String
 
-        Public ReadOnly Property LabourRateDescription As String Implements ITransactionLineViewerInfo.LabourRateDescription
+        Public ReadOnly Property LabourRateDescription As String
             Get
                 Return _LabourRateDescription
             End Get
@@ -209,21 +209,21 @@ Namespace Common.Enquiry
         Private _LabourRateDescription As String
 
         '' STAGE INFO '' 
-        Public ReadOnly Property StageId As Integer Implements ITransactionLineViewerInfo.StageId
+        Public ReadOnly Property StageId As Integer
             Get
                 Return _StageId
             End Get
         End Property
         Private _StageId As Integer
 
-        Public ReadOnly Property StageCode As String Implements ITransactionLineViewerInfo.StageCode
+        Public ReadOnly Property StageCode As String
             Get
                 Return _StageCode
             End Get
         End Property
         Private _StageCode As String
 
-        Public ReadOnly Property StageDescription As String Implements ITransactionLineViewerInfo.StageDescription
+        Public ReadOnly Property StageDescription As String
             Get
                 Return _StageDescription
             End Get
@@ -231,21 +231,21 @@ Namespace Common.Enquiry
         Private _StageDescription As String
 
         '' COST CENTRE INFO '' 
-        Public ReadOnly Property CostCentreId As Integer Implements ITransactionLineViewerInfo.CostCentreId
+        Public ReadOnly Property CostCentreId As Integer
             Get
                 Return _CostCentreId
             End Get
         End Property
         Private _CostCentreId As Integer
 
-        Public ReadOnly Property CostCentreCode As String Implements ITransactionLineViewerInfo.CostCentreCode
+        Public ReadOnly Property CostCentreCode As String
             Get
                 Return _CostCentreCode
             End Get
         End Property
         Private _CostCentreCode As String
 
-        Public ReadOnly Property CostCentreDescription As String Implements ITransactionLineViewerInfo.CostCentreDescription
+        Public ReadOnly Property CostCentreDescription As String
             Get
                 Return _CostCentreDescription
             End Get
@@ -253,21 +253,21 @@ Namespace Common.Enquiry
         Private _CostCentreDescription As String
 
         '' COST CATEGORY INFO '' 
-        Public ReadOnly Property CostCategoryId As Integer Implements ITransactionLineViewerInfo.CostCategoryId
+        Public ReadOnly Property CostCategoryId As Integer
             Get
                 Return _CostCategoryId
             End Get
         End Property
         Private _CostCategoryId As Integer
 
-        Public ReadOnly Property CostCategoryCode As String Implements ITransactionLineViewerInfo.CostCategoryCode
+        Public ReadOnly Property CostCategoryCode As String
             Get
                 Return _CostCategoryCode
             End Get
         End Property
         Private _CostCategoryCode As String
 
-        Public ReadOnly Property CostCategoryDescription As String Implements ITransactionLineViewerInfo.CostCategoryDescription
+        Public ReadOnly Property CostCategoryDescription As String
             Get
                 Return _CostCategoryDescription
             End Get
@@ -275,7 +275,7 @@ Namespace Common.Enquiry
         Private _CostCategoryDescription As String
 
         '' INVOICE FIELDS '' 
-        Public ReadOnly Property QtyHours As Decimal Implements ITransactionLineViewerInfo.QtyHours
+        Public ReadOnly Property QtyHours As Decimal
             Get
                 Return _QtyHours
             End Get
@@ -283,63 +283,63 @@ Namespace Common.Enquiry
 
         Private _QtyHours As Decimal
 
-        Public ReadOnly Property QtyUnits As Decimal Implements ITransactionLineViewerInfo.QtyUnits
+        Public ReadOnly Property QtyUnits As Decimal
             Get
                 Return _QtyUnits
             End Get
         End Property
         Private _QtyUnits As Decimal
 
-        Public ReadOnly Property UnitCost As Decimal Implements ITransactionLineViewerInfo.UnitCost
+        Public ReadOnly Property UnitCost As Decimal
             Get
                 Return _UnitCost
             End Get
         End Property
         Private _UnitCost As Decimal
 
-        Public ReadOnly Property Cost As Decimal Implements ITransactionLineViewerInfo.Cost
+        Public ReadOnly Property Cost As Decimal
             Get
                 Return _Cost
             End Get
         End Property
         Private _Cost As Decimal
 
-        Public ReadOnly Property UnitCharge As Decimal Implements ITransactionLineViewerInfo.UnitCharge
+        Public ReadOnly Property UnitCharge As Decimal
             Get
                 Return _UnitCharge
             End Get
         End Property
         Private _UnitCharge As Decimal
 
-        Public ReadOnly Property Charge As Decimal Implements ITransactionLineViewerInfo.Charge
+        Public ReadOnly Property Charge As Decimal
             Get
                 Return _Charge
             End Get
         End Property
         Private _Charge As Decimal
 
-        Public ReadOnly Property StartDateTime As System.DateTime Implements ITransactionLineViewerInfo.StartDateTime
+        Public ReadOnly Property StartDateTime As System.DateTime
             Get
                 Return _StartDateTime
             End Get
         End Property
         Private _StartDateTime As System.DateTime
 
-        Public ReadOnly Property EndDateTime As System.DateTime Implements ITransactionLineViewerInfo.EndDateTime
+        Public ReadOnly Property EndDateTime As System.DateTime
             Get
                 Return _EndDateTime
             End Get
         End Property
         Private _EndDateTime As System.DateTime
 
-        Public ReadOnly Property Notes As String Implements ITransactionLineViewerInfo.Notes
+        Public ReadOnly Property Notes As String
             Get
                 Return _Notes
             End Get
         End Property
         Private _Notes As String
 
-        Public ReadOnly Property HasDocument As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument As Boolean
             Get
                 Return _HasDocument
             End Get
@@ -347,28 +347,28 @@ Namespace Common.Enquiry
         Private _HasDocument As Boolean
 
         '' DETAILS FIELDS '' 
-        Public ReadOnly Property LastModifiedBy As String Implements ITransactionLineViewerInfo.LastModifiedBy
+        Public ReadOnly Property LastModifiedBy As String
             Get
                 Return _LastModifiedBy
             End Get
         End Property
         Private _LastModifiedBy As String
 
-        Public ReadOnly Property LastModifiedOn As Date Implements ITransactionLineViewerInfo.LastModifiedOn
+        Public ReadOnly Property LastModifiedOn As Date
             Get
                 Return _LastModifiedOn
             End Get
         End Property
         Private _LastModifiedOn As Date
 
-        Public ReadOnly Property CreatedBy As String Implements ITransactionLineViewerInfo.CreatedBy
+        Public ReadOnly Property CreatedBy As String
             Get
                 Return _CreatedBy
             End Get
         End Property
         Private _CreatedBy As String
 
-        Public ReadOnly Property CreatedOn As Date Implements ITransactionLineViewerInfo.CreatedOn
+        Public ReadOnly Property CreatedOn As Date
             Get
                 Return _CreatedOn
             End Get

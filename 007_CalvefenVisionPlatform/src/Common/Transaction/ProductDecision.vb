@@ -47,7 +47,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the containing product decision mode enumeration value.
         ''' </summary>
-        Public ReadOnly Property ProductDecisionMode() As ProductDecisionMode
+        Public ReadOnly Property ProductDecisionMode() As ProductDecisionMode Implements IProductDecision.ProductDecisionMode
             Get
                 Return ReadProperty(ProductDecisionModeProperty)
             End Get
@@ -61,7 +61,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the product decision line list.
         ''' </summary>
-        Public ReadOnly Property ProductDecisions() As ProductDecisionLineList
+        Public ReadOnly Property ProductDecisions() As ProductDecisionLineList Implements IProductDecision.ProductDecisions
             Get
                 Return ReadProperty(ProductDecisionsProperty)
             End Get
@@ -75,7 +75,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the containing product decision transaction.
         ''' </summary>
-        Public ReadOnly Property Transaction() As ISalesTransaction
+        Public ReadOnly Property Transaction() As ISalesTransaction Implements IProductDecision.Transaction
             Get
                 Return ReadProperty(TransactionProperty)
             End Get

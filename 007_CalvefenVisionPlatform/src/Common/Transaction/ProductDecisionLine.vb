@@ -31,7 +31,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Overriden Id property.
         ''' </summary>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements IProductDecisionLine.Id
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -40,7 +40,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets a pointer to the parent transaction line this decision will transfer the line too.
         ''' </summary>
-        Public ReadOnly Property TransactionLine() As ISalesTransactionLine
+        Public ReadOnly Property TransactionLine() As ISalesTransactionLine Implements IProductDecisionLine.TransactionLine
             Get
                 Return ReadProperty(TransactionLineProperty)
             End Get
@@ -50,7 +50,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the parent transaction line identifier
         ''' </summary>
-        Public ReadOnly Property TransactionLineId() As Integer Implements IProductDecisionLine.TransactionLineId
+        Public ReadOnly Property TransactionLineId() As Integer
             Get
                 Return GetProperty(_TransactionLineIdProperty)
             End Get
@@ -60,7 +60,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the product identifier.
         ''' </summary>
-        Public ReadOnly Property Product() As Integer Implements IProductDecisionLine.Product
+        Public ReadOnly Property Product() As Integer
             Get
                 Return GetProperty(_ProductProperty)
             End Get
@@ -70,7 +70,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the sort code identifier loaded to the product.
         ''' </summary>
-        Public ReadOnly Property SortCode() As Integer Implements IProductDecisionLine.SortCode
+        Public ReadOnly Property SortCode() As Integer
             Get
                 Return GetProperty(_SortCodeProperty)
             End Get
@@ -80,7 +80,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the product group identifier.
         ''' </summary>
-        Public ReadOnly Property [Group]() As Integer Implements IProductDecisionLine.Group
+        Public ReadOnly Property [Group]() As Integer
             Get
                 Return GetProperty(_GroupProperty)
             End Get
@@ -90,7 +90,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the numerical unit of measure associated to the parent transaction line.
         ''' </summary>
-        Public ReadOnly Property UnitOfMeasure() As Integer Implements IProductDecisionLine.UnitOfMeasure
+        Public ReadOnly Property UnitOfMeasure() As Integer
             Get
                 Return GetProperty(_UnitOfMeasureProperty)
             End Get
@@ -100,7 +100,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the number of units attributed to the unit of measure.
         ''' </summary>
-        Public ReadOnly Property UnitOfMeasurefactor() As Integer Implements IProductDecisionLine.UnitOfMeasurefactor
+        Public ReadOnly Property UnitOfMeasurefactor() As Integer
             Get
                 Return GetProperty(_UnitOfMeasurefactorProperty)
             End Get
@@ -110,7 +110,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets available quantity of product relative to unit of measure.
         ''' </summary>
-        Public ReadOnly Property QuantityAvailable() As Decimal? Implements IProductDecisionLine.QuantityAvailable
+        Public ReadOnly Property QuantityAvailable() As Decimal?
             Get
                 Return GetProperty(QuantityAvailableProperty)
             End Get
@@ -120,7 +120,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets back order quantity of product relative to unit of measure.
         ''' </summary>
-        Public ReadOnly Property QuantityBackOrder() As Decimal? Implements IProductDecisionLine.QuantityBackOrder
+        Public ReadOnly Property QuantityBackOrder() As Decimal?
             Get
                 Return GetProperty(QuantityBackOrderProperty)
             End Get
@@ -131,7 +131,7 @@ Namespace Common.Transaction
         ''' Gets the availability status of the sort for the item less back orders.
         ''' </summary>
         ''' <remarks>The amount available could change depends on whether concessions are allowed</remarks>
-        Public ReadOnly Property QuantityFree() As Decimal? Implements IProductDecisionLine.QuantityFree
+        Public ReadOnly Property QuantityFree() As Decimal?
             Get
                 Return GetProperty(QuantityFreeProperty)
             End Get
@@ -141,7 +141,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets a calculated quantity available less the back order quantity of product relative to unit of measure.
         ''' </summary>
-        Public ReadOnly Property QuantityNet() As Decimal? Implements IProductDecisionLine.QuantityNet
+        Public ReadOnly Property QuantityNet() As Decimal?
             Get
                 Return GetProperty(QuantityNetProperty)
             End Get
@@ -151,7 +151,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets available total quantity of product relative to unit of measure.
         ''' </summary>
-        Public ReadOnly Property TotalQuantityAvailable() As Decimal? Implements IProductDecisionLine.TotalQuantityAvailable
+        Public ReadOnly Property TotalQuantityAvailable() As Decimal?
             Get
                 Return GetProperty(TotalQuantityAvailableProperty)
             End Get
@@ -161,7 +161,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets back order total quantity of product relative to unit of measure.
         ''' </summary>
-        Public ReadOnly Property TotalQuantityBackOrder() As Decimal? Implements IProductDecisionLine.TotalQuantityBackOrder
+        Public ReadOnly Property TotalQuantityBackOrder() As Decimal?
             Get
                 Return GetProperty(TotalQuantityBackOrderProperty)
             End Get
@@ -172,7 +172,7 @@ Namespace Common.Transaction
         ''' Gets the availability status of the sort for the item less back orders.
         ''' </summary>
         ''' <remarks>The amount available could change depends on whether concessions are allowed</remarks>
-        Public ReadOnly Property TotalQuantityFree() As Decimal? Implements IProductDecisionLine.TotalQuantityFree
+        Public ReadOnly Property TotalQuantityFree() As Decimal?
             Get
                 Return GetProperty(TotalQuantityFreeProperty)
             End Get
@@ -182,7 +182,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets a calculated quantity available less the back order total quantity of product relative to unit of measure.
         ''' </summary>
-        Public ReadOnly Property TotalQuantityNet() As Decimal? Implements IProductDecisionLine.TotalQuantityNet
+        Public ReadOnly Property TotalQuantityNet() As Decimal?
             Get
                 Return GetProperty(TotalQuantityNetProperty)
             End Get
@@ -207,7 +207,7 @@ Namespace Common.Transaction
         ''' Gets the effected inventory location for any transactional operation.
         ''' </summary>
         <Required()> _
-        Public ReadOnly Property Location() As Integer Implements IProductDecisionLine.Location
+        Public ReadOnly Property Location() As Integer
             Get
                 Return GetProperty(_LocationProperty)
             End Get
@@ -225,7 +225,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the priority analysis code result.
         ''' </summary>
-        Public ReadOnly Property Priority() As Integer Implements IProductDecisionLine.Priority
+        Public ReadOnly Property Priority() As Integer
             Get
                 Return GetProperty(_PriorityProperty)
             End Get
@@ -235,7 +235,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the priority analysis code notes.
         ''' </summary>
-        Public ReadOnly Property Notes() As String Implements IProductDecisionLine.Notes
+        Public ReadOnly Property Notes() As String
             Get
                 Return GetProperty(_NotesProperty)
             End Get
@@ -268,7 +268,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the product barcode/code/description 
         ''' </summary>
-        Public ReadOnly Property ProductCodeDescription() As String Implements IProductDecisionLine.ProductCodeDescription
+        Public ReadOnly Property ProductCodeDescription() As String
             Get
                 Return GetProperty(_ProductCodeDescriptionProperty)
             End Get
@@ -278,7 +278,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the supplier code
         ''' </summary>
-        Public ReadOnly Property SupplierCode() As String Implements IProductDecisionLine.SupplierCode
+        Public ReadOnly Property SupplierCode() As String
             Get
                 Return GetProperty(_SupplierCodeProperty)
             End Get
@@ -288,7 +288,7 @@ Namespace Common.Transaction
         ''' <summary>
         ''' Gets the customer code.
         ''' </summary>
-        Public ReadOnly Property CustomerCode() As String Implements IProductDecisionLine.CustomerCode
+        Public ReadOnly Property CustomerCode() As String
             Get
                 Return GetProperty(_CustomerCodeProperty)
             End Get
@@ -296,7 +296,7 @@ Namespace Common.Transaction
 
         Private _extendedProperties As CustomFields(Of ProductDecisionLine)
 
-        Public ReadOnly Property ExtendedProperties() As ICustomFields
+        Public ReadOnly Property ExtendedProperties() As ICustomFields Implements IExtendedPropertyInfoList.ExtendedProperties
             Get
                 Return _extendedProperties
             End Get

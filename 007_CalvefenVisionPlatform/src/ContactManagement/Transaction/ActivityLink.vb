@@ -23,28 +23,28 @@ Public Class ActivityLink
     End Property
     Private Shared ReadOnly _IdProperty As Csla.PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
 
-    Public ReadOnly Property ParentId As Integer
+    Public ReadOnly Property ParentId As Integer Implements ICRMLink.ParentId
         Get
             Return GetProperty(_ParentIdProperty)
         End Get
     End Property
     Private Shared ReadOnly _ParentIdProperty As Csla.PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.ParentId)
 
-    Public ReadOnly Property ParentType As Type
+    Public ReadOnly Property ParentType As Type Implements ICRMLink.ParentType
         Get
             Return GetProperty(_ParentTypeProperty)
         End Get
     End Property
     Private Shared ReadOnly _ParentTypeProperty As Csla.PropertyInfo(Of Type) = RegisterProperty(Of Type)(Function(p) p.ParentType)
 
-    Public ReadOnly Property ObjectType As ObjectType
+    Public ReadOnly Property ObjectType As ObjectType Implements ICRMLink.ObjectType
         Get
             Return GetProperty(_ObjectTypeProperty)
         End Get
     End Property
     Private Shared ReadOnly _ObjectTypeProperty As Csla.PropertyInfo(Of ObjectType) = RegisterProperty(Of ObjectType)(Function(p) p.ObjectType)
 
-    Public ReadOnly Property ObjectTypeName As String
+    Public ReadOnly Property ObjectTypeName As String Implements ICRMLink.ObjectTypeName
         Get
             ' A link loads either an object type or a transaction type, never both. When
             ' ObjectType is None, the name comes from the transaction type instead.
@@ -72,20 +72,20 @@ Public Class ActivityLink
         End Get
     End Property
 
-    Public ReadOnly Property TransactionTypeName As String
+    Public ReadOnly Property TransactionTypeName As String Implements ICRMLink.TransactionTypeName
         Get
             Return TransactionType.ToString("g").ToFriendlyName
         End Get
     End Property
 
-    Public ReadOnly Property Code As String
+    Public ReadOnly Property Code As String Implements ICRMLink.Code
         Get
             Return GetProperty(_CodeProperty)
         End Get
     End Property
     Private Shared ReadOnly _CodeProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Code)
 
-    Public ReadOnly Property Description As String
+    Public ReadOnly Property Description As String Implements ICRMLink.Description
         Get
             Return GetProperty(_DescriptionProperty)
         End Get
@@ -104,7 +104,7 @@ Public Class ActivityLink
         Return CalvefenGeneralBusinessBase(Of ActivityLink).CanEdit
     End Function
 
-    Public Overloads Function CanAccess() As Boolean
+    Public Overloads Function CanAccess() As Boolean Implements ICRMLink.CanAccess
         Return CalvefenGeneralBusinessBase(Of ActivityLink).CanAccess
     End Function
 

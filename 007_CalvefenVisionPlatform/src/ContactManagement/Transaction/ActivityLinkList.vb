@@ -11,7 +11,7 @@ Partial Public Class ActivityLinkList
 
 #Region " Properties and Methods "
 
-    Public Overrides ReadOnly Property IsValid As Boolean
+    Public Overrides ReadOnly Property IsValid As Boolean Implements ICRMLinkList.IsValid
         Get
             Return MyBase.IsValid
         End Get

@@ -107,7 +107,7 @@ Namespace ContactManagement.Transaction
         End Property
 
         <Required>
-        Public Property Category As Integer
+        Public Property Category As Integer Implements ICaseFile.Category
             Get
                 Return GetProperty(_CategoryProperty)
             End Get
@@ -136,7 +136,7 @@ Namespace ContactManagement.Transaction
             End Set
         End Property
 
-        Public Property Project As Integer
+        Public Property Project As Integer Implements ICaseFile.Project
             Get
                 Return GetProperty(_ProjectProperty)
             End Get
@@ -199,7 +199,7 @@ Namespace ContactManagement.Transaction
             End Set
         End Property
 
-        Public Property Supplier As Integer
+        Public Property Supplier As Integer Implements ICaseFile.Supplier
             Get
                 Return GetProperty(_SupplierProperty)
             End Get
@@ -208,7 +208,7 @@ Namespace ContactManagement.Transaction
             End Set
         End Property
 
-        Public Property Customer As Integer
+        Public Property Customer As Integer Implements ICaseFile.Customer
             Get
                 Return GetProperty(_CustomerProperty)
             End Get
@@ -312,7 +312,7 @@ Namespace ContactManagement.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property CaseFileLinksExist As Boolean
+        Public ReadOnly Property CaseFileLinksExist As Boolean Implements ICaseFile.CaseFileLinksExist
             Get
                 If FieldManager.FieldExists(_CaseFileLinksProperty) Then
                     Return CaseFileLinks?.Any

@@ -154,7 +154,7 @@ Namespace ContactManagement.Transaction
         ''' This function determines whether the user has rights to edit this object or not
         ''' </summary>
         ''' 
-        Public Function CanEdit() As Boolean
+        Public Function CanEdit() As Boolean Implements ICRMLink.CanEdit
             ' Rights are checked against the linked object's type, not the link itself. ParentType
             ' must not be Nothing here.
             Dim p = Principal.CurrentPrincipal()
@@ -164,7 +164,7 @@ Namespace ContactManagement.Transaction
         ''' This function determines whether the user has rights to access this object or not
         ''' </summary>
         ''' 
-        Public Function CanAccess() As Boolean
+        Public Function CanAccess() As Boolean Implements ICRMLink.CanAccess
             ' Same rule as CanEdit: access depends on the linked object's type name.
             Dim p = Principal.CurrentPrincipal()
             Return p.CanAccessObject(ParentType.FullName)

@@ -16,7 +16,7 @@ Namespace ContactManagement.Transaction
         Inherits CalvefenBusinessListBase(Of CaseFileLinkList, CaseFileLink)
         Implements ICRMLinkList
 
-        Public Overrides ReadOnly Property IsValid As Boolean
+        Public Overrides ReadOnly Property IsValid As Boolean Implements ICRMLinkList.IsValid
             Get
                 Return MyBase.IsValid
             End Get

@@ -409,7 +409,7 @@ Namespace Core.Data
 
             If outputString?.ToUpper = "FALSE" OrElse outputString = "0" Then Return False
 
-            Throw New Exception(String.Format("{0} : {1} is not a Boolean Value", Name, outputString))
+            Throw New System.Exception(String.Format("{0} : {1} is not a Boolean Value", Name, outputString))
 
         End Function
 
@@ -507,7 +507,7 @@ Namespace Core.Data
 
                 Return Nothing
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 ' Any other failure is reported with its message, and the value becomes Nothing.
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
@@ -566,7 +566,7 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
 
@@ -617,7 +617,7 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
 
@@ -665,7 +665,7 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
 
@@ -713,7 +713,7 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
 
@@ -766,7 +766,7 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
 
@@ -810,7 +810,7 @@ Namespace Core.Data
                             ' can add a second message.
                             outputValue = DirectCast([Enum].Parse(enumType, StringValue, True), T)
 
-                        Catch ex As Exception
+                        Catch ex As System.Exception
 
                             errorsText.AppendLine(String.Format("{0} '{1}' could not be converted to a {2} ", sourceColumnName.ToFriendlyName, StringValue, enumType.Name))
 
@@ -843,7 +843,7 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As Exception
+            Catch extent As System.Exception
 
                 errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
 

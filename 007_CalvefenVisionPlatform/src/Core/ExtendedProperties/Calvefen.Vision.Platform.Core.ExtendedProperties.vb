@@ -18,6 +18,7 @@ Namespace Core.ExtendedProperties
 		[Decimal]
 		Memo
 		Enumeration
+		Character
 	End Enum
 
 	#End Region

@@ -318,9 +318,9 @@ Namespace Core.ExtendedProperties
         ''' </summary>
         Public Function [GetDefaultValue]() As String
 
-            For Each Item In Me
-                If Item.Value Then
-                    Return Item.Key
+            For Each choice In Me
+                If choice.Value Then
+                    Return choice.Key
                 End If
             Next
 

@@ -63,7 +63,7 @@ Namespace Core.Plugin
             End If
           End If
         Next
-      Catch ex As Exception
+      Catch ex As System.Exception
         ' eat it
       End Try
 

@@ -202,7 +202,7 @@ Namespace Core.Primitive
         Public Shared Function GetObject(ByVal code As String) As CountryInfo
             Try
                 Return GetList.First(Function(obj) obj.Code = code)
-            Catch ex As Exception
+            Catch ex As System.Exception
                 Return Nothing
             End Try
         End Function
@@ -221,7 +221,7 @@ Namespace Core.Primitive
         Public Shared Function GetByCurrency(ByVal currency As String) As CountryInfo
             Try
                 Return GetList.First(Function(obj) obj.DefaultCurrencyCode = currency)
-            Catch ex As Exception
+            Catch ex As System.Exception
                 Return Nothing
             End Try
         End Function

@@ -190,22 +190,22 @@ Namespace Core.Tracking
             RaiseListChangedEvents = False
             IsReadOnly = False
 
-            For Each item In criteria.Value.TrackingSearchResults
-                If item.NestedSerialNumbers Is Nothing Then
+            For Each result In criteria.Value.TrackingSearchResults
+                If result.NestedSerialNumbers Is Nothing Then
                     ' A lot or serial only numbered item will be added if it passes filter
-                    If IsFiltered(item, criteria.Value.UseByDate, criteria.Value.SearchCriteria) Then Add(item)
+                    If IsFiltered(result, criteria.Value.UseByDate, criteria.Value.SearchCriteria) Then Add(result)
 
-                ElseIf IsFiltered(item, criteria.Value.UseByDate, criteria.Value.SearchCriteria) Then
+                ElseIf IsFiltered(result, criteria.Value.UseByDate, criteria.Value.SearchCriteria) Then
                     ' filter is used as the criteria for searching lots, if the lot is filtered in then the master and all sub items will be returned
-                    Add(item)
-                ElseIf item.NestedSerialNumbers.Any(Function(s) IsFiltered(s, criteria.Value.UseByDate, criteria.Value.SearchCriteria)) Then
+                    Add(result)
+                ElseIf result.NestedSerialNumbers.Any(Function(s) IsFiltered(s, criteria.Value.UseByDate, criteria.Value.SearchCriteria)) Then
 
                     ' if the filter is not filtering on the lot but matches a serial number, only the serial number
                     ' is returned, this allows users to browse historic serials
-                    Dim trackingItem = item.Clone()
+                    Dim trackingItem = result.Clone()
                     ' Enumerates the original item's serials and removes from the copy, so the
                     ' list being enumerated is not the one being changed.
-                    For Each serial In item.NestedSerialNumbers.Where(Function(s) Not IsFiltered(s, criteria.Value.UseByDate, criteria.Value.SearchCriteria))
+                    For Each serial In result.NestedSerialNumbers.Where(Function(s) Not IsFiltered(s, criteria.Value.UseByDate, criteria.Value.SearchCriteria))
                         trackingItem.NestedSerialNumbers.Remove(serial.Id)
                     Next
                     Add(trackingItem)

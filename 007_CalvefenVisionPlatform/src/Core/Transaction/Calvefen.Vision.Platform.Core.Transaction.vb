@@ -59,7 +59,18 @@ Namespace Core.Transaction
 	#Region " IPostBKTransactionLine "
 
 	Public Interface IPostBKTransactionLine
+		ReadOnly Property SourceId() As Integer
+		ReadOnly Property ParentSourceId() As Integer
 		ReadOnly Property ParentSourceTransactionType As Enumerations.TransactionType
+		ReadOnly Property BankAccount() As Integer
+		ReadOnly Property TransactionDate() As Date
+		ReadOnly Property Reference() As String
+		ReadOnly Property GroupReference() As String
+		ReadOnly Property Description() As String
+		ReadOnly Property Debit() As Decimal
+		ReadOnly Property Credit() As Decimal
+		ReadOnly Property TransactionType() As Enumerations.TransactionType
+		ReadOnly Property Presented() As Boolean
 
 	End Interface
 

@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports Csla
+Imports Calvefen.Vision.Platform.Extensions
 
 Namespace Core.Transaction
 

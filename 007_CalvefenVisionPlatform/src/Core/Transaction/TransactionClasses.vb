@@ -89,67 +89,67 @@ Namespace Core.Transaction
 
 #Region " Properties "
 
-        Public ReadOnly Property BankAccount() As Integer
+        Public ReadOnly Property BankAccount() As Integer Implements IPostBKTransactionLine.BankAccount
             Get
                 Return _BankAccount
             End Get
         End Property
 
-        Public ReadOnly Property Credit() As Decimal
+        Public ReadOnly Property Credit() As Decimal Implements IPostBKTransactionLine.Credit
             Get
                 Return _credit
             End Get
         End Property
 
-        Public ReadOnly Property Debit() As Decimal
+        Public ReadOnly Property Debit() As Decimal Implements IPostBKTransactionLine.Debit
             Get
                 Return _debit
             End Get
         End Property
 
-        Public ReadOnly Property Description() As String
+        Public ReadOnly Property Description() As String Implements IPostBKTransactionLine.Description
             Get
                 Return _description
             End Get
         End Property
 
-        Public ReadOnly Property Presented() As Boolean
+        Public ReadOnly Property Presented() As Boolean Implements IPostBKTransactionLine.Presented
             Get
                 Return _Presented
             End Get
         End Property
 
-        Public ReadOnly Property GroupReference() As String
+        Public ReadOnly Property GroupReference() As String Implements IPostBKTransactionLine.GroupReference
             Get
                 Return _GroupReference
             End Get
         End Property
 
-        Public ReadOnly Property Reference() As String
+        Public ReadOnly Property Reference() As String Implements IPostBKTransactionLine.Reference
             Get
                 Return _reference
             End Get
         End Property
 
-        Public ReadOnly Property TransactionDate() As Date
+        Public ReadOnly Property TransactionDate() As Date Implements IPostBKTransactionLine.TransactionDate
             Get
                 Return _transactionDate
             End Get
         End Property
 
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements IPostBKTransactionLine.TransactionType
             Get
                 Return _transactionType
             End Get
         End Property
 
-        Public ReadOnly Property SourceId() As Integer
+        Public ReadOnly Property SourceId() As Integer Implements IPostBKTransactionLine.SourceId
             Get
                 Return _sourceId
             End Get
         End Property
 
-        Public ReadOnly Property ParentSourceId() As Integer
+        Public ReadOnly Property ParentSourceId() As Integer Implements IPostBKTransactionLine.ParentSourceId
             Get
                 Return _parentSourceId
             End Get

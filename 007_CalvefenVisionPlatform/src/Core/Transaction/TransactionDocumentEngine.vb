@@ -31,7 +31,7 @@ Namespace Core.Transaction
             ' Transaction id 0 with both company and user templates included checks the templates
             ' available for the type as a whole, not for one transaction.
             Dim items = TransactionTemplateInfoList.GetList(0, TransactionType, True, True, Nothing, Nothing)
-            Return items.Any(Function(obj) obj.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.No)
+            Return items.Any(Function(obj) obj.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.None)
         End Function
 
         Public Shared Function HasActiveTemplate(ByVal TransactionType As Core.Enumerations.TransactionType) As Boolean
@@ -64,7 +64,7 @@ Namespace Core.Transaction
                         previewHandler.Invoke(e)
                     End If
                     'Generate archive version
-                    If generateHandler IsNot Nothing AndAlso (item.OutputMethod = Enumerations.TransactionPrintOutputMethod.Email OrElse item.OutputMethod = Enumerations.TransactionPrintOutputMethod.EmailPreview OrElse item.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.No) Then
+                    If generateHandler IsNot Nothing AndAlso (item.OutputMethod = Enumerations.TransactionPrintOutputMethod.Email OrElse item.OutputMethod = Enumerations.TransactionPrintOutputMethod.EmailPreview OrElse item.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.None) Then
                         generatedDocument = generateHandler.Invoke(e)
                         Dim archiveMessage = ArchiveTransactionDocument(source, generatedDocument, item)
                         If Not String.IsNullOrWhiteSpace(archiveMessage) Then
@@ -92,7 +92,7 @@ Namespace Core.Transaction
                             emailPreviewHandler.Invoke(emailAddress, Subject, attachmentName, generatedDocument, Body)
                         End If
                     End If
-                Catch ex As Exception
+                Catch ex As System.Exception
                     ' Failures are collected per item so that one bad template does not stop the
                     ' rest; GetBaseException reports the innermost cause.
                     archiveMessages.AppendLine(String.Format("The following error occurred: {0}", ex.GetBaseException.Message))
@@ -141,7 +141,7 @@ Namespace Core.Transaction
                         If String.IsNullOrEmpty(Subject) Then Subject = String.Format("{0} - {1}", transactionType.ToString("g").ToFriendlyName, source.TransactionReference)
                         If emailPreviewHandler IsNot Nothing Then emailPreviewHandler.Invoke(emailAddress, Subject, attachmentName, generatedDocument, Body)
                     End If
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Errors.AppendLine(String.Format("The following error occurred: {0}", ex.GetBaseException.Message))
                 End Try
             Next
@@ -178,7 +178,7 @@ Namespace Core.Transaction
                         ' per template that did not throw.
                         lstOfGeneratedDocuments.Add(GeneratedDocument)
                     End If
-                Catch ex As Exception
+                Catch ex As System.Exception
                 End Try
             Next
             If reportData IsNot Nothing Then
@@ -202,7 +202,7 @@ Namespace Core.Transaction
             Dim reportDesign As Object = Nothing
             Dim archiveMessages As New System.Text.StringBuilder
             ' Only templates that request archiving are regenerated.
-            For Each item As TransactionTemplateInfo In list.Where(Function(obj) obj.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.No)
+            For Each item As TransactionTemplateInfo In list.Where(Function(obj) obj.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.None)
                 Try
                     GetReportData(transactionId, transactionType, transactionPlatform, reportType, platformType, reportDesign, item, reportData)
                     Dim e As New PrintingEventArgs(reportDesign, item.ReportTemplate, reportData, transactionPlatform.GetParameters, item.Printer, item.PaperBin, item.Copies, item.ExportFormat)
@@ -213,7 +213,7 @@ Namespace Core.Transaction
                             archiveMessages.AppendLine(archiveMessage)
                         End If
                     End If
-                Catch ex As Exception
+                Catch ex As System.Exception
                     archiveMessages.AppendLine(String.Format("The following error occurred: {0}", ex.GetBaseException.Message))
                 End Try
             Next
@@ -270,7 +270,7 @@ Namespace Core.Transaction
         Private Shared Function ArchiveTransactionDocument(ByVal transactionId As Integer, ByVal tt As Core.Enumerations.TransactionType, ArchiveDocument As Byte(), ByVal item As TransactionTemplateInfo) As String
             ' Nothing is stored when the template does not archive or the handler returned no
             ' bytes, and an empty string is returned.
-            If item.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.No AndAlso ArchiveDocument IsNot Nothing Then
+            If item.ArchiveDocument <> Enumerations.TransactionPrintArchiveDocument.None AndAlso ArchiveDocument IsNot Nothing Then
                 Try
                     ScalarCommand.ExecuteNonQuery("[trn].[mergeDocumentArchive]",
                        New Dictionary(Of String, Object) From {

@@ -111,8 +111,8 @@ Namespace Core.UnitManagement
         ''' <param name="value">Value whose data type Is a member of Calvefen.Vision.Platform.Core.UnitManagement.Enumerations.VolumeUnit</param>
         ''' <returns>Boolean value representing metric assignation</returns>
         Public Overrides Function IsMetric(ByVal value As Enumerations.VolumeUnit) As Boolean
-            ' None counts as metric here and also as cubic in IsCubic.
-            Return value = Enumerations.VolumeUnit.None _
+            ' CubicCentimetre counts as metric here and also as cubic in IsCubic.
+            Return value = Enumerations.VolumeUnit.CubicCentimetre _
             OrElse value = Enumerations.VolumeUnit.CubicMetre _
             OrElse value = Enumerations.VolumeUnit.Millilitre _
             OrElse value = Enumerations.VolumeUnit.Litre
@@ -160,7 +160,7 @@ Namespace Core.UnitManagement
             Return value = Enumerations.VolumeUnit.CubicInch _
                        OrElse value = Enumerations.VolumeUnit.CubicFeet _
                        OrElse value = Enumerations.VolumeUnit.CubicYard _
-                       OrElse value = Enumerations.VolumeUnit.None _
+                       OrElse value = Enumerations.VolumeUnit.CubicCentimetre _
                        OrElse value = Enumerations.VolumeUnit.CubicMetre
         End Function
 

@@ -310,9 +310,15 @@ Namespace Creditors.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
+            End Get
+        End Property
+
+        Private ReadOnly Property TransactionLineId() As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionLineId
+            Get
+                Return Id
             End Get
         End Property
 
@@ -382,7 +388,7 @@ Namespace Creditors.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property Reference() As String Implements Common.Enquiry.ITransactionLineViewerInfo.Reference
+        Public ReadOnly Property Reference() As String
             Get
                 Return GetProperty(_ReferenceProperty)
             End Get

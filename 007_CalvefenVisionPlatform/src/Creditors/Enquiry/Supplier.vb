@@ -441,13 +441,13 @@ Namespace Creditors.Enquiry
             End Get
         End Property
 
-        Private Shared ReadOnly _RemindersProperty As PropertyInfo(Of ReminderInfoList) = RegisterProperty(Of ReminderInfoList)(Function(c) c.Reminders)
-        Public ReadOnly Property Reminders() As ReminderInfoList
+        Private Shared ReadOnly _RemindersProperty As PropertyInfo(Of Common.Enquiry.ReminderInfoList) = RegisterProperty(Of Common.Enquiry.ReminderInfoList)(Function(c) c.Reminders)
+        Public ReadOnly Property Reminders() As Common.Enquiry.ReminderInfoList
             Get
                 If Not FieldManager.FieldExists(_RemindersProperty) Then
                     ' Reminders are filtered to the supplier reminder type. The same Id under
                     ' another ReminderType would belong to a different entity.
-                    LoadProperty(_RemindersProperty, ReminderInfoList.GetList(Me.Id, ReminderType.Supplier))
+                    LoadProperty(_RemindersProperty, Common.Enquiry.ReminderInfoList.GetList(Me.Id, ReminderType.Supplier))
                 End If
                 Return GetProperty(_RemindersProperty)
             End Get

@@ -671,7 +671,7 @@ Namespace Creditors.Transaction
 #Region " Tracking "
 
         Private Shared ReadOnly _TrackingProperty As PropertyInfo(Of TransactionLineTracking) = RegisterProperty(GetType(JSPurchaseReturnLine), New PropertyInfo(Of TransactionLineTracking)("Tracking"))
-        Public Property Tracking() As TransactionLineTracking
+        Public Property Tracking() As TransactionLineTracking Implements ITrackingTransactionLine.Tracking
             Get
                 Return GetProperty(_TrackingProperty)
             End Get

@@ -27,6 +27,14 @@ Namespace FixedAssets.Transaction
         Implements Vision.Platform.Core.Transaction.ITransactionDocument
 
 #Region " Business Methods "
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _DepreciationBookProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.DepreciationBook)
+        Private Shared ReadOnly _DepreciationToProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.DepreciationTo)
+        Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.AnalysisCode)
+        Private Shared ReadOnly _ProjectProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Project)
+        Private Shared ReadOnly _DepreciationBookDetailsProperty As PropertyInfo(Of DepreciationBookDetailInfo) = RegisterProperty(Of DepreciationBookDetailInfo)(Function(c) c.DepreciationBookDetails)
         ''' <summary>
         ''' The identity of this depreciation run
         ''' </summary>

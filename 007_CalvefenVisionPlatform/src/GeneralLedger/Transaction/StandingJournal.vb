@@ -22,6 +22,24 @@ Namespace GeneralLedger.Transaction
         Implements IJournalTransaction, ICloneAsNew
 
 #Region " Properties "
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
+        Private Shared ReadOnly _ProjectProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Project)
+        Private Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.AnalysisCode)
+        Private Shared ReadOnly _ExpiryDateProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.ExpiryDate)
+        Private Shared ReadOnly _ExpiryMethodProperty As PropertyInfo(Of ExpiryMethod) = RegisterProperty(Of ExpiryMethod)(Function(c) c.ExpiryMethod)
+        Private Shared ReadOnly _NextDueOnProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.NextDueOn)
+        Private Shared ReadOnly _OccurencesProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Occurences)
+        Private Shared ReadOnly _RemainingOccurencesProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.RemainingOccurences)
+        Private Shared ReadOnly _StartDateProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.StartDate)
+        Private Shared ReadOnly _ScheduleProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Schedule)
+        Private Shared ReadOnly _AutomaticReversalProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.AutomaticReversal)
+        Private Shared ReadOnly _CopyPreviousLinesDescriptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDescription)
+        Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesReference)
+        Private Shared ReadOnly _IncrementReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncrementReference)
+        Private Shared ReadOnly _ReversalModeProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.ReversalMode)
+        Private Shared ReadOnly _IsProcessable As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IsProcessable)
 
         ''' <summary>
         ''' Gets the transaction Id
@@ -956,6 +974,10 @@ Namespace GeneralLedger.Transaction
         <Serializable()> _
         Partial Private Class ProcessCriteria
             Inherits Csla.CriteriaBase
+
+            Private _id As Integer
+            Private _reversal As Boolean
+            Private _transactionDate As Date
 
             Public ReadOnly Property Id() As Integer
                 Get

@@ -13,7 +13,7 @@ Namespace Inventory.Enquiry
 #Region " Properties Definition "
 
         Private _Id As Integer
-        Private Shared ReadOnly _SalesChartProperty As PropertyInfo(Of Data.DataTable) = RegisterProperty(Of Data.DataTable)(Function(c) c.SalesChart)
+        Private Shared ReadOnly _SalesChartProperty As PropertyInfo(Of DataTable) = RegisterProperty(Of DataTable)(Function(c) c.SalesChart)
 
 #End Region
 
@@ -25,7 +25,7 @@ Namespace Inventory.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property SalesChart() As Data.DataTable
+        Public ReadOnly Property SalesChart() As DataTable
             Get
                 Return GetProperty(_SalesChartProperty)
             End Get
@@ -70,7 +70,7 @@ Namespace Inventory.Enquiry
                         .Parameters.AddWithValue("@SystemDate", Common.UserDefaultManager.GetManager.CM.SystemDate)
                         ' The empty table has to be stored first, because SalesChart reads it back
                         ' from the property before Load fills it.
-                        LoadProperty(_SalesChartProperty, New Data.DataTable)
+                        LoadProperty(_SalesChartProperty, New DataTable)
                         SalesChart.Load(.ExecuteReader, Data.LoadOption.OverwriteChanges)
                     End With
                 End Using

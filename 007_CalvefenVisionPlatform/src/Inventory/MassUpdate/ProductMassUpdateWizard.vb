@@ -416,7 +416,7 @@ Namespace Inventory.MassUpdate
 
         End Sub
 
-        Protected Overrides Sub OnChildChanged(e As ChildChangedEventArgs)
+        Protected Overrides Sub OnChildChanged(e As Csla.Core.ChildChangedEventArgs)
             MyBase.OnChildChanged(e)
 
             If TypeOf (e.ChildObject) Is ProductSourceDetailList OrElse

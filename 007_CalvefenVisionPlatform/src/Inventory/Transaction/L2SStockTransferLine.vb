@@ -449,7 +449,7 @@ Namespace Inventory.Transaction
 
 #Region " Factory Methods "
 
-        Friend Shared Function NewObject() As L2SStockTransferLine
+        Friend Overloads Shared Function NewObject() As L2SStockTransferLine
             Return DataPortal.CreateChild(Of L2SStockTransferLine)()
         End Function
 

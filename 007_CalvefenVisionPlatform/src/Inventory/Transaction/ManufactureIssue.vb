@@ -549,7 +549,7 @@ Namespace Inventory.Transaction
                             LoadProperty(_ManufactureBeforeProperty, .GetNullableDateTime("ManufactureBefore"))
                             LoadProperty(_ManufactureCompletedOnProperty, .GetNullableDateTime("ManufactureCompletedOn"))
 
-                            LoadProperty(_SourceTransactionLineIdProperty, .GetInteger("SourceTransactionId"))
+                            LoadProperty(_SourceTransactionIdProperty, .GetInteger("SourceTransactionId"))
                             LoadProperty(_SourceTransactionLineIdProperty, .GetInteger("SourceTransactionLineId"))
                             LoadProperty(_SourceTransactionTypeProperty, .GetNullableEnum(Of TransactionType)("SourceTransactionTypeId"))
 
@@ -576,6 +576,74 @@ Namespace Inventory.Transaction
                         End With
                     End Using
                 End Using
+            End Using
+        End Sub
+
+        ''' <summary>
+        ''' Saves the header through [ic].[mergeManufactureIssue], then the lines and materials,
+        ''' which take the header's Id. Posting updates the source order first and its quantities
+        ''' after, as a return does.
+        ''' </summary>
+        Protected Overrides Sub OnInsertUpdate(IsPosted As Boolean)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                If IsAutomatic AndAlso MyBase.IsNew Then LoadProperty(_TransactionNumberProperty, TransactionAutoNumber.GetNext(Me.GetType()))
+                If IsPosted Then ManufactureOrder.UpdateOrder(Me)
+                Using command = cm.Connection.CreateCommand
+                    command.CommandType = CommandType.StoredProcedure
+                    command.CommandText = "[ic].[mergeManufactureIssue]"
+                    With command.Parameters
+                        Dim idParam = .AddWithValue("@ManufactureIssueId", Id)
+                        idParam.Direction = ParameterDirection.InputOutput
+                        Dim modifiedParam = .AddWithValue("@LastModifiedOn", DateTime.Now)
+                        modifiedParam.Direction = ParameterDirection.InputOutput
+                        .AddWithValue("@ManufactureIssueNumber", TransactionNumber)
+                        .AddWithValue("@Description", Description)
+                        .AddWithValue("@SourceTransactionTypeId", If(SourceTransactionType.HasValue, CObj(Convert.ToInt32(SourceTransactionType)), DBNull.Value))
+                        .AddWithValue("@SourceTransactionId", SourceTransactionId)
+                        .AddWithValue("@SourceTransactionLineId", SourceTransactionLineId)
+                        .AddWithValue("@TransactionDate", TransactionDate)
+                        .AddWithValue("@Notes", Notes)
+                        .AddWithValue("@UseWorkOrder", UseWorkOrder)
+                        .AddWithValue("@ManufactureWorkOrderStatusId", If(ManufactureWorkOrderStatus.HasValue, CObj(Convert.ToInt32(ManufactureWorkOrderStatus)), DBNull.Value))
+                        .AddWithValue("@UserId", Principal.CurrentPrincipal().UserId)
+                        .AddWithValue("@PriorityId", If(Priority = 0, DBNull.Value, CObj(Priority)))
+                        .AddWithValue("@ManufactureOn", If(ManufactureOn.HasValue, CObj(ManufactureOn.Value), DBNull.Value))
+                        .AddWithValue("@ManufactureBefore", If(ManufactureBefore.HasValue, CObj(ManufactureBefore.Value), DBNull.Value))
+                        .AddWithValue("@ManufactureCompletedOn", If(ManufactureCompletedOn.HasValue, CObj(ManufactureCompletedOn.Value), DBNull.Value))
+                        .AddWithValue("@IsPosted", IsPosted)
+                        .AddWithValue("@LastModifiedBy", Principal.CurrentPrincipal().UserName)
+                        .AddWithValue("@ApplicationKey", "Vision453609U")
+                        ' Batch and sequence numbers are sent only when posting.
+                        If IsPosted Then
+                            .AddWithValue("@BatchNo", BatchNo)
+                            .AddWithValue("@SequenceNo", SequenceNo)
+                        End If
+                        command.ExecuteNonQuery()
+
+                        _LastModifiedBy = Principal.CurrentPrincipal().UserName
+                        _LastModifiedDateTime = Convert.ToDateTime(modifiedParam.Value)
+                        If MyBase.IsNew Then
+                            LoadProperty(_IdProperty, Convert.ToInt32(idParam.Value))
+                            _CreatedBy = _LastModifiedBy
+                            _CreationDateTime = _LastModifiedDateTime
+                        End If
+                    End With
+                End Using
+
+                If IsPosted Then
+                    ManufactureOrder.UpdateQuantities(Me)
+                    ApplicationLog.WriteEntry(Id, Me.GetType(), ApplicationLogAction.Process)
+                    Core.ExtendedProperties.ExtendedPropertyList.ArchiveCustomFields(Me, [Enum].GetName(GetType(TransactionType), TransactionType))
+                    For Each ln As ManufactureIssueLine In Lines
+                        Core.ExtendedProperties.ExtendedPropertyList.ArchiveCustomFields(ln, String.Format("{0}Line", [Enum].GetName(GetType(TransactionType), TransactionType)))
+                    Next
+                Else
+                    ApplicationLog.WriteEntry(Id, Me.GetType(), If(MyBase.IsNew, ApplicationLogAction.Add, ApplicationLogAction.Edit))
+                End If
+
+                ' Children are saved after the header, so new lines and materials can use its Id.
+                Csla.DataPortal.UpdateChild(Lines, Me, IsPosted)
+                FieldManager.UpdateChildren(Me, IsPosted)
             End Using
         End Sub
 

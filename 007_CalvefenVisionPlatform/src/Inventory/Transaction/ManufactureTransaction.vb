@@ -818,6 +818,17 @@ Namespace Inventory.Transaction
 #End Region
 
         ''' <summary>
+        ''' Each manufacture document supplies its own short name, allowed source documents and
+        ''' data access for create, fetch, save and delete.
+        ''' </summary>
+        Protected MustOverride Function GetShortTransactionName() As String Implements IManufactureTransaction.GetShortTransactionName
+        Public MustOverride ReadOnly Property AllowedSourceTransactionTypes As List(Of TransactionType) Implements IManufactureTransaction.AllowedSourceTransactionTypes
+        Protected MustOverride Sub OnCreate()
+        Protected MustOverride Sub OnFetch(Id As Integer)
+        Protected MustOverride Sub OnInsertUpdate(IsPosted As Boolean)
+        Protected MustOverride Sub OnDelete(Id As Integer)
+
+        ''' <summary>
         ''' Clears key information, typically used to clone a transaction or create multiple copies
         ''' </summary>
         ''' <remarks></remarks>

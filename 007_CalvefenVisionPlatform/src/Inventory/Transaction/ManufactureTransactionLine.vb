@@ -1247,6 +1247,53 @@ Namespace Inventory.Transaction
 
 #End Region
 
+#Region " Inventory Postings "
+
+        ''' <summary>
+        ''' True when the line's product comes into stock (issue), False when it goes out (return).
+        ''' </summary>
+        Protected MustOverride ReadOnly Property StockIn As Boolean Implements IManufactureTransactionLine.StockIn
+
+        Protected MustOverride ReadOnly Property TrackingTransactionType As TransactionType Implements ITrackingTransactionLine.TransactionType
+
+        Private ReadOnly Property IExtendedProperty_ParentID As Integer Implements IExtendedProperty.ParentID
+            Get
+                Return Id
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The materials of this line, posted before the line itself.
+        ''' </summary>
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                If RootParent Is Nothing Then Return New List(Of IICTransactionLine)
+                Return RootParent.Materials.Where(Function(obj) obj.ManufactureTransactionLineId = Id).Cast(Of IICTransactionLine)().ToList
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The manufactured product at its stock value: into the destination location on an issue,
+        ''' out of the source location on a return. Orders move no stock.
+        ''' </summary>
+        Public ReadOnly Property InventoryPosting As IEnumerable(Of IPostICTransactionLine) Implements IICTransactionLine.InventoryPosting
+            Get
+                Dim result As New List(Of IPostICTransactionLine)
+                Dim root = RootParent
+                If root Is Nothing OrElse BaseQuantity = 0 OrElse TrackingTransactionType = TransactionType.ManufactureOrder Then Return result
+                If StockIn Then
+                    result.Add(ICPosting.NewObject(Product, DestinationLocation, StockValue, 0, StockValue, 0, BaseQuantity, 0,
+                                                   Description, root.TransactionNumber, root.TransactionReference, root.TransactionDate, TrackingTransactionType, Id))
+                Else
+                    result.Add(ICPosting.NewObject(Product, SourceLocation, 0, StockValue, 0, StockValue, 0, BaseQuantity,
+                                                   Description, root.TransactionNumber, root.TransactionReference, root.TransactionDate, TrackingTransactionType, Id))
+                End If
+                Return result
+            End Get
+        End Property
+
+#End Region
+
 #Region " Clone As New "
 
         Protected Overridable Sub CloneAsNew() Implements ICloneAsNew.CloneAsNew

@@ -375,7 +375,7 @@ Namespace Inventory.Transaction
             ValidationRules.AddRule(Of StockTransfer)(AddressOf DuplicateSerialNumbersExist, "Lines", 50)
         End Sub
 
-        Private Shared Function DuplicateSerialNumbersExist(target As StockTransfer, e As RuleArgs) As Boolean
+        Private Shared Function DuplicateSerialNumbersExist(target As StockTransfer, e As Csla.Validation.RuleArgs) As Boolean
 
             ' The check runs only on fetch and update, not on each edit, because it walks every
             ' serial number on every line.

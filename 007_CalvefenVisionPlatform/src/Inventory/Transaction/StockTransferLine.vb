@@ -919,6 +919,12 @@ Namespace Inventory.Transaction
 
 #Region " Stock Transfer Properties "
 
+        Public Overridable ReadOnly Property SourceLocationDetails() As LocationDetailInfo
+            Get
+                Return Nothing
+            End Get
+        End Property
+
         Public Overridable ReadOnly Property DestinationLocationDetails() As LocationDetailInfo Implements ITrackingTransactionLine.DestinationLocationDetails
             Get
                 Return Nothing

@@ -326,7 +326,7 @@ Namespace Inventory.Transaction
             Throw New NotImplementedException("Cannot create an empty stocktake, use the wizard factory instead")
         End Sub
 
-        Private Sub DataPortal_Create(ByVal criteria As StocktakeCriteria)
+        Private Overloads Sub DataPortal_Create(ByVal criteria As StocktakeCriteria)
 
             ' Both dates start as CountedOn. criteria.TransactionDate would give the same value,
             ' since the criteria constructor copies CountedOn into it.

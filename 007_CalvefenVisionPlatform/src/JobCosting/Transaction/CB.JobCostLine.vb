@@ -329,13 +329,13 @@ Namespace JobCosting.Transaction
 
 #Region " Properties "
 
-        Public ReadOnly Property BankAccount As Integer
+        Public ReadOnly Property BankAccount As Integer Implements IPostBKTransactionLine.BankAccount
             Get
                 Return Account
             End Get
         End Property
 
-        Public ReadOnly Property Credit As Decimal
+        Public ReadOnly Property Credit As Decimal Implements IPostBKTransactionLine.Credit
             Get
                 ' A zero quantity counts as a credit. Both sides return Cost in bank currency, not
                 ' BaseCost.
@@ -344,26 +344,26 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property Debit As Decimal
+        Public ReadOnly Property Debit As Decimal Implements IPostBKTransactionLine.Debit
             Get
                 If Quantity < 0 Then Return Cost
                 Return 0
             End Get
         End Property
 
-        Public Shadows ReadOnly Property Description As String
+        Public Shadows ReadOnly Property Description As String Implements IPostBKTransactionLine.Description
             Get
                 Return MyBase.Description
             End Get
         End Property
 
-        Public Shadows ReadOnly Property GroupReference As String
+        Public Shadows ReadOnly Property GroupReference As String Implements IPostBKTransactionLine.GroupReference
             Get
                 Return MyBase.GroupReference
             End Get
         End Property
 
-        Public ReadOnly Property ParentSourceId As Integer
+        Public ReadOnly Property ParentSourceId As Integer Implements IPostBKTransactionLine.ParentSourceId
             Get
                 Return RootParent.TransactionId
             End Get
@@ -375,19 +375,19 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property Presented As Boolean
+        Public ReadOnly Property Presented As Boolean Implements IPostBKTransactionLine.Presented
             Get
                 Return False ' Job costing bank lines don't allow the presented flag
             End Get
         End Property
 
-        Public Shadows ReadOnly Property Reference As String
+        Public Shadows ReadOnly Property Reference As String Implements IPostBKTransactionLine.Reference
             Get
                 Return MyBase.Reference
             End Get
         End Property
 
-        Public ReadOnly Property SourceId As Integer
+        Public ReadOnly Property SourceId As Integer Implements IPostBKTransactionLine.SourceId
             Get
                 Return Id
             End Get
@@ -396,7 +396,7 @@ Namespace JobCosting.Transaction
         ''' <summary>
         ''' Always the root's date; a line has no date of its own.
         ''' </summary>
-        Public ReadOnly Property TransactionDate As Date
+        Public ReadOnly Property TransactionDate As Date Implements IPostBKTransactionLine.TransactionDate
             Get
                 Return RootParent.TransactionDate
             End Get
@@ -406,7 +406,7 @@ Namespace JobCosting.Transaction
         ''' Bank postings are Payments, while ParentSourceTransactionType reports the source as
         ''' JobCost.
         ''' </summary>
-        Public ReadOnly Property TransactionType As TransactionType
+        Public ReadOnly Property TransactionType As TransactionType Implements IPostBKTransactionLine.TransactionType
             Get
                 Return Core.Enumerations.TransactionType.Payment
             End Get

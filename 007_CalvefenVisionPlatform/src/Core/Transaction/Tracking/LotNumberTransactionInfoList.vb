@@ -107,7 +107,7 @@ Namespace Core.Transaction.Tracking
             Else
                 ' The trailing comma is trimmed, so with both columns missing the message ends in
                 ' "LotNumber,Quantity".
-                Throw New Exception(System.String.Format("Error in import file. The following column(s) could not be found : {0}", missingColumns.Substring(0, missingColumns.Length - 1)))
+                Throw New System.Exception(System.String.Format("Error in import file. The following column(s) could not be found : {0}", missingColumns.Substring(0, missingColumns.Length - 1)))
             End If
 
         End Function
@@ -176,9 +176,9 @@ Namespace Core.Transaction.Tracking
                         UseByDate = Nothing
                         ' UseByDate is only read when the column exists, and otherwise stays
                         ' Nothing for every row.
-                        If useByDateInMissingColumns AndAlso Not reader.TryParseNullableDate("UseByDate", UseByDate) Then Throw New Exception("UseByDate is not a valid date")
+                        If useByDateInMissingColumns AndAlso Not reader.TryParseNullableDate("UseByDate", UseByDate) Then Throw New System.Exception("UseByDate is not a valid date")
                         Dim quantity As Decimal = 0D
-                        If Not reader.TryParseDecimal("Quantity", quantity) Then Throw New Exception("Quantity is not valid")
+                        If Not reader.TryParseDecimal("Quantity", quantity) Then Throw New System.Exception("Quantity is not valid")
 
                         ' Rows with a blank lot number or a zero quantity are dropped without an
                         ' error, and they are still removed from the table.
@@ -199,7 +199,7 @@ Namespace Core.Transaction.Tracking
                         ' with their messages.
                         LotNumbers.Rows.RemoveAt(index)
 
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         ' The failed row keeps its data and gets the message in the Error column,
                         ' and index moves past it to the row the reader reaches next.
                         LotNumbers.Rows(index)(columnError) = String.Format("{0}", ex.Message)

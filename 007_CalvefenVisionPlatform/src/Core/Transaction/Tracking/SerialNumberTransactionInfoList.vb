@@ -32,7 +32,7 @@ Namespace Core.Transaction.Tracking
         ''' </summary>
         Public ReadOnly Property ValidCount() As Integer
             Get
-                Return Me.Count(Function(s) s.IsValid)
+                Return Enumerable.Count(Me, Function(s) s.IsValid)
             End Get
         End Property
 
@@ -51,21 +51,21 @@ Namespace Core.Transaction.Tracking
         Public Shadows Sub AddRange(ByVal range As SerialNumberTransactionInfoList)
 
             RaiseListChangedEvents = False
-            For Each item In range
-                If Not (item.SourceId > 0 AndAlso Me.Any(Function(o) o.SourceId = item.SourceId)) Then
-                    MyBase.Add(item)
+            For Each serial In range
+                If Not (serial.SourceId > 0 AndAlso Me.Any(Function(o) o.SourceId = serial.SourceId)) Then
+                    MyBase.Add(serial)
                 End If
 
                 ' Remove item from deleted list if it  is there
-                If item.SourceId <> Nothing Then
-                    Dim DeletedItem = DeletedList.FirstOrDefault(Function(o) o.SourceId = item.SourceId)
+                If serial.SourceId <> Nothing Then
+                    Dim DeletedItem = DeletedList.FirstOrDefault(Function(o) o.SourceId = serial.SourceId)
                     If DeletedItem IsNot Nothing Then
                         DeletedList.Remove(DeletedItem)
                     End If
                 End If
 
-                If Me.RootParent.TrackingTransactionLine.TransactionType = TransactionType.Stocktake AndAlso item.SourceId <= 0 Then
-                    Me.RootParent.SerialCostTrackingNewNumbers.Add(item)
+                If Me.RootParent.TrackingTransactionLine.TransactionType = TransactionType.Stocktake AndAlso serial.SourceId <= 0 Then
+                    Me.RootParent.SerialCostTrackingNewNumbers.Add(serial)
                 End If
             Next
             RaiseListChangedEvents = True
@@ -116,7 +116,7 @@ Namespace Core.Transaction.Tracking
             If String.IsNullOrWhiteSpace(ErrorString) Then
                 Succeed = True
             Else
-                Throw New Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", ErrorString.Substring(0, ErrorString.Length - 1)))
+                Throw New System.Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", ErrorString.Substring(0, ErrorString.Length - 1)))
             End If
 
             Return Succeed
@@ -272,7 +272,7 @@ Namespace Core.Transaction.Tracking
                             Me.Add(SerialNumberTransactionInfo.GetObject(SerialNumberString, 0))
                         End If
                         SerialNumbers.Rows.RemoveAt(RowIndex)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         SerialNumbers.Rows(RowIndex).Item(ErrorColumn) = String.Format("{0}", ex.Message)
                         RowIndex += 1
                     End Try
