@@ -3,6 +3,8 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.ComponentModel.DataAnnotations;
+using ValidationException = Csla.Validation.ValidationException;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Runtime.Serialization;
@@ -18,9 +20,6 @@ namespace Csla.Core
         void MarkAsChild();
         void MarkNew();
         void MarkOld();
-        void Invoke(DataPortalEventArgs e);
-        void InvokeComplete(DataPortalEventArgs e);
-        void InvokeError(DataPortalEventArgs e, Exception ex);
     }
 
     /// <summary>Registered-property storage shared by editable and read-only objects.</summary>
@@ -122,7 +121,7 @@ namespace Csla.Core
     /// <summary>An editable business object: state, rules, children and n-level undo.</summary>
     [Serializable]
     public abstract class BusinessBase : ManagedObjectBase, IEditableBusinessObject, IParent, IDataPortalTarget, IUndoable,
-        INotifyPropertyChanging, IDataErrorInfo, IEditableObject, ICloneable, ISavable
+        INotifyPropertyChanging, IEditableObject, ICloneable, ISavable
     {
         private bool _isNew = true;
         private bool _isDirty = true;
@@ -134,9 +133,6 @@ namespace Csla.Core
         private readonly Stack<object[]> _undoStates = new Stack<object[]>();
         [NonSerialized] private ValidationRules _validationRules;
         [NonSerialized] private IParent _parent;
-        [NonSerialized] private PropertyChangedEventHandler _propertyChanged;
-        [NonSerialized] private PropertyChangingEventHandler _propertyChanging;
-        [NonSerialized] private EventHandler<ChildChangedEventArgs> _childChanged;
 
         protected BusinessBase() { }
 
@@ -158,7 +154,37 @@ namespace Csla.Core
 
         internal virtual ValidationRules CreateValidationRules(BrokenRulesCollection brokenRules) { return new ValidationRules(this, brokenRules); }
 
-        protected virtual void AddBusinessRules() { }
+        private static readonly Dictionary<Type, List<Tuple<System.Reflection.PropertyInfo, ValidationAttribute>>> _annotations =
+            new Dictionary<Type, List<Tuple<System.Reflection.PropertyInfo, ValidationAttribute>>>();
+
+        /// <summary>The base rules: one rule for each validation attribute (Required, StringLength, Range …) on the
+        /// object's properties, broken with the attribute's message.</summary>
+        protected virtual void AddBusinessRules()
+        {
+            List<Tuple<System.Reflection.PropertyInfo, ValidationAttribute>> list;
+            lock (_annotations)
+            {
+                if (!_annotations.TryGetValue(GetType(), out list))
+                    _annotations[GetType()] = list = GetType().GetProperties()
+                        .SelectMany(p => p.GetCustomAttributes(typeof(ValidationAttribute), true).Cast<ValidationAttribute>().Select(a => Tuple.Create(p, a))).ToList();
+            }
+            var registered = FieldManager.GetRegisteredProperties();
+            foreach (var item in list)
+            {
+                var property = item.Item1;
+                var attribute = item.Item2;
+                var info = registered.FirstOrDefault(p => p.Name == property.Name);
+                var args = new RuleArgs(property.Name, info == null ? property.Name : info.FriendlyName);
+                ValidationRules.Add(attribute.GetType().Name, (target, e) =>
+                {
+                    var context = new ValidationContext(target, null, null) { MemberName = e.PropertyName, DisplayName = e.PropertyFriendlyName };
+                    var result = attribute.GetValidationResult(property.GetValue(target, null), context);
+                    if (result == ValidationResult.Success) return true;
+                    e.Description = result.ErrorMessage;
+                    return false;
+                }, args, 0);
+            }
+        }
 
         [Browsable(false)]
         public virtual BrokenRulesCollection BrokenRulesCollection { get { return _brokenRules; } }
@@ -312,56 +338,34 @@ namespace Csla.Core
         void IDataPortalTarget.MarkNew() { MarkNew(); }
         void IDataPortalTarget.MarkOld() { MarkOld(); }
 
-        void IDataPortalTarget.Invoke(DataPortalEventArgs e)
+        /// <summary>Runs the DataPortal_/Child_ OnDataPortalInvoke hooks: stage 0 before, 1 after, 2 on error.</summary>
+        internal void PortalEvent(DataPortalEventArgs e, int stage, Exception ex)
         {
-            if (IsChild) Child_OnDataPortalInvoke(e); else DataPortal_OnDataPortalInvoke(e);
-        }
-
-        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e)
-        {
-            if (IsChild) Child_OnDataPortalInvokeComplete(e); else DataPortal_OnDataPortalInvokeComplete(e);
-        }
-
-        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex)
-        {
-            if (IsChild) Child_OnDataPortalException(e, ex); else DataPortal_OnDataPortalException(e, ex);
+            if (stage == 0) { if (IsChild) Child_OnDataPortalInvoke(e); else DataPortal_OnDataPortalInvoke(e); }
+            else if (stage == 1) { if (IsChild) Child_OnDataPortalInvokeComplete(e); else DataPortal_OnDataPortalInvokeComplete(e); }
+            else if (IsChild) Child_OnDataPortalException(e, ex); else DataPortal_OnDataPortalException(e, ex);
         }
 
         #endregion
 
         #region Events and children
 
-        public event PropertyChangedEventHandler PropertyChanged
-        {
-            add { _propertyChanged = (PropertyChangedEventHandler)Delegate.Combine(_propertyChanged, value); }
-            remove { _propertyChanged = (PropertyChangedEventHandler)Delegate.Remove(_propertyChanged, value); }
-        }
+        [field: NonSerialized]
+        public event PropertyChangedEventHandler PropertyChanged;
 
-        public event PropertyChangingEventHandler PropertyChanging
-        {
-            add { _propertyChanging = (PropertyChangingEventHandler)Delegate.Combine(_propertyChanging, value); }
-            remove { _propertyChanging = (PropertyChangingEventHandler)Delegate.Remove(_propertyChanging, value); }
-        }
+        [field: NonSerialized]
+        public event PropertyChangingEventHandler PropertyChanging;
 
-        public event EventHandler<ChildChangedEventArgs> ChildChanged
-        {
-            add { _childChanged = (EventHandler<ChildChangedEventArgs>)Delegate.Combine(_childChanged, value); }
-            remove { _childChanged = (EventHandler<ChildChangedEventArgs>)Delegate.Remove(_childChanged, value); }
-        }
+        [field: NonSerialized]
+        public event EventHandler<ChildChangedEventArgs> ChildChanged;
 
-        protected virtual void OnPropertyChanged(string propertyName)
-        {
-            _propertyChanged?.Invoke(this, new PropertyChangedEventArgs(propertyName));
-        }
+        protected virtual void OnPropertyChanged(string propertyName) { PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(propertyName)); }
 
-        protected virtual void OnPropertyChanging(string propertyName)
-        {
-            _propertyChanging?.Invoke(this, new PropertyChangingEventArgs(propertyName));
-        }
+        protected virtual void OnPropertyChanging(string propertyName) { PropertyChanging?.Invoke(this, new PropertyChangingEventArgs(propertyName)); }
 
         protected virtual void OnUnknownPropertyChanged() { OnPropertyChanged(string.Empty); }
 
-        protected virtual void OnChildChanged(ChildChangedEventArgs e) { _childChanged?.Invoke(this, e); }
+        protected virtual void OnChildChanged(ChildChangedEventArgs e) { ChildChanged?.Invoke(this, e); }
 
         internal override void OnFieldStored(object oldValue, object newValue)
         {
@@ -509,24 +513,6 @@ namespace Csla.Core
 
         #endregion
 
-        #region IDataErrorInfo
-
-        string IDataErrorInfo.Error
-        {
-            get { return IsSelfValid ? string.Empty : string.Join(Environment.NewLine, _brokenRules.Where(r => r.Severity == RuleSeverity.Error).Select(r => r.Description)); }
-        }
-
-        string IDataErrorInfo.this[string columnName]
-        {
-            get
-            {
-                var rule = _brokenRules.GetFirstBrokenRule(columnName);
-                return rule == null ? string.Empty : rule.Description;
-            }
-        }
-
-        #endregion
-
         /// <summary>Registers a property for objectType (callers outside the type's own class).</summary>
         public static PropertyInfo<P> RegisterProperty<P>(Type objectType, PropertyInfo<P> info)
         {
@@ -556,6 +542,16 @@ namespace Csla
         protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, P defaultValue)
         {
             return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, object>> property)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property)));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, P defaultValue)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), null, defaultValue));
         }
 
         protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, RelationshipTypes relationship)

@@ -52,6 +52,20 @@ namespace Csla.Data
 
         public int RefCount { get { return _refCount; } }
 
+        /// <summary>A manager seen through its connection only; disposing it releases the manager.</summary>
+        public sealed class ManagedConnection : IDisposable
+        {
+            private readonly ConnectionManager<C> _manager;
+
+            internal ManagedConnection(ConnectionManager<C> manager) { _manager = manager; }
+
+            public C Connection { get { return _manager.Connection; } }
+
+            public void Dispose() { _manager.Dispose(); }
+        }
+
+        public static implicit operator ManagedConnection(ConnectionManager<C> manager) { return new ManagedConnection(manager); }
+
         public void Dispose()
         {
             if (_refCount == 0) return;
@@ -76,7 +90,6 @@ namespace Csla.Data
         public virtual object GetValue(int i) { return DataReader.IsDBNull(i) ? null : DataReader.GetValue(i); }
         public virtual int GetInt32(string name) { return GetInt32(GetOrdinal(name)); }
         public virtual int GetInt32(int i) { return DataReader.IsDBNull(i) ? 0 : DataReader.GetInt32(i); }
-        public virtual double GetDouble(string name) { return GetDouble(GetOrdinal(name)); }
         public virtual double GetDouble(int i) { return DataReader.IsDBNull(i) ? 0 : DataReader.GetDouble(i); }
         public virtual SmartDate GetSmartDate(string name) { return GetSmartDate(GetOrdinal(name), true); }
         public virtual SmartDate GetSmartDate(int i) { return GetSmartDate(i, true); }
@@ -85,7 +98,6 @@ namespace Csla.Data
         {
             return DataReader.IsDBNull(i) ? new SmartDate(minIsEmpty) : new SmartDate(DataReader.GetDateTime(i), minIsEmpty);
         }
-        public virtual Guid GetGuid(string name) { return GetGuid(GetOrdinal(name)); }
         public virtual Guid GetGuid(int i) { return DataReader.IsDBNull(i) ? Guid.Empty : DataReader.GetGuid(i); }
         public virtual bool Read() { return DataReader.Read(); }
         public virtual bool NextResult() { return DataReader.NextResult(); }
@@ -101,28 +113,22 @@ namespace Csla.Data
         {
             return DataReader.IsDBNull(i) ? 0 : DataReader.GetBytes(i, fieldOffset, buffer, bufferOffset, length);
         }
-        public virtual char GetChar(string name) { return GetChar(GetOrdinal(name)); }
         public virtual char GetChar(int i) { return DataReader.IsDBNull(i) ? char.MinValue : DataReader.GetChar(i); }
-        public virtual long GetChars(string name, long fieldOffset, char[] buffer, int bufferOffset, int length) { return GetChars(GetOrdinal(name), fieldOffset, buffer, bufferOffset, length); }
         public virtual long GetChars(int i, long fieldOffset, char[] buffer, int bufferOffset, int length)
         {
             return DataReader.IsDBNull(i) ? 0 : DataReader.GetChars(i, fieldOffset, buffer, bufferOffset, length);
         }
         public virtual IDataReader GetData(string name) { return GetData(GetOrdinal(name)); }
         public virtual IDataReader GetData(int i) { return DataReader.GetData(i); }
-        public virtual string GetDataTypeName(string name) { return GetDataTypeName(GetOrdinal(name)); }
         public virtual string GetDataTypeName(int i) { return DataReader.GetDataTypeName(i); }
         public virtual DateTime GetDateTime(string name) { return GetDateTime(GetOrdinal(name)); }
         public virtual DateTime GetDateTime(int i) { return DataReader.IsDBNull(i) ? DateTime.MinValue : DataReader.GetDateTime(i); }
         public virtual decimal GetDecimal(string name) { return GetDecimal(GetOrdinal(name)); }
         public virtual decimal GetDecimal(int i) { return DataReader.IsDBNull(i) ? 0m : DataReader.GetDecimal(i); }
-        public virtual Type GetFieldType(string name) { return GetFieldType(GetOrdinal(name)); }
         public virtual Type GetFieldType(int i) { return DataReader.GetFieldType(i); }
-        public virtual float GetFloat(string name) { return GetFloat(GetOrdinal(name)); }
         public virtual float GetFloat(int i) { return DataReader.IsDBNull(i) ? 0f : DataReader.GetFloat(i); }
         public virtual short GetInt16(string name) { return GetInt16(GetOrdinal(name)); }
         public virtual short GetInt16(int i) { return DataReader.IsDBNull(i) ? (short)0 : DataReader.GetInt16(i); }
-        public virtual long GetInt64(string name) { return GetInt64(GetOrdinal(name)); }
         public virtual long GetInt64(int i) { return DataReader.IsDBNull(i) ? 0L : DataReader.GetInt64(i); }
         public virtual string GetName(int i) { return DataReader.GetName(i); }
         public int GetOrdinal(string name) { return DataReader.GetOrdinal(name); }

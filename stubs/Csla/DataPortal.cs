@@ -68,8 +68,6 @@ namespace Csla
 
         public static T Create<T>(object criteria) { return (T)Run(typeof(T), null, DataPortalOperations.Create, "DataPortal_Create", new[] { criteria }); }
 
-        public static object Create(object criteria) { return Run(TypeOf(criteria), null, DataPortalOperations.Create, "DataPortal_Create", new[] { criteria }); }
-
         public static T Fetch<T>() { return (T)Run(typeof(T), null, DataPortalOperations.Fetch, "DataPortal_Fetch", NoArgs); }
 
         public static T Fetch<T>(object criteria) { return (T)Run(typeof(T), null, DataPortalOperations.Fetch, "DataPortal_Fetch", new[] { criteria }); }
@@ -105,10 +103,6 @@ namespace Csla
 
         public static void BeginFetch<T>(object criteria, EventHandler<DataPortalResult<T>> callback) { Begin(callback, () => Fetch<T>(criteria)); }
 
-        public static void BeginCreate<T>(EventHandler<DataPortalResult<T>> callback) { Begin(callback, () => Create<T>()); }
-
-        public static void BeginCreate<T>(object criteria, EventHandler<DataPortalResult<T>> callback) { Begin(callback, () => Create<T>(criteria)); }
-
         /// <summary>Runs the call on a worker thread under the caller's principal, then calls back with the result or error.</summary>
         private static void Begin<T>(EventHandler<DataPortalResult<T>> callback, Func<T> call)
         {
@@ -137,25 +131,25 @@ namespace Csla
         {
             var target = obj ?? Activator.CreateInstance(objectType, true);
             var portalTarget = target as IDataPortalTarget;
+            var bo = target as Core.BusinessBase;
             var e = new DataPortalEventArgs(operation, objectType);
             try
             {
-                portalTarget?.Invoke(e);
+                bo?.PortalEvent(e, 0, null);
                 if (operation == DataPortalOperations.Create) portalTarget?.MarkNew();
                 if (method != null) CallMethod(target, method, args, false);
                 if (operation == DataPortalOperations.Fetch) portalTarget?.MarkOld();
                 if (operation == DataPortalOperations.Update && portalTarget != null)
                 {
-                    var bo = target as Core.BusinessBase;
                     if (bo != null && bo.IsDeleted) portalTarget.MarkNew(); else portalTarget.MarkOld();
                 }
-                portalTarget?.InvokeComplete(e);
+                bo?.PortalEvent(e, 1, null);
                 return target;
             }
             catch (Exception ex)
             {
                 var inner = Unwrap(ex);
-                try { portalTarget?.InvokeError(e, inner); } catch { }
+                try { bo?.PortalEvent(e, 2, inner); } catch { }
                 throw new DataPortalException(string.Format("DataPortal.{0} failed ({1})", operation, inner.Message), inner, target);
             }
         }
@@ -200,7 +194,7 @@ namespace Csla
             }
             if (bo.IsDeleted)
             {
-                if (!bo.IsNew) RunChild(child, DataPortalOperations.Delete, "Child_DeleteSelf", parameters, true);
+                if (!bo.IsNew) RunChild(child, DataPortalOperations.Update, "Child_DeleteSelf", parameters, true);
                 target.MarkNew();
             }
             else
@@ -212,18 +206,18 @@ namespace Csla
 
         private static void RunChild(object child, DataPortalOperations operation, string method, object[] args, bool allowParameterless)
         {
-            var target = child as IDataPortalTarget;
+            var bo = child as Core.BusinessBase;
             var e = new DataPortalEventArgs(operation, child.GetType());
             try
             {
-                target?.Invoke(e);
+                bo?.PortalEvent(e, 0, null);
                 CallMethod(child, method, args ?? NoArgs, allowParameterless);
-                target?.InvokeComplete(e);
+                bo?.PortalEvent(e, 1, null);
             }
             catch (Exception ex)
             {
                 var inner = Unwrap(ex);
-                try { target?.InvokeError(e, inner); } catch { }
+                try { bo?.PortalEvent(e, 2, inner); } catch { }
                 if (inner == ex) throw;
                 System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(inner).Throw();
             }
@@ -244,7 +238,7 @@ namespace Csla
         private static void CallMethod(object target, string name, object[] args, bool allowParameterless)
         {
             var method = FindMethod(target.GetType(), name, args, out object[] callArgs);
-            if (method == null && allowParameterless && args.Length > 0) method = FindMethod(target.GetType(), name, NoArgs, out callArgs);
+            if (method == null && allowParameterless && args.Length > 0) method = FindMethod(target.GetType(), name, NoArgs, out callArgs, true);
             if (method == null)
                 throw new NotSupportedException(string.Format("{0}.{1} is not implemented for these arguments", target.GetType().FullName, name));
             var transactional = (TransactionalAttribute)Attribute.GetCustomAttribute(method, typeof(TransactionalAttribute), true);
@@ -273,14 +267,16 @@ namespace Csla
             }
         }
 
-        private static MethodInfo FindMethod(Type type, string name, object[] args, out object[] callArgs)
+        private static MethodInfo FindMethod(Type type, string name, object[] args, out object[] callArgs, bool ownOnly = false)
         {
             const BindingFlags flags = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.DeclaredOnly;
             for (var t = type; t != null; t = t.BaseType)
             {
-                MethodInfo best = null;
+                // The stand-in's own empty Child_XYZ bodies are not a match for a parameterless fallback.
+                if (ownOnly && t.Assembly == typeof(DataPortal).Assembly) break;
+                MethodInfo best = null, paramsMethod = null;
+                object[] bestArgs = null;
                 int bestScore = -1;
-                MethodInfo paramsMethod = null;
                 foreach (var m in t.GetMethods(flags).Where(m => m.Name == name))
                 {
                     var ps = m.GetParameters();
@@ -289,25 +285,26 @@ namespace Csla
                         paramsMethod = m;
                         continue;
                     }
-                    if (ps.Length != args.Length) continue;
+                    if (ps.Length < args.Length || ps.Skip(args.Length).Any(p => !p.IsOptional)) continue;
                     int score = 0;
                     bool ok = true;
-                    for (int i = 0; i < ps.Length && ok; i++)
+                    for (int i = 0; i < args.Length && ok; i++)
                     {
                         var pt = ps[i].ParameterType;
                         if (args[i] == null) ok = !pt.IsValueType || Nullable.GetUnderlyingType(pt) != null;
                         else if (pt.IsInstanceOfType(args[i])) score += Depth(pt);
                         else ok = false;
                     }
-                    if (ok && score > bestScore)
+                    if (ok && (score > bestScore || (score == bestScore && ps.Length < best.GetParameters().Length)))
                     {
                         best = m;
                         bestScore = score;
+                        bestArgs = args.Concat(ps.Skip(args.Length).Select(p => p.DefaultValue)).ToArray();
                     }
                 }
                 if (best != null)
                 {
-                    callArgs = args;
+                    callArgs = bestArgs;
                     return best;
                 }
                 if (paramsMethod != null)

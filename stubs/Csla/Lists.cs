@@ -30,7 +30,6 @@ namespace Csla.Core
         {
             AllowEdit = false;
             AllowNew = false;
-            AllowRemove = false;
         }
 
         public bool IsReadOnly
@@ -47,10 +46,7 @@ namespace Csla.Core
         protected override void ClearItems()
         {
             CheckWritable();
-            var allowRemove = AllowRemove;
-            AllowRemove = true;
             base.ClearItems();
-            AllowRemove = allowRemove;
         }
 
         protected override void InsertItem(int index, C item)
@@ -62,22 +58,13 @@ namespace Csla.Core
         protected override void RemoveItem(int index)
         {
             CheckWritable();
-            var allowRemove = AllowRemove;
-            AllowRemove = true;
             base.RemoveItem(index);
-            AllowRemove = allowRemove;
         }
 
         protected override void SetItem(int index, C item)
         {
             CheckWritable();
             base.SetItem(index, item);
-        }
-
-        protected override object AddNewCore()
-        {
-            CheckWritable();
-            return base.AddNewCore();
         }
     }
 }
@@ -86,27 +73,17 @@ namespace Csla
 {
     /// <summary>A read-only list of read-only children.</summary>
     [Serializable]
-    public abstract class ReadOnlyListBase<T, C> : ReadOnlyBindingList<C>, IDataPortalTarget, ICloneable where T : ReadOnlyListBase<T, C>
+    public abstract class ReadOnlyListBase<T, C> : ReadOnlyBindingList<C>, ICloneable where T : ReadOnlyListBase<T, C>
     {
         public T Clone() { return (T)ObjectCloner.Clone(this); }
 
         object ICloneable.Clone() { return Clone(); }
 
-        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
-
-        void IDataPortalTarget.MarkAsChild() { }
-        void IDataPortalTarget.MarkNew() { }
-        void IDataPortalTarget.MarkOld() { }
-        void IDataPortalTarget.Invoke(DataPortalEventArgs e) { DataPortal_OnDataPortalInvoke(e); }
-        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e) { DataPortal_OnDataPortalInvokeComplete(e); }
-        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex) { DataPortal_OnDataPortalException(e, ex); }
     }
 
     /// <summary>A read-only list of key/value pairs.</summary>
     [Serializable]
-    public abstract class NameValueListBase<K, V> : ReadOnlyBindingList<NameValueListBase<K, V>.NameValuePair>, IDataPortalTarget, ICloneable
+    public abstract class NameValueListBase<K, V> : ReadOnlyBindingList<NameValueListBase<K, V>.NameValuePair>, ICloneable
     {
         [Serializable]
         public class NameValuePair
@@ -138,33 +115,12 @@ namespace Csla
             return item == null ? default(V) : item.Value;
         }
 
-        /// <summary>The key for a value, or the type's default when the value is not in the list.</summary>
-        public K Key(V value)
-        {
-            var item = GetItemByValue(value);
-            return item == null ? default(K) : item.Key;
-        }
-
         public bool ContainsKey(K key) { return GetItemByKey(key) != null; }
-
-        public bool ContainsValue(V value) { return GetItemByValue(value) != null; }
 
         public NameValuePair GetItemByKey(K key) { return this.FirstOrDefault(i => Equals(i.Key, key)); }
 
-        public NameValuePair GetItemByValue(V value) { return this.FirstOrDefault(i => Equals(i.Value, value)); }
-
         public object Clone() { return ObjectCloner.Clone(this); }
 
-        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
-
-        void IDataPortalTarget.MarkAsChild() { }
-        void IDataPortalTarget.MarkNew() { }
-        void IDataPortalTarget.MarkOld() { }
-        void IDataPortalTarget.Invoke(DataPortalEventArgs e) { DataPortal_OnDataPortalInvoke(e); }
-        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e) { DataPortal_OnDataPortalInvokeComplete(e); }
-        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex) { DataPortal_OnDataPortalException(e, ex); }
     }
 
     /// <summary>An editable list of editable children; removed children wait in DeletedList until saved.</summary>
@@ -176,7 +132,6 @@ namespace Csla
         private bool _isChild;
         private readonly Stack<Tuple<List<C>, List<C>>> _undoStates = new Stack<Tuple<List<C>, List<C>>>();
         [NonSerialized] private IParent _parent;
-        [NonSerialized] private EventHandler<ChildChangedEventArgs> _childChanged;
 
         protected BusinessListBase()
         {
@@ -208,21 +163,6 @@ namespace Csla
         void IDataPortalTarget.MarkAsChild() { MarkAsChild(); }
         void IDataPortalTarget.MarkNew() { }
         void IDataPortalTarget.MarkOld() { }
-
-        void IDataPortalTarget.Invoke(DataPortalEventArgs e)
-        {
-            if (IsChild) Child_OnDataPortalInvoke(e); else DataPortal_OnDataPortalInvoke(e);
-        }
-
-        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e)
-        {
-            if (IsChild) Child_OnDataPortalInvokeComplete(e); else DataPortal_OnDataPortalInvokeComplete(e);
-        }
-
-        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex)
-        {
-            if (IsChild) Child_OnDataPortalException(e, ex); else DataPortal_OnDataPortalException(e, ex);
-        }
 
         #endregion
 
@@ -275,13 +215,10 @@ namespace Csla
 
         #region Child events
 
-        public event EventHandler<ChildChangedEventArgs> ChildChanged
-        {
-            add { _childChanged = (EventHandler<ChildChangedEventArgs>)Delegate.Combine(_childChanged, value); }
-            remove { _childChanged = (EventHandler<ChildChangedEventArgs>)Delegate.Remove(_childChanged, value); }
-        }
+        [field: NonSerialized]
+        public event EventHandler<ChildChangedEventArgs> ChildChanged;
 
-        protected virtual void OnChildChanged(ChildChangedEventArgs e) { _childChanged?.Invoke(this, e); }
+        protected virtual void OnChildChanged(ChildChangedEventArgs e) { ChildChanged?.Invoke(this, e); }
 
         private void Hook(C item)
         {
@@ -390,13 +327,7 @@ namespace Csla
 
         protected virtual void DataPortal_Create() { }
         protected virtual void DataPortal_Update() { throw new NotSupportedException("Update is not supported by this list"); }
-        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
         protected virtual void Child_Create() { }
-        protected virtual void Child_OnDataPortalInvoke(DataPortalEventArgs e) { }
-        protected virtual void Child_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
-        protected virtual void Child_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
 
         /// <summary>Saves the deleted children, then every dirty child, through the child data portal.</summary>
         protected virtual void Child_Update(params object[] parameters)

@@ -9,7 +9,7 @@ namespace Csla
 {
     /// <summary>A read-only business object: managed properties that only its own code loads.</summary>
     [Serializable]
-    public abstract class ReadOnlyBase<T> : ManagedObjectBase, IReadOnlyObject, IDataPortalTarget, ICloneable where T : ReadOnlyBase<T>
+    public abstract class ReadOnlyBase<T> : ManagedObjectBase, IReadOnlyObject, ICloneable where T : ReadOnlyBase<T>
     {
         protected static PropertyInfo<P> RegisterProperty<P>(PropertyInfo<P> info) { return PropertyInfoManager.RegisterProperty(typeof(T), info); }
 
@@ -26,6 +26,16 @@ namespace Csla
         protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, string friendlyName, P defaultValue)
         {
             return RegisterProperty(new PropertyInfo<P>(PropertyName(property), friendlyName, defaultValue));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, object>> property)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property)));
+        }
+
+        protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, P defaultValue)
+        {
+            return RegisterProperty(new PropertyInfo<P>(PropertyName(property), null, defaultValue));
         }
 
         protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property, RelationshipTypes relationship)
@@ -47,33 +57,14 @@ namespace Csla
 
         object ICloneable.Clone() { return Clone(); }
 
-        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
-
-        void IDataPortalTarget.MarkAsChild() { }
-        void IDataPortalTarget.MarkNew() { }
-        void IDataPortalTarget.MarkOld() { }
-        void IDataPortalTarget.Invoke(DataPortalEventArgs e) { DataPortal_OnDataPortalInvoke(e); }
-        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e) { DataPortal_OnDataPortalInvokeComplete(e); }
-        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex) { DataPortal_OnDataPortalException(e, ex); }
     }
 
     /// <summary>A command run through the data portal's DataPortal_Execute.</summary>
     [Serializable]
-    public abstract class CommandBase : IDataPortalTarget
+    public abstract class CommandBase
     {
         protected virtual void DataPortal_Execute() { throw new NotSupportedException("Execute is not supported by this command"); }
-        protected virtual void DataPortal_OnDataPortalInvoke(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalInvokeComplete(DataPortalEventArgs e) { }
-        protected virtual void DataPortal_OnDataPortalException(DataPortalEventArgs e, Exception ex) { }
 
-        void IDataPortalTarget.MarkAsChild() { }
-        void IDataPortalTarget.MarkNew() { }
-        void IDataPortalTarget.MarkOld() { }
-        void IDataPortalTarget.Invoke(DataPortalEventArgs e) { DataPortal_OnDataPortalInvoke(e); }
-        void IDataPortalTarget.InvokeComplete(DataPortalEventArgs e) { DataPortal_OnDataPortalInvokeComplete(e); }
-        void IDataPortalTarget.InvokeError(DataPortalEventArgs e, Exception ex) { DataPortal_OnDataPortalException(e, ex); }
     }
 
     /// <summary>Criteria passed to the data portal; ObjectType names the business type when known.</summary>

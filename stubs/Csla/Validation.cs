@@ -6,6 +6,7 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Csla.Core;
+using Microsoft.VisualBasic.CompilerServices;
 
 namespace Csla.Validation
 {
@@ -161,7 +162,12 @@ namespace Csla.Validation
 
         private void Add(Delegate handler, Func<object, RuleArgs, bool> invoke, RuleArgs args, int priority)
         {
-            var name = string.Format("rule://{0}/{1}", handler.Method.Name, args.PropertyName);
+            Add(handler.Method.Name, invoke, args, priority);
+        }
+
+        internal void Add(string ruleName, Func<object, RuleArgs, bool> invoke, RuleArgs args, int priority)
+        {
+            var name = string.Format("rule://{0}/{1}", ruleName, args.PropertyName);
             _rules.Add(new Rule { Name = name, Invoke = invoke, Args = args, Priority = priority, Order = _rules.Count });
         }
 
@@ -269,11 +275,6 @@ namespace Csla.Validation
         public BrokenRulesCollection GetBrokenRules() { return _broken; }
 
         public bool IsValid { get { return _broken.ErrorCount == 0; } }
-
-        public string[] GetRuleDescriptions()
-        {
-            return _rules.Select(r => r.Name).ToArray();
-        }
     }
 
     /// <summary>The rules of a business object of type T: handlers may take the target as T.</summary>
@@ -290,9 +291,36 @@ namespace Csla.Validation
         public void AddRule<R>(RuleHandler<T, R> handler, R args) where R : RuleArgs { AddRule<T, R>(handler, args); }
         public void AddRule<R>(RuleHandler<T, R> handler, R args, int priority) where R : RuleArgs { AddRule<T, R>(handler, args, priority); }
     }
+}
 
-    /// <summary>Ready-made rules that read the property by name from the target.</summary>
-    public static class CommonRules
+namespace Csla.Validation.CommonRules
+{
+    public class MaxLengthRuleArgs : RuleArgs
+    {
+        public MaxLengthRuleArgs(string propertyName, int maxLength) : base(propertyName) { MaxLength = maxLength; }
+        public MaxLengthRuleArgs(IPropertyInfo propertyInfo, int maxLength) : base(propertyInfo) { MaxLength = maxLength; }
+        public int MaxLength { get; }
+    }
+
+    public class RegExRuleArgs : RuleArgs
+    {
+        public RegExRuleArgs(string propertyName, string regex) : base(propertyName) { RegEx = new Regex(regex); }
+        public RegExRuleArgs(IPropertyInfo propertyInfo, string regex) : base(propertyInfo) { RegEx = new Regex(regex); }
+        public RegExRuleArgs(string propertyName, Regex regex) : base(propertyName) { RegEx = regex; }
+        public Regex RegEx { get; }
+    }
+
+    public class IntegerMinValueRuleArgs : RuleArgs
+    {
+        public IntegerMinValueRuleArgs(string propertyName, int minValue) : base(propertyName) { MinValue = minValue; }
+        public IntegerMinValueRuleArgs(IPropertyInfo propertyInfo, int minValue) : base(propertyInfo) { MinValue = minValue; }
+        public int MinValue { get; }
+    }
+
+    /// <summary>Ready-made rules that read the property by name from the target. A VB module, so its rules
+    /// are reached as Csla.Validation.CommonRules.X while the platform's own CommonRules class keeps its name.</summary>
+    [StandardModule]
+    public static class CommonRulesModule
     {
         private static object Value(object target, RuleArgs e) { return Utilities.CallByName(target, e.PropertyName, CallType.Get); }
 
@@ -304,13 +332,6 @@ namespace Csla.Validation
                 return false;
             }
             return true;
-        }
-
-        public class MaxLengthRuleArgs : RuleArgs
-        {
-            public MaxLengthRuleArgs(string propertyName, int maxLength) : base(propertyName) { MaxLength = maxLength; }
-            public MaxLengthRuleArgs(IPropertyInfo propertyInfo, int maxLength) : base(propertyInfo) { MaxLength = maxLength; }
-            public int MaxLength { get; }
         }
 
         public static bool StringMaxLength(object target, RuleArgs e)
@@ -325,14 +346,6 @@ namespace Csla.Validation
             return true;
         }
 
-        public class RegExRuleArgs : RuleArgs
-        {
-            public RegExRuleArgs(string propertyName, string regex) : base(propertyName) { RegEx = new Regex(regex); }
-            public RegExRuleArgs(IPropertyInfo propertyInfo, string regex) : base(propertyInfo) { RegEx = new Regex(regex); }
-            public RegExRuleArgs(string propertyName, Regex regex) : base(propertyName) { RegEx = regex; }
-            public Regex RegEx { get; }
-        }
-
         public static bool RegExMatch(object target, RuleArgs e)
         {
             var value = Convert.ToString(Value(target, e)) ?? "";
@@ -342,13 +355,6 @@ namespace Csla.Validation
                 return false;
             }
             return true;
-        }
-
-        public class IntegerMinValueRuleArgs : RuleArgs
-        {
-            public IntegerMinValueRuleArgs(string propertyName, int minValue) : base(propertyName) { MinValue = minValue; }
-            public IntegerMinValueRuleArgs(IPropertyInfo propertyInfo, int minValue) : base(propertyInfo) { MinValue = minValue; }
-            public int MinValue { get; }
         }
 
         public static bool IntegerMinValue(object target, RuleArgs e)

@@ -32,7 +32,7 @@ Public Class ApplicationLog
           Using cmd = cm.Connection.CreateCommand
 
             'set the command
-            cmd.CommandType = Data.CommandType.StoredProcedure
+            cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "[admin].[addApplicationLogEntry]"
 
             'Add Parameters n VALUES 

@@ -25,7 +25,7 @@ Namespace Admin
       Using cmd = cm.Connection.CreateCommand
 
         'set the command
-        cmd.CommandType = Data.CommandType.StoredProcedure
+        cmd.CommandType = CommandType.StoredProcedure
         cmd.CommandText = "[admin].[getApplicationLog]"
 
         Using dr = New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)

@@ -113,7 +113,7 @@ Public Class BICOptions
       Using cmd = cm.Connection.CreateCommand
 
         'set the command
-        cmd.CommandType = Data.CommandType.Text
+        cmd.CommandType = CommandType.Text
         cmd.CommandText = String.Format("SELECT * FROM {0} WHERE {1} = {2}", BIC_OPTIONS.TABLES.SYSTEM_OPTIONS.TABLE_NAME, BIC_OPTIONS.TABLES.SYSTEM_OPTIONS.FIELDS.OPTION_KEY, _
                                         "@OptionKey")
 
@@ -148,7 +148,7 @@ Public Class BICOptions
   Private Sub DoInsertUpdate()
     Using cm = Core.Data.ConnectionManager.GetCommonManager
       Using cmd = cm.Connection.CreateCommand
-        cmd.CommandType = Data.CommandType.StoredProcedure
+        cmd.CommandType = CommandType.StoredProcedure
         cmd.CommandText = BIC_OPTIONS.STORED_PROCS.MERGE_SYSTEM_OPTIONS.ROUTINE_NAME
         With cmd
           .Parameters.AddWithValue(BIC_OPTIONS.STORED_PROCS.MERGE_SYSTEM_OPTIONS.PARAMETERS.OPTION_KEY, BIC_OPTIONS.BIC_REPOSITORY_PATH)

@@ -546,7 +546,7 @@ Namespace Admin
       Dim possiblePlugins = PayProcessDevicePluginList.GetList()
 
       'Add Plugins MISSING from document file
-      For Each plugin In possiblePlugins
+      For Each plugin As PayProcessDevicePlugin In possiblePlugins
         ' Keys are compared as plugin.Id.ToString, so entries must be stored in that same text
         ' form. New plugins start as "None".
         If (From p In document.Root.Element("PayAndProcessPlugins").Elements() Where p.Attribute("Key").Value = plugin.Id.ToString).FirstOrDefault Is Nothing Then
@@ -555,7 +555,7 @@ Namespace Admin
       Next
 
       'Remove obsolete plugins in document file
-      For Each plugin In document.Root.Element("PayAndProcessPlugins").Elements.ToList()
+      For Each plugin As XElement In document.Root.Element("PayAndProcessPlugins").Elements.ToList()
         ' The loop runs over a ToList snapshot, so removing an element does not change the
         ' sequence being walked. Entries under PayAndProcessPluginSettings are never pruned here.
         If possiblePlugins.FirstOrDefault(Function(obj) obj.Id.ToString = plugin.Attribute("Key").Value) Is Nothing Then
@@ -637,7 +637,7 @@ Namespace Admin
 
       ' After UpdatePayAndProcessPlugins, each listed id has an entry, as long as GetList returns
       ' the same ids both times. Otherwise Plugin is Nothing.
-      For Each plugin In Me.PayProcessDevicePlugins
+      For Each plugin As PayProcessDevicePlugin In Me.PayProcessDevicePlugins
         plugin.Plugin = Me.GetValue(document, "PayAndProcessPlugins", plugin.Id.ToString, "Value")
       Next
 
@@ -663,7 +663,7 @@ Namespace Admin
       Me.UpdateValue(document, "SignaturePlugins", "Signature", Me.SignatureDevicePlugin)
 
       ' Any plugin whose Plugin value is Nothing makes UpdateValue throw before anything is saved.
-      For Each plugin In Me.PayProcessDevicePlugins
+      For Each plugin As PayProcessDevicePlugin In Me.PayProcessDevicePlugins
         Me.UpdateValue(document, "PayAndProcessPlugins", plugin.Id.ToString, plugin.Plugin)
       Next
 

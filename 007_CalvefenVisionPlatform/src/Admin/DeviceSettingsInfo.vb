@@ -207,7 +207,7 @@ Namespace Admin
             LoadProperty(_PayProcessDevicePluginsProperty, PayProcessDevicePluginList)
           Else
             Dim document As XDocument = XDocument.Parse(DocumentStream)
-            For Each plugin In PayProcessDevicePluginList
+            For Each plugin As PayProcessDevicePlugin In PayProcessDevicePluginList
               plugin.Plugin = GetValue(document, "PayAndProcessPlugins", plugin.Id.ToString, "Value")
             Next
 

@@ -46,7 +46,7 @@ Public Class ExtendedPropertyGroupTransactionTypeList
     ''' next save resend them for all rows, not just edited ones.
     ''' </summary>
     Friend Shadows Sub MarkAllDirty()
-        For Each item In Me
+        For Each item As ExtendedPropertyGroupTransactionType In Me
             item.MarkDirty()
         Next
     End Sub

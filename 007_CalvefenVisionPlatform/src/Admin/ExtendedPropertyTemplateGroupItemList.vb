@@ -53,7 +53,7 @@ Namespace Admin
         Using cmd = cm.Connection.CreateCommand
 
           'set the command
-          cmd.CommandType = Data.CommandType.Text
+          cmd.CommandType = CommandType.Text
           cmd.CommandText = String.Format("SELECT * FROM {0} WHERE {1} = @ExtendedPropertyTemplateGroupId", "[admin].[ExtendedPropertyTemplateGroupItem]", "ExtendedPropertyTemplateGroupId")
 
           'Add Parameters n VALUES 

@@ -149,7 +149,7 @@ Namespace Admin
           _LargeImage = My.Resources.ExternalApplications32
           _Image = My.Resources.ExternalApplications16
         End If
-      Catch ex As Exception
+      Catch ex As System.Exception
         _LargeImage = My.Resources.ExternalApplications32
         _Image = My.Resources.ExternalApplications16
       End Try

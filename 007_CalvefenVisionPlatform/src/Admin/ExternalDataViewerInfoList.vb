@@ -36,7 +36,7 @@ Namespace Admin
       Using cmd = cm.Connection.CreateCommand
 
         'set the command
-        cmd.CommandType = Data.CommandType.Text
+        cmd.CommandType = CommandType.Text
         cmd.CommandText = "SELECT * FROM [admin].[ExternalDataViewer] WHERE ViewerType = @ViewerType ORDER BY [Order] ASC"
 
         'Add Parameters n VALUES 

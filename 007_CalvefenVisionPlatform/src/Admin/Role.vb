@@ -144,7 +144,7 @@ Namespace Admin
 
                     cmd.Parameters.AddWithValue("@RoleId", criteria.Value)
 
-                    Using dr As ExtendedSafeDataReader = New ExtendedSafeDataReader(cmd.ExecuteReader)
+                    Using dr As Core.Data.ExtendedSafeDataReader = New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
 
                         If Not dr.Read Then
                             Throw New Exception.DoesNotExistException(Me.GetType)
@@ -331,7 +331,7 @@ Namespace Admin
 
                             .Parameters.AddWithValue("@RoleId", _RoleId)
 
-                            Using dr As New ExtendedSafeDataReader(cmd.ExecuteReader)
+                            Using dr As New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
                                 ' When no row is found, IsSystemRole stays False.
                                 If dr.Read Then
                                     _IsSystemRole = dr.GetBoolean("IsSystemRole")

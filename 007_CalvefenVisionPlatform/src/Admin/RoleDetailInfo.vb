@@ -71,7 +71,7 @@ Namespace Admin
     ''' Only the value is sent as a parameter. The column and table names are fixed text.
     ''' </summary>
     Private Sub DataPortal_Fetch(ByVal criteria As SingleCriteria(Of RoleDetailInfo, Integer))
-      Using cm As ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+      Using cm As Csla.Data.ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
         Using cmd As SqlCommand = cm.Connection.CreateCommand
           cmd.CommandType = CommandType.Text
           cmd.CommandText = _

@@ -60,7 +60,7 @@ Namespace Admin
     <RunLocal()> _
     Private Overloads Sub DataPortal_Create()
 
-      LoadProperty(_IdProperty, Principal.CurrentPrincipal.UserId)
+      LoadProperty(_IdProperty, Security.Principal.CurrentPrincipal.UserId)
 
       MyBase.DataPortal_Create()
 

@@ -116,7 +116,7 @@ Namespace Admin
 
       ' Only deletion is persisted. Without DeleteAction, saving does nothing for this item.
       If DeleteAction Then
-        Using cm As ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+        Using cm As Csla.Data.ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
           Using cmd As SqlCommand = cm.Connection.CreateCommand
             cmd.CommandType = CommandType.StoredProcedure

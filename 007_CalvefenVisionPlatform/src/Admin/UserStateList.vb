@@ -46,7 +46,7 @@ Namespace Admin
       ' Change events stay off while rows are added and are turned back on after the reader is
       ' closed.
       RaiseListChangedEvents = False
-      Using cm As ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+      Using cm As Csla.Data.ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
         Using cmd As SqlCommand = cm.Connection.CreateCommand
           cmd.CommandType = CommandType.StoredProcedure

@@ -37,7 +37,7 @@ Namespace Cashbook
 
     Private Shared ReadOnly _IsAutomaticProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(p) p.IsAutomatic)
 
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements Transaction.ICashbook.Id
       Get
         Return GetProperty(_IdProperty)
       End Get
@@ -54,7 +54,7 @@ Namespace Cashbook
       End Set
     End Property
 
-    Public Property Description() As String
+    Public Property Description() As String Implements Transaction.ICashbook.Description
       Get
         Return GetProperty(_DescriptionProperty)
       End Get
@@ -63,7 +63,7 @@ Namespace Cashbook
       End Set
     End Property
 
-    Public Property BankAccount() As Integer
+    Public Property BankAccount() As Integer Implements Transaction.ICashbook.BankAccount
       Get
         Return GetProperty(_BankAccountProperty)
       End Get
@@ -93,7 +93,7 @@ Namespace Cashbook
     ''' <summary>
     ''' Gets the bank account detail info object
     ''' </summary>
-    Public ReadOnly Property BankAccountDetails() As BankAccountDetailInfo
+    Public ReadOnly Property BankAccountDetails() As BankAccountDetailInfo Implements Transaction.ICashbook.BankAccountDetails
       Get
         If Not FieldManager.FieldExists(_BankAccountDetailsProperty) Then
           LoadProperty(_BankAccountDetailsProperty, BankAccountDetailInfo.GetObject(Me.BankAccount))
@@ -112,7 +112,7 @@ Namespace Cashbook
       End Get
     End Property
 
-    Public Property IsAutomatic() As Boolean
+    Public Property IsAutomatic() As Boolean Implements IAutoNoOverride.IsAutomatic
       Get
         Return GetProperty(_IsAutomaticProperty)
       End Get

@@ -44,7 +44,7 @@ Namespace Cashbook
         ''' <returns></returns>
         ''' <value>Allows clients to set the Project, by integer value</value>
         <Required()> _
-        Public Overridable Property Project() As Integer
+        Public Overridable Property Project() As Integer Implements Transaction.ICashbookLine.Project
             Get
                 Return GetProperty(_ProjectProperty)
             End Get
@@ -130,7 +130,7 @@ Namespace Cashbook
         ''' <returns></returns>
         ''' <remarks></remarks>
         Protected Shared ReadOnly _BaseTaxProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.BaseTax)
-        Public ReadOnly Property BaseTax() As Decimal
+        Public ReadOnly Property BaseTax() As Decimal Implements Transaction.ICashbookLine.BaseTax
             Get
                 Return GetProperty(_BaseTaxProperty)
             End Get
@@ -192,7 +192,7 @@ Namespace Cashbook
         ''' <value>Allows clients to set the DiscountAmount, by decimal value</value>
         ''' <remarks>System is dependant on this value being calculated.  Therefore
         ''' setting this value can truly alter the functionality of the system</remarks>
-        Public Property DiscountAmount() As Decimal
+        Public Property DiscountAmount() As Decimal Implements Transaction.ICashbookLine.DiscountAmount
             Get
                 Return GetProperty(_DiscountAmountProperty)
             End Get
@@ -202,7 +202,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _AccountTypeProperty As PropertyInfo(Of Core.Enumerations.CashbookTransactionLineType) = RegisterProperty(Of Core.Enumerations.CashbookTransactionLineType)(Function(c) c.AccountType)
-        Public Property AccountType() As Enumerations.CashbookTransactionLineType
+        Public Property AccountType() As Enumerations.CashbookTransactionLineType Implements Transaction.ICashbookLine.AccountType
             Get
                 Return GetProperty(_AccountTypeProperty)
             End Get
@@ -212,7 +212,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _AccountProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Account)
-        Public Property Account() As Integer
+        Public Property Account() As Integer Implements Transaction.ICashbookLine.Account
             Get
                 Return GetProperty(_AccountProperty)
             End Get
@@ -253,7 +253,7 @@ Namespace Cashbook
         ''' <value>Allows clients to set the SettlementDiscount, by decimal value</value>
         ''' <remarks>System is dependant on this value being calculated.  Therefore
         ''' setting this value can truly alter the functionality of the system</remarks>
-        Public Property SettlementDiscount() As Decimal
+        Public Property SettlementDiscount() As Decimal Implements Transaction.ICashbookLine.SettlementDiscount
             Get
                 Return GetProperty(_SettlementDiscountProperty)
             End Get
@@ -263,7 +263,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _PresentedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.Presented)
-        Public Property Presented() As Boolean
+        Public Property Presented() As Boolean Implements Transaction.ICashbookLine.Presented
             Get
                 Return GetProperty(_PresentedProperty)
             End Get
@@ -273,7 +273,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _PrintableProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.Printable)
-        Public Property Printable() As Boolean
+        Public Property Printable() As Boolean Implements Transaction.ICashbookLine.Printable
             Get
                 Return GetProperty(_PrintableProperty)
             End Get
@@ -283,7 +283,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _EFTProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.EFT)
-        Public Property EFT() As Boolean
+        Public Property EFT() As Boolean Implements Transaction.ICashbookLine.EFT
             Get
                 Return GetProperty(_EFTProperty)
             End Get
@@ -293,7 +293,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _TaxCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TaxCode)
-        Public Property TaxCode() As Integer
+        Public Property TaxCode() As Integer Implements Transaction.ICashbookLine.TaxCode
             Get
                 Return GetProperty(_TaxCodeProperty)
             End Get
@@ -303,7 +303,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _TaxProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Tax)
-        Public ReadOnly Property Tax() As Decimal
+        Public ReadOnly Property Tax() As Decimal Implements Transaction.ICashbookLine.Tax
             Get
                 Return GetProperty(_TaxProperty)
             End Get
@@ -348,7 +348,7 @@ Namespace Cashbook
             End Get
         End Property
 
-        Protected Friend Overridable ReadOnly Property Outstanding() As Decimal
+        Protected Friend Overridable ReadOnly Property Outstanding() As Decimal Implements Transaction.ICashbookLine.Outstanding
             Get
                 Return 0
             End Get
@@ -610,7 +610,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _CostCategoryProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.CostCategory)
-        Public Property CostCategory() As Integer
+        Public Property CostCategory() As Integer Implements Transaction.ICashbookLine.CostCategory
             Get
                 Return GetProperty(_CostCategoryProperty)
             End Get
@@ -620,7 +620,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _CostCentreProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.CostCentre)
-        Public Property CostCentre() As Integer
+        Public Property CostCentre() As Integer Implements Transaction.ICashbookLine.CostCentre
             Get
                 Return GetProperty(_CostCentreProperty)
             End Get
@@ -630,7 +630,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _StageProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Stage)
-        Public Property Stage() As Integer
+        Public Property Stage() As Integer Implements Transaction.ICashbookLine.Stage
             Get
                 Return GetProperty(_StageProperty)
             End Get
@@ -640,7 +640,7 @@ Namespace Cashbook
         End Property
 
         Protected Shared ReadOnly _ChargeProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Charge)
-        Public Property Charge() As Decimal
+        Public Property Charge() As Decimal Implements Transaction.ICashbookLine.Charge
             Get
                 Return GetProperty(_ChargeProperty)
             End Get

@@ -23,7 +23,7 @@ Namespace Cashbook
       End Get
     End Property
 
-    Public ReadOnly Property RootParent As CashbookTemplate Implements ICashbookLineList.RootParent
+    Public ReadOnly Property RootParent As CashbookTemplate
       Get
         ' In a split list the parent is the split line, and the template is reached through that
         ' line's RootParent.
@@ -35,7 +35,7 @@ Namespace Cashbook
       End Get
     End Property
 
-    Public ReadOnly Property ParentLine As CashbookTemplateLine Implements ICashbookLineList.ParentLine
+    Public ReadOnly Property ParentLine As CashbookTemplateLine
       Get
         If IsSplitList Then
           ' Only a split list has a parent line; a top-level list returns Nothing.

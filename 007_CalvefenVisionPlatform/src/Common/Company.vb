@@ -164,7 +164,7 @@ Namespace Common
         Public Property PhysicalAddress() As CompanyAddress
             Get
                 If Not (FieldManager.FieldExists(_PhysicalAddressProperty)) Then
-                    LoadProperty(_PhysicalAddressProperty, CompanyAddress.GetObject(AddressType.Physical))
+                    LoadProperty(_PhysicalAddressProperty, CompanyAddress.CreateObject(AddressType.Physical))
                 End If
                 Return GetProperty(_PhysicalAddressProperty)
             End Get
@@ -180,7 +180,7 @@ Namespace Common
         Public Property PostalAddress() As CompanyAddress
             Get
                 If Not (FieldManager.FieldExists(_PostalAddressProperty)) Then
-                    LoadProperty(_PostalAddressProperty, CompanyAddress.GetObject(AddressType.Postal))
+                    LoadProperty(_PostalAddressProperty, CompanyAddress.CreateObject(AddressType.Postal))
                 End If
                 Return GetProperty(_PostalAddressProperty)
             End Get
@@ -196,7 +196,7 @@ Namespace Common
         Public Property DeliveryAddress() As CompanyAddress
             Get
                 If Not (FieldManager.FieldExists(_DeliveryAddressProperty)) Then
-                    LoadProperty(_DeliveryAddressProperty, CompanyAddress.GetObject(AddressType.Delivery))
+                    LoadProperty(_DeliveryAddressProperty, CompanyAddress.CreateObject(AddressType.Delivery))
                 End If
                 Return GetProperty(_DeliveryAddressProperty)
             End Get

@@ -235,7 +235,7 @@ Namespace Common
                 ' Only options whose output method is Browse or Email count. The rule fails as
                 ' soon as one of the contact's document entries shares a TransactionTypeId with
                 ' such an option while Email is blank or whitespace.
-                For Each [option] As TransactionDocumentOption In (From obj In savedDisabledOptions Where obj.OutputMethod = OutputMethods.Browse OrElse obj.OutputMethod = OutputMethods.Email)
+                For Each [option] As TransactionDocumentOption In (From obj In savedDisabledOptions Where obj.OutputMethod = Enumerations.DocumentOutputMethod.EmailPreview OrElse obj.OutputMethod = Enumerations.DocumentOutputMethod.Email)
                     If (target.TransactionDocuments.Any(Function(obj) obj.TransactionTypeId = [option].TransactionTypeId)) Then
                         e.Description = "Cannot send selected transaction documents without a valid email address"
                         Return False

@@ -163,7 +163,7 @@ Namespace Common
             End If
 
             If Not String.IsNullOrWhiteSpace(missingCols) Then
-                Throw New Exception($"Error in import file.{Environment.NewLine} The following required column(s) could not be found : {missingCols.Substring(0, missingCols.Length - 1)}")
+                Throw New System.Exception($"Error in import file.{Environment.NewLine} The following required column(s) could not be found : {missingCols.Substring(0, missingCols.Length - 1)}")
             End If
 
         End Sub
@@ -256,14 +256,14 @@ Namespace Common
                                             Me.Remove(rateChargeItem)
                                         End If
                                     End If
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     If newCreated Then
                                         Me.Remove(rateChargeItem)
                                     End If
                                     result.AppendLine(ex.Message)
                                 End Try
                             End If
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             result.AppendLine(ex.Message)
                         End Try
 

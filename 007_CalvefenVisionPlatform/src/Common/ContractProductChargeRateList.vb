@@ -165,7 +165,7 @@ Public NotInheritable Class ContractProductChargeRateList
     If Not String.IsNullOrWhiteSpace(errors) Then
       ' The last trailing comma is cut off. For example, "Account,PriceScale," becomes
       ' "Account,PriceScale".
-      Throw New Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, errors.Substring(0, errors.Length - 1)))
+      Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, errors.Substring(0, errors.Length - 1)))
     End If
 
   End Sub
@@ -275,7 +275,7 @@ Public NotInheritable Class ContractProductChargeRateList
                   End If
                 End If
 
-              Catch ex As Exception
+              Catch ex As System.Exception
                 If addedNew Then
                   Me.Remove(o)
                 End If
@@ -284,7 +284,7 @@ Public NotInheritable Class ContractProductChargeRateList
 
             End If
 
-          Catch ex As Exception
+          Catch ex As System.Exception
             sbErrorMessage.AppendLine(ex.Message)
           End Try
 

@@ -373,7 +373,7 @@ Namespace Common
 
                 ' Static inside a Shared function, so the master list is loaded once and shared by
                 ' every Currency instance for the life of the process.
-                Static _oList As CurrencyInfoList = CurrencyInfoList.GetList
+                Static _oList As Core.Primitive.CurrencyInfoList = Core.Primitive.CurrencyInfoList.GetList
                 Dim _oCurrency = _oList.FirstOrDefault(Function(o) o.Code = target.Code)
                 ' First throws if no registered property has this name. The rule is only attached
                 ' to Code, so this is the Code property.

@@ -340,7 +340,7 @@ Namespace Common
                                 ' Code must already be loaded. First throws when the currency list
                                 ' has no entry with this code, so the whole fetch fails instead of
                                 ' leaving TurnoverRatio at zero.
-                                LoadProperty(_TurnoverRatioProperty, CurrencyInfoList.GetList.First(Function(obj) obj.Code = ReadProperty(_CodeProperty)).TurnoverRatio)
+                                LoadProperty(_TurnoverRatioProperty, Core.Primitive.CurrencyInfoList.GetList.First(Function(obj) obj.Code = ReadProperty(_CodeProperty)).TurnoverRatio)
                                 ' Currency and number settings both take the currency's own
                                 ' digits, separators and symbol, so the C and N format strings
                                 ' follow this currency rather than the current culture.

@@ -84,7 +84,7 @@ Namespace Common
       MyBase.AddBusinessRules()
       ' Rejects duplicate codes in the document category table. The table, code field and key
       ' field are passed to the shared rule.
-      ValidationRules.AddRule(AddressOf CommonRules.NoDuplicatesAllowed, New CommonRules.NoDuplicatesAllowedArgs(_CodeProperty, Core.Enumerations.Tables.DocumentCategory.FullName, Core.Enumerations.Fields.Code, Core.Enumerations.Fields.DocumentCategoryId))
+      ValidationRules.AddRule(AddressOf CommonRules.NoDuplicatesAllowed, New CommonRules.NoDuplicatesAllowedArgs(_CodeProperty, "[cm].[DocumentCategory]", "Code", "DocumentCategoryId"))
     End Sub
 #End Region
 

@@ -241,7 +241,7 @@ Namespace Common
                         End If
                     End If
                 End Using
-            Catch ex As Exception
+            Catch ex As System.Exception
                 'accept the default
 
             End Try

@@ -58,7 +58,7 @@ Namespace Common
             Add(NI)
             Try
                 NI.LoadFromFile(FilePath)
-            Catch ex As Exception
+            Catch ex As System.Exception
                 Remove(NI)
                 Throw
             End Try

@@ -108,7 +108,7 @@ Public NotInheritable Class Picture
     Private Shared Function ValidImage(target As Picture, e As Csla.Validation.RuleArgs) As Boolean
 
         ' The image check runs only when RuleState is None.
-        If target.RuleState <> RuleState.None Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         If e.PropertyName.Equals(_PictureProperty.Name) Then
             Try

@@ -123,7 +123,7 @@ Namespace Common
             ' Code must be unique across [cm].[Priority]. GetObject(code) depends on this to
             ' resolve a single id.
             ValidationRules.AddRule(AddressOf Calvefen.Vision.Platform.Validation.CommonRules.NoDuplicatesAllowed, _
-                                    GetNoDuplicatesAllowedArgs(_CodeProperty, "[cm].[Priority]", "Code", "PriorityId", Nothing))
+                                    New Calvefen.Vision.Platform.Validation.CommonRules.NoDuplicatesAllowedArgs(_CodeProperty, "[cm].[Priority]", "Code", "PriorityId", Nothing))
 
         End Sub
 

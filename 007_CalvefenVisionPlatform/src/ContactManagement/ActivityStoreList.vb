@@ -43,8 +43,8 @@ Namespace ContactManagement
                     cmd.CommandText = "[crm].[updateActivityStoreInfo]"
                     ' Ids of current items and of deleted items are each sent as one
                     ' comma-separated string. An empty list sends an empty string.
-                    cmd.Parameters.AddTableParameter("@ActivitiesExisting", (From obj In Me.Items.ToList Select obj.Id.ToString).ToDelimeterSeparatedString(","))
-                    cmd.Parameters.AddTableParameter("@ActivitiesDeleted", (From obj In Me.DeletedList Select obj.Id.ToString).ToDelimeterSeparatedString(","))
+                    cmd.Parameters.AddTableParameter("@ActivitiesExisting", (From obj In Me.Items.ToList Select id = obj.Id.ToString).ToDelimeterSeparatedString(","))
+                    cmd.Parameters.AddTableParameter("@ActivitiesDeleted", (From obj In Me.DeletedList Select id = obj.Id.ToString).ToDelimeterSeparatedString(","))
                     cmd.Parameters.AddWithValue("@ParentTypeFullName", ParentType.FullName)
                     cmd.Parameters.AddWithValue("@ParentId", ParentId)
                     ' Every row returned is appended. Items already in the list are never removed

@@ -119,7 +119,7 @@ Public Class Address
     ''' other case it passes without changes, so an empty address stays empty.
     ''' </summary>
     Private Shared Function SetDefaultCountry(ByVal target As Address, ByVal e As Csla.Validation.RuleArgs) As Boolean
-        If target.RuleState = Enumerations.ObjectRuleState.Normal AndAlso _
+        If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso _
            target.Street <> "" Then
             Return CommonRules.SetDefaultCountry(target, e)
         End If

@@ -1181,6 +1181,18 @@ Partial Public MustInherit Class Sale(Of T As Sale(Of T))
 
 #End Region
 
+#Region " Links "
+
+    ''' <summary>
+    ''' Records at fetch time whether the sale has links, so SaleLinksExist needs no further
+    ''' query.
+    ''' </summary>
+    Private Sub CheckSaleLinkList()
+        LoadProperty(_SaleLinksExistProperty, SaleLinkList.Exists(Id, StageType))
+    End Sub
+
+#End Region
+
 #Region " ILockableObject Interface "
 
     Private ReadOnly Property _Id() As Integer Implements ILockableObject.Id

@@ -52,6 +52,15 @@ Namespace ContactManagement
       Return AddNew(ObjectId, Type.GetType(Core.Enumerations.TransactionTypeInfoList.GetList().First(Function(obj) obj.Key = TransactionType)?.Value, False, True))
     End Function
 
+    ''' <summary>
+    ''' Adds a new link to the record with this id and type.
+    ''' </summary>
+    Public Function AddNew(ByVal ObjectId As Integer, ByVal ObjectType As Type) As SaleLink
+        Dim item As SaleLink = SaleLink.GetObject(ObjectId, ObjectType)
+        Me.Add(item)
+        Return item
+    End Function
+
 #End Region
 
 #Region " Constructors "

@@ -144,13 +144,13 @@ Namespace ContactManagement
 
     Private Shared Function ValidateStages(ByVal target As SalesProcess, e As RuleArgs) As Boolean
       ' Stages are counted only when RuleState is None. Any other RuleState makes this rule pass.
-      If Not target.RuleState = RuleState.None Then Return True
+      If Not target.RuleState = Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
       ' A stage counts only if it is both Winnable and Processable. For example, two winnable
       ' stages that are both not processable give a count of 0 and fail. An empty list always
       ' fails.
       Dim activeStageCount As Integer = (From obj As SalesProcessStage In target.SalesStages
-                                        Where obj.StageType = SalesProcessStageType.Winnable _
+                                        Where obj.StageType = Core.Enumerations.StageType.Opportunity _
                                         AndAlso obj.Processable Select obj).Count
 
       If activeStageCount = 0 Then

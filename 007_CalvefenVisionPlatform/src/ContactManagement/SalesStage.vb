@@ -101,9 +101,9 @@ Namespace ContactManagement
       ' The duplicate check on Code uses the table and columns mapped for this type, and it is
       ' given the Id column as well as the Code column.
       ValidationRules.AddRule(AddressOf CommonRules.NoDuplicatesAllowed, New CommonRules.NoDuplicatesAllowedArgs(_CodeProperty, _
-                                                                                                                Provider.GetTableName(Me.GetType), _
-                                                                                                                Provider.GetColumn(Me.GetType, Admin.PropertyName.Code), _
-                                                                                                                Provider.GetColumn(Me.GetType, Admin.PropertyName.Id)))
+                                                                                                                "[crm].[SalesStage]", _
+                                                                                                                "Code", _
+                                                                                                                "SalesStageId"))
 
     End Sub
 

@@ -119,7 +119,7 @@ Public Class ApprovalGroupLimit
         Private Shared Function SetRequiredOptionOnLimitChange(target As ApprovalGroupLimit, e As RuleArgs) As Boolean
             ' This rule never fails validation. It only adjusts sibling lines, and it does nothing
             ' unless RuleState is None.
-            If target.RuleState <> ObjectRuleState.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
             Dim list = TryCast(target.Parent, ApprovalGroupLimitList)
             If list IsNot Nothing Then
@@ -154,7 +154,7 @@ Public Class ApprovalGroupLimit
 
             ' This rule never fails validation. It only adjusts sibling lines, and it does nothing
             ' unless RuleState is None.
-            If target.RuleState <> ObjectRuleState.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
             Dim list = TryCast(target.Parent, ApprovalGroupLimitList)
             If list IsNot Nothing Then

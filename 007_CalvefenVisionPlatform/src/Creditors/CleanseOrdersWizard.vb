@@ -131,7 +131,7 @@ Public Class CleanseOrdersWizard
     Public Shared Function GetObject() As CleanseOrdersWizard
         ' The access check runs before the data portal is called, so a user who fails it gets a
         ' SecurityException and no object is created.
-        If Not CanAccess() Then Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(CleanseOrdersWizard).Name))
+        If Not CanAccess() Then Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(CleanseOrdersWizard).Name))
         Return DataPortal.Create(Of CleanseOrdersWizard)()
     End Function
 

@@ -153,9 +153,9 @@ Public Class CleanseOrdersInfo
     End Sub
 
     Private Shared Function WarnOnLock(ByVal target As CleanseOrdersInfo, _
-                                                  ByVal e As Validation.RuleArgs) As Boolean
+                                                  ByVal e As Csla.Validation.RuleArgs) As Boolean
         e.Description = "Record is locked"
-        e.Severity = Validation.RuleSeverity.Warning
+        e.Severity = Csla.Validation.RuleSeverity.Warning
         Return target.PurchaseOrderLocked = Nothing
     End Function
 

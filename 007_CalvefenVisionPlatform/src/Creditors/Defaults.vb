@@ -565,7 +565,7 @@ Namespace Creditors
             ' Throws only when the user has neither edit nor access rights; either one is enough
             ' to fetch.
             If Not CanEdit AndAlso Not CanAccess Then
-                Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(Defaults).Name))
+                Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(Defaults).Name))
 
             End If
 

@@ -140,7 +140,7 @@ Namespace Creditors
                     ' factor of 12 are priced as 36 units.
                     Dim priceInfo = target.ProductDetails.GetPurchasePrice(target.SupplierDetails, UserDefaultManager.GetManager.CM.SystemDate, Math.Abs(target.Quantity * target.UnitOfMeasureFactor), target.UnitOfMeasure, target.UnitOfMeasureFactor, target.RootParent.Defaults.IC.PurchasePricePrecision, 1, target.TaxCode, False, target.Location)
                     ' Only the cost matching the template's price entry mode is set.
-                    If target.RootParent.PriceEntryMode = PriceMode.ExcludeTax Then
+                    If target.RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
                         ' The price is per base unit and is scaled to the line's unit, e.g. 2.50 x
                         ' 12 = 30.00. With no price, dividing and then multiplying by the factor
                         ' leaves the current cost unchanged.

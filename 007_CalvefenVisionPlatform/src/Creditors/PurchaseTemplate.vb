@@ -286,7 +286,7 @@ Namespace Creditors
             ' Only runs when the rule state is Undetermined. Fetches and explicit re-checks
             ' (OnFetch, PropertyHasChanged) return True without touching TemplateNumber, so a
             ' stored number is never replaced on load.
-            If target.RuleState <> ValidationRuleState.Undetermined Then
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then
                 Return True
             End If
 
@@ -334,7 +334,7 @@ Namespace Creditors
         End Function
 
         Private Shared Function ProjectValueUpdated(target As PurchaseTemplate, e As RuleArgs) As Boolean
-            If target.RuleState <> ValidationRuleState.Undetermined Then
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then
                 Return True
             End If
 
@@ -365,7 +365,7 @@ Namespace Creditors
         End Function
 
         Private Shared Function AnalysisCodeValueUpdated(target As PurchaseTemplate, e As RuleArgs) As Boolean
-            If target.RuleState <> ValidationRuleState.Undetermined Then
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then
                 Return True
             End If
 
@@ -430,7 +430,7 @@ Namespace Creditors
         End Function
 
         Private Shared Function SupplierValueUpdated(target As PurchaseTemplate, e As RuleArgs) As Boolean
-            If target.RuleState <> ValidationRuleState.Undetermined Then
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then
                 Return True
             End If
 

@@ -503,7 +503,7 @@ Namespace Creditors
         Protected Shared Function QuantityChanged(target As PurchaseTemplateLine, e As RuleArgs) As Boolean
             ' Costs are rebuilt only when the user edits the line. During fetch, update or a
             ' refresh, the stored costs are kept as loaded.
-            If Not target.RuleState = Validation.ValidationRuleState.None Then Return True
+            If Not target.RuleState = Validation.ValidationRuleState.PropertyHasChanged Then Return True
             With target
                 If Not .SupplierDetails Is Nothing Then
                     .LoadProperty(_CostExclusiveProperty, Math.Round(.Quantity * .UnitCostExclusive, .SupplierDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero))

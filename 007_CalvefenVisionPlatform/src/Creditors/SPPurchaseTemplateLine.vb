@@ -121,7 +121,7 @@ Namespace Creditors
 
         Public Shared Function UpdateProductRelatedProperties(target As SPPurchaseTemplateLine, e As RuleArgs) As Boolean
 
-            If target.RuleState <> TagRuleState.Closed Then
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then
 
                 If target.FieldManager.IsFieldDirty(_Account2Property) Then
 
@@ -168,7 +168,7 @@ Namespace Creditors
 
         Private Shared Function UpdateProductCostProperties(target As SPPurchaseTemplateLine, e As RuleArgs) As Boolean
 
-            If target.RuleState <> TagRuleState.Closed Then
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then
 
                 If target.Parent IsNot Nothing Then
                     ' On a saved line, quantity or location changes reprice the line only once the
@@ -181,7 +181,7 @@ Namespace Creditors
                             Dim unitPrice As Core.Transaction.PricingEngine.PriceInfo = target.ProductDetails.GetPurchasePrice(target.SupplierDetails, UserDefaultManager.GetManager.CM.SystemDate, Math.Abs((target.Quantity * target.UnitOfMeasureFactor)), target.UnitOfMeasure,
                                 target.UnitOfMeasureFactor, target.RootParent.Defaults.IC.PurchasePricePrecision, 1D, target.TaxCode, False, target.Location)
 
-                            If target.RootParent.PriceEntryMode = TransactionPriceEntryMode.UnitExclusive Then
+                            If target.RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
                                 ' The price is per factor-1 unit and is scaled to the line's unit;
                                 ' for example, 1.50 × 6 = 9.00. When the price is 0, the current
                                 ' cost is divided and re-multiplied by the factor, so it is kept.

@@ -236,7 +236,7 @@ Namespace Creditors
                                     ' The parse ignores case. Any parse failure becomes the
                                     ' per-row message above, not the raw exception.
                                     tmpPricingMethod = [Enum].Parse(GetType(SpecialPriceProductType), dr.ParseString("ProductType").ToFieldName(), True)
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     productTypeError = String.Format("Value {0} is not a valid value for Product Type", tmpPricingMethodString)
                                 End Try
                             End If
@@ -244,7 +244,7 @@ Namespace Creditors
                             ' Throwing here sends the message to the row's Error column through
                             ' the Catch below, so the row is skipped and kept.
                             If Not String.IsNullOrWhiteSpace(productTypeError) Then
-                                Throw New Exception(productTypeError)
+                                Throw New System.Exception(productTypeError)
                             End If
 
                             Select Case tmpPricingMethod
@@ -276,7 +276,7 @@ Namespace Creditors
                             ' lineIndex becomes 1, and C is removed from 1. Lines ends holding
                             ' only B.
                             Lines.Rows.RemoveAt(lineIndex)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             Lines.Rows(lineIndex).Item(errorColumn) = String.Format("{0}", ex.Message)
                             lineIndex = lineIndex + 1
                         End Try
@@ -333,7 +333,7 @@ Namespace Creditors
                 ' The trailing comma is trimmed, for example "Supplier,Value," becomes
                 ' "Supplier,Value". StructureType is not required here, but Structure rows read
                 ' it.
-                Throw New Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", invalidCols.Substring(0, invalidCols.Length - 1)))
+                Throw New System.Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", invalidCols.Substring(0, invalidCols.Length - 1)))
             End If
         End Sub
 

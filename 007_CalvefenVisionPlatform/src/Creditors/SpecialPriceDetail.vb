@@ -259,7 +259,7 @@ Namespace Creditors
         Private Shared Function ValidDiscountOrPrice(target As Object, e As RuleArgs) As Boolean
             Dim detail As SpecialPriceDetail = TryCast(target, SpecialPriceDetail)
             If detail IsNot Nothing Then
-                If detail.TableType = SpecialPriceTableType.Percentages Then
+                If detail.TableType = SpecialPriceTableType.Discount Then
                     ' Both ends of the percentage range are inclusive, so -100 and 100 pass and
                     ' 100.0001 fails.
                     If detail.Value >= -100 AndAlso Not Convert.ToDouble(detail.Value) > 100.0 Then

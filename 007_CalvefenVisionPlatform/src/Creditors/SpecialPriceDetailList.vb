@@ -113,7 +113,7 @@ Public NotInheritable Class SpecialPriceDetailList
         ' Errors are joined with ", ". For example: "No value was provided for Supplier, Value abc
         ' is not numeric for Quantity".
         If Not String.IsNullOrWhiteSpace(strError) Then
-            Throw New Exception(strError)
+            Throw New System.Exception(strError)
         Else
             ' UpdateDuplicateLines runs only when Overwrite is True. A new line is added when
             ' Overwrite is False or when no existing line matched.

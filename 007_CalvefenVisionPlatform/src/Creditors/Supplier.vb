@@ -884,7 +884,7 @@ Namespace Creditors
         End Sub
 
         Private Shared Function IsAutomaticUpdated(target As Supplier, e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState = ValidationRuleState.Normal Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 If target.IsNew() Then
                     If target.IsAutomatic Then
                         target.LoadProperty(_CodeProperty, TransactionAutoNumber.GetDefaultText())
@@ -940,7 +940,7 @@ Namespace Creditors
         End Function
 
         Private Shared Function TaxCodeChanged(target As Supplier, e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState = ValidationRuleState.Normal Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 If target.TaxCodeId <> 0 Then
                     target.LoadProperty(_TaxStatusProperty, SupplierTaxStatus.Taxable)
                 End If
@@ -951,7 +951,7 @@ Namespace Creditors
 
 
         Private Shared Function MinimumFreeFreightOrderIsValid(target As Supplier, e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState = ValidationRuleState.Normal Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 If (target.MinimumFreeFreightOrder = 0 OrElse target.MinimumFreeFreightOrder >= target.MinimumOrder) Then Return True
 
                 e.Description = "Minimum free freight order must be greater than or equal to minimum order"
@@ -961,7 +961,7 @@ Namespace Creditors
         End Function
 
         Private Shared Function MinimumOrderChanged(target As Supplier, e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState = ValidationRuleState.Normal Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 If target.MinimumFreeFreightOrder <> 0 AndAlso target.MinimumOrder > target.MinimumFreeFreightOrder Then target.SetProperty(_MinimumFreeFreightOrderProperty, target.MinimumOrder)
             End If
 

@@ -170,11 +170,11 @@ Namespace Creditors
 
         ''' <summary>
         ''' Raises a warning, not an error, when a control account on a saved group differs from the
-        ''' value stored in the database. New groups and passes outside the Checking rule state
+        ''' value stored in the database. New groups and passes outside the property-changed rule state
         ''' always pass. Each check costs one database round trip.
         ''' </summary>
         Private Shared Function CheckOriginalAccount(target As SupplierGroup, e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ValidationRuleState.Checking OrElse target.IsNew Then
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged OrElse target.IsNew Then
                 Return True
             End If
             e.Severity = Csla.Validation.RuleSeverity.Warning

@@ -144,7 +144,7 @@ Namespace Debtors
             If CanAccess() Then
                 Return DataPortal.Create(Of CleanseOrdersWizard)()
             End If
-            Throw New Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(CleanseOrdersWizard).Name))
+            Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(CleanseOrdersWizard).Name))
         End Function
 
         Protected Overrides Sub AddBusinessRules()

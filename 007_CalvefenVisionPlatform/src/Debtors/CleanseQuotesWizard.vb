@@ -260,7 +260,7 @@ Namespace Debtors
             ' State and status filters are held as strings of the enum's integer value and are
             ' passed to GetList as they are.
             LoadProperty(_QuoteStateProperty, CInt(SalesQuoteState.Processed).ToString)
-            LoadProperty(_QuoteStatusProperty, CInt(SalesQuoteStatus.Draft).ToString)
+            LoadProperty(_QuoteStatusProperty, CInt(SalesQuoteStatus.Pending).ToString)
             LoadProperty(_SetQuoteStatusProperty, True)
             LoadProperty(_SetQuoteStatusToProperty, SalesQuoteStatus.Rejected)
             LoadProperty(_DeleteProcessedQuotesProperty, False)

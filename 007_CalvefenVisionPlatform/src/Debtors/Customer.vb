@@ -267,7 +267,7 @@ Namespace Debtors
                     End If
 
                     FieldManager.UpdateChildren(Me)
-                    ApplicationLog.WriteEntry(Id, [GetType](), If(IsNew, ApplicationLogAction.Create, ApplicationLogAction.Update))
+                    ApplicationLog.WriteEntry(Id, [GetType](), If(IsNew, ApplicationLogAction.Add, ApplicationLogAction.Edit))
                 End Using
             End Using
         End Sub

@@ -61,7 +61,7 @@ Namespace Debtors
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[dr].[getCustomerInfo]"
                     cmd.CommandTimeout = Database.DefaultExtendedCommandTimeOut
-                    cmd.Parameters.AddWithValue("@AddressTypeId", CInt(Enumerations.Database.CustomerAddressType.RegisteredAddress))
+                    cmd.Parameters.AddWithValue("@AddressTypeId", CInt(Enumerations.AddressType.Physical))
                     ' The date parameter is left out completely when no date is given, so the
                     ' procedure runs without it.
                     If criteria.Value.HasValue Then

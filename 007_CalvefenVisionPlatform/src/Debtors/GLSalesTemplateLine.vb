@@ -54,7 +54,7 @@ Namespace Debtors
 
         Public Shared Function UpdateGLRelatedProperties(ByVal target As GLSalesTemplateLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' The description and tax code are changed only while RuleState is None.
-            If target.RuleState <> Validation.RuleState.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.None Then Return True
 
             ' Lines whose account has not changed keep their current description and tax code.
             If target.FieldManager.IsFieldDirty(_AccountProperty) Then

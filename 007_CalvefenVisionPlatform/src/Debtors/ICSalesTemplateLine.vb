@@ -103,7 +103,7 @@ Namespace Debtors
       With target
 
         'If in a deleted state then leave this rule.
-        If .RuleState <> ObjectRuleState.None Then Return True
+        If .RuleState <> Validation.ValidationRuleState.None Then Return True
 
         If .FieldManager.IsFieldDirty(_AccountProperty) Then
 
@@ -203,7 +203,7 @@ Namespace Debtors
     ''' </summary>
     Public Shared Function UpdateProductPrice(ByVal target As ICSalesTemplateLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
       'Do not look to update price if in a deleted state.
-      If target.RuleState <> ObjectRuleState.None Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.None Then Return True
 
       If target.Parent Is Nothing Then Return True
 
@@ -219,7 +219,7 @@ Namespace Debtors
                                                                                                      .RootParent.Defaults.DR.AlwaysUseSpecialPrices, 1D, .TaxCode)
 
         'Now update the unit charge
-        If .RootParent.PriceEntryMode = PriceEntryMode.ExTax Then
+        If .RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
           'The charge is entered Exclusive of Tax, so return the exclusive and inclusive prices by default
           .UnitChargeExclusive = .UnitOfMeasureFactor * If(priceDetails.ExclusiveUnitPrice = 0, .UnitChargeExclusive / .UnitOfMeasureFactor, priceDetails.ExclusiveUnitPrice)
 

@@ -82,7 +82,7 @@ Namespace Debtors
       With target
 
         'If in a deleted state then leave this rule.
-        If .RuleState <> ObjectRuleState.None OrElse .RootParent Is Nothing Then Return True
+        If .RuleState <> Validation.ValidationRuleState.None OrElse .RootParent Is Nothing Then Return True
 
         If .FieldManager.IsFieldDirty(_AccountProperty) Then
           'Load up the template line with the job details

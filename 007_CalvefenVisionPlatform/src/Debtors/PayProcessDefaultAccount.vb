@@ -59,7 +59,7 @@ Namespace Debtors
             End Set
         End Property
 
-        Private Shared ReadOnly _PaymentTypeProperty As PropertyInfo(Of Enumerations.PayProcessDefaultAccountType) = RegisterProperty(Of Enumerations.PayProcessDefaultAccountType)(Function(c) c.PaymentType)
+        Friend Shared ReadOnly _PaymentTypeProperty As PropertyInfo(Of Enumerations.PayProcessDefaultAccountType) = RegisterProperty(Of Enumerations.PayProcessDefaultAccountType)(Function(c) c.PaymentType)
         ''' <summary>
         ''' Gets or sets the Payment Type.
         ''' </summary>

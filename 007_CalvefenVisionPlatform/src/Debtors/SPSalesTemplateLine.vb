@@ -179,7 +179,7 @@ Namespace Debtors
                                                                                       1, _
                                                                                       target.TaxCode)
 
-        If target.RootParent.PriceEntryMode = PriceEntryModes.Exclusive Then
+        If target.RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
           ' The engine returns a base-unit price, which is scaled to the line's unit. For example,
           ' 2.50 with a factor of 12 gives 30.00. A zero price divides and then multiplies by the
           ' same factor, so the current charge stays as it is.

@@ -554,7 +554,7 @@ Namespace Debtors
                 SetProperty(_FixedPriceTemplateProperty, value)
             End Set
         End Property
-        Private ReadOnly Property UseAutomaticNumberingInterface() As Boolean Implements IAutoNoOverride.UseAutomaticNumbering
+        Private ReadOnly Property UseAutomaticNumbering() As Boolean Implements IAutoNoOverride.UseAutomaticNumbering
             Get
                 Return TransactionAutoNumber.UseAutoGenerator(Me.GetType)
             End Get

@@ -648,13 +648,13 @@ Namespace Debtors
                     If target.PriceEntryMode = TransactionPriceMode.Exclusive Then
                         ' Exclusive entry: inclusive unit = exclusive unit + tax on one unit, then
                         ' inclusive total = that unit times quantity.
-                        target.LoadProperty(_UnitChargeInclusiveProperty, target.UnitChargeExclusive + CalculateExclusiveTax(target.UnitChargeExclusive, target.TaxCode).TotalTax)
+                        target.LoadProperty(_UnitChargeInclusiveProperty, target.UnitChargeExclusive + CalculateExclusiveTax(target.UnitChargeExclusive, target.TaxCode, 28).TotalTax)
                         target.LoadProperty(_ChargeInclusiveProperty, Decimal.Round(target.UnitChargeInclusive * target.Quantity, target.CustomerDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero))
 
                     Else
                         ' Inclusive entry: exclusive unit = inclusive unit - the tax contained in
                         ' it.
-                        target.LoadProperty(_UnitChargeExclusiveProperty, target.UnitChargeInclusive - CalculateInclusiveTax(target.UnitChargeInclusive, target.TaxCode).TotalTax)
+                        target.LoadProperty(_UnitChargeExclusiveProperty, target.UnitChargeInclusive - CalculateInclusiveTax(target.UnitChargeInclusive, target.TaxCode, 28).TotalTax)
                         target.LoadProperty(_ChargeExclusiveProperty, Decimal.Round(target.UnitChargeExclusive * target.Quantity, target.CustomerDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero))
 
                     End If
@@ -728,7 +728,7 @@ Namespace Debtors
                     target.LoadProperty(_ChargeExclusiveProperty, target.ChargeInclusive - CalculateInclusiveTax(target.ChargeInclusive, target.TaxCode, target.CustomerDetails.Group.Currency.Decimals).TotalTax)
                     ' The exclusive unit charge is taken from the inclusive unit charge less its
                     ' own tax, not from the exclusive total divided by quantity.
-                    target.LoadProperty(_UnitChargeExclusiveProperty, target.UnitChargeInclusive - CalculateInclusiveTax(target.UnitChargeInclusive, target.TaxCode).TotalTax)
+                    target.LoadProperty(_UnitChargeExclusiveProperty, target.UnitChargeInclusive - CalculateInclusiveTax(target.UnitChargeInclusive, target.TaxCode, 28).TotalTax)
                 End If
 
             End If
@@ -808,7 +808,7 @@ Namespace Debtors
             ' New lines start at quantity 1, loaded directly so no rules fire.
             LoadProperty(_QuantityProperty, 1)
 
-            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(SalesTemplateLine).Name))
+            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(SalesTemplateLine).Name, 0))
 
             MyBase.Child_Create()
 
@@ -819,7 +819,7 @@ Namespace Debtors
             LoadProperty(_AnalysisCodeProperty, source.AnalysisCode)
             LoadProperty(_SalesRepresentativeProperty, source.SalesRepresentative)
 
-            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(SalesTemplateLine).Name))
+            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(SalesTemplateLine).Name, 0))
             ' Copies the source's extended property values into the freshly loaded list, so the
             ' list must be loaded first.
             ExtendedProperties.CopyExtendedProperties(source)

@@ -256,7 +256,7 @@ Namespace Debtors
                             Else
                                 Try
                                     accountType = CInt([Enum].Parse(GetType(SpecialPriceAccountType), reader.ParseString("AccountType").ToFieldName, True)) 'We're using the direct enums now
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     errorMessage = String.Format("Value {0} is not a valid value for Account Type", accountTypeString)
                                 End Try
                             End If
@@ -267,14 +267,14 @@ Namespace Debtors
                             Else
                                 Try
                                     productType = [Enum].Parse(GetType(SpecialPriceProductType), reader.ParseString("ProductType").ToFieldName, True)
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     errorMessage = AppendError(errorMessage, String.Format("Value {0} is not a valid value for Product Type", productTypeString))
                                 End Try
                             End If
 
                             'Check for error before proceeding
                             If Not String.IsNullOrWhiteSpace(errorMessage) Then
-                                Throw New Exception(errorMessage)
+                                Throw New System.Exception(errorMessage)
                             End If
 
                             'Load account info object
@@ -321,7 +321,7 @@ Namespace Debtors
                             ' marked at 0 and the index becomes 1, and C is removed at 1, leaving
                             ' just B.
                             Lines.Rows.RemoveAt(lineIndex)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             ' Every failure for a row lands here, including the combined
                             ' type-parse message and any exception from the detail import. One bad
                             ' row never stops the loop.
@@ -396,7 +396,7 @@ Namespace Debtors
             If Not String.IsNullOrWhiteSpace(missingColumns) Then
                 ' The trailing comma is cut off, so a table missing Currency and Value reports
                 ' "Currency,Value".
-                Throw New Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", missingColumns.Substring(0, missingColumns.Length - 1)))
+                Throw New System.Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", missingColumns.Substring(0, missingColumns.Length - 1)))
             End If
 
         End Sub

@@ -1,5 +1,6 @@
 Imports Csla
 Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Extensions
 
 Namespace Debtors
 
@@ -98,7 +99,7 @@ Public NotInheritable Class SpecialPriceDetailList
 
         ' All problems with the row are raised together in one exception, joined by commas.
         ' Nothing is added to the list for a row with any error.
-        If Not String.IsNullOrWhiteSpace(eText) Then Throw New Exception(eText)
+        If Not String.IsNullOrWhiteSpace(eText) Then Throw New System.Exception(eText)
 
         ' With overwrite on, a matching line only has its price replaced, and no new line is
         ' added.

@@ -44,7 +44,7 @@ Namespace FixedAssets
     ''' Active is not part of either lookup interface, so only callers that know this type can see
     ''' it.
     ''' </summary>
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
       Get
         Return _active
       End Get

@@ -38,7 +38,7 @@ Namespace FixedAssets
         End Property
 
         Private _active As Boolean
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _active
             End Get

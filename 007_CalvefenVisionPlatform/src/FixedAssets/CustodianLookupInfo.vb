@@ -32,7 +32,7 @@ Public NotInheritable Class CustodianLookupInfo
     End Property
 
     Private _Active As Boolean
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
         Get
             Return _Active
         End Get

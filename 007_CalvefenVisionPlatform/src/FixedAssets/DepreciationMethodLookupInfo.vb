@@ -38,7 +38,7 @@ Public NotInheritable Class DepreciationMethodLookupInfo
     ''' Active is not part of either lookup interface, so callers see it only through this concrete
     ''' type.
     ''' </summary>
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
         Get
             Return _active
         End Get

@@ -28,12 +28,12 @@ Namespace FixedAssets
         End Property
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
 
-        Public ReadOnly Property InsuranceList As InsuranceInfoList
+        Public ReadOnly Property InsuranceList As Enquiry.InsuranceInfoList
             Get
                 Return GetProperty(_InsuranceListProperty)
             End Get
         End Property
-        Private Shared ReadOnly _InsuranceListProperty As PropertyInfo(Of InsuranceInfoList) = RegisterProperty(Of InsuranceInfoList)(Function(c) c.InsuranceList)
+        Private Shared ReadOnly _InsuranceListProperty As PropertyInfo(Of Enquiry.InsuranceInfoList) = RegisterProperty(Of Enquiry.InsuranceInfoList)(Function(c) c.InsuranceList)
 
         Public ReadOnly Property DepreciationBookList As DepreciationBookInfoList
             Get
@@ -80,7 +80,7 @@ Namespace FixedAssets
             LoadProperty(_IdProperty, fixedAssetId)
             ' Both lists are loaded here at fetch time, not on first access. LoadProperty sets the
             ' values without property authorization checks or change notifications.
-            LoadProperty(_InsuranceListProperty, InsuranceInfoList.GetList(fixedAssetId))
+            LoadProperty(_InsuranceListProperty, Enquiry.InsuranceInfoList.GetList(fixedAssetId))
             LoadProperty(_DepreciationBookListProperty, DepreciationBookInfoList.GetList(fixedAssetId))
 
         End Sub

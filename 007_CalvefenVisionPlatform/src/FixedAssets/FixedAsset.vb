@@ -691,7 +691,7 @@ Namespace FixedAssets
         ''' True means Code is generated when a new asset is inserted. See CanWriteProperty and
         ''' IsAutomaticUpdated.
         ''' </summary>
-        Public Property IsAutomatic As Boolean Implements IFixedAssetRules.IsAutomatic
+        Public Property IsAutomatic As Boolean Implements IAutoNoOverride.IsAutomatic
             Get
                 Return GetProperty(_IsAutomaticProperty)
             End Get
@@ -708,7 +708,7 @@ Namespace FixedAssets
         ''' Override default child changed logic to allow specific properties to be raised
         ''' </summary>
         ''' <param name="e"></param>
-        Protected Overrides Sub OnChildChanged(ByVal e As ChildChangedEventArgs)
+        Protected Overrides Sub OnChildChanged(ByVal e As Csla.Core.ChildChangedEventArgs)
             ' Raises a change on the parent property that owns the child, so rules and bindings on
             ' that property react to edits made inside the child. The base call still runs for
             ' every child.

@@ -41,7 +41,7 @@ Public NotInheritable Class FixedAssetGroupLookupInfo : Inherits CalvefenReadOnl
         End Get
     End Property
 
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
         Get
             Return _active
         End Get

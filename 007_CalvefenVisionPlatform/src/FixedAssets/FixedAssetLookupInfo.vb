@@ -23,7 +23,7 @@ Public NotInheritable Class FixedAssetLookupInfo
     Public Overrides ReadOnly Property Id As Integer Implements ILookupInfo.Id, IWebLookupInfo.Id
   Public ReadOnly Property Code As String Implements ILookupInfo.Code, IWebLookupInfo.Code
   Public ReadOnly Property Description As String Implements ILookupInfo.Description, IWebLookupInfo.Description
-  Public ReadOnly Property Active As Boolean 
+  Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
   
 #End Region
 

@@ -47,7 +47,7 @@ Public NotInheritable Class InsuranceLookupInfo
     End Property
 
     Private _Active As Boolean
-    Public ReadOnly Property Active() As Boolean
+    Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
         Get
             Return _Active
         End Get

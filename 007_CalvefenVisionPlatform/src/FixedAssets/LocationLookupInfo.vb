@@ -47,7 +47,7 @@ Namespace FixedAssets
         ''' <summary>
         ''' Active is on neither lookup interface, so callers reach it only through this type.
         ''' </summary>
-        Public ReadOnly Property Active As Boolean
+        Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _active
             End Get

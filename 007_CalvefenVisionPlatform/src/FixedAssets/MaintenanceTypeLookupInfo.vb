@@ -43,7 +43,7 @@ Namespace FixedAssets
         ''' <summary>
         ''' Active is not part of IWebLookupInfo, so web lookups see only Id, Code and Description.
         ''' </summary>
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _active
             End Get

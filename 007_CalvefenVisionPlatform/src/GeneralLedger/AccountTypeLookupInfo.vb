@@ -16,7 +16,7 @@ Namespace GeneralLedger
 #Region " Control Properties "
 
         Private _Id As Integer
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ILookupInfo.Id
             Get
                 Return _Id
             End Get

@@ -90,6 +90,13 @@ Namespace GeneralLedger
             If cachedObject IsNot Nothing AndAlso CacheHelper.RefreshRequired("GeneralLedgerDefaults", cachedObject._retrievedOn) Then
                 cachedObject = Nothing
             End If
+            Return GetCachedObject()
+        End Function
+
+        ''' <summary>
+        ''' The cached defaults as they are, fetched only when none are held.
+        ''' </summary>
+        Friend Shared Function GetCachedObject() As DefaultInfo
             If cachedObject Is Nothing Then cachedObject = DataPortal.Fetch(Of DefaultInfo)()
             Return cachedObject
         End Function

@@ -10,7 +10,7 @@ Public NotInheritable Class FinancialYearLookupInfo
     Implements ILookupInfo
 
     Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements ILookupInfo.Id
         Get
             Return GetProperty(_IdProperty)
         End Get

@@ -142,7 +142,7 @@ Public Class PeriodList
                         ' The procedure returns the periods first and their role rows in a second
                         ' result set. Roles load only once every period exists.
                         DR.NextResult()
-                        For Each item In Me
+                        For Each item As Period In Me
                             item.LoadRoles(DR)
                         Next
                     End Using
@@ -165,7 +165,7 @@ Public Class PeriodList
             ' fields still show as dirty. Only that year is passed to the refresh, and with no
             ' date change no refresh runs.
             Dim changed = Me.OrderBy(Function(obj) obj.Year).FirstOrDefault(Function(obj) obj.DateChanged)
-            For Each item In Me
+            For Each item As Period In Me
                 DataPortal.UpdateChild(Me)
             Next
 

@@ -30,14 +30,14 @@ Public Class PeriodRoleList
     End Property
 
     Public Sub SetAll()
-        For Each item In Me
-            item.Allowed = True
+        For Each role In Me
+            role.Allowed = True
         Next
     End Sub
 
     Public Sub SetNone()
-        For Each item In Me
-            item.Allowed = False
+        For Each role In Me
+            role.Allowed = False
         Next
     End Sub
 
@@ -50,8 +50,8 @@ Public Class PeriodRoleList
     ''' </summary>
     Friend Shared Function GetList(source As PeriodRoleList) As PeriodRoleList
         Dim list = DataPortal.CreateChild(Of PeriodRoleList)()
-        For Each item In source
-            list.Add(PeriodRole.NewObject(item))
+        For Each role In source
+            list.Add(PeriodRole.NewObject(role))
         Next
         Return list
     End Function

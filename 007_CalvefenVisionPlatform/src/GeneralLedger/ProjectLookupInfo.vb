@@ -38,7 +38,7 @@ Namespace GeneralLedger
         End Property
 
         Private _isActive As Boolean
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _isActive
             End Get

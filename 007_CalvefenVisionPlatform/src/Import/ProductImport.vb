@@ -1403,7 +1403,7 @@ Namespace Import
                                             "[ic].[Product]", _
                                             "ProductId"), _
                         New Dictionary(Of String, Object) From {{"@ProductId", target.Id}})
-                result = (currentPostByMethod = target.PostByMethod) OrElse Not HasTransactionsRule.OutstandingTransactionsExist(GetType(Product), target.Id)
+                result = (currentPostByMethod = target.PostByMethod) OrElse Not HasTransactionsRule.OutstandingTransactionsExist(GetType(Inventory.Product), target.Id)
                 e.Severity = Csla.Validation.RuleSeverity.Information
                 e.Description = "Changing the posting method may require general ledger postings"
 

@@ -48,7 +48,7 @@ Namespace Inventory
             ' all rows are added.
             IsReadOnly = False
             RaiseListChangedEvents = False
-            Using cm As ConnectionManager = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = cm.Connection.CreateCommand
                     cmd.CommandType = CommandType.Text
                     ' Rows come only from assemblies with CurrentVersion = 1. Code, description

@@ -115,7 +115,7 @@ Namespace Inventory
         Protected Shared ReadOnly _ProductLinesTickedProperty As PropertyInfo(Of Int32) = RegisterProperty(Of Int32)(Function(c) c.ProductLinesTicked)
         Public Overloads ReadOnly Property ProductLinesTicked() As Int32
             Get
-                Return Me.ProductLines.Count(Function(obj) obj.Include = True)
+                Return Me.ProductLines.Where(Function(obj) obj.Include = True).Count()
             End Get
         End Property
 
@@ -150,7 +150,7 @@ Namespace Inventory
         ''' DataPortal_Insert would then make no change.
         ''' </summary>
         Public Function ObjectIsValid() As Boolean
-            If Me.ProductLines.Count(Function(obj) obj.Include = True) < 1 Then
+            If Me.ProductLines.Where(Function(obj) obj.Include = True).Count() < 1 Then
                 Return False
             End If
 

@@ -325,8 +325,8 @@ Namespace Inventory
             ValidationRules.AddDependentProperty(_IsDiminishingStockProperty, _CostingMethodProperty)
             ValidationRules.AddDependentProperty(_IsSerialTrackedProperty, _CostingMethodProperty)
             ValidationRules.AddDependentProperty(_AllowNegativeStockProperty, _CostingMethodProperty)
-            ValidationRules.AddRule(Of Product)(AddressOf UpdateAllowNegativeStock, _CostingMethodProperty, Validation.RulePriority.AboveNormal)
-            ValidationRules.AddRule(Of Product)(AddressOf UpdateAllowNegativeStock, _IsDiminishingStockProperty, Validation.RulePriority.AboveNormal)
+            ValidationRules.AddRule(Of Product)(AddressOf UpdateAllowNegativeStock, _CostingMethodProperty)
+            ValidationRules.AddRule(Of Product)(AddressOf UpdateAllowNegativeStock, _IsDiminishingStockProperty)
         End Sub
 
         ''' <summary>

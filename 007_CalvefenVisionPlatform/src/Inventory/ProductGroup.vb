@@ -361,7 +361,7 @@ Public Class ProductGroup
                             ByVal e As Csla.Validation.RuleArgs) As Boolean
         ' Runs only for a saved group whose RuleState is NoChange. New groups have no stored
         ' account to compare against.
-        If target.RuleState <> ObjectState.NoChange OrElse target.IsNew Then
+        If target.RuleState <> ValidationRuleState.NoChange OrElse target.IsNew Then
             Return True
         End If
         ' Severity and message are set before any test, so the False returned at the end shows as

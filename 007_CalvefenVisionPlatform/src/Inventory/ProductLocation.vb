@@ -341,7 +341,7 @@ Namespace Inventory
 
     Private Shared Function ValidateOrderLevel(ByVal target As ProductLocation, ByVal e As Csla.Validation.RuleArgs) As Boolean
       ' The rule does nothing unless RuleState is None.
-      If target.RuleState <> Enumerations.RuleState.None Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.None Then Return True
 
       ' The comparison is the same in both branches. Only the message differs, depending on which
       ' property triggered the check.
@@ -435,7 +435,7 @@ Namespace Inventory
     End Function
 
     Private Shared Function UpdateAlternatePurchaseLocation(ByVal target As ProductLocation, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RuleState <> Enumerations.RuleState.None Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.None Then Return True
 
       If target.AllowPurchases Then
         ' The bypass is needed because CanWriteProperty refuses AlternatePurchaseLocation while

@@ -1140,7 +1140,7 @@ Namespace Inventory
             ' flagged back-to-back: zero and two both fail.
             If target.BackToBackOrderingMethodId = Enumerations.BackToBackOrderingMethod.Never Then Return True
 
-            Dim args = target.StructuredProductSuppliers.Count(Function(obj) obj.IsBackToBackSupplier = True)
+            Dim args = target.StructuredProductSuppliers.Where(Function(obj) obj.IsBackToBackSupplier = True).Count()
 
             If args > 1 Then
                 e.Description = "Cannot have more than one Back to Back Supplier"

@@ -411,7 +411,7 @@ Namespace Inventory
                     ' their alternate are rechecked so they can report that it can no longer be
                     ' purchased into.
                     Dim validLocations = .Where(Function(obj) Not obj.AllowPurchases AndAlso obj.AlternatePurchaseLocation = target.LocationId AndAlso target.Id <> obj.Id)
-                    For Each validLocation In validLocations
+                    For Each validLocation As StructuredProductLocation In validLocations
                         validLocation.CheckRules(_AllowPurchasesProperty)
                     Next
                 End With

@@ -37,7 +37,7 @@ Namespace Inventory
         Private _UniqueCodes As Validation.NoDuplicateItems(Of String, StructuredProductProduct)
         Private Sub InitUniqueCodes(forceReset As Boolean)
             If _UniqueCodes Is Nothing Then
-                _UniqueCodes = New NoDuplicateItems(Of String, StructuredProductProduct)(Me, "[ic].[Product]", "ProductId", StructuredProductProduct._IdProperty, "Code", StructuredProductProduct._CodeProperty)
+                _UniqueCodes = New NoDuplicateItems(Of String, StructuredProductProduct)(Me, "[ic].[Product]", "ProductId", Function(obj) obj.Id, "Code", Function(obj) obj.Code, Sub(obj) obj.CheckRules(StructuredProductProduct._CodeProperty))
                 ' A newly built checker is always reset before use.
                 forceReset = True
             End If

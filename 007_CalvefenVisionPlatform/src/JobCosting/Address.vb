@@ -86,7 +86,7 @@ Public Class Address
     ' Do not make setter public as the address type of 
     ' this class is not allowed to change
     Private Shared ReadOnly _AddressTypeProperty As PropertyInfo(Of AddressType) = RegisterProperty(Of AddressType)(New PropertyInfo(Of AddressType)("AddressType"))
-    Public ReadOnly Property AddressType() As AddressType
+    Public ReadOnly Property AddressType() As AddressType Implements IAddress.AddressType
         Get
             Return GetProperty(_AddressTypeProperty)
         End Get

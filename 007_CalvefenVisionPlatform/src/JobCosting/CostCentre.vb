@@ -566,7 +566,7 @@ Namespace JobCosting
         End Property
         Private _isActive As Boolean
 
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements Core.IWebLookupInfo.Active
             Get
                 Return _isActive
             End Get

@@ -15,28 +15,28 @@ Namespace JobCosting
 #Region " Business Methods "
 
         Private _Id As Integer
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements IWebLookupInfo.Id
             Get
                 Return _Id
             End Get
         End Property
 
         Private _Code As String
-        Public ReadOnly Property Code() As String
+        Public ReadOnly Property Code() As String Implements IWebLookupInfo.Code
             Get
                 Return _Code
             End Get
         End Property
 
         Private _Description As String
-        Public ReadOnly Property Description() As String
+        Public ReadOnly Property Description() As String Implements IWebLookupInfo.Description
             Get
                 Return _Description
             End Get
         End Property
 
         Private _IsActive As Boolean = False
-        Public ReadOnly Property Active() As Boolean
+        Public ReadOnly Property Active() As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _IsActive
             End Get

@@ -18,7 +18,7 @@ Public NotInheritable Class JobTemplate
 #Region " Business Properties "
 
     Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
         Get
             Return GetProperty(_IdProperty)
         End Get
@@ -234,7 +234,7 @@ Public NotInheritable Class JobTemplate
     End Property
 
     Private Shared ReadOnly _IsAutomaticProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IsAutomatic)
-    Public Property IsAutomatic() As Boolean
+    Public Property IsAutomatic() As Boolean Implements Core.IAutoNoOverride.IsAutomatic
         Get
             Return GetProperty(_IsAutomaticProperty)
         End Get

@@ -69,7 +69,7 @@ Namespace JobCosting
         ''' The checks run in order, so a missing stage is reported as required before existence or
         ''' active status is tested.
         ''' </summary>
-        Private Shared Function ValidStage(target As JobTemplateStage, e As Validation.RuleArgs) As Boolean
+        Private Shared Function ValidStage(target As JobTemplateStage, e As Csla.Validation.RuleArgs) As Boolean
 
             Dim stage = StageDetailInfo.GetObject(target.StageId)
 
@@ -96,7 +96,7 @@ Namespace JobCosting
 
         End Function
 
-        Private Shared Function UniqueStage(target As JobTemplateStage, e As Validation.RuleArgs) As Boolean
+        Private Shared Function UniqueStage(target As JobTemplateStage, e As Csla.Validation.RuleArgs) As Boolean
 
             ' Only an item inside a JobTemplateStageList is checked; an item with no parent list
             ' always passes.

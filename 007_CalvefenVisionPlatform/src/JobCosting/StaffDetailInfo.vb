@@ -95,7 +95,7 @@ Namespace JobCosting
         ''' </summary>
         Friend Function CalculateUnitChargeRate(serviceItem As ServiceItemDetailInfo, customer As CustomerDetailInfo, TransactionDate As Date, priority As Common.PriorityDetailInfo) As Decimal
 
-            Dim servicePrice As Transaction.PricingEngine.PriceInfo
+            Dim servicePrice As Core.Transaction.PricingEngine.PriceInfo
 
             ' The overload takes priority before transactionDate, unlike this method's own
             ' parameter order. Precision 4 and tax code 0 are fixed here and are not taken from
@@ -113,16 +113,16 @@ Namespace JobCosting
         ''' <summary>
         ''' This passes Me as the labour rate to the pricing engine for job-based pricing.
         ''' </summary>
-        Friend Function GetContractLabourPrice(job As JobDetailInfo, transactionDate As Date, pricePrecision As Integer, TaxCodeId As Integer) As Transaction.PricingEngine.PriceInfo
-            Return Transaction.PricingEngine.GetContractLabourPrice(job, Me, transactionDate, pricePrecision, TaxCodeId)
+        Friend Function GetContractLabourPrice(job As JobDetailInfo, transactionDate As Date, pricePrecision As Integer, TaxCodeId As Integer) As Core.Transaction.PricingEngine.PriceInfo
+            Return Core.Transaction.PricingEngine.GetContractLabourPrice(job, Me, transactionDate, pricePrecision, TaxCodeId)
         End Function
 
         ''' <summary>
         ''' This passes Me as the labour rate to the pricing engine for service-item pricing for a
         ''' customer and priority.
         ''' </summary>
-        Friend Function GetContractLabourPrice(serviceItem As ServiceItemDetailInfo, customer As CustomerDetailInfo, priority As Common.PriorityDetailInfo, transactionDate As Date, pricePrecision As Integer, TaxCodeId As Integer) As Transaction.PricingEngine.PriceInfo
-            Return Transaction.PricingEngine.GetContractLabourPrice(serviceItem, customer, Me, priority, transactionDate, pricePrecision, TaxCodeId)
+        Friend Function GetContractLabourPrice(serviceItem As ServiceItemDetailInfo, customer As CustomerDetailInfo, priority As Common.PriorityDetailInfo, transactionDate As Date, pricePrecision As Integer, TaxCodeId As Integer) As Core.Transaction.PricingEngine.PriceInfo
+            Return Core.Transaction.PricingEngine.GetContractLabourPrice(serviceItem, customer, Me, priority, transactionDate, pricePrecision, TaxCodeId)
         End Function
 
 #End Region

@@ -20,7 +20,7 @@ Namespace JobCosting
         Private _JobActive As Boolean
         Private _ServiceActive As Boolean
 
-        Public Overloads Overrides ReadOnly Property Id() As Integer
+        Public Overloads Overrides ReadOnly Property Id() As Integer Implements ILookupInfo.Id
             Get
                 Return _Id
             End Get
@@ -38,11 +38,7 @@ Namespace JobCosting
             End Get
         End Property
 
-        ''' <summary>
-        ''' ILookupInfo.Active maps to JobActive. Generic lookup code therefore treats staff with
-        ''' JobActive False as inactive even when ServiceActive is True.
-        ''' </summary>
-        Public ReadOnly Property JobActive() As Boolean Implements ILookupInfo.Active
+        Public ReadOnly Property JobActive() As Boolean
             Get
                 Return _JobActive
             End Get

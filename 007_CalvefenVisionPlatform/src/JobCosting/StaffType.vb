@@ -18,7 +18,7 @@ Namespace JobCosting
 #Region " Properties "
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
-        Public Overloads Overrides ReadOnly Property Id() As Integer
+        Public Overloads Overrides ReadOnly Property Id() As Integer Implements Core.ILockableObject.Id
             Get
                 Return GetProperty(_IdProperty)
             End Get

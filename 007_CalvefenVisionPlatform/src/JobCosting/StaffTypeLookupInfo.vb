@@ -13,7 +13,7 @@ Namespace JobCosting
 #Region " Business Methods "
 
         Private _Id As Integer
-        Public Overloads Overrides ReadOnly Property Id() As Integer
+        Public Overloads Overrides ReadOnly Property Id() As Integer Implements ILookupInfo.Id
             Get
                 Return _Id
             End Get
@@ -34,7 +34,7 @@ Namespace JobCosting
         End Property
 
         Private _Active As Boolean
-        Public ReadOnly Property Active() As Boolean Implements ILookupInfo.Active
+        Public ReadOnly Property Active() As Boolean
             Get
                 Return _Active
             End Get

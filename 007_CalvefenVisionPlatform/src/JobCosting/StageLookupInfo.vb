@@ -34,7 +34,7 @@ Namespace JobCosting
         End Property
         Dim _Description As String
 
-        Public ReadOnly Property Active As Boolean
+        Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
             Get
                 Return _Active
             End Get

@@ -99,7 +99,7 @@ Namespace RENBEVIK
     ''' </summary>
     Private Shared Function ValidAccount(target As AccountMap, e As Csla.Validation.RuleArgs) As Boolean
       ' Returns True without checking anything when rule checking is switched off.
-      If target.RuleState <> RuleStates.Enabled Then
+      If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then
         Return True
       End If
 

@@ -60,8 +60,8 @@ Namespace RENBEVIK
         If Import.Defaults.BagDepositChoice = Defaults.BagDepositOption.Individual OrElse
            Import.Defaults.BagDepositChoice = Defaults.BagDepositOption.AccrueByDayTotal Then
           RaiseListChangedEvents = False
-          For Each File In Import.FilesToImport
-            Dim doc As XDocument = XDocument.Load(File.fot)
+          For Each File As File In Import.FilesToImport
+            Dim doc As XDocument = XDocument.Load(File.File)
             ' For example "DD/MM/CCYY" becomes "dd/MM/yyyy". Every "m" becomes month "M".
             Dim Date_Format As String = doc.<HOFILE>?.@DATE_FORMAT?.Trim().ToLower().Replace("c", "y").Replace("m", "M")
             Dim BankRecords As List(Of XElement) = doc.<HOFILE>.<TRANSACTION>.Where(Function(obj) obj.@appn_cd = "ARMHDR01").ToList

@@ -38,7 +38,7 @@ Namespace RENBEVIK
         For Each f In Import.FilesToImport
           ' Grouping happens per file, so the same date appearing in two files produces two
           ' separate journals.
-          Dim doc = XDocument.Load(f.FileName)
+          Dim doc = XDocument.Load(f.File)
 
           ' DATE_FORMAT becomes a .NET pattern by lowercasing, then turning "c" into "y" and "m"
           ' into "M". For example, "CCYY-MM-DD" becomes "yyyy-MM-dd". Because of this, the pattern

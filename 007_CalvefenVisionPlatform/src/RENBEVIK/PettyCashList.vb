@@ -64,7 +64,7 @@ Namespace RENBEVIK
       Dim _DateFormat As String
 
       For Each _File As File In Import.FilesToImport
-        _Docs = XDocument.Load(_File.FileName)
+        _Docs = XDocument.Load(_File.File)
         ' Maps the file's date pattern to .NET format letters, so "DD/MM/CCYY" becomes
         ' "dd/MM/yyyy". The result is Nothing when DATE_FORMAT is absent.
         _DateFormat = _Docs.<HOFILE>?.@DATE_FORMAT?.Trim.ToLower.Replace("c", "y").Replace("m", "M")

@@ -65,7 +65,7 @@ Namespace RENBEVIK
         ' Suppresses a change event per added purchase during the bulk load.
         RaiseListChangedEvents = False
         For Each File As File In Import.FilesToImport
-          Dim document = XDocument.Load(File.FullName)
+          Dim document = XDocument.Load(File.File)
           ' Lower-casing then mapping c to y and m to M turns e.g. "DD/MM/CCYY" into "dd/MM/yyyy";
           ' "M" is needed because lower-case "mm" means minutes. Nothing if HOFILE or DATE_FORMAT
           ' is absent.
@@ -106,7 +106,7 @@ Namespace RENBEVIK
       End If
 
       For Each element In groupedTransactions
-        Dim purchase = Purchase.GetObject(Import, element, dateFormat, False)
+        Dim purchase As Purchase = Purchase.GetObject(Import, element, dateFormat, False)
         ' Invoice groups that produce no lines are dropped.
         If purchase.Lines.Count > 0 Then Me.Add(purchase)
       Next

@@ -78,7 +78,7 @@ Namespace RENBEVIK
                 Me.RaiseListChangedEvents = False
 
                 For Each importFile In Import.FilesToImport
-                    Dim document As XDocument = XDocument.Load(importFile.FullPath)
+                    Dim document As XDocument = XDocument.Load(importFile.File)
 
                     Dim dateFormatElement = document.<HOFILE>.@DATE_FORMAT
 

@@ -248,8 +248,8 @@ Namespace RENBEVIK
             For Each importFile As File In FilesToImport
                 'Archive FileName
                 My.Computer.FileSystem.MoveFile(
-                                  importFile.FullPath,
-                                  IO.Path.Combine(DefaultInfo.GetCachedObject.ImportOutputProcessedPath, IO.Path.GetFileName(importFile.FullPath)), True)
+                                  importFile.File,
+                                  IO.Path.Combine(DefaultInfo.GetCachedObject.ImportOutputProcessedPath, IO.Path.GetFileName(importFile.File)), True)
             Next
 
             'Delete All Files older than number of days from the archive folder 

@@ -1,3 +1,4 @@
+Imports Csla
 Imports Csla.Validation
 Imports System.Reflection
 Imports System.Linq.Expressions

@@ -1,3 +1,4 @@
+Imports Csla
 Imports Csla.Validation
 Imports Calvefen.Vision.Platform.Core.Primitive
 Imports System.Text.RegularExpressions

@@ -1,5 +1,5 @@
 using Calvefen.Vision.Platform;
-using Calvefen.Vision.Platform.Data;
+using Calvefen.Vision.Platform.Core.Data;
 
 namespace FenviVel.Brarerix
 {

@@ -46,7 +46,7 @@ Namespace Admin.Breakpoints
 
                     End If
 
-                Catch ex As Exception
+                Catch ex As System.Exception
 
                 End Try
 

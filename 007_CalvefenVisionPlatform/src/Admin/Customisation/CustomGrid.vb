@@ -237,7 +237,7 @@ Namespace Admin.Customisation
         Private Sub AssignValue(propertyName As [String], source As CustomGrid)
             Try
                 Me.GetType().GetProperty(propertyName).SetValue(Me, Me.GetType().GetProperty(propertyName).GetValue(source, Nothing), Nothing)
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
         End Sub

@@ -110,7 +110,7 @@ Namespace Admin.Customisation
           MarkDirty()
         End Using
       Else
-        Throw New Exception("Imports are not allowed on system information panels")
+        Throw New System.Exception("Imports are not allowed on system information panels")
       End If
 
     End Sub
@@ -119,7 +119,7 @@ Namespace Admin.Customisation
 
       Try
         Me.GetType().GetProperty(propertyName).SetValue(Me, Me.GetType().GetProperty(propertyName).GetValue(source, Nothing), Nothing)
-      Catch ex As Exception
+      Catch ex As System.Exception
 
       End Try
 

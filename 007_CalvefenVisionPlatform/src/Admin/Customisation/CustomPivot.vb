@@ -247,9 +247,9 @@ Namespace Admin.Customisation
             MyBase.AddBusinessRules()
             With ValidationRules
                 .AddRule(Of NoDuplicatesAllowedArgs)(AddressOf NoDuplicatesAllowed, New NoDuplicatesAllowedArgs(_DescriptionProperty, _
-                                                            ApplicationDbObjects.Tables.admin.CustomPivot, _
-                                                            ApplicationDbObjects.Columns.CustomPivot.Title, _
-                                                            ApplicationDbObjects.Columns.CustomPivot.CustomPivotId))
+                                                            "[admin].[CustomPivot]", _
+                                                            "Title", _
+                                                            "CustomPivotId"))
             End With
         End Sub
 

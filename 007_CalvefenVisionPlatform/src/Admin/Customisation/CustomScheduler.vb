@@ -256,7 +256,7 @@ Namespace Admin.Customisation
         ''' widened to All. Other resource types leave StaffType as it is.
         ''' </summary>
         Private Shared Function UpdateResourceType(target As CustomScheduler, e As Csla.Validation.RuleArgs) As Boolean
-            If Not (target.RuleState = CustomScheduler.RuleStates.SaveRule) Then Return True
+            If Not (target.RuleState = Validation.ValidationRuleState.OnUpdate) Then Return True
 
             If (target.ResourceType = Enumerations.SchedulerResourceType.None) Then
                 target.StaffType = Enumerations.StaffResourceType.None
@@ -294,7 +294,7 @@ Namespace Admin.Customisation
         ''' matches the StaffType about to be stored.
         ''' </summary>
         Private Shared Function UpdateStaffRequestType(target As CustomScheduler, e As Csla.Validation.RuleArgs) As Boolean
-            If Not (target.RuleState = CustomScheduler.RuleStates.SaveRule) Then Return True
+            If Not (target.RuleState = Validation.ValidationRuleState.OnUpdate) Then Return True
 
             target.LoadProperty(_StaffTypeRecordsProperty, CustomSchedulerStaffResourceTypeRecordList.GetList(target.Id, target.StaffType))
             target.PropertyHasChanged(_StaffTypeRecordsProperty.Name)
@@ -318,7 +318,7 @@ Namespace Admin.Customisation
         ''' both current values.
         ''' </summary>
         Private Shared Function UpdateAppointmentType(target As CustomScheduler, e As Csla.Validation.RuleArgs) As Boolean
-            If Not (target.RuleState = CustomScheduler.RuleStates.SaveRule) Then Return True
+            If Not (target.RuleState = Validation.ValidationRuleState.OnUpdate) Then Return True
 
             Dim jobAppType As Enumerations.JobAppointmentType = target.JobType
             Dim servReqAppType As Enumerations.ServiceRequestAppointmentType = target.ServiceRequestType
@@ -380,7 +380,7 @@ Namespace Admin.Customisation
         ''' appointment rule may just have changed.
         ''' </summary>
         Private Shared Function UpdateJobType(target As CustomScheduler, e As Csla.Validation.RuleArgs) As Boolean
-            If Not (target.RuleState = CustomScheduler.RuleStates.SaveRule) Then Return True
+            If Not (target.RuleState = Validation.ValidationRuleState.OnUpdate) Then Return True
 
             target.LoadProperty(_JobTypeRecordsProperty, CustomSchedulerJobAppointmentTypeRecordList.GetList(target.Id, target.JobType))
             target.PropertyHasChanged(_JobTypeRecordsProperty.Name)
@@ -412,7 +412,7 @@ Namespace Admin.Customisation
         ''' ServiceRequestType.
         ''' </summary>
         Private Shared Function UpdateServiceRequestType(target As CustomScheduler, e As Csla.Validation.RuleArgs) As Boolean
-            If Not (target.RuleState = CustomScheduler.RuleStates.SaveRule) Then Return True
+            If Not (target.RuleState = Validation.ValidationRuleState.OnUpdate) Then Return True
 
             target.LoadProperty(_ServiceRequestTypeRecordsProperty, CustomSchedulerServiceRequestAppointmentTypeRecordList.GetList(target.Id, target.ServiceRequestType))
             target.PropertyHasChanged(_ServiceRequestTypeRecordsProperty.Name)

@@ -196,7 +196,7 @@ Public NotInheritable Class CustomSearch
     Private Sub AssignValue(ByVal propertyName As String, ByVal source As CustomSearch)
         Try
             Me.GetType.GetProperty(propertyName).SetValue(Me, Me.GetType.GetProperty(propertyName).GetValue(source, Nothing), Nothing)
-        Catch ex As Exception
+        Catch ex As System.Exception
             '// Swallow and continue
         End Try
     End Sub
@@ -289,7 +289,7 @@ Public NotInheritable Class CustomSearch
 
     Private Overloads Sub DataPortal_Fetch(ByVal criteria As SingleCriteria(Of CustomSearch, Integer))
 
-        Using cn = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+        Using cn = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
             Using cm As SqlClient.SqlCommand = cn.Connection.CreateCommand
                 cm.CommandType = CommandType.Text
                 cm.CommandText = String.Format( _
@@ -341,7 +341,7 @@ Public NotInheritable Class CustomSearch
 
     Private Sub DoInsertUpdate()
 
-        Using cn = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+        Using cn = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
             Using cm As SqlClient.SqlCommand = cn.Connection.CreateCommand
                 cm.CommandType = CommandType.StoredProcedure
                 cm.CommandText = "[admin].[mergeQuickSearch]"
@@ -369,7 +369,7 @@ Public NotInheritable Class CustomSearch
     <Transactional(TransactionalTypes.TransactionScope)> _
     Private Overloads Sub DataPortal_Delete(ByVal criteria As SingleCriteria(Of CustomSearch, Integer))
 
-        Using cn = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+        Using cn = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
             ApplicationLog.WriteEntry(criteria.Value, Me.GetType, ApplicationLogAction.Delete)
 
             Using cm As SqlClient.SqlCommand = cn.Connection.CreateCommand
@@ -524,7 +524,7 @@ Public Class CustomSearchInfoList
 
         IsReadOnly = False
         RaiseListChangedEvents = False
-        Using cn = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+        Using cn = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
             Using cm As SqlClient.SqlCommand = cn.Connection.CreateCommand
                 cm.CommandType = CommandType.Text
                 cm.CommandText = _

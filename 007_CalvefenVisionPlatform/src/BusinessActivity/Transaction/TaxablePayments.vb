@@ -519,7 +519,7 @@ Namespace BusinessActivity.Transaction
         Public Shared Function CheckTaxNumber(ByVal target As TaxablePayments, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' Like the other custom rules here, this passes without checking unless RuleState is
             ' Unchanged.
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             ' An empty ABN passes here, and the Required attribute reports it instead.
             If Not String.IsNullOrEmpty(target.CompanyABN) Then
                 Return CountryRules.ValidTaxFileNumber(target, e)
@@ -528,7 +528,7 @@ Namespace BusinessActivity.Transaction
             End If
         End Function
         Private Shared Function ValidatePostCode(ByVal target As TaxablePayments, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If e.PropertyName.Equals(_PhysicalPostCodeProperty.Name) Then
                 ' IsNumeric(Nothing) is False, so a missing post code gets this message before
                 ' Trim is reached.
@@ -556,7 +556,7 @@ Namespace BusinessActivity.Transaction
         End Function
 
         Private Shared Function ValidateState(ByVal target As TaxablePayments, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             ' Any exception while reloading the state value becomes the 'State value is invalid.'
             ' message instead of leaving the rule.
             Try
@@ -573,7 +573,7 @@ Namespace BusinessActivity.Transaction
                         target.LoadProperty(Of String)(_PostalPostCodeProperty, "9999")
                     End If
                 End If
-            Catch ex As Exception
+            Catch ex As System.Exception
                 e.Description = "State value is invalid."
                 Return False
             End Try
@@ -581,7 +581,7 @@ Namespace BusinessActivity.Transaction
         End Function
 
         Private Shared Function ValidatePhoneNumber(ByVal target As TaxablePayments, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If Not String.IsNullOrEmpty(target.PhoneNumber) Then
                 ' Match is not anchored, so the pattern only has to occur somewhere in the value.
                 If Not System.Text.RegularExpressions.Regex.Match(target.PhoneNumber, "\(?(\d{2})\)? ?(\d{4}) (\d{4})").Success AndAlso Not System.Text.RegularExpressions.Regex.Match(target.PhoneNumber, "\(?(\d{4})\)? ?(\d{3}) (\d{3})").Success Then
@@ -593,7 +593,7 @@ Namespace BusinessActivity.Transaction
             Return True
         End Function
         Private Shared Function ValidateFaxNumber(ByVal target As TaxablePayments, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If Not String.IsNullOrEmpty(target.FaxNumber) Then
                 ' Fax numbers accept only the 'XX XXXX XXXX' form. The 'XXXX XXX XXX' form that
                 ' the phone rule allows fails here.
@@ -607,7 +607,7 @@ Namespace BusinessActivity.Transaction
         End Function
         Private Shared Function FilterChanged(ByVal target As TaxablePayments, _
                                            ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
             ' OnChildChanged sets this flag. A line edit only re-validates the selection, so the
             ' list is not reloaded and the user's Include choices stay.
@@ -652,7 +652,7 @@ Namespace BusinessActivity.Transaction
         End Function
 
         Private Shared Function CountryRequired(ByVal target As TaxablePayments, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> ObjectState.Unchanged Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If e.PropertyName.Equals(_PhysicalCountryProperty.Name) Then
                 ' Either post code 9999 or state OTH makes a non-blank country mandatory.
                 If (target.PhysicalPostCode = "9999" OrElse target.PhysicalState = TaxablePaymentStateLocations.OTH) AndAlso target.PhysicalCountry.Trim = "" Then
@@ -774,11 +774,11 @@ Namespace BusinessActivity.Transaction
                 ProduceExportFile()
                 ArchiveExportFile()
 
-            Catch ex As Exception
+            Catch ex As System.Exception
                 ' The wrapper is a plain Exception, not an IOException. The inner Catch never
                 ' matches, so the wrapped error always reaches the caller.
                 Try
-                    Throw New Exception("Error occured while processing taxable payments", ex)
+                    Throw New System.Exception("Error occured while processing taxable payments", ex)
                 Catch ioEx As System.IO.IOException
 
                 End Try

@@ -318,7 +318,7 @@ Namespace BusinessActivity.Transaction
             ' The field rules below return True while Include is False. Re-running them here adds
             ' their errors when a line is included and clears them when it is excluded. The bank
             ' rules are not re-run because they do not look at Include.
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             target.CheckRules(_PayeeContactPhoneNumberProperty)
             target.CheckRules(_PayeeABNProperty)
             target.CheckRules(_PayeePostCodeProperty)
@@ -371,7 +371,7 @@ Namespace BusinessActivity.Transaction
         Private Shared Function ValidateAddressLine1(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             ' Lines with Include set to False are never blocked by a required-field rule.
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If String.IsNullOrEmpty(target.PayeeAddressLine1) Then
                 e.Severity = RuleSeverity.Error
                 e.Description = "Address Line 1 is required."
@@ -382,7 +382,7 @@ Namespace BusinessActivity.Transaction
 
         Private Shared Function ValidatePayeeName(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If String.IsNullOrEmpty(target.PayeeName) Then
                 e.Severity = RuleSeverity.Error
                 e.Description = "Payee name is required."
@@ -393,7 +393,7 @@ Namespace BusinessActivity.Transaction
 
         Private Shared Function ValidateAmount(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             ' One rule serves three amount properties, and e.PropertyName selects which value is
             ' tested. Zero is allowed and only negative values fail.
             If e.PropertyName.Equals(_TotalGSTProperty.Name) Then
@@ -420,7 +420,7 @@ Namespace BusinessActivity.Transaction
 
         Private Shared Function ValidateSuburb(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             If String.IsNullOrEmpty(target.PayeeSuburb) Then
                 e.Severity = RuleSeverity.Error
                 e.Description = "Suburb is required."
@@ -432,7 +432,7 @@ Namespace BusinessActivity.Transaction
         Private Shared Function ValidatePhoneNumber(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
 
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             'length check test had to be added to allow blank input validation to pass. 
             'Reason : Regex matches when no input are also passing the test and hence 
             'throwing invalid content to save on line deletion without any phone number
@@ -462,7 +462,7 @@ Namespace BusinessActivity.Transaction
 
         Private Shared Function ValidatePostCode(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             ' The postcode must be numeric and exactly 4 characters long after trimming. No
             ' severity is set here, so the RuleArgs default applies.
             If Not IsNumeric(target.PayeePostCode) OrElse target.PayeePostCode.Trim.Length <> 4 Then
@@ -482,7 +482,7 @@ Namespace BusinessActivity.Transaction
 
         Private Shared Function ValidateState(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
             Try
                 ' The PayeeState text is kept in step with the enum name. For OTH the postcode is
@@ -493,7 +493,7 @@ Namespace BusinessActivity.Transaction
                 ' A state of OTH is never left with a postcode other than "9999" after this rule
                 ' runs.
                 If target.PayeeStateId = TaxablePaymentStateLocations.OTH Then target.SetProperty(_PayeePostCodeProperty, "9999")
-            Catch ex As Exception
+            Catch ex As System.Exception
                 e.Description = "State value is invalid."
                 Return False
             End Try
@@ -503,7 +503,7 @@ Namespace BusinessActivity.Transaction
 
         Private Shared Function ValidateCountry(ByVal target As TaxablePaymentsLine, ByVal e As RuleArgs) As Boolean
             If target.Include = False Then Return True
-            If target.RuleState <> RuleAction.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
             ' A postcode of "9999" or a state of OTH marks the payee as outside Australia. The
             ' country must then be present and must not pass the Australia/AUS check.
@@ -563,7 +563,7 @@ Namespace BusinessActivity.Transaction
                     ' still match an enum name. Any parse failure, such as an unknown or blank
                     ' name, falls back to OTH, which in turn forces the postcode to "9999" below.
                     LoadProperty(_PayeeStateIdProperty, [Enum].Parse(GetType(TaxablePaymentStateLocations), edr.GetString("PayeeState").Replace(" ", "")))
-                Catch ex As Exception
+                Catch ex As System.Exception
                     LoadProperty(_PayeeStateIdProperty, TaxablePaymentStateLocations.OTH)
                 End Try
 

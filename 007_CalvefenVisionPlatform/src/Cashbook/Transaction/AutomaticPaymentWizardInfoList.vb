@@ -20,7 +20,7 @@ Public Class AutomaticPaymentWizardInfoList
         Return Not Me.Any(Function(obj) obj.Include = True AndAlso obj.IsValid = False)
     End Function
 
-    Public ReadOnly Property RootParent() As AutomaticPaymentWizard
+    Public ReadOnly Property RootParent() As AutomaticPaymentWizard Implements IAutomaticPaymentWizardLineList.RootParent
         Get
             ' This throws if the parent is some other type, and returns Nothing when there is no
             ' parent.

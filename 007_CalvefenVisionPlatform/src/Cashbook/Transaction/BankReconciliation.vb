@@ -266,7 +266,7 @@ Namespace Cashbook.Transaction
 
 #Region " Document Properties "
 
-        Public ReadOnly Property Documents As Common.DocumentStoreList
+        Public ReadOnly Property Documents As Common.DocumentStoreList Implements IDocumentStoreList.Documents
             Get
                 If Not FieldManager.FieldExists(_DocumentsProperty) Then
                     LoadProperty(_DocumentsProperty, Common.DocumentStoreList.GetList(Me.Id, Me.GetType))
@@ -276,7 +276,7 @@ Namespace Cashbook.Transaction
             End Get
         End Property
 
-        Public ReadOnly Property DocumentsExist As Boolean
+        Public ReadOnly Property DocumentsExist As Boolean Implements IDocumentStoreList.DocumentsExist
             Get
                 ' Once the full list is loaded, the answer comes from memory, so documents added
                 ' in this session count. Otherwise a single existence query is run and cached.
@@ -363,7 +363,7 @@ Namespace Cashbook.Transaction
 
 
         Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
-            If IsProcessed Then Return False
+            If Processed Then Return False
             ' Once a processed reconciliation exists, the opening balance is carried from its
             ' closing balance and cannot be edited. Only DataPortal_Fetch sets the flag, so an
             ' object from NewObject always allows the edit.

@@ -303,7 +303,7 @@ Namespace Cashbook.Transaction
         ''' This exposes the owning reconciliation through its interface, so callers do not need the
         ''' concrete parent type.
         ''' </summary>
-        Public ReadOnly Property RootParent As IBankReconciliationTransaction
+        Public ReadOnly Property RootParent As IBankReconciliationTransaction Implements IBankReconciliationLineList.RootParent
             Get
                 Return Parent
             End Get

@@ -349,7 +349,7 @@ Namespace Cashbook.Transaction
         ''' This rule is used as a change handler and always passes. It rebuilds the file name and
         ''' reloads the transaction lines.
         ''' </summary>
-        Private Shared Function BankChanged(ByVal target As BankTransfer, ByVal e As Validation.RuleArgs) As Boolean
+        Private Shared Function BankChanged(ByVal target As BankTransfer, ByVal e As Csla.Validation.RuleArgs) As Boolean
             If target.RuleState <> RuleState.None Then Return True
             target.LoadProperty(_FileExtensionProperty, target.BankDetail.FileLayoutFileName)
 
@@ -374,7 +374,7 @@ Namespace Cashbook.Transaction
             Return True
         End Function
 
-        Private Shared Function BankLayoutValid(ByVal target As BankTransfer, ByVal e As Validation.RuleArgs) As Boolean
+        Private Shared Function BankLayoutValid(ByVal target As BankTransfer, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' The checks run in order, so only the first failure is reported.
             If Not target.BankDetail.IsValid = True Then
                 e.Description = "A valid bank account must be selected"
@@ -390,14 +390,14 @@ Namespace Cashbook.Transaction
             Return target.BankDetail.EFTAllowed
         End Function
 
-        Private Shared Function FileExists(ByVal target As BankTransfer, ByVal e As Validation.RuleArgs) As Boolean
+        Private Shared Function FileExists(ByVal target As BankTransfer, ByVal e As Csla.Validation.RuleArgs) As Boolean
             e.Description = "This file already exists and will be overridden"
             ' The severity is a warning, so an existing file does not block saving.
             e.Severity = RuleSeverity.Warning
             Return Not File.Exists(target.FullFilePath)
         End Function
 
-        Private Shared Function PathExists(ByVal target As BankTransfer, ByVal e As Validation.RuleArgs) As Boolean
+        Private Shared Function PathExists(ByVal target As BankTransfer, ByVal e As Csla.Validation.RuleArgs) As Boolean
             e.Description = "This path does not exist"
             ' The severity is an error, so saving is blocked until the folder exists.
             e.Severity = RuleSeverity.Error

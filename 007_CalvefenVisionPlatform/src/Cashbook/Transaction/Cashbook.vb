@@ -32,7 +32,7 @@ Namespace Cashbook.Transaction
         Private Shared ReadOnly _DefaultGroupReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.DefaultGroupReference)
         Private Shared ReadOnly _ExcludeGroupReferenceOnPaymentsProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.ExcludeGroupReferenceOnPayments)
         Private Shared ReadOnly _CurrencyDetailsProperty As PropertyInfo(Of CurrencyDetailInfo) = RegisterProperty(Of CurrencyDetailInfo)(Function(c) c.CurrencyDetails)
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ICashbook.Id
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -62,7 +62,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property BankAccount() As Integer
+        Public Property BankAccount() As Integer Implements ICashbook.BankAccount
             Get
                 Return GetProperty(_BankAccountProperty)
             End Get
@@ -71,7 +71,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property Description() As String
+        Public Property Description() As String Implements ICashbook.Description
             Get
                 Return GetProperty(_DescriptionProperty)
             End Get
@@ -80,7 +80,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property OffsetMethod() As OffsetMethod
+        Public Property OffsetMethod() As OffsetMethod Implements ICashbookTransaction.OffsetMethod
             Get
                 Return GetProperty(_OffsetMethodProperty)
             End Get
@@ -89,7 +89,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public ReadOnly Property BankAccountDetails() As BankAccountDetailInfo
+        Public ReadOnly Property BankAccountDetails() As BankAccountDetailInfo Implements ICashbook.BankAccountDetails
             Get
                 ' Looked up through the cache on every read, so it follows BankAccount as soon as
                 ' that changes.
@@ -97,7 +97,7 @@ Namespace Cashbook.Transaction
             End Get
         End Property
 
-        Public Property CopyPreviousLinesDate() As Boolean
+        Public Property CopyPreviousLinesDate() As Boolean Implements ICashbookTransaction.CopyPreviousLinesDate
             Get
                 Return GetProperty(_CopyPreviousLinesDateProperty)
             End Get
@@ -106,7 +106,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property CopyPreviousLinesDescription() As Boolean
+        Public Property CopyPreviousLinesDescription() As Boolean Implements ICashbookTransaction.CopyPreviousLinesDescription
             Get
                 Return GetProperty(_CopyPreviousLinesDescriptionProperty)
             End Get
@@ -115,7 +115,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property IncrementReference() As Boolean
+        Public Property IncrementReference() As Boolean Implements ICashbookTransaction.IncrementReference
             Get
                 Return GetProperty(_IncrementReferenceProperty)
             End Get
@@ -124,7 +124,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property CopyPreviousLinesReference() As Boolean
+        Public Property CopyPreviousLinesReference() As Boolean Implements ICashbookTransaction.CopyPreviousLinesReference
             Get
                 Return GetProperty(_CopyPreviousLinesReferenceProperty)
             End Get
@@ -133,7 +133,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property DefaultGroupReference() As String
+        Public Property DefaultGroupReference() As String Implements ICashbookTransaction.DefaultGroupReference
             Get
                 Return GetProperty(_DefaultGroupReferenceProperty)
             End Get
@@ -142,7 +142,7 @@ Namespace Cashbook.Transaction
             End Set
         End Property
 
-        Public Property ExcludeGroupReferenceOnPayments() As Boolean
+        Public Property ExcludeGroupReferenceOnPayments() As Boolean Implements ICashbookTransaction.ExcludeGroupReferenceOnPayments
             Get
                 Return GetProperty(_ExcludeGroupReferenceOnPaymentsProperty)
             End Get
@@ -293,6 +293,18 @@ Namespace Cashbook.Transaction
             End If
         End Sub
 
+        Protected Overrides Sub DoProcess()
+            ' Check all of the construction/process rules
+            CheckRules(ValidationRuleState.OnUpdate)
+
+            ' Every line is written again along with the header, which is now saved as posted.
+            Lines.ToList.ForEach(Sub(obj)
+                                     If Not obj.IsDirty Then DirectCast(obj, ITransactionLine).MarkAsDirty()
+                                 End Sub)
+
+            DoInsertUpdate(True)
+        End Sub
+
         Protected Overrides Sub AddGeneralLedgerPostings(AutoPostings As AutoPostingList, Postings As List(Of IPostGLTransactionLine))
             MyBase.AddGeneralLedgerPostings(AutoPostings, Postings)
 
@@ -338,7 +350,7 @@ Namespace Cashbook.Transaction
         ''' Appends the template's lines after any existing lines. The template's description always
         ''' replaces the batch's, even on an existing batch.
         ''' </summary>
-        Public Sub AddTemplateDocument(templateId As Integer, selectedTransactionDate As DateTime)
+        Public Sub AddTemplateDocument(templateId As Integer, selectedTransactionDate As DateTime) Implements ICashbookTransaction.AddTemplateDocument
 
             ' Retrieve the template
             Dim template As CashbookTemplate = CalvefenGeneralBusinessBase(Of CashbookTemplate).ReadObject(templateId)
@@ -512,6 +524,21 @@ Namespace Cashbook.Transaction
             Return True
         End Function
 
+        Private Shared Function BankAccountValidated(target As Cashbook, e As Csla.Validation.RuleArgs) As Boolean
+            ' A bank account of 0 or less is not checked by this rule.
+            If target.BankAccount > 0 Then
+                If Not target.BankAccountDetails.IsValid Then
+                    e.Description = "Bank Account is not valid"
+                    Return False
+                End If
+                If Not target.BankAccountDetails.Active Then
+                    e.Description = "Bank Account is not active"
+                    Return False
+                End If
+            End If
+            Return True
+        End Function
+
         Private Shared Function IncrementReferenceAllowed(target As Cashbook, e As Csla.Validation.RuleArgs) As Boolean
 
             ' Acts only when RuleState is 0. In any other state the rule passes without touching
@@ -547,13 +574,13 @@ Namespace Cashbook.Transaction
         ''' <param name="template"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Shared Function GetObject(template As ICashbook, transactionDate As Date, groupReference As String, excludeGroupReferenceOnPayments As Boolean) As Cashbook
+        Public Shared Overloads Function GetObject(template As ICashbook, transactionDate As Date, groupReference As String, excludeGroupReferenceOnPayments As Boolean) As Cashbook
             ' TemplateCriteria routes the data portal to the DataPortal_Create(TemplateCriteria)
             ' overload rather than the parameterless one.
             Return DataPortal.Create(Of Cashbook)(New TemplateCriteria(template, transactionDate, groupReference, excludeGroupReferenceOnPayments))
         End Function
 
-        Public Shared Shadows Function GetObject(sourceObject As ITransaction, transactionNumber As String) As Cashbook
+        Public Shared Overloads Function GetObject(sourceObject As ITransaction, transactionNumber As String) As Cashbook
 
             ' Only constant names are formatted into the SQL. The transaction number goes in as a
             ' parameter.
@@ -585,7 +612,7 @@ Namespace Cashbook.Transaction
         End Sub
 
         ' Just copy reference data from template and create a blank transaction
-        Protected Sub DataPortal_Create(criteria As TemplateCriteria)
+        Protected Overloads Sub DataPortal_Create(criteria As TemplateCriteria)
 
             OnCreate()
 

@@ -34,10 +34,10 @@ Namespace Cashbook.Transaction
 
 #Region " Properties "
 
-    Public MustOverride ReadOnly Property CurrencyDetails() As CurrencyDetailInfo
+    Public MustOverride ReadOnly Property CurrencyDetails() As CurrencyDetailInfo Implements ICashbookLine.CurrencyDetails
 
     Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id", "Id"))
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements ICashbookLine.Id
       Get
         Return GetProperty(_IdProperty)
       End Get
@@ -61,7 +61,7 @@ Namespace Cashbook.Transaction
       End Get
     End Property
 
-    Public ReadOnly Property CurrencyDescription As String
+    Public ReadOnly Property CurrencyDescription As String Implements ICashbookLine.CurrencyDescription
       Get
         Return CurrencyDetails.Description
       End Get
@@ -88,7 +88,7 @@ Namespace Cashbook.Transaction
     End Property
 
     Protected Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("TransactionDate", "Transaction Date"))
-    Public Property TransactionDate() As Date Implements ICashbookLine.TransactionDate
+    Public Property TransactionDate() As Date Implements ICashbookTransactionLine.TransactionDate
       Get
         ' A split line reports the date of its first split line. An empty split uses the system
         ' date. Split lines after the first follow their parent line, so their own stored date is
@@ -151,7 +151,7 @@ Namespace Cashbook.Transaction
     End Property
 
     Protected Shared ReadOnly _WithHoldingAmountProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(New PropertyInfo(Of Decimal)("WithHoldingAmount"))
-    Public Property WithHoldingAmount() As Decimal
+    Public Property WithHoldingAmount() As Decimal Implements ICashbookTransactionLine.WithHoldingAmount
       Get
         Return GetProperty(_WithHoldingAmountProperty)
       End Get
@@ -161,7 +161,7 @@ Namespace Cashbook.Transaction
     End Property
 
     Protected Shared ReadOnly _VoluntaryAmountProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(New PropertyInfo(Of Decimal)("VoluntaryAmount"))
-    Public Property VoluntaryAmount() As Decimal
+    Public Property VoluntaryAmount() As Decimal Implements ICashbookTransactionLine.VoluntaryAmount
       Get
         Return GetProperty(_VoluntaryAmountProperty)
       End Get
@@ -320,7 +320,7 @@ Namespace Cashbook.Transaction
     ''' <summary>
     ''' Notes always read as empty, and assigned values are discarded.
     ''' </summary>
-    Public Property Notes() As String Implements ICashbookLine.Notes
+    Public Property Notes() As String Implements ITransactionLine.Notes
       Get
         Return String.Empty
       End Get
@@ -329,7 +329,7 @@ Namespace Cashbook.Transaction
     End Property
 
     Protected Shared ReadOnly _TaxMethodProperty As PropertyInfo(Of CashbookTaxMethod) = RegisterProperty(Of CashbookTaxMethod)(New PropertyInfo(Of CashbookTaxMethod)("TaxMethod", "TaxMethod", CashbookTaxMethod.Default))
-    Public Property TaxMethod() As CashbookTaxMethod Implements ICashbookLine.TaxMethod
+    Public Property TaxMethod() As CashbookTaxMethod Implements ICashbookTransactionLine.TaxMethod
       Get
         Return GetProperty(_TaxMethodProperty)
       End Get
@@ -376,7 +376,7 @@ Namespace Cashbook.Transaction
     ''' So if the transaction issues a credit it is the whole amount, if it is a partial
     ''' payment the amount is debitted to the the outstanding against this transaction minus the amount of the partial payment.
     ''' </summary>
-    Protected Friend Overridable ReadOnly Property Outstanding() As Decimal
+    Protected Friend Overridable ReadOnly Property Outstanding() As Decimal Implements ICashbookLine.Outstanding
       Get
         Return Decimal.Zero
       End Get
@@ -411,14 +411,14 @@ Namespace Cashbook.Transaction
     Protected Shared ReadOnly _SplitLinesProperty As PropertyInfo(Of CashbookLineList) = RegisterProperty(Of CashbookLineList)(New PropertyInfo(Of CashbookLineList)("SplitLines", "Split Lines"))
 
     Protected Shared ReadOnly _OffsetLinesProperty As PropertyInfo(Of CashbookLineOffsetList) = RegisterProperty(Of CashbookLineOffsetList)(New PropertyInfo(Of CashbookLineOffsetList)("OffsetLines", "Offset Lines"))
-    Public ReadOnly Property OffsetsLoaded() As Boolean
+    Public ReadOnly Property OffsetsLoaded() As Boolean Implements ICashbookTransactionLine.OffsetsLoaded
       Get
         ' FieldExists is checked first so that a field never loaded reads as not loaded.
         ' CloneAsNew clears it again.
         Return Me.FieldManager.FieldExists(_OffsetLinesProperty) AndAlso ReadProperty(_OffsetLinesProperty) IsNot Nothing
       End Get
     End Property
-    Public Overridable ReadOnly Property OffsetLines() As CashbookLineOffsetList
+    Public Overridable ReadOnly Property OffsetLines() As CashbookLineOffsetList Implements ICashbookTransactionLine.OffsetLines
       Get
         ' Returns a new empty list on each call, so nothing added to it here is kept.
         Return CashbookLineOffsetList.NewList
@@ -432,7 +432,7 @@ Namespace Cashbook.Transaction
     End Property
 
     Protected Shared ReadOnly _BaseTaxProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(New PropertyInfo(Of Decimal)("BaseTax", "BaseTax"))
-    Public Overridable ReadOnly Property BaseTax() As Decimal
+    Public Overridable ReadOnly Property BaseTax() As Decimal Implements ICashbookLine.BaseTax
       Get
         Return GetProperty(_BaseTaxProperty)
       End Get
@@ -451,7 +451,7 @@ Namespace Cashbook.Transaction
     End Property
 
     'the primary rule here is that we never allow LCY in both the bank and the cashbook entry 
-    Public Overridable ReadOnly Property UseForeignExchange() As Boolean
+    Public Overridable ReadOnly Property UseForeignExchange() As Boolean Implements ICashbookLine.UseForeignExchange
       Get
         ' This is false when either currency is invalid or the line has no bank. It is true unless
         ' both the line and the bank use the base currency.
@@ -516,7 +516,7 @@ Namespace Cashbook.Transaction
       End Get
     End Property
 
-    Public Overridable ReadOnly Property BaseDeposit() As Decimal
+    Public Overridable ReadOnly Property BaseDeposit() As Decimal Implements ICashbookLine.BaseDeposit
       Get
         ' Amounts are divided by the rate and rounded to base decimals. For example, Deposit 100
         ' at rate 0.8 gives 125.00. A zero rate throws DivideByZeroException.
@@ -527,25 +527,25 @@ Namespace Cashbook.Transaction
 
     End Property
 
-    Public Overridable ReadOnly Property BasePayment() As Decimal
+    Public Overridable ReadOnly Property BasePayment() As Decimal Implements ICashbookLine.BasePayment
       Get
         Return Decimal.Round(Payment / BaseExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
       End Get
     End Property
 
-    Public Overridable ReadOnly Property BaseWithHoldingAmount() As Decimal
+    Public Overridable ReadOnly Property BaseWithHoldingAmount() As Decimal Implements ICashbookLine.BaseWithHoldingAmount
       Get
         Return Decimal.Round(WithHoldingAmount / BaseExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
       End Get
     End Property
 
-    Public Overridable ReadOnly Property BaseVoluntaryAmount() As Decimal
+    Public Overridable ReadOnly Property BaseVoluntaryAmount() As Decimal Implements ICashbookLine.BaseVoluntaryAmount
       Get
         Return Decimal.Round(VoluntaryAmount / BaseExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
       End Get
     End Property
 
-    Public Overridable ReadOnly Property BaseDiscountAmount() As Decimal
+    Public Overridable ReadOnly Property BaseDiscountAmount() As Decimal Implements ICashbookLine.BaseDiscountAmount
       Get
         Return Decimal.Round(DiscountAmount / BaseExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
       End Get
@@ -738,11 +738,11 @@ Namespace Cashbook.Transaction
 
 #Region " Methods "
 
-    Protected Friend MustOverride Sub AddGeneralLedgerPostings(ByVal AutoPostings As AutoPostingList, ByVal Postings As List(Of IPostGLTransactionLine))
+    Protected Friend MustOverride Sub AddGeneralLedgerPostings(ByVal AutoPostings As AutoPostingList, ByVal Postings As List(Of IPostGLTransactionLine)) Implements ICashbookTransactionLine.AddGeneralLedgerPostings
 
-    Protected Friend MustOverride Sub AddBankPostings(ByVal Postings As List(Of IPostBKTransactionLine))
+    Protected Friend MustOverride Sub AddBankPostings(ByVal Postings As List(Of IPostBKTransactionLine)) Implements ICashbookTransactionLine.AddBankPostings
 
-    Public Sub TemplatePopulateLineData(ByVal line As CashbookTemplateLine, ByRef prevLineAdded As CashbookLine, ByRef lines As CashbookLineList, ByVal selectTranDate As Date, ByVal copyPrevLineDesc As Boolean, ByVal defGroupRef As String, ByVal copyPrevLineRef As Boolean, ByVal defaults As DefaultManager)
+    Public Sub TemplatePopulateLineData(ByVal line As CashbookTemplateLine, ByRef prevLineAdded As CashbookLine, ByRef lines As CashbookLineList, ByVal selectTranDate As Date, ByVal copyPrevLineDesc As Boolean, ByVal defGroupRef As String, ByVal copyPrevLineRef As Boolean, ByVal defaults As DefaultManager) Implements ICashbookTransactionLine.TemplatePopulateLineData
 
       ' Inside BypassPropertyChecks the assignments do not run rules on every property, so
       ' template values are copied without triggering per-field recalculation.

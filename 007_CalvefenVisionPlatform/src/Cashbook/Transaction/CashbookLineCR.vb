@@ -172,6 +172,24 @@ Namespace Cashbook.Transaction
     End Function
 #Region " Posting "
 
+    ''' <summary>
+    ''' The bank side of the line, with the realised gain or loss on the bank. The supplier side
+    ''' reaches the ledger through the creditor postings.
+    ''' </summary>
+    Protected Friend Overrides Sub AddGeneralLedgerPostings(ByVal AutoPostings As AutoPostingList, ByVal Postings As System.Collections.Generic.List(Of IPostGLTransactionLine))
+      Dim AutoParent As ICashbookTransaction = CType(Parent, ICashbookTransactionLineList).RootParent
+      Dim BankDetails As GeneralLedger.BankAccountDetailInfo = Me.BankAccountDetails
+
+      AutoPostings.Add(GLPosting.NewObject(BankDetails.Account.Id,
+                                           If(TransactionType = TransactionType.Payment, Decimal.Zero, BaseTotal),
+                                           If(TransactionType = TransactionType.Receipt, Decimal.Zero, BaseTotal),
+                                           "AUTOPOSTING", AutoParent.TransactionNumber, "", TransactionDate, AutoParent.TransactionType, Project))
+
+      AutoPostings.AddControlGainLossAutomaticPostings(BankDetails.Account.Id, BankDetails.Currency.RealisedGainAccount.Id,
+                                                       BankDetails.Currency.RealisedLossAccount.Id, AutoParent.TransactionType,
+                                                       BankVariation, TransactionDate, "AUTOPOSTING", AutoParent.TransactionNumber, "", Project)
+    End Sub
+
     Protected Friend Overrides Sub AddBankPostings(ByVal Postings As System.Collections.Generic.List(Of Core.Transaction.IPostBKTransactionLine))
       ' Parent must implement ICashbookTransactionLineList, or this cast throws.
       Dim parentTransaction As ICashbookTransaction = CType(Me.Parent, ICashbookTransactionLineList).RootParent
@@ -650,6 +668,12 @@ Namespace Cashbook.Transaction
     End Sub
 
 #End Region
+
+    Public ReadOnly Property Offsets() As IEnumerable(Of ITransactionOffset) Implements ITransactionLineOffsets.Offsets
+      Get
+        Return OffsetLines.Cast(Of ITransactionOffset)()
+      End Get
+    End Property
 
     Public ReadOnly Property PartyType() As String Implements ITransactionLineOffsets.PartyType
       Get

@@ -185,6 +185,24 @@ Namespace Cashbook.Transaction
 
 #Region " Data Access "
 
+        ''' <summary>
+        ''' The bank side of the line, with the realised gain or loss on the bank. The customer side
+        ''' reaches the ledger through the debtor postings.
+        ''' </summary>
+        Protected Friend Overrides Sub AddGeneralLedgerPostings(ByVal AutoPostings As AutoPostingList, ByVal Postings As List(Of IPostGLTransactionLine))
+            Dim AutoParent As ICashbookTransaction = CType(Parent, ICashbookTransactionLineList).RootParent
+            Dim BankDetails As GeneralLedger.BankAccountDetailInfo = Me.BankAccountDetails
+
+            AutoPostings.Add(GLPosting.NewObject(BankDetails.Account.Id,
+                                                 If(TransactionType = TransactionType.Payment, Decimal.Zero, BaseTotal),
+                                                 If(TransactionType = TransactionType.Receipt, Decimal.Zero, BaseTotal),
+                                                 "AUTOPOSTING", AutoParent.TransactionNumber, "", TransactionDate, AutoParent.TransactionType, Project))
+
+            AutoPostings.AddControlGainLossAutomaticPostings(BankDetails.Account.Id, BankDetails.Currency.RealisedGainAccount.Id,
+                                                             BankDetails.Currency.RealisedLossAccount.Id, AutoParent.TransactionType,
+                                                             BankVariation, TransactionDate, "AUTOPOSTING", AutoParent.TransactionNumber, "", Project)
+        End Sub
+
         Protected Friend Overrides Sub AddBankPostings(Postings As List(Of IPostBKTransactionLine))
             Dim cbtran As ICashbookTransaction = CType(Me.Parent, ICashbookTransactionLineList).RootParent
             ' A base-currency bank posts base amounts, while a foreign bank posts the Real
@@ -604,6 +622,12 @@ Namespace Cashbook.Transaction
 #End Region
 
 #Region " IPartyTransaction "
+
+        Public ReadOnly Property Offsets() As IEnumerable(Of ITransactionOffset) Implements ITransactionLineOffsets.Offsets
+            Get
+                Return OffsetLines.Cast(Of ITransactionOffset)()
+            End Get
+        End Property
 
         Public ReadOnly Property PartyType As String Implements ITransactionLineOffsets.PartyType
             Get

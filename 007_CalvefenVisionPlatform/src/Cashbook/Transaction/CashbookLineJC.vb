@@ -10,6 +10,7 @@ Imports Calvefen.Vision.Platform.Inventory
 Imports Calvefen.Vision.Platform.JobCosting
 Imports Calvefen.Vision.Platform.JobCosting.Transaction
 Imports Calvefen.Vision.Platform.Validation
+Imports Calvefen.Vision.Platform.Common
 
 Namespace Cashbook.Transaction
 

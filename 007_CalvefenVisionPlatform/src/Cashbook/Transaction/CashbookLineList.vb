@@ -27,7 +27,7 @@ Namespace Cashbook.Transaction
             ' must be marked as dirty so the database is
             ' updated with the new order
             For iIndex As Integer = index To Me.Count - 1
-                If Not Me(iIndex).IsDirty Then Me(iIndex).MarkAsDirty()
+                If Not Me(iIndex).IsDirty Then DirectCast(Me(iIndex), ITransactionLine).MarkAsDirty()
             Next
         End Sub
 
@@ -41,7 +41,7 @@ Namespace Cashbook.Transaction
                 ' must be marked as dirty so the database is
                 ' updated with the new order
                 For iIndex As Integer = index To Me.Count - 1
-                    If Not Me(iIndex).IsDirty Then Me(iIndex).MarkAsDirty()
+                    If Not Me(iIndex).IsDirty Then DirectCast(Me(iIndex), ITransactionLine).MarkAsDirty()
                 Next
 
             End If
@@ -140,7 +140,7 @@ Namespace Cashbook.Transaction
                 lastLineAdded = previousLineAdded
             Else ' if the new line is to be added to the split lines
                 If line IsNot Nothing AndAlso (TryCast(line.SplitLines, CashbookLineList)) IsNot Nothing AndAlso line.SplitLines.Count > 0 Then
-                    lastLineAdded = line.SplitLines.Last
+                    lastLineAdded = CType(line.SplitLines, CashbookLineList).Last
                 ElseIf line IsNot Nothing AndAlso cashbook.Lines.IndexOf(line) > 0 Then
                     If cashbook.Lines.Item(cashbook.Lines.IndexOf(line) - 1).AccountType = CashbookTransactionLineType.SPLIT Then
                         lastLineAdded = (TryCast(cashbook.Lines.Item(cashbook.Lines.IndexOf(line) - 1).SplitLines, CashbookLineList)).LastOrDefault

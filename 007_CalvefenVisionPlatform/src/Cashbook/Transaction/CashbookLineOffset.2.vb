@@ -310,6 +310,13 @@ Namespace Cashbook.Transaction
 #Region " Public Methods "
 
         ''' <summary>
+        ''' Whether any offset is marked to be processed with the line.
+        ''' </summary>
+        Friend Function OffsetsMarkedForProcess() As Boolean
+            Return Me.Any(Function(o) o.Process)
+        End Function
+
+        ''' <summary>
         ''' This is purely to remove unused CashbookLineOffset
         ''' which are initially created for use as default creation
         ''' values.  These are only required to be saved in the database

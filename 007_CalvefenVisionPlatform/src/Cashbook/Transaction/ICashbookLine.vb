@@ -90,5 +90,10 @@ Namespace Cashbook.Transaction
     Property CostCategory As Integer
 
     Sub UpdateParentProperties()
+
+    ReadOnly Property CurrencyDetails() As Common.CurrencyDetailInfo
+    ReadOnly Property UseForeignExchange() As Boolean
+    Property ExchangeRateIsFixed() As Boolean
+    Property ExchangeRate() As Decimal
   End Interface
 End Namespace

@@ -7,6 +7,7 @@ Namespace Cashbook.Transaction
     ''' Narrows RootParent to the owning cashbook transaction.
     ''' </summary>
     ReadOnly Property RootParent() As ICashbookTransaction
+    ReadOnly Property ParentLine() As ICashbookTransactionLine
 
   End Interface
 End Namespace

@@ -56,7 +56,7 @@ Namespace Cashbook.Transaction
                     ' FirstReferenceNumber and both amounts, and B holds the next number.
                     Me.Add(POSClearingWizardInfo.NewObject(trans, iteration, parent.GroupReference))
                     If (parent.IncrementalReference = True) Then
-                        iteration = iteration.IncrementReferenceNumber
+                        iteration = CommonCommands.IncrementReferenceNumber(iteration)
                     End If
                 Else
                     entry.AddAmount(trans.Amount)

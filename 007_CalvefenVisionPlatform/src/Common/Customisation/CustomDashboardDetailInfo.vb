@@ -173,7 +173,7 @@ Namespace Common.Customisation
                                         ' The MemoryStream is left open because GDI+ needs the
                                         ' source stream for the whole life of a Bitmap loaded from
                                         ' it.
-                                        Dim img As Drawing.Image = Drawing.Bitmap.FromStream(New MemoryStream(.GetValue("Icon")))
+                                        Dim img As Drawing.Image = Drawing.Bitmap.FromStream(New MemoryStream(CType(.GetValue("Icon"), Byte())))
 
                                         ' An icon already at the target size is used as is. Any
                                         ' other size is stretched into a new bitmap, ignoring
@@ -187,7 +187,7 @@ Namespace Common.Customisation
                                         _LargeImage = My.Resources.Dashboard32
                                         _Image = My.Resources.Dashboard16
                                     End If
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     'Ignore
                                 End Try
                             End With
@@ -418,7 +418,7 @@ Namespace Common.Customisation
                             ' reused only at exactly 16x16 or 32x32, and is stretched otherwise.
                             If Not dr.IsDBNull("Icon") Then
 
-                                Dim img As Drawing.Image = Drawing.Bitmap.FromStream(New MemoryStream(dr.GetValue("Icon")))
+                                Dim img As Drawing.Image = Drawing.Bitmap.FromStream(New MemoryStream(CType(dr.GetValue("Icon"), Byte())))
 
                                 _LargeImage = If(img.Width = 32 AndAlso img.Height = 32, img, New Drawing.Bitmap(img, 32, 32))
                                 _Image = If(img.Width = 16 AndAlso img.Height = 16, img, New Drawing.Bitmap(img, 16, 16))

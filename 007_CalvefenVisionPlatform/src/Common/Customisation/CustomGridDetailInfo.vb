@@ -151,7 +151,7 @@ Namespace Common.Customisation
                 ' ObjectType.None always returns False without asking the principal. The same
                 ' applies to the edit, delete and access checks below.
                 If ObjectType <> ObjectType.None Then
-                    Return CurrentPrincipal.CanAddObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
+                    Return Security.Principal.CurrentPrincipal.CanAddObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
                 End If
 
                 Return False
@@ -161,7 +161,7 @@ Namespace Common.Customisation
         Public Function CanEditItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanEditItem
 
                 If ObjectType <> ObjectType.None Then
-                    Return CurrentPrincipal.CanEditObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
+                    Return Security.Principal.CurrentPrincipal.CanEditObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
                 End If
 
                 Return False
@@ -171,7 +171,7 @@ Namespace Common.Customisation
         Public Function CanDeleteItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanDeleteItem
 
                 If ObjectType <> ObjectType.None Then
-                    Return CurrentPrincipal.CanDeleteObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
+                    Return Security.Principal.CurrentPrincipal.CanDeleteObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
                 End If
 
                 Return False
@@ -181,7 +181,7 @@ Namespace Common.Customisation
         Public Function CanAccessItem(ObjectType As Core.Enumerations.ObjectType) As Boolean Implements ICustomisableGridInfo.CanAccessItem
 
                 If ObjectType <> ObjectType.None Then
-                    Return CurrentPrincipal.CanAccessObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
+                    Return Security.Principal.CurrentPrincipal.CanAccessObject(ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = ObjectType)?.Value)
                 End If
 
                 Return False
@@ -192,20 +192,20 @@ Namespace Common.Customisation
             Get
                 ' Unlike the item checks, the transaction checks have no None guard. Every
                 ' TransactionType value is passed to the principal.
-                Return CurrentPrincipal.CanAddObject(TransactionTypeInfoList.GetList().FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
+                Return Security.Principal.CurrentPrincipal.CanAddObject(TransactionTypeInfoList.GetList().FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
             End Get
         End Property
 
         Public Function CanEditTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanEditTransaction
-                Return CurrentPrincipal.CanEditObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
+                Return Security.Principal.CurrentPrincipal.CanEditObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
         End Function
 
         Public Function CanDeleteTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanDeleteTransaction
-                Return CurrentPrincipal.CanDeleteObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
+                Return Security.Principal.CurrentPrincipal.CanDeleteObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
         End Function
 
         Public Function CanAccessTransaction(TransactionType As Core.Enumerations.TransactionType) As Boolean Implements ICustomisableGridInfo.CanAccessTransaction
-                Return CurrentPrincipal.CanAccessObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
+                Return Security.Principal.CurrentPrincipal.CanAccessObject(TransactionTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = TransactionType)?.Value)
         End Function
 
 #End Region
@@ -216,7 +216,7 @@ Namespace Common.Customisation
 
             ' The permission key is the type's full name, a dot, then the id. Id 12 checks
             ' "Calvefen.Vision.Platform.Common.Customisation.CustomGridDetailInfo.12".
-            Return CurrentPrincipal.CanAccessObject($"{GetType(CustomGridDetailInfo).FullName}.{Id}")
+            Return Security.Principal.CurrentPrincipal.CanAccessObject($"{GetType(CustomGridDetailInfo).FullName}.{Id}")
 
         End Function
 
@@ -355,7 +355,7 @@ Namespace Common.Customisation
 
                                 End If
 
-                            Catch ex As Exception
+                            Catch ex As System.Exception
                                 ' Do nothing
                             End Try
 

@@ -145,7 +145,7 @@ Public Class CustomPivotDetailInfo
 	''' name&gt;.42", so granting access to one pivot grants nothing for another.
 	''' </summary>
 	Public Shared Function CanAccess(ByVal Id As Integer) As Boolean
-		Return CurrentPrincipal.CanAccessObject(String.Format("{0}.{1}", GetType(CustomPivotDetailInfo).FullName, Id))
+		Return Security.Principal.CurrentPrincipal.CanAccessObject(String.Format("{0}.{1}", GetType(CustomPivotDetailInfo).FullName, Id))
 	End Function
 
 
@@ -357,7 +357,7 @@ Public Class CustomPivotDetailInfo
 		If value <> ObjectType.None Then
 			Dim nvp = ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = value)
 			If nvp IsNot Nothing Then
-				Return CurrentPrincipal.CanAddObject(nvp.Value)
+				Return Security.Principal.CurrentPrincipal.CanAddObject(nvp.Value)
 			End If
 		End If
 		Return False
@@ -367,7 +367,7 @@ Public Class CustomPivotDetailInfo
 		If value <> ObjectType.None Then
 			Dim nvp = ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = value)
 			If nvp IsNot Nothing Then
-				Return CurrentPrincipal.CanEditObject(nvp.Value)
+				Return Security.Principal.CurrentPrincipal.CanEditObject(nvp.Value)
 			End If
 		End If
 		Return False
@@ -377,7 +377,7 @@ Public Class CustomPivotDetailInfo
 		If value <> ObjectType.None Then
 			Dim nvp = ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = value)
 			If nvp IsNot Nothing Then
-				Return CurrentPrincipal.CanDeleteObject(nvp.Value)
+				Return Security.Principal.CurrentPrincipal.CanDeleteObject(nvp.Value)
 			End If
 		End If
 		Return False
@@ -387,7 +387,7 @@ Public Class CustomPivotDetailInfo
 		If value <> ObjectType.None Then
 			Dim nvp = ObjectTypeInfoList.GetList.FirstOrDefault(Function(obj) obj.Key = value)
 			If nvp IsNot Nothing Then
-				Return CurrentPrincipal.CanAccessObject(nvp.Value)
+				Return Security.Principal.CurrentPrincipal.CanAccessObject(nvp.Value)
 			End If
 		End If
 		Return False

@@ -244,7 +244,7 @@ Namespace Common.Enquiry
                 ' block for a time already stored is dropped.
                 Try
                     Log.Add(NextLine.ChangeTime, sbTmp.ToString)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     'Ignore
                 End Try
                 sbTmp.Clear()
@@ -260,7 +260,7 @@ Namespace Common.Enquiry
                 sbTmp.AppendLine(sClose)
                 Try
                     Log.Add(PrevLine.ChangeTime, sbTmp.ToString)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     'Ignore
                 End Try
             Else
@@ -286,7 +286,7 @@ Namespace Common.Enquiry
                     ' next block starts.
                     Try
                         Log.Add(PrevLine.ChangeTime, sbTmp.ToString)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         'Ignore
                     End Try
                     sbTmp.Clear()
@@ -395,7 +395,7 @@ Namespace Common.Enquiry
                 sbTmp.AppendLine(sClose)
                 Try
                     Log.Add(PrevLine.ChangeTime, sbTmp.ToString)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     'Ignore
                 End Try
             Else
@@ -408,7 +408,7 @@ Namespace Common.Enquiry
                     End If
                     Try
                         Log.Add(PrevLine.ChangeTime, sbTmp.ToString)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         'Ignore
                     End Try
                     sbTmp.Clear()

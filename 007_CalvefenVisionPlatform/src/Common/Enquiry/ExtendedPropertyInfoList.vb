@@ -80,7 +80,7 @@ Public Class ExtendedPropertyInfoList(Of T As ExtendedPropertyInfoList(Of T))
                         ' set values appropriately
 
 
-                        For Each item In Me
+                        For Each item As ExtendedPropertyInfo In Me
                             Dim val = em.GetValue(item.Name)
                             If val IsNot Nothing Then
                                 ' load the value unbacked only sends if dirty
@@ -121,7 +121,7 @@ Public Class ExtendedPropertyInfoList(Of T As ExtendedPropertyInfoList(Of T))
             Me.Add(info.Clone())
         Next
 
-        For Each item In Me
+        For Each item As ExtendedPropertyInfo In Me
             Try
                 Dim val = edr.GetValue(item.Name)
                 If val IsNot Nothing Then

@@ -38,6 +38,15 @@ Partial Public Class ActivityLinkList
         Return AddNew(ObjectId, Type.GetType(TransactionTypeInfoList.GetList.First(Function(obj) obj.Key = TransactionType)?.Value, False, True))
     End Function
 
+    ''' <summary>
+    ''' Adds a new link to the record with this id and type.
+    ''' </summary>
+    Public Overloads Function AddNew(ByVal ObjectId As Integer, ByVal ObjectType As Type) As ActivityLink
+        Dim item As ActivityLink = ActivityLink.GetObject(ObjectId, ObjectType)
+        Me.Add(item)
+        Return item
+    End Function
+
     Friend Shared Function GetList(ByVal ActivityId As Integer) As ActivityLinkList
         Return DataPortal.FetchChild(Of ActivityLinkList)(ActivityId)
     End Function

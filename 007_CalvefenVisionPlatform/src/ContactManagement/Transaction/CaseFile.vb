@@ -726,6 +726,18 @@ Namespace ContactManagement.Transaction
 
 #End Region 'Data Access
 
+#Region " Links "
+
+        ''' <summary>
+        ''' Records at fetch time whether the case has links, so CaseFileLinksExist needs no
+        ''' further query.
+        ''' </summary>
+        Private Sub CheckCaseFileLinkList()
+            LoadProperty(_CaseFileLinksExistProperty, CaseFileLinkList.Exists(Id))
+        End Sub
+
+#End Region
+
 #Region " ILockableObject "
 
         Private ReadOnly Property LockId As Integer Implements ILockableObject.Id

@@ -93,7 +93,7 @@ Namespace ContactManagement.Transaction
 
             If LinkType = CaseFileActionsLinkType.Creation Then
                 LoadProperty(_ActionsProperty, "Creation")
-            ElseIf LinkType <> CaseFileActionsLinkType.Changed Then
+            ElseIf LinkType <> CaseFileActionsLinkType.Maintenance Then
                 LoadProperty(_ActionsProperty, String.Format("Linked {0} {1}", _
                                                              edr.GetString("EntityType").ToFriendlyName.ToLower(), _
                                                              edr.GetString("CodeDescription")))

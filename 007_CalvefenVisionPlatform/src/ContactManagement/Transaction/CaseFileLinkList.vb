@@ -51,6 +51,15 @@ Namespace ContactManagement.Transaction
             Return Me.AddNew(ObjectId, childObjectType)
         End Function
 
+        ''' <summary>
+        ''' Adds a new link to the record with this id and type.
+        ''' </summary>
+        Public Function AddNew(ByVal ObjectId As Integer, ByVal ObjectType As Type) As CaseFileLink
+            Dim item As CaseFileLink = CaseFileLink.GetObject(ObjectId, ObjectType)
+            Me.Add(item)
+            Return item
+        End Function
+
 #Region "Constructors"
 
         Private Sub New()

@@ -15,5 +15,12 @@ Namespace Core.Enumerations
     ClearChangeLog = 10
     ImportWizard = 11
 
+    ''' <summary>
+    ''' The other names that callers log an added or an edited record under.
+    ''' </summary>
+    Create = Add : Created = Add : Creation = Add : Insert = Add : AddRecord = Add : Save = Add
+    Update = Edit : Updated = Edit : Modify = Edit : Modified = Edit : Modification = Edit
+    Amend = Edit : Amended = Edit : AmendRecord = Edit : Change = Edit
+
   End Enum
 End Namespace

@@ -39,7 +39,7 @@ Namespace Core.ExtendedProperties
             End Get
         End Property
 
-        Private Shared ReadOnly _ValueProperty As PropertyInfo(Of Object) = RegisterProperty(Of Object)(New PropertyInfo(Of Object)("ObjectValue", Nothing))
+        Private Shared ReadOnly _ValueProperty As PropertyInfo(Of Object) = RegisterProperty(Of Object)(New PropertyInfo(Of Object)("ObjectValue"))
         Public ReadOnly Property ObjectValue() As Object
             Get
                 Return ReadProperty(_ValueProperty)

@@ -83,6 +83,19 @@ Namespace Core.MassUpdate
 
     Public MustOverride Sub BuildSourceList() Implements IMassUpdateWizard.BuildSourceList
 
+    ''' <summary>
+    ''' The list the rule is attached to (the built source or filter list) must exist and hold at
+    ''' least one row, or there is nothing to update.
+    ''' </summary>
+    Protected Shared Function ValidSourceList(target As Object, e As Csla.Validation.RuleArgs) As Boolean
+      Dim list = TryCast(CallByName(target, e.PropertyName, CallType.Get), System.ComponentModel.IBindingList)
+      If list Is Nothing OrElse list.Count = 0 Then
+        e.Description = "There are no records to update."
+        Return False
+      End If
+      Return True
+    End Function
+
 #End Region
 
     ''' <summary>

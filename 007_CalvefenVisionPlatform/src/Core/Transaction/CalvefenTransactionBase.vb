@@ -260,8 +260,8 @@ Namespace Core.Transaction
                 _NextID -= 1
             End SyncLock
         End Function
-        Protected Shared ReadOnly _LinesCleared As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("LinesCleared", Nothing))
-        Protected Shared ReadOnly _ProcessedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("Processed", Nothing))
+        Protected Shared ReadOnly _LinesCleared As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("LinesCleared"))
+        Protected Shared ReadOnly _ProcessedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("Processed"))
 
 #End Region
 

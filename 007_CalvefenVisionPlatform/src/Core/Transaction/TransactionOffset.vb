@@ -431,7 +431,7 @@ Namespace Core.Transaction
             ' Values loaded during a fetch are kept as stored; recalculating them here would
             ' overwrite the allocation that was read.
             Select Case target.RuleState
-                Case CallMethod.Fetch
+                Case ValidationRuleState.OnFetch
                     Return True
             End Select
 
@@ -465,7 +465,7 @@ Namespace Core.Transaction
         Private Shared Function DiscountUpdated(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
 
             Select Case target.RuleState
-                Case CallMethod.Fetch
+                Case ValidationRuleState.OnFetch
                     Return True
             End Select
 
@@ -514,7 +514,7 @@ Namespace Core.Transaction
                                                ByVal e As Csla.Validation.RuleArgs) As Boolean
 
             Select Case target.RuleState
-                Case CallMethod.Fetch
+                Case ValidationRuleState.OnFetch
                     Return True
             End Select
             If e.PropertyName = _DiscountAmountProperty.Name Then
@@ -549,7 +549,7 @@ Namespace Core.Transaction
         Private Shared Function ProcessUpdated(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
 
             Select Case target.RuleState
-                Case CallMethod.Fetch
+                Case ValidationRuleState.OnFetch
                     Return True
             End Select
             If e.PropertyName = _ProcessProperty.Name Then

@@ -59,28 +59,25 @@ Namespace Creditors.Enquiry
                 ' no branch runs. Account, code, description, object type and unit of measure then
                 ' keep their defaults.
                 LoadProperty(_AccountTypeProperty, .GetNullableEnum(Of PurchaseLineType)("PurchaseLineTypeId"))
-                If AccountType = PurchaseLineType.Job OrElse AccountType = PurchaseLineType.ChargeOut Then
+                If AccountType = PurchaseLineType.JC OrElse AccountType = PurchaseLineType.JS Then
                     'Job
-                    ' ChargeOut back-compat: previously these two enum values were distinct. They are now, treated as the same value,
-                    '   but when saved any new ones will be saved as the correct value, whereas old ones with the incorrect value
-                    '   will be saved with the previously correct value.
                     LoadProperty(_AccountProperty, .GetInteger("JobId"))
                     LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("JobDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Job)
-                ElseIf AccountType = PurchaseLineType.Account Then
+                ElseIf AccountType = PurchaseLineType.GL Then
                     'GL Account
                     LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                     LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Account)
-                ElseIf AccountType = PurchaseLineType.ServiceRequest Then
+                ElseIf AccountType = PurchaseLineType.SV Then
                     'Service Request
                     LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.ServiceRequest)
-                ElseIf AccountType = PurchaseLineType.Product OrElse AccountType = PurchaseLineType.Memo Then
+                ElseIf AccountType = PurchaseLineType.IC OrElse AccountType = PurchaseLineType.SP Then
                     'Product or Memo
                     LoadProperty(_AccountProperty, .GetInteger("ProductId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ProductCode"))
@@ -93,7 +90,7 @@ Namespace Creditors.Enquiry
                     ' Memo lines read the product columns and are also tagged as products.
                     ' Anything switching on the object type cannot tell a memo from a product.
                     LoadProperty(_ObjectTypeProperty, ObjectType.Product)
-                ElseIf AccountType = PurchaseLineType.FixedAsset Then
+                ElseIf AccountType = PurchaseLineType.FA Then
                     'Fixed Assset
                     LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
                     LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
@@ -167,28 +164,25 @@ Namespace Creditors.Enquiry
                 LoadProperty(_IdProperty, .GetInteger("PurchaseReturnLineId"))
                 LoadProperty(_LineNoProperty, .GetInteger("LineNo"))
                 LoadProperty(_AccountTypeProperty, .GetNullableEnum(Of PurchaseLineType)("PurchaseLineTypeId"))
-                If AccountType = PurchaseLineType.Job OrElse AccountType = PurchaseLineType.ChargeOut Then
+                If AccountType = PurchaseLineType.JC OrElse AccountType = PurchaseLineType.JS Then
                     'Job
-                    ' ChargeOut back-compat: previously these two enum values were distinct. They are now, treated as the same value,
-                    '   but when saved any new ones will be saved as the correct value, whereas old ones with the incorrect value
-                    '   will be saved with the previously correct value.
                     LoadProperty(_AccountProperty, .GetInteger("JobId"))
                     LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("JobDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Job)
-                ElseIf AccountType = PurchaseLineType.Account Then
+                ElseIf AccountType = PurchaseLineType.GL Then
                     'GL Account
                     LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                     LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Account)
-                ElseIf AccountType = PurchaseLineType.ServiceRequest Then
+                ElseIf AccountType = PurchaseLineType.SV Then
                     'Service Request
                     LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.ServiceRequest)
-                ElseIf AccountType = PurchaseLineType.Product OrElse AccountType = PurchaseLineType.Memo Then
+                ElseIf AccountType = PurchaseLineType.IC OrElse AccountType = PurchaseLineType.SP Then
                     'Product or Memo
                     LoadProperty(_AccountProperty, .GetInteger("ProductId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ProductCode"))
@@ -197,7 +191,7 @@ Namespace Creditors.Enquiry
                     LoadProperty(_UnitOfMeasureCodeProperty, .GetString("UnitOfMeasureCode"))
                     LoadProperty(_UnitOfMeasureDescriptionProperty, .GetString("UnitOfMeasureDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Product)
-                ElseIf AccountType = PurchaseLineType.FixedAsset Then
+                ElseIf AccountType = PurchaseLineType.FA Then
                     'Fixed Assset
                     LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
                     LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))

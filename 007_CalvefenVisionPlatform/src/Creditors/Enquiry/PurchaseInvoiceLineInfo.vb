@@ -67,8 +67,8 @@ Namespace Creditors.Enquiry
                 LoadProperty(_AccountTypeProperty, .GetNullableEnum(Of PurchaseLineType)("PurchaseLineTypeId"))
 
                 'Account info to ItemCode(Job/Account)
-                If (AccountType = PurchaseLineType.Task OrElse _
-                AccountType = PurchaseLineType.Project) Then
+                If (AccountType = PurchaseLineType.JC OrElse _
+                AccountType = PurchaseLineType.JS) Then
                     ' Task and project lines both point at a job, so both read the job columns and
                     ' report ObjectType.Job.
                     LoadProperty(_AccountProperty, .GetInteger("JobId"))
@@ -77,22 +77,22 @@ Namespace Creditors.Enquiry
                     LoadProperty(_ObjectTypeProperty, ObjectType.Job)
 
                     'Account info to ItemCode(Account)
-                ElseIf (AccountType = PurchaseLineType.Account) Then
+                ElseIf (AccountType = PurchaseLineType.GL) Then
                     LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                     LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Account)
 
                     'Account info to ItemCode(ServiceRequest)
-                ElseIf (AccountType = PurchaseLineType.ServiceRequest) Then
+                ElseIf (AccountType = PurchaseLineType.SV) Then
                     LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.ServiceRequest)
 
                     'Account info to ItemCode(Product/Asset)
-                ElseIf (AccountType = PurchaseLineType.Product OrElse _
-                AccountType = PurchaseLineType.AssetRegister) Then
+                ElseIf (AccountType = PurchaseLineType.IC OrElse _
+                AccountType = PurchaseLineType.SP) Then
                     ' Product and asset register lines both read the product columns and report
                     ' ObjectType.Product. Only this branch loads unit of measure; every other line
                     ' type leaves it at its default.
@@ -105,7 +105,7 @@ Namespace Creditors.Enquiry
                     LoadProperty(_ObjectTypeProperty, ObjectType.Product)
 
                     'Account info to ItemCode(FixedAsset)
-                ElseIf (AccountType = PurchaseLineType.FixedAsset) Then
+                ElseIf (AccountType = PurchaseLineType.FA) Then
                     LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
                     LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("FixedAssetDescription"))
@@ -183,30 +183,30 @@ Namespace Creditors.Enquiry
                 LoadProperty(_AccountTypeProperty, New Core.Enumerations.PurchaseLineType?(.GetEnum(Of PurchaseLineType)("PurchaseLineTypeId")))
 
                 'Account info to ItemCode(Job/Account)
-                If (AccountType = PurchaseLineType.Task OrElse _
-                AccountType = PurchaseLineType.Project) Then
+                If (AccountType = PurchaseLineType.JC OrElse _
+                AccountType = PurchaseLineType.JS) Then
                     LoadProperty(_AccountProperty, .GetInteger("JobId"))
                     LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("JobDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Job)
 
                     'Account info to ItemCode(Account)
-                ElseIf (AccountType = PurchaseLineType.Account) Then
+                ElseIf (AccountType = PurchaseLineType.GL) Then
                     LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                     LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.Account)
 
                     'Account info to ItemCode(ServiceRequest)
-                ElseIf (AccountType = PurchaseLineType.ServiceRequest) Then
+                ElseIf (AccountType = PurchaseLineType.SV) Then
                     LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
                     LoadProperty(_ObjectTypeProperty, ObjectType.ServiceRequest)
 
                     'Account info to ItemCode(Product/Asset)
-                ElseIf (AccountType = PurchaseLineType.Product OrElse _
-                AccountType = PurchaseLineType.AssetRegister) Then
+                ElseIf (AccountType = PurchaseLineType.IC OrElse _
+                AccountType = PurchaseLineType.SP) Then
                     ' Same mapping as for invoices: product and asset register lines share the
                     ' product columns and are the only ones given a unit of measure.
                     LoadProperty(_AccountProperty, .GetInteger("ProductId"))
@@ -218,7 +218,7 @@ Namespace Creditors.Enquiry
                     LoadProperty(_ObjectTypeProperty, ObjectType.Product)
 
                     'Account info to ItemCode(FixedAsset)
-                ElseIf (AccountType = PurchaseLineType.FixedAsset) Then
+                ElseIf (AccountType = PurchaseLineType.FA) Then
                     LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
                     LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("FixedAssetDescription"))

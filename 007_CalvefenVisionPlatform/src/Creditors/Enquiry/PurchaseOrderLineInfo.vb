@@ -35,24 +35,24 @@ Namespace Creditors.Enquiry
                 Select Case AccountType
                     ' Job and Contract lines both read the job columns and both show as ObjectType
                     ' Job.
-                    Case Enumerations.PurchaseLineType.Job, Enumerations.PurchaseLineType.Contract
+                    Case Enumerations.PurchaseLineType.JC, Enumerations.PurchaseLineType.JS
                         LoadProperty(_AccountProperty, .GetInteger("JobId"))
                         LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
                         LoadProperty(_AccountDescriptionProperty, .GetString("JobDescription"))
                         LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Job)
-                    Case Enumerations.PurchaseLineType.Account
+                    Case Enumerations.PurchaseLineType.GL
                         LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                         LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                         LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
                         LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Account)
-                    Case Enumerations.PurchaseLineType.ServiceRequest
+                    Case Enumerations.PurchaseLineType.SV
                         LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
                         LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
                         LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
                         LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.ServiceRequest)
                     ' Product and Asset lines both read product columns and show as ObjectType
                     ' Product. These are the only types that load a unit of measure.
-                    Case Enumerations.PurchaseLineType.Product, Enumerations.PurchaseLineType.Asset
+                    Case Enumerations.PurchaseLineType.IC, Enumerations.PurchaseLineType.SP
                         LoadProperty(_AccountProperty, .GetInteger("ProductId"))
                         LoadProperty(_AccountCodeProperty, .GetString("ProductCode"))
                         LoadProperty(_AccountDescriptionProperty, .GetString("ProductDescription"))
@@ -60,7 +60,7 @@ Namespace Creditors.Enquiry
                         LoadProperty(_UnitOfMeasureCodeProperty, .GetString("UnitOfMeasureCode"))
                         LoadProperty(_UnitOfMeasureDescriptionProperty, .GetString("UnitOfMeasureDescription"))
                         LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Product)
-                    Case Enumerations.PurchaseLineType.FixedAsset
+                    Case Enumerations.PurchaseLineType.FA
                         LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
                         LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
                         LoadProperty(_AccountDescriptionProperty, .GetString("FixedAssetDescription"))

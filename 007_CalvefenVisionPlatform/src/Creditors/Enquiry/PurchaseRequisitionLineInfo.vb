@@ -88,24 +88,24 @@ Namespace Creditors.Enquiry
         ' Any other type, or a null PurchaseLineTypeId, leaves them unloaded. A new
         ' PurchaseLineType needs its own case and matching reader columns.
         Select Case AccountType
-          Case PurchaseLineType.Job, PurchaseLineType.JobCloseProduct
+          Case PurchaseLineType.JC, PurchaseLineType.JS
             LoadProperty(_AccountProperty, .GetInteger("JobId"))
             LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("JobDescription"))
             LoadProperty(_ObjectTypeProperty, ObjectType.Job)
-          Case PurchaseLineType.GeneralLedger
+          Case PurchaseLineType.GL
             LoadProperty(_AccountProperty, .GetInteger("AccountId"))
             LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
             LoadProperty(_ObjectTypeProperty, ObjectType.Account)
-          Case PurchaseLineType.ServiceRequest
+          Case PurchaseLineType.SV
             LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
             LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
             LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
             LoadProperty(_ObjectTypeProperty, ObjectType.ServiceRequest)
           ' Only product and trade-in lines carry a unit of measure. For the other types the unit
           ' of measure properties stay unloaded.
-          Case PurchaseLineType.Product, PurchaseLineType.ProductTradeIn
+          Case PurchaseLineType.IC, PurchaseLineType.SP
             LoadProperty(_AccountProperty, .GetInteger("ProductId"))
             LoadProperty(_AccountCodeProperty, .GetString("ProductCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("ProductDescription"))
@@ -113,7 +113,7 @@ Namespace Creditors.Enquiry
             LoadProperty(_UnitOfMeasureCodeProperty, .GetString("UnitOfMeasureCode"))
             LoadProperty(_UnitOfMeasureDescriptionProperty, .GetString("UnitOfMeasureDescription"))
             LoadProperty(_ObjectTypeProperty, ObjectType.Product)
-          Case PurchaseLineType.FixedAsset
+          Case PurchaseLineType.FA
             LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
             LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("FixedAssetDescription"))

@@ -59,22 +59,22 @@ Namespace Creditors.Enquiry
           LoadProperty(_AccountTypeProperty, .GetNullableEnum(Of PurchaseLineType)("PurchaseLineTypeId"))
           Dim lt As PurchaseLineType? = AccountType
           ' Job and LocalJob both read the job columns and map to ObjectType.Job.
-          If lt = PurchaseLineType.Job OrElse lt = PurchaseLineType.LocalJob Then
+          If lt = PurchaseLineType.JC OrElse lt = PurchaseLineType.JS Then
             LoadProperty(_AccountProperty, .GetInteger("JobId"))
             LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("JobDescription"))
             LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Job)
-          ElseIf lt = PurchaseLineType.Account Then
+          ElseIf lt = PurchaseLineType.GL Then
             LoadProperty(_AccountProperty, .GetInteger("AccountId"))
             LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
             LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Account)
-          ElseIf lt = PurchaseLineType.ServiceRequest Then
+          ElseIf lt = PurchaseLineType.SV Then
             LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
             LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
             LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
             LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.ServiceRequest)
-          ElseIf lt = PurchaseLineType.Product OrElse lt = PurchaseLineType.ProductService Then
+          ElseIf lt = PurchaseLineType.IC OrElse lt = PurchaseLineType.SP Then
             LoadProperty(_AccountProperty, .GetInteger("ProductId"))
             LoadProperty(_AccountCodeProperty, .GetString("ProductCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("ProductDescription"))
@@ -82,7 +82,7 @@ Namespace Creditors.Enquiry
             LoadProperty(_UnitOfMeasureCodeProperty, .GetString("UnitOfMeasureCode"))
             LoadProperty(_UnitOfMeasureDescriptionProperty, .GetString("UnitOfMeasureDescription"))
             LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Product)
-          ElseIf lt = PurchaseLineType.FixedAsset Then
+          ElseIf lt = PurchaseLineType.FA Then
             LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
             LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
             LoadProperty(_AccountDescriptionProperty, .GetString("FixedAssetDescription"))

@@ -47,8 +47,8 @@ Namespace Creditors.Enquiry
 
                 ' Package component and timesheet lines both point at a job, so they share the job
                 ' columns.
-                If Me.AccountType = Enumerations.PurchaseLineType.PackageComponent OrElse
-                Me.AccountType = Enumerations.PurchaseLineType.TimeSheet Then
+                If Me.AccountType = Enumerations.PurchaseLineType.JC OrElse
+                Me.AccountType = Enumerations.PurchaseLineType.JS Then
 
                     LoadProperty(_AccountProperty, .GetInteger("JobId"))
                     LoadProperty(_AccountCodeProperty, .GetString("JobCode"))
@@ -56,22 +56,22 @@ Namespace Creditors.Enquiry
 
                     LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Job)
 
-                ElseIf Me.AccountType = Enumerations.PurchaseLineType.Account Then
+                ElseIf Me.AccountType = Enumerations.PurchaseLineType.GL Then
                     LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                     LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
 
                     LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Account)
 
-                ElseIf Me.AccountType = Enumerations.PurchaseLineType.ServiceOrder Then
+                ElseIf Me.AccountType = Enumerations.PurchaseLineType.SV Then
                     LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
                     LoadProperty(_AccountCodeProperty, .GetString("ServiceRequestNumber"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("ServiceRequestDescription"))
 
                     LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.ServiceRequest)
 
-                ElseIf Me.AccountType = Enumerations.PurchaseLineType.Product OrElse
-                Me.AccountType = Enumerations.PurchaseLineType.Raisin Then
+                ElseIf Me.AccountType = Enumerations.PurchaseLineType.IC OrElse
+                Me.AccountType = Enumerations.PurchaseLineType.SP Then
 
                     ' Product and Raisin lines both read the product columns and are the only
                     ' lines that load a unit of measure.
@@ -85,7 +85,7 @@ Namespace Creditors.Enquiry
 
                     LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Product)
 
-                ElseIf Me.AccountType = Enumerations.PurchaseLineType.FixedAsset Then
+                ElseIf Me.AccountType = Enumerations.PurchaseLineType.FA Then
                     LoadProperty(_AccountProperty, .GetInteger("FixedAssetId"))
                     LoadProperty(_AccountCodeProperty, .GetString("FixedAssetCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("FixedAssetDescription"))

@@ -283,9 +283,9 @@ Public Class SupplierSourceDetail
     ''' </summary>
     Private Shared Function CheckTransactionsAndCurrency(target As SupplierSourceDetail, e As RuleArgs) As Boolean
 
-        ' The rule does nothing unless RuleState is Validating and the bulk change is to
+        ' The rule does nothing unless rules run in the property-changed state and the bulk change is to
         ' "GroupId", matched exactly.
-        If target.RuleState = ObjectRuleState.Validating AndAlso _propertyToChange.Equals("GroupId") Then
+        If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso _propertyToChange.Equals("GroupId") Then
             ' The bulk target value is converted to Int32 and compared with this supplier's
             ' CurrencyId. A value that cannot convert throws here.
             If Convert.ToInt32(_targetValueToChangeTo) <> target.CurrencyId Then

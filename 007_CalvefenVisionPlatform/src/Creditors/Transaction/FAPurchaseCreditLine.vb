@@ -42,7 +42,7 @@ Namespace Creditors.Transaction
     ''' </summary>
     Protected Overrides Sub UpdatesForExchangeRateChanged()
       MyBase.UpdatesForExchangeRateChanged()
-      If DirectCast(Me.RootParent.PriceEntryMode, SerialisedPriceEntryModes) = SerialisedPriceEntryModes.Exclusive Then
+      If Me.RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
         Me.CheckRules(ValidationRuleState.OnFetch, _UnitCostExclusiveProperty)
         Me.PropertyHasChanged(_UnitCostExclusiveProperty.Name)
       Else

@@ -75,29 +75,29 @@ Namespace Creditors.Transaction
       ' the quantity and duplicate checks in group Three.
       ValidationRules.AddRule(Of FAPurchaseInvoiceLine)(AddressOf ValidateFixedAsset, _
                                                        _AccountProperty, _
-                                                       RuleGroup.One)
+                                                       0)
 
       ValidationRules.AddRule(Of FAPurchaseInvoiceLine)(AddressOf UpdateFixedAssetRelatedProperties, _
                                                        _AccountProperty, _
-                                                       RuleGroup.Two)
+                                                       1)
 
       'The ordering of the rule groups  is important
       ValidationRules.AddRule(Of FAPurchaseInvoiceLine)(AddressOf MaximumQuantity, _
                                                          _QuantityInvoiceProperty, _
-                                                         RuleGroup.Three)
+                                                         2)
 
       ' The same MaximumQuantity rule guards the invoice, deliver and order quantities.
       ValidationRules.AddRule(Of FAPurchaseInvoiceLine)(AddressOf MaximumQuantity, _
                                                          _QuantityDeliverProperty, _
-                                                         RuleGroup.Three)
+                                                         2)
 
       ValidationRules.AddRule(Of FAPurchaseInvoiceLine)(AddressOf MaximumQuantity, _
                                                          _QuantityOrderProperty, _
-                                                         RuleGroup.Three)
+                                                         2)
 
       ValidationRules.AddRule(Of FAPurchaseInvoiceLine)(AddressOf DuplicateFixedAssetLines, _
                                                         _AccountProperty, _
-                                                        RuleGroup.Three)
+                                                        2)
 
     End Sub
 

@@ -75,20 +75,20 @@ Namespace Creditors.Transaction
       ' the quantity and duplicate checks in group Three.
       ValidationRules.AddRule(Of FAPurchaseOrderLine)(AddressOf ValidateFixedAsset, _
                                                        _AccountProperty, _
-                                                       RuleGroup.One)
+                                                       0)
 
       ValidationRules.AddRule(Of FAPurchaseOrderLine)(AddressOf UpdateFixedAssetRelatedProperties, _
                                                        _AccountProperty, _
-                                                       RuleGroup.Two)
+                                                       1)
 
       ' Only the order quantity is capped here.
       ValidationRules.AddRule(Of FAPurchaseOrderLine)(AddressOf MaximumQuantity, _
                                                        _QuantityOrderProperty, _
-                                                       RuleGroup.Three)
+                                                       2)
 
       ValidationRules.AddRule(Of FAPurchaseOrderLine)(AddressOf DuplicateFixedAssetLines, _
                                                      _AccountProperty, _
-                                                     RuleGroup.Three)
+                                                     2)
 
 
     End Sub

@@ -73,19 +73,19 @@ Namespace Creditors.Transaction
       ' the quantity and duplicate checks in group Three.
       ValidationRules.AddRule(Of FAPurchaseRequisitionLine)(AddressOf ValidateFixedAsset, _
                                                        _AccountProperty, _
-                                                       RuleGroup.One)
+                                                       0)
 
       ValidationRules.AddRule(Of FAPurchaseRequisitionLine)(AddressOf UpdateFixedAssetRelatedProperties, _
                                                        _AccountProperty, _
-                                                       RuleGroup.Two)
+                                                       1)
 
       ValidationRules.AddRule(Of FAPurchaseRequisitionLine)(AddressOf MaximumQuantity, _
                                                        _QuantityOrderProperty, _
-                                                       RuleGroup.Three)
+                                                       2)
 
       ValidationRules.AddRule(Of FAPurchaseRequisitionLine)(AddressOf DuplicateFixedAssetLines, _
                                                            _AccountProperty, _
-                                                           RuleGroup.Three)
+                                                           2)
 
 
     End Sub

@@ -213,7 +213,7 @@ Namespace Creditors.Transaction
             ' a per-base-unit cost. For example, 24 per dozen with a factor of 12 gives 2.
             If SourceOrderLineId = 0 OrElse Not ProductDetails.IsDiminishingStock OrElse QuantityCredit = 0 Then
 
-                LoadProperty(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, BaseUnitCostExclusiveWithDiscount / UnitOfMeasureFactor, GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
+                LoadProperty(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, BaseUnitCostExclusiveWithDiscount / UnitOfMeasureFactor, TrackingCommon.GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
 
             Else
                 Dim originalStockValue As Decimal = 0D 'hold the stock cost of the invoice
@@ -252,7 +252,7 @@ Namespace Creditors.Transaction
                     LoadProperty(Of Decimal)(_BaseStockValueProperty, Decimal.Round(originalStockValue, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
                 Else
                     'there were some qty of unspecified cost that were returned
-                    LoadProperty(Of Decimal)(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, Math.Round(originalStockValue / BaseQuantity, SupplierDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero), GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
+                    LoadProperty(Of Decimal)(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, Math.Round(originalStockValue / BaseQuantity, SupplierDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero), TrackingCommon.GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
                 End If
             End If
         End Sub
@@ -362,7 +362,7 @@ Namespace Creditors.Transaction
         Public Sub UpdateTrackingDetails(ByVal target As Core.Transaction.ITrackingTransactionLine) Implements Core.Transaction.ITrackingTransactionLine.UpdateTrackingDetails
             ' Tracking is replaced only while fetching or when no rule is running. In any other
             ' rule state, the call does nothing.
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.None Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
                 Using BypassPropertyChecks
                     Me.Tracking = Core.Transaction.Tracking.TransactionLineTracking.GetObject(target)
                 End Using

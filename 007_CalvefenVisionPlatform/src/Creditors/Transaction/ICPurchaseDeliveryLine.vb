@@ -464,7 +464,7 @@ Namespace Creditors.Transaction
     Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
       ' The tracking is rebuilt only during fetch or field change. Other rule states leave it as
       ' is.
-      If RuleState <> ValidationRuleState.OnFetch AndAlso RuleState <> ValidationRuleState.OnFieldChange Then Return
+      If RuleState <> ValidationRuleState.OnFetch AndAlso RuleState <> ValidationRuleState.PropertyHasChanged Then Return
 
       ' Bypassing checks lets the rebuild happen even when CanWriteProperty would refuse Tracking.
       Using Me.BypassPropertyChecks

@@ -414,7 +414,7 @@ Namespace Creditors.Transaction
         Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
             ' Tracking is only replaced while fetching or before a rule state is set. In any other
             ' state this call does nothing.
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.Undetermined Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
                 ' Property checks are bypassed because CanWriteProperty can refuse Tracking for
                 ' products that do not need it.
                 Using BypassPropertyChecks

@@ -89,9 +89,9 @@ Namespace Creditors.Transaction
             Me.Account = productId
             ' The analysis code and project ids are applied only when the creditor defaults use
             ' that level. Otherwise they are ignored.
-            If Me.RootParent.Defaults.CR.AnalysisCodeLevel <> AnalysisCodeLevel.None _
+            If Me.RootParent.Defaults.CR.AnalysisCodeLevel <> TransactionLevelMethod.None _
             Then Me.AnalysisCode = analysisCodeId
-            If Me.RootParent.Defaults.CR.ProjectLevel <> ProjectLevel.None _
+            If Me.RootParent.Defaults.CR.ProjectLevel <> TransactionLevelMethod.None _
             Then Me.Project = projectId
             Me.Location = locationId
             Me.UnitOfMeasure = unitOfMeasureId

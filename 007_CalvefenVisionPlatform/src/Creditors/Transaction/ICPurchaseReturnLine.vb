@@ -395,7 +395,7 @@ Namespace Creditors.Transaction
 #End Region
 
         Public Sub UpdateTrackingDetails(target As Core.Transaction.ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.OnInsertUpdate Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.OnUpdate Then
                 Using BypassPropertyChecks
                     Me.Tracking = TransactionLineTracking.GetObject(target)
                 End Using

@@ -45,7 +45,7 @@ Namespace Creditors.Transaction
             End Get
 
             Set(value As Integer)
-                Me.PropertyHasChanged()
+                Me.PropertyHasChanged(_ProjectProperty.Name)
                 Me.LoadProperty(_ProjectProperty, Me.JobDetails.ProjectId)
             End Set
         End Property

@@ -77,7 +77,7 @@ Namespace Creditors.Transaction
         Private Sub UpdateDatabaseAfterProcess()
             Using manager = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = manager.Connection.CreateCommand
-                    cmd.CommandType = Data.CommandType.StoredProcedure
+                    cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[cr].[updatePurchaseDeliveryLine]"
 
                     With cmd.Parameters
@@ -114,24 +114,24 @@ Namespace Creditors.Transaction
         Protected Overrides Sub AddBusinessRules()
             MyBase.AddBusinessRules()
 
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf CommonRules.ValidJob, _AccountProperty, RulePriority.Error)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf CommonRules.ValidJob, _AccountProperty, 0)
 
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf CostCentreRequired, _CostCentreProperty, RulePriority.Error)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf StageRequired, _StageProperty, RulePriority.Error)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf CostCategoryRequired, _CostCategoryProperty, RulePriority.Error)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf CostCentreRequired, _CostCentreProperty, 0)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf StageRequired, _StageProperty, 0)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf CostCategoryRequired, _CostCategoryProperty, 0)
 
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf ValidateCostCentre, _CostCentreProperty, RulePriority.Information)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf ValidateStage, _StageProperty, RulePriority.Information)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf ValidateCostCategory, _CostCategoryProperty, RulePriority.Information)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf ValidateCostCentre, _CostCentreProperty, 1)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf ValidateStage, _StageProperty, 1)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf ValidateCostCategory, _CostCategoryProperty, 1)
 
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCostRelatedProperties, _AccountProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _CostCategoryProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _UnitCostExclusiveProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _UnitCostInclusiveProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _CostExclusiveProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _CostInclusiveProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _QuantityDeliverProperty, RulePriority.None)
-            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _ChargeProperty, RulePriority.None)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCostRelatedProperties, _AccountProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _CostCategoryProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _UnitCostExclusiveProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _UnitCostInclusiveProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _CostExclusiveProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _CostInclusiveProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _QuantityDeliverProperty, 2)
+            ValidationRules.AddRule(Of JCPurchaseDeliveryLine)(AddressOf UpdateJobCharge, _ChargeProperty, 2)
 
             ValidationRules.AddDependentProperty(_AccountProperty, _CostCentreProperty)
             ValidationRules.AddDependentProperty(_AccountProperty, _StageProperty)

@@ -704,7 +704,7 @@ Namespace Creditors.Transaction
 
             'Only update tracking on load or update therafter
             If RuleState = Validation.ValidationRuleState.OnFetch OrElse
-               RuleState = Validation.ValidationRuleState.None Then
+               RuleState = Validation.ValidationRuleState.PropertyHasChanged Then
 
                 Using BypassPropertyChecks
                     Tracking = Core.Transaction.Tracking.TransactionLineTracking.GetObject(target)

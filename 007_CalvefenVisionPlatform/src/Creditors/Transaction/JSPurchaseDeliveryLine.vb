@@ -681,7 +681,7 @@ Namespace Creditors.Transaction
         Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
             ' Tracking is copied from the target only while the line is being fetched or while no
             ' rule processing is under way. At any other time the call does nothing.
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.None Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
                 Using BypassPropertyChecks
                     Tracking = TransactionLineTracking.GetObject(target)
                 End Using

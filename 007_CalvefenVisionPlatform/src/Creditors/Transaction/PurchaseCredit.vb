@@ -265,7 +265,7 @@ Namespace Creditors.Transaction
         Private Shared Function InvoiceSupplierUpdated(target As PurchaseCredit, e As RuleArgs) As Boolean
             ' Do not execute check again if we are in the process if an execute
             ' A save action will immediately after a check
-            If target.RuleState <> RuleState.None OrElse target.IsProcessed Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged OrElse target.IsProcessed Then Return True
 
             Dim supplier = target.InvoiceSupplier
 

@@ -192,8 +192,8 @@ Namespace Creditors.Transaction
             ValidationRules.AddRule(Of PurchaseCreditLine)(AddressOf ValidateQuantityReturned, _QuantityReturnProperty)
             ValidationRules.AddRule(Of PurchaseCreditLine)(AddressOf ValidateQuantityBackOrdered, _QuantityBackOrderProperty)
 
-            ValidationRules.AddRule(Of PurchaseCreditLine)(AddressOf ValidateQuantityBackOrderBasedOnLicensingAndStops, _QuantityBackOrderProperty, RulePriority.Medium)
-            ValidationRules.AddRule(Of PurchaseCreditLine)(AddressOf ValidateQuantityReturnBasedOnLicensingAndStops, _QuantityReturnProperty, RulePriority.Medium)
+            ValidationRules.AddRule(Of PurchaseCreditLine)(AddressOf ValidateQuantityBackOrderBasedOnLicensingAndStops, _QuantityBackOrderProperty, 2)
+            ValidationRules.AddRule(Of PurchaseCreditLine)(AddressOf ValidateQuantityReturnBasedOnLicensingAndStops, _QuantityReturnProperty, 2)
 
             ' A change to credit rechecks the back order rules, because licensing ties back order
             ' to what credit drives.
@@ -276,13 +276,13 @@ Namespace Creditors.Transaction
 
 #Region " Factory Methods "
 
-        Protected Sub Child_Create()
+        Protected Overloads Sub Child_Create()
             MyBase.LoadProperty(_IdProperty, GetNextId())
             MyBase.LoadProperty(_QuantityCreditProperty, 1D)
             ' With no deliveries licence, return must equal credit, so it starts at 1 to match the
             ' default credit of 1.
             MyBase.LoadProperty(_QuantityReturnProperty, If(Not LicenseRights.ModuleRights.HasPurchaseDeliveries, 1D, 0D))
-            MyBase.LoadProperty(Of ExtendedProperties.ExtendedPropertyList)(_ExtendedPropertiesProperty, ExtendedProperties.ExtendedPropertyList.GetList(GetType(PurchaseCreditLine).Name, 0))
+            MyBase.LoadProperty(Of Core.ExtendedProperties.ExtendedPropertyList)(_ExtendedPropertiesProperty, Core.ExtendedProperties.ExtendedPropertyList.GetList(GetType(PurchaseCreditLine).Name, 0))
             MyBase.Child_Create()
         End Sub
 
@@ -336,7 +336,7 @@ Namespace Creditors.Transaction
 
             End With
 
-            MyBase.LoadProperty(Of ExtendedProperties.ExtendedPropertyList)(_ExtendedPropertiesProperty, ExtendedProperties.ExtendedPropertyList.GetList(GetType(PurchaseCreditLine).Name, Me.Id))
+            MyBase.LoadProperty(Of Core.ExtendedProperties.ExtendedPropertyList)(_ExtendedPropertiesProperty, Core.ExtendedProperties.ExtendedPropertyList.GetList(GetType(PurchaseCreditLine).Name, Me.Id))
 
         End Sub
 

@@ -199,7 +199,7 @@ Namespace Creditors.Transaction
         ''' The invoice supplier is the order supplier's head office, or the order supplier itself.
         ''' </summary>
         Private Shared Function OrderSupplierUpdated(target As PurchaseDelivery, e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState = Validation.ValidationRuleState.IsValidating Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
             target.LoadProperty(_InvoiceSupplierProperty, If(target.OrderSupplierDetails.HeadOffice <> 0, target.OrderSupplierDetails.HeadOffice, target.OrderSupplier))
             target.CheckRules(_InvoiceSupplierProperty)
             Return True

@@ -403,7 +403,7 @@ Namespace Creditors.Transaction
             ' This rule never breaks; it always returns True and exists only for its side effect
             ' on the order supplier. It is skipped when the rule state is Other or the invoice is
             ' processed.
-            If Not target.RuleState = CalvefenTransactionBase(Of PurchaseInvoice, PurchaseInvoiceLineList, PurchaseInvoiceLine).ValidationRuleState.Other _
+            If Not target.RuleState = Validation.ValidationRuleState.OnUpdate _
                 AndAlso Not target.IsProcessed Then
 
                 Dim supplierId As Integer = target.InvoiceSupplier
@@ -654,7 +654,7 @@ Namespace Creditors.Transaction
         Protected Overrides Sub OnFetch(ByVal Id As Integer)
 
             Using connectionManager As ConnectionManager(Of SqlClient.SqlConnection) = _
-                            ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                            Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
 
 
                 Using cmd As SqlClient.SqlCommand = connectionManager.Connection.CreateCommand()
@@ -753,7 +753,7 @@ Namespace Creditors.Transaction
         ''' <param name="IsPosted">Has this transaction been posted?</param>
         Protected Overrides Sub OnInsertUpdate(ByVal IsPosted As Boolean)
 
-            Using connectionManager = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using connectionManager = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
 
                 ' Only new automatic invoices take the next number; existing invoices keep the
                 ' number they were saved with.
@@ -894,7 +894,7 @@ Namespace Creditors.Transaction
         Protected Overrides Sub OnDelete(ByVal Id As Integer)
 
             Using connectionManager As ConnectionManager(Of SqlClient.SqlConnection) = _
-                           ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                           Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
 
                 ' The log entry is written before the delete runs.
                 ApplicationLog.WriteEntry(Id, Me.GetType, Enumerations.ApplicationLogAction.Delete)

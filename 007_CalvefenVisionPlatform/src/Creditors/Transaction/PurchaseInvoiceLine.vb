@@ -258,7 +258,7 @@ Namespace Creditors.Transaction
 
 #Region " Create "
 
-        Protected Shadows Sub Child_Create()
+        Protected Overloads Sub Child_Create()
 
             LoadProperty(_IdProperty, GetNextId)
 

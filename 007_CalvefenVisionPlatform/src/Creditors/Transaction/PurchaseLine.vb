@@ -712,7 +712,7 @@ RegisterProperty(Of Decimal)(Function(c) c.QuantityCredited, "QuantityCredited")
         Return GetProperty(_TaxCodeProperty)
       End Get
       Set(ByVal value As Integer)
-        TaxCodeLookupInfoList.GetList().FirstOrDefault(Function(o) o.Code = "103")
+        Core.TaxCodeLookupInfoList.GetList().FirstOrDefault(Function(o) o.Code = "103")
         SetProperty(_TaxCodeProperty, value)
       End Set
     End Property
@@ -2097,7 +2097,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     ''' </summary>
     Protected Shared Function UpdateProductRelatedProperties(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
       ' Defaults are applied only on user edits, never when fetching or saving.
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       Dim product As Inventory.ProductDetailInfo = TryCast(target, Inventory.Transaction.IProductDetail)?.ProductDetails()
       If product Is Nothing Then Return True
       Dim accountProperty As PropertyInfo(Of Integer) = _AccountProperty
@@ -2154,7 +2154,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
         If target.Quantity < minQty.GetValueOrDefault(Decimal.MinValue) Then target.Quantity = If(supProd?.UnitOfMeasureMinimumQuantity, 1)
 
         Select Case target.SupplierDetails.TaxStatus
-          Case SupplierTaxStatus.None
+          Case CType(0, SupplierTaxStatus)
             'Nothing particular when tax is not associated, yet.
           Case SupplierTaxStatus.Taxable
             ' For taxable suppliers the tax code is chosen in this order: the supplier's code,
@@ -2221,7 +2221,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
       Return True
     End Function
     Protected Shared Function UpdateGLRelatedProperties(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       Dim glAccount As GeneralLedger.AccountDetailInfo = TryCast(target, GeneralLedger.Transaction.IAccountDetail)?.AccountDetails()
       If glAccount Is Nothing Then Return True
 
@@ -2230,7 +2230,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
         target.Description = glAccount.Description()
 
         Select Case target.SupplierDetails.TaxStatus
-          Case SupplierTaxStatus.None
+          Case CType(0, SupplierTaxStatus)
             'NOTHING NEEDED
           Case SupplierTaxStatus.Taxable
             If target.SupplierDetails.TaxCode.Id <> 0 Then
@@ -2387,7 +2387,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     ''' plus update any tax code prices
     ''' </summary>
     Protected Shared Function UpdateJobCharge(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       Dim jobDetail = TryCast(target, JobCosting.Transaction.IJobDetail)?.JobDetails()
       If jobDetail Is Nothing Then Return True
       Dim itemType = TryCast(target, Inventory.Transaction.IProductDetail)?.ProductDetails()
@@ -2468,7 +2468,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Function
 
     Private Shared Function UpdateJobRelatedProperties(ByVal target As T, ByVal e As Csla.Validation.RuleArgs, ByVal UseDescription As Boolean) As Boolean
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       Dim jobDetail = TryCast(target, JobCosting.Transaction.IJobDetail)?.JobDetails()
       'Job might be null before this rule is fully processed
       If jobDetail Is Nothing Then Return True
@@ -2481,7 +2481,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
         target.LoadProperty(_ProjectProperty, jobDetail.ProjectId())
 
         Select Case target.SupplierDetails.TaxStatus
-          Case SupplierTaxStatus.None
+          Case CType(0, SupplierTaxStatus)
             'NOTHING NEEDED
           Case SupplierTaxStatus.Taxable
             If target.SupplierDetails.TaxCode.Id <> 0 Then
@@ -2524,7 +2524,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Function
 
     Protected Shared Function UpdateFixedAssetRelatedProperties(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       Dim asset = TryCast(target, FixedAssets.Transaction.IFixedAssetDetail)?.FixedAssetDetails()
 
@@ -2534,7 +2534,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
         target.Description = asset.Description()
 
         Select Case target.SupplierDetails.TaxStatus
-          Case SupplierTaxStatus.None
+          Case CType(0, SupplierTaxStatus)
             'NOTHING NEEDED
           Case SupplierTaxStatus.Taxable
             If target.SupplierDetails.TaxCode.Id <> 0 Then
@@ -2589,7 +2589,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Function
 
     Protected Shared Function UpdateProductCostProperties(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       ' Only lines typed directly, not copied from a source document, are repriced. This happens
       ' when the line is new or its account, unit of measure or location changes.
       If target.Parent IsNot Nothing AndAlso target.SourceDocumentId = 0 AndAlso
@@ -2695,11 +2695,11 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Function
 
     Protected Shared Function UpdateServiceRequestRelatedProperties(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       If target.FieldManager.IsFieldDirty(_AccountProperty) Then
 
         Select Case target.SupplierDetails.TaxStatus
-          Case SupplierTaxStatus.None
+          Case CType(0, SupplierTaxStatus)
             'NOTHING NEEDED
           Case SupplierTaxStatus.Taxable
             If target.SupplierDetails.TaxCode.Id <> 0 Then
@@ -2724,7 +2724,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Function
 
     Protected Shared Function UpdateCharge(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
       If e.PropertyName.Equals(_ChargeProperty.Name) Then
         target.LoadProperty(_UnitChargeProperty, target.Charge.SafeDivide(target.Quantity))
       ElseIf target.SourceOrderLineId = 0 Then
@@ -2870,7 +2870,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
 
     Protected Shared Function QuantityChanged(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
 
-      If target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.SupplierDetails IsNot Nothing Then
         ' LoadProperty sets both totals without running their rules, so a quantity change does not
@@ -3049,6 +3049,32 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
 
     End Function
 
+    ''' <summary>
+    ''' Stock taken out by the line (returned, or delivered as a negative quantity) may not exceed
+    ''' what is on hand at its location, unless the product allows negative stock, when it only
+    ''' warns if the defaults ask for it.
+    ''' </summary>
+    Protected Shared Function ValidateStockOnHand(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
+      If target.RootParent Is Nothing OrElse CType(target.RootParent, IProcessable).IsProcessed Then Return True
+      Dim product = TryCast(target, Inventory.Transaction.IProductDetail)?.ProductDetails
+      If product Is Nothing OrElse Not product.IsValid OrElse Not product.IsDiminishingStock Then Return True
+      If product.AllowNegativeStock AndAlso Not target.RootParent.Defaults.IC.WarnOnNegativeStockMovement Then Return True
+
+      Dim baseOut As Decimal = target.BaseQuantityReturn - target.BaseQuantityDeliver
+      If baseOut <= 0D Then Return True
+
+      Dim stockOnHand As Decimal = product.GetStockOnHand(target.Location)
+      If stockOnHand - baseOut >= 0D Then Return True
+
+      If product.AllowNegativeStock Then
+        e.Severity = Csla.Validation.RuleSeverity.Warning
+        e.Description = String.Format("Stock will go into negative ({0:0.00##} available)", stockOnHand.SafeDivide(target.UnitOfMeasureFactor))
+      Else
+        e.Description = String.Format("Stock will go into negative and is not allowed ({0:0.00##} available).", stockOnHand.SafeDivide(target.UnitOfMeasureFactor))
+      End If
+      Return False
+    End Function
+
     Protected Shared Function ValidateQuantityOrdered(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
       If target.Parent IsNot Nothing AndAlso
          (CType(target.RootParent, IProcessable).IsProcessed AndAlso Not CType(target.Parent, IPurchaseTransactionLineList).RootParent.AllowWriteAfterProcess OrElse CType(target.Parent, IPurchaseTransactionLineList).RootParent.ValidationOverridden()) Then Return True
@@ -3184,7 +3210,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
       If target.Parent IsNot Nothing AndAlso
          CType(target.RootParent, IProcessable).IsProcessed Then Return True
 
-      If target.RuleState <> ValidationRuleState.OnDefault Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       ' Any user edit to a unit cost or the discount makes the price Custom.
       target.PricingMethod = PricingMethod.Custom
@@ -3307,7 +3333,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
 
     End Sub
 
-    Protected Sub Child_Create(ByVal source As IPurchaseTransactionLine)
+    Protected Overloads Sub Child_Create(ByVal source As IPurchaseTransactionLine)
       LoadProperty(_ProjectProperty, source.Project)
       LoadProperty(_AnalysisCodeProperty, source.AnalysisCode)
       LoadProperty(_SourceOrderIdProperty, source.SourceOrderId)
@@ -3319,7 +3345,7 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
       MyBase.Child_Create()
     End Sub
 
-    Private Sub MarkAsDirty() Implements Core.Transaction.ITransactionLine.MarkAsDirty
+    Friend Sub MarkAsDirty() Implements Core.Transaction.ITransactionLine.MarkAsDirty
       MarkDirty(True)
     End Sub
 

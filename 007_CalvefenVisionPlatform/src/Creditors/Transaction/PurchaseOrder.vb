@@ -388,7 +388,7 @@ Namespace Creditors.Transaction
         Private Shared Function OrderSupplierUpdated(ByVal target As PurchaseOrder, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' During a full validation pass nothing is reloaded, so the invoice supplier is only
             ' reset when the order supplier itself changes.
-            If target.RuleState = RuleState.IsValidating Then Return True
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
             ' The invoice supplier is the head office when one is set, otherwise the order
             ' supplier itself. LoadProperty sets it without firing change rules, so its rules are

@@ -19,6 +19,19 @@ Namespace Creditors.Transaction
 #Region " Orders For Other Documents "
 
         ''' <summary>
+        ''' A return, like a credit, only orders lines that back-order without returning anything.
+        ''' </summary>
+        Public Shared Sub UpdateOrder(Transaction As PurchaseReturn)
+            Dim raiseEvents As Boolean = Transaction.Lines.RaiseListChangedEvents
+            Try
+                Transaction.Lines.RaiseListChangedEvents = False
+                UpdateOrder(DirectCast(Transaction, IPurchaseTransaction), False)
+            Finally
+                Transaction.Lines.RaiseListChangedEvents = raiseEvents
+            End Try
+        End Sub
+
+        ''' <summary>
         ''' Lines of a delivery, invoice or credit that were entered without an order get one: a
         ''' purchase order is made and processed for them and each line is linked to its order
         ''' line. receivesGoods is False for a credit, where only lines that return nothing are
@@ -52,6 +65,23 @@ Namespace Creditors.Transaction
                 toOrder(index).SourceLineId = order.Lines(index).Id
             Next
         End Sub
+
+        ''' <summary>
+        ''' Moves what is still outstanding on each line of source (ordered less the larger of net
+        ''' delivered and net invoiced, e.g. 10 ordered and 4 delivered moves 6) onto a new line of
+        ''' target, and reduces the source line by it. Returns whether anything moved.
+        ''' </summary>
+        Friend Shared Function MoveOutstandingLines(source As PurchaseOrder, target As PurchaseOrder) As Boolean
+            Dim moved As Boolean = False
+            For Each line As PurchaseOrderLine In source.Lines.ToList
+                Dim outstanding As Decimal = line.QuantityOrder - Math.Max(line.QuantityNetDelivered, line.QuantityNetInvoiced)
+                If outstanding = 0D Then Continue For
+                AddNewOrderLine(target, line).QuantityOrder = outstanding
+                line.QuantityOrder -= outstanding
+                moved = True
+            Next
+            Return moved
+        End Function
 
 #End Region
 

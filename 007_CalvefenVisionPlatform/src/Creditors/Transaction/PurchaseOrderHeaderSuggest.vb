@@ -199,6 +199,30 @@ Namespace Creditors.Transaction
 
 #End Region
 
+#Region " Total Weight & Volume "
+
+    ''' <summary>
+    ''' The weight of every suggested line, in the default mass unit.
+    ''' </summary>
+    Public ReadOnly Property TotalWeight() As UnitManagement.Mass
+      Get
+        Dim unit = RootParent.Defaults.IC.MassUnit
+        Return New UnitManagement.Mass() With {.Value = SuggestedOrderLines.Sum(Function(obj) UnitManagement.Units.Mass.Convert(obj.TotalWeight.Value, obj.TotalWeight.Measure, unit)), .Measure = unit}
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' The volume of every suggested line, in the default volume unit.
+    ''' </summary>
+    Public ReadOnly Property TotalVolume() As UnitManagement.Volume
+      Get
+        Dim unit = RootParent.Defaults.IC.VolumeUnit
+        Return New UnitManagement.Volume() With {.Value = SuggestedOrderLines.Sum(Function(obj) UnitManagement.Units.Volume.Convert(obj.TotalVolume.Value, obj.TotalVolume.Measure, unit)), .Measure = unit}
+      End Get
+    End Property
+
+#End Region
+
 #Region " Total Suggested "
 
     Public ReadOnly Property BaseTotalSuggestedValue() As Decimal
@@ -605,7 +629,7 @@ Namespace Creditors.Transaction
     Private Shared Function MinimumOrderAndFreeFreightValidate(ByVal target As PurchaseOrderHeaderSuggest, ByVal e As Csla.Validation.RuleArgs) As Boolean
       ' The check runs only in the None and OnFetch rule states. In every other state it passes
       ' without looking at the lines.
-      If target.RuleState <> ValidationRuleState.None AndAlso target.RuleState <> ValidationRuleState.OnFetch Then
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged AndAlso target.RuleState <> ValidationRuleState.OnFetch Then
         Return True
       Else
         'Don't check rules for when no minimum order is present.

@@ -145,6 +145,24 @@ Namespace Creditors.Transaction
             End Get
         End Property
 
+        ''' <summary>
+        ''' The weight of the top-up lines, in the default mass unit.
+        ''' </summary>
+        Public ReadOnly Property TopUpWeight() As UnitManagement.Mass
+            Get
+                Return New UnitManagement.Mass() With {.Value = TopUpLines.Sum(Function(obj) UnitManagement.Units.Mass.Convert(obj.TotalWeight.Value, obj.TotalWeight.Measure, Defaults.IC.MassUnit)), .Measure = Defaults.IC.MassUnit}
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The volume of the top-up lines, in the default volume unit.
+        ''' </summary>
+        Public ReadOnly Property TopUpVolume() As UnitManagement.Volume
+            Get
+                Return New UnitManagement.Volume() With {.Value = TopUpLines.Sum(Function(obj) UnitManagement.Units.Volume.Convert(obj.TotalVolume.Value, obj.TotalVolume.Measure, Defaults.IC.VolumeUnit)), .Measure = Defaults.IC.VolumeUnit}
+            End Get
+        End Property
+
         Public ReadOnly Property TotalWeight() As UnitManagement.Mass
             Get
                 ' Both weights are converted to the default mass unit before adding. The sum is

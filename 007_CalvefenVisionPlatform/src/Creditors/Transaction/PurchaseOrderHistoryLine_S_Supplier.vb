@@ -307,7 +307,7 @@ Namespace Creditors.Transaction
         Public Shared Function ClearProduct(target As SPPurchaseOrderLine, e As Csla.Validation.RuleArgs) As Boolean
             ' The product is cleared only when RuleState is NoState; in any other state the rule
             ' passes and leaves Account2 as it is.
-            If target.RuleState <> RuleState.NoState Then
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then
                 Return True
             End If
             ' This assignment goes through the property setter, not LoadProperty, so the Account2

@@ -77,7 +77,7 @@ Namespace Creditors.Transaction
         ''' New lines order 1 for delivery on the system date. Extended properties are keyed on id 0
         ''' until the line is saved.
         ''' </summary>
-        Protected Sub Child_Create()
+        Protected Overloads Sub Child_Create()
             LoadProperty(_IdProperty, GetNextId)
             LoadProperty(_QuantityOrderProperty, 1)
             LoadProperty(_DeliveryDateProperty, UserDefaultManager.GetManager.CM.SystemDate)

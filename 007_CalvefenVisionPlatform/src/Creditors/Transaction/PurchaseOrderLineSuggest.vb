@@ -689,7 +689,7 @@ Namespace Creditors.Transaction
     ''' LoadProperty is used so the quantity rules are not run again from inside this rule.
     ''' </summary>
     Private Shared Function SelectedChanged(target As PurchaseOrderLineSuggest, e As RuleArgs) As Boolean
-      If target.RuleState <> RuleHandlerType.Normal Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.QuantityToOrder = 0 AndAlso target.Selected Then
         target.LoadProperty(QuantityToOrderProperty, Math.Round(target.QuantitySuggestOrder, 4, MidpointRounding.AwayFromZero))
@@ -706,7 +706,7 @@ Namespace Creditors.Transaction
     ''' </summary>
     Private Shared Function ValidateQuantityToOrder(target As PurchaseOrderLineSuggest, e As RuleArgs) As Boolean
 
-      If target.RuleState <> RuleHandlerType.Normal Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.QuantityToOrder = 0 AndAlso target.Selected Then
         target.LoadProperty(SelectedProperty, False)
@@ -725,7 +725,7 @@ Namespace Creditors.Transaction
     ''' </summary>
     Private Shared Function ValidateUOM(target As PurchaseOrderLineSuggest, e As RuleArgs) As Boolean
 
-      If target.RuleState <> RuleHandlerType.Normal Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       Dim ret = Calvefen.Vision.Platform.Validation.CommonRules.ValidUnitOfMeasure(target, e)
       target._UnitOfMeasureFactor = target.ProductDetails.ProductUnitOfMeasures.GetProductUnitOfMeasureFactor(target.UnitOfMeasureId)
@@ -754,7 +754,7 @@ Namespace Creditors.Transaction
     ''' </summary>
     Private Shared Function UpdateProductPrice(target As PurchaseOrderLineSuggest, e As RuleArgs) As Boolean
 
-      If target.RuleState <> RuleHandlerType.Normal OrElse target.RootParent Is Nothing Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged OrElse target.RootParent Is Nothing Then Return True
 
       ' Looked up once and then cached. RecalculateSupplier resets it to Nothing so that it is
       ' checked again for a new supplier.
@@ -799,7 +799,7 @@ Namespace Creditors.Transaction
     ''' </summary>
     Private Shared Function CalculateCostValues(target As PurchaseOrderLineSuggest, e As RuleArgs) As Boolean
 
-      If target.RuleState <> RuleHandlerType.Normal Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
       ' Added this rule since we want at some point in time this code to not be dependent on a specific object
       ' instance
@@ -832,7 +832,7 @@ Namespace Creditors.Transaction
     ''' </summary>
     Private Shared Function ValidateSupplierOrderQuantity(target As PurchaseOrderLineSuggest, e As RuleArgs) As Boolean
 
-      If target.RuleState <> RuleHandlerType.Normal OrElse target.QuantityToOrder <= 0 Then Return True
+      If target.RuleState <> ValidationRuleState.PropertyHasChanged OrElse target.QuantityToOrder <= 0 Then Return True
 
       If target.SupplierUnitOfMeasureQuantityBreak IsNot Nothing AndAlso target.QuantityToOrder Mod target.SupplierUnitOfMeasureQuantityBreak <> 0 Then
         e.Description = "Quantity ordered does not meet quantity break value"

@@ -16,6 +16,23 @@ Namespace Creditors.Transaction
         ''' </summary>
         Private _sourceOrders As List(Of TransactionFinderInfo)
 
+        ''' <summary>
+        ''' The order or quote the lines are moved onto; it is handed back unsaved.
+        ''' </summary>
+        Private _newOrder As PurchaseOrder
+
+        ''' <summary>
+        ''' Each source order's outstanding quantities move onto new lines of the new order; the
+        ''' source lines keep only what was already delivered or invoiced, and each source order is
+        ''' processed again with its reduced quantities.
+        ''' </summary>
+        Protected Overrides Sub DataPortal_Execute()
+            For Each source As TransactionFinderInfo In _sourceOrders
+                Dim order As PurchaseOrder = PurchaseOrder.GetObject(_newOrder, source.Id)
+                If PurchaseOrder.MoveOutstandingLines(order, _newOrder) Then order.Process()
+            Next
+        End Sub
+
         Private Sub New()
             'Constructor restrictions
         End Sub

@@ -253,7 +253,7 @@ Namespace Creditors.Transaction
         Public Function CanGenerateOrders() As Boolean
             If PurchaseOrder.CanAdd AndAlso
              PurchaseOrder.CanAccess Then
-                If Not GetAllBrokenRules.Any(Function(obj) obj.Severity = Validation.RuleSeverity.Error) Then
+                If Not GetAllBrokenRules.Any(Function(obj) obj.Severity = Csla.Validation.RuleSeverity.Error) Then
                     Return SuggestedOrders.Any(Function(obj) obj.HasSelectedLines())
                 End If
             End If
@@ -264,7 +264,7 @@ Namespace Creditors.Transaction
         Public Iterator Function GenerateOrdersReadyToProcess() As IEnumerable(Of PurchaseOrder)
             For Each suggest As PurchaseOrderHeaderSuggest In Me.SuggestedOrders
                 If suggest.HasSelectedLines() Then
-                    Yield suggest.GenerateOrder()
+                    Yield suggest.GenerateOrderReadyToProcess()
                 End If
             Next
         End Function

@@ -90,14 +90,14 @@ Namespace Creditors.Transaction
     Private Shared Function ProjectRequired(ByVal target As PurchaseRequisitionLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
       ' A processed requisition skips the project rule, but only when orders are not auto-created
       ' from requisitions. With auto-create on, the rule still applies after processing.
-      If target.Parent IsNot Nothing AndAlso target.Parent.RootParent.IsProcessed AndAlso Not target.Parent.RootParent.Defaults.CR.AutoCreateOrderFromRequisition Then
+      If target.Parent IsNot Nothing AndAlso target.RootParent.IsProcessed AndAlso Not target.RootParent.Defaults.CR.AutoCreateOrderFromRequisition Then
         Return True
       ElseIf target.Parent IsNot Nothing Then
 
         ' JC lines are exempt from forced project entry. The check applies only when the project
         ' level is set per line.
-        If target.Parent.RootParent.Defaults.CR.ForceProject _
-        AndAlso target.Parent.RootParent.Defaults.CR.ProjectLevel = TransactionLevelMethod.ByLine _
+        If target.RootParent.Defaults.CR.ForceProject _
+        AndAlso target.RootParent.Defaults.CR.ProjectLevel = TransactionLevelMethod.ByLine _
         AndAlso Not target.AccountType = PurchaseLineType.JC _
         AndAlso target.Project = 0 Then
           e.Description = "A valid project should be selected"
@@ -113,14 +113,14 @@ Namespace Creditors.Transaction
 
     Private Shared Function AnalysisCodeRequired(ByVal target As PurchaseRequisitionLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
       ' Same processed and auto-create exemption as the project rule.
-      If target.Parent IsNot Nothing AndAlso target.Parent.RootParent.IsProcessed AndAlso Not target.Parent.RootParent.Defaults.CR.AutoCreateOrderFromRequisition Then
+      If target.Parent IsNot Nothing AndAlso target.RootParent.IsProcessed AndAlso Not target.RootParent.Defaults.CR.AutoCreateOrderFromRequisition Then
         Return True
       ElseIf target.Parent IsNot Nothing Then
 
         ' JC lines are exempt from forced analysis codes, and only line-level analysis is enforced
         ' here.
-        If target.Parent.RootParent.Defaults.CR.ForceAnalysisCode _
-        AndAlso target.Parent.RootParent.Defaults.CR.AnalysisCodeLevel = TransactionLevelMethod.ByLine _
+        If target.RootParent.Defaults.CR.ForceAnalysisCode _
+        AndAlso target.RootParent.Defaults.CR.AnalysisCodeLevel = TransactionLevelMethod.ByLine _
         AndAlso Not target.AccountType = PurchaseLineType.JC _
         AndAlso target.AnalysisCode = 0 Then
           e.Description = "A valid analysis code should be selected"
@@ -144,7 +144,7 @@ Namespace Creditors.Transaction
 
 #Region " Child Create "
 
-    Protected Sub Child_Create()
+    Protected Overloads Sub Child_Create()
       ' New lines default to a quantity of 1 and delivery today. Extended properties are keyed by
       ' 0 because no stored id exists yet.
       LoadProperty(_IdProperty, GetNextId())

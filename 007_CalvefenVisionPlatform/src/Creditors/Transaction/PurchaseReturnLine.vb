@@ -129,7 +129,7 @@ Namespace Creditors.Transaction
 
 #Region " Data Access "
 
-        Protected Sub Child_Create()
+        Protected Overloads Sub Child_Create()
             LoadProperty(_IdProperty, GetNextId())
             LoadProperty(_QuantityReturnProperty, 1D)
             LoadProperty(_DeliveryDateProperty, UserDefaultManager.GetManager.CM.SystemDate)

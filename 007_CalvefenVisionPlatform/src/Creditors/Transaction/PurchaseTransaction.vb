@@ -280,15 +280,15 @@ Namespace Creditors.Transaction
         Public ReadOnly Property LinesExtendedProperties As ExtendedPropertyTemplateItemInfoList Implements IPurchaseTransaction.LinesExtendedProperties
             Get
                 If Not FieldManager.FieldExists(_LinesExtendedPropertiesProperty) Then
-                    LoadProperty(_LinesExtendedPropertiesProperty, ExtendedPropertyTemplateItemInfoList.GetList(String.Format("{0}Line", [Enum].GetName(GetType(TransactionType), TransactionType))))
+                    LoadProperty(_LinesExtendedPropertiesProperty, ExtendedPropertyTemplateItemInfoList.GetList(String.Format("{0}Line", [Enum].GetName(GetType(TransactionType), TransactionType)), 0))
                 End If
                 Return GetProperty(_LinesExtendedPropertiesProperty)
             End Get
         End Property
 
         ''' <summary>
-        ''' Set only through <see cref="IPurchaseTransaction.ValidationOverridden"/> readers; a
-        ''' document never overrides its own line validation.
+        ''' Purchase documents never override their lines' validation, so the lines always check
+        ''' their ordered quantities.
         ''' </summary>
         Public ReadOnly Property ValidationOverridden As Boolean Implements IPurchaseTransaction.ValidationOverridden
             Get
@@ -565,7 +565,7 @@ Namespace Creditors.Transaction
         Public Function AddICLine(barcode As String) As IPurchaseTransactionLine Implements IPurchaseTransaction.AddICLine
             Dim found = BarcodeFinder.FindProduct(barcode)
             If found.Product = 0 Then Throw New Core.Exception.DoesNotExistException(GetType(Inventory.Product))
-            Dim line As IPurchaseTransactionLine = Lines.AddNew(PurchaseLineType.IC)
+            Dim line As IPurchaseTransactionLine = TransactionLines.AddNew(PurchaseLineType.IC)
             line.Account = found.Product
             If found.Location <> 0 Then line.Location = found.Location
             If found.UnitOfMeasure <> 0 Then line.UnitOfMeasure = found.UnitOfMeasure
@@ -581,7 +581,7 @@ Namespace Creditors.Transaction
             If spLine.AccountType <> PurchaseLineType.SP Then Throw New ArgumentException("Invalid line index passed")
             Dim lineLocation As Integer = If(spLine.Location = 0, Location, spLine.Location)
             Dim existingProductIds As String = (From obj In Lines Where obj.AccountType = PurchaseLineType.SP AndAlso obj.Location = lineLocation
-                                                Select obj.Account2.ToString).Distinct.ToList.ToDelimeterSeparatedString(",")
+                                                Select productId = obj.Account2.ToString).Distinct.ToList.ToDelimeterSeparatedString(",")
             Dim raiseEvents As Boolean = Lines.RaiseListChangedEvents
             Try
                 Lines.RaiseListChangedEvents = False
@@ -637,7 +637,7 @@ Namespace Creditors.Transaction
         Public Overloads Sub AddSourceDocument(documents As List(Of TransactionFinderInfo)) Implements IPurchaseTransaction.AddSourceDocument
             If (From doc In documents Select doc.TransactionType).Distinct.Count > 1 Then Throw New ArgumentOutOfRangeException("Only a single transaction type can be passed to this routine")
             If (From doc In documents Select doc.Account).Distinct.Count > 1 Then Throw New ArgumentOutOfRangeException("Only a single supplier account can be used to this routine")
-            For Each doc In (From d In documents Order By d.TransactionDate, d.Id)
+            For Each doc In documents.OrderBy(Function(d) d.TransactionDate).ThenBy(Function(d) d.Id)
                 AddSourceDocument(doc.Id, doc.TransactionType)
             Next
         End Sub
@@ -654,13 +654,13 @@ Namespace Creditors.Transaction
             End If
             Select Case SourceTransactionType
                 Case TransactionType.PurchaseRequisition
-                    CopySourceDocument(CalvefenTransactionBase(Of PurchaseRequisition, PurchaseRequisitionLineList, PurchaseRequisitionLine).ReadObject(SourceId))
+                    AddSourceDocument(CalvefenTransactionBase(Of PurchaseRequisition, PurchaseRequisitionLineList, PurchaseRequisitionLine).ReadObject(SourceId))
                 Case TransactionType.PurchaseOrder
-                    CopySourceDocument(CalvefenTransactionBase(Of PurchaseOrder, PurchaseOrderLineList, PurchaseOrderLine).ReadObject(SourceId))
+                    AddSourceDocument(CalvefenTransactionBase(Of PurchaseOrder, PurchaseOrderLineList, PurchaseOrderLine).ReadObject(SourceId))
                 Case TransactionType.PurchaseDelivery
-                    CopySourceDocument(CalvefenTransactionBase(Of PurchaseDelivery, PurchaseDeliveryLineList, PurchaseDeliveryLine).ReadObject(SourceId))
+                    AddSourceDocument(CalvefenTransactionBase(Of PurchaseDelivery, PurchaseDeliveryLineList, PurchaseDeliveryLine).ReadObject(SourceId))
                 Case TransactionType.PurchaseInvoice
-                    CopySourceDocument(CalvefenTransactionBase(Of PurchaseInvoice, PurchaseInvoiceLineList, PurchaseInvoiceLine).ReadObject(SourceId))
+                    AddSourceDocument(CalvefenTransactionBase(Of PurchaseInvoice, PurchaseInvoiceLineList, PurchaseInvoiceLine).ReadObject(SourceId))
             End Select
         End Sub
 
@@ -668,7 +668,7 @@ Namespace Creditors.Transaction
         ''' The first source document sets the header (suppliers, references, currency, landed
         ''' cost); each source line becomes a line of the same type filled by PopulateLineData.
         ''' </summary>
-        Private Sub CopySourceDocument(source As IPurchaseTransaction)
+        Friend Overloads Sub AddSourceDocument(source As IPurchaseTransaction)
             If Not HasSourceDocument AndAlso Lines.Count = 0 Then
                 OrderSupplier = source.OrderSupplier
                 LoadProperty(_InvoiceSupplierProperty, source.InvoiceSupplier)
@@ -700,7 +700,7 @@ Namespace Creditors.Transaction
             Try
                 Lines.RaiseListChangedEvents = False
                 For Each sourceLine As IPurchaseTransactionLine In source.Lines
-                    Dim line As IPurchaseTransactionLine = Lines.AddNew(sourceLine.AccountType, False)
+                    Dim line As IPurchaseTransactionLine = TransactionLines.AddNew(sourceLine.AccountType, False)
                     line.PopulateLineData(source, Me.GetType, sourceLine)
                 Next
             Finally
@@ -729,7 +729,7 @@ Namespace Creditors.Transaction
             Try
                 Lines.RaiseListChangedEvents = False
                 For Each templateLine As PurchaseTemplateLine In template.Lines
-                    Dim line As IPurchaseTransactionLine = Lines.AddNew(templateLine.AccountType, False)
+                    Dim line As IPurchaseTransactionLine = TransactionLines.AddNew(templateLine.AccountType, False)
                     line.TemplatePopulateLineData(template, templateLine, CurrencyDetails, Defaults.CR.AnalysisCodeLevel, Defaults.CR.ProjectLevel)
                 Next
             Finally
@@ -812,7 +812,7 @@ Namespace Creditors.Transaction
         ''' rate (buy rate), analysis code and delivery instructions.
         ''' </summary>
         Private Shared Function SupplierValueUpdated(target As T, e As RuleArgs) As Boolean
-            If target.RuleState <> ValidationRuleState.Default OrElse target.IsProcessed Then Return True
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged OrElse target.IsProcessed Then Return True
             Dim details As SupplierDetailInfo = target.SupplierDetails
             If Not details.IsValid Then Return True
             If Not target.ExchangeRateIsFixed Then

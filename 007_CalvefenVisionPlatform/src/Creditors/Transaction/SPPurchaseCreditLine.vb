@@ -325,7 +325,7 @@ Namespace Creditors.Transaction
 
     Public Sub UpdateTrackingDetails(ByVal target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
       ' only update the tracking information during a 'change of transaction' or it is being loaded
-      If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.None Then
+      If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
         ' Rules are bypassed so that assigning Tracking does not feed back into validation while
         ' it is being rebuilt.
         Using BypassPropertyChecks

@@ -323,7 +323,7 @@ Namespace Creditors.Transaction
         ''' </summary>
         Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
             ' Only set the Tracking if rule state is "phase 1"
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.WhenPropertyHasChanged Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
                 Using BypassPropertyChecks
                     ' BypassPropertyChecks skips CanWriteProperty, so tracking is set even when
                     ' the property is not writable.

@@ -326,45 +326,45 @@ Namespace Creditors.Transaction
 
             ' Account2Required has the lowest order, so it is placed ahead of the product checks
             ' on Account2.
-            ValidationRules.AddRule _
-            (AddressOf Account2Required, _Account2Property, ValidationOrder:=-1)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf Account2Required, _Account2Property, -1)
 
-            ValidationRules.AddRule _
-            (AddressOf ValidPurchaseProduct, _Account2Property, ValidationOrder:=0)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf ValidPurchaseProduct, _Account2Property, 0)
 
-            ValidationRules.AddRule _
-            (AddressOf ValidPurchaseProduct, _Account2Property, ValidationOrder:=0)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf ValidPurchaseProduct, _Account2Property, 0)
 
             ' CheckStopPurchaseOrder has order 5, after the other back order rule at order 1.
-            ValidationRules.AddRule _
-            (AddressOf CheckStopPurchaseOrder, _QuantityBackOrderProperty, ValidationOrder:=5)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf CheckStopPurchaseOrder, _QuantityBackOrderProperty, 5)
 
-            ValidationRules.AddRule _
-           (AddressOf ValidStructuredProduct, _AccountProperty, ValidationOrder:=0)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+           (AddressOf ValidStructuredProduct, _AccountProperty, 0)
 
-            ValidationRules.AddRule _
-            (AddressOf UpdateProductRelatedProperties, _Account2Property, ValidationOrder:=1)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf UpdateProductRelatedProperties, _Account2Property, 1)
 
-            ValidationRules.AddRule _
-            (AddressOf ValidateLocation, _LocationProperty, ValidationOrder:=0)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf ValidateLocation, _LocationProperty, 0)
 
-            ValidationRules.AddRule _
-            (AddressOf ValidateStockOnHand, _QuantityReturnProperty, ValidationOrder:=1)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf ValidateStockOnHand, _QuantityReturnProperty, 1)
 
-            ValidationRules.AddRule _
-            (AddressOf UpdateProductCostProperties, _Account2Property, ValidationOrder:=2)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf UpdateProductCostProperties, _Account2Property, 2)
 
-            ValidationRules.AddRule _
-            (AddressOf UpdateProductCostProperties, _QuantityReturnProperty, ValidationOrder:=2)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf UpdateProductCostProperties, _QuantityReturnProperty, 2)
 
-            ValidationRules.AddRule _
-            (AddressOf UpdateProductCostProperties, _UnitOfMeasureProperty, ValidationOrder:=2)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf UpdateProductCostProperties, _UnitOfMeasureProperty, 2)
 
-            ValidationRules.AddRule _
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
             (AddressOf ValidateUOM, _UnitOfMeasureProperty)
 
-            ValidationRules.AddRule _
-            (AddressOf ValidateSupplierOrderQuantity, _QuantityBackOrderProperty, ValidationOrder:=1)
+            ValidationRules.AddRule(Of SPPurchaseReturnLine) _
+            (AddressOf ValidateSupplierOrderQuantity, _QuantityBackOrderProperty, 1)
 
             ' Changing the product rechecks location, return quantity and back order quantity.
             ValidationRules.AddDependentProperty(_Account2Property, _LocationProperty)
@@ -374,7 +374,7 @@ Namespace Creditors.Transaction
 
             ' The tracking rules depend on product, location, return quantity and tracking
             ' together.
-            ValidationRules.AddTrackingRules(_Account2Property, _LocationProperty, _QuantityReturnProperty, _TrackingProperty)
+            ValidationRules.AddTrackingRules(Of SPPurchaseReturnLine)(_Account2Property, _LocationProperty, _QuantityReturnProperty, _TrackingProperty)
             ValidationRules.AddDependentProperty(_TrackingProperty, _QuantityReturnProperty)
 
         End Sub
@@ -385,7 +385,7 @@ Namespace Creditors.Transaction
 
             ' Tracking is rebuilt only while fetching or outside rule processing, so a running
             ' rule does not replace the object it is checking.
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.None Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
                 Using BypassPropertyChecks
                     Tracking = _
                     TransactionLineTracking.GetObject(target)

@@ -305,7 +305,7 @@ Namespace Creditors.Transaction
       ValidationRules.AddDependentProperty(_Account2Property, _UnitOfMeasureProperty)
       ValidationRules.AddDependentProperty(_Account2Property, _QuantityOrderProperty)
 
-      ValidationRules.AddTrackingRules(_Account2Property, _LocationProperty, _QuantityReturnProperty, _TrackingProperty)
+      ValidationRules.AddTrackingRules(Of SVPurchaseCreditLine)(_Account2Property, _LocationProperty, _QuantityReturnProperty, _TrackingProperty)
       ' A tracking change makes the return quantity rules run again, so quantity and tracked
       ' details stay in step.
       ValidationRules.AddDependentProperty(_TrackingProperty, _QuantityReturnProperty)

@@ -523,7 +523,7 @@ Namespace Creditors.Transaction
         Public Sub UpdateTrackingDetails(ByVal target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
 
             If RuleState = ValidationRuleState.OnFetch OrElse
-               RuleState = ValidationRuleState.Saving Then
+               RuleState = ValidationRuleState.OnUpdate Then
 
                 Using BypassPropertyChecks
                     Tracking = TransactionLineTracking.GetObject(target)

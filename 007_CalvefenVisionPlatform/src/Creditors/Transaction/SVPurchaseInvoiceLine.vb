@@ -568,7 +568,7 @@ Namespace Creditors.Transaction
         Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
             ' Tracking is replaced only in the OnFetch or None rule states; in any other state the
             ' call does nothing.
-            If Me.RuleState = ValidationRuleState.OnFetch OrElse Me.RuleState = ValidationRuleState.None Then
+            If Me.RuleState = ValidationRuleState.OnFetch OrElse Me.RuleState = ValidationRuleState.PropertyHasChanged Then
                 Using BypassPropertyChecks
                     Me.Tracking = TransactionLineTracking.GetObject(target)
                 End Using

@@ -606,7 +606,7 @@ Namespace Creditors.Transaction
         ''' </summary>
         Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
 
-            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.OnInsertUpdate Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.OnUpdate Then
                 Using BypassPropertyChecks
                     Tracking = TransactionLineTracking.GetObject(target)
                 End Using

@@ -290,12 +290,12 @@ RegisterProperty(Of Boolean)(Function(c) c.ShowHighestPrioritySuppliers)
             End If
         End If
         If propertyName.Equals(_AnalysisCodeProperty.Name) Then
-            ' Analysis code and project are locked when the defaults set their level to zero.
-            If DefaultInfo.GetCachedObject.AnalysisCodeLevel = AnalysisCodeLevel.Zero Then
+            ' Analysis code and project are locked when the defaults set their level to none.
+            If DefaultInfo.GetCachedObject.AnalysisCodeLevel = Core.Enumerations.TransactionLevelMethod.None Then
                 Return False
             End If
         ElseIf propertyName.Equals(_ProjectProperty.Name) Then
-            If DefaultInfo.GetCachedObject.ProjectLevel = ProjectLevel.Zero Then
+            If DefaultInfo.GetCachedObject.ProjectLevel = Core.Enumerations.TransactionLevelMethod.None Then
                 Return False
             End If
         End If

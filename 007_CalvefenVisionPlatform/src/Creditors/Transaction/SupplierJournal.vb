@@ -28,6 +28,15 @@ Namespace Creditors.Transaction
 
 #Region "Properties"
 
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Description", "Description", String.Empty))
+        Private Shared ReadOnly _OffsetMethodProperty As PropertyInfo(Of OffsetMethod) = RegisterProperty(Of OffsetMethod)(New PropertyInfo(Of OffsetMethod)("OffsetMethod"))
+        Private Shared ReadOnly _IncrementReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("IncrementReference"))
+        Private Shared ReadOnly _CopyPreviousLinesDateProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CopyPreviousLinesDate"))
+        Private Shared ReadOnly _CopyPreviousLinesDescriptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CopyPreviousLinesDescription"))
+        Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CopyPreviousLinesReference"))
+
+
         Public Overrides ReadOnly Property Id As Integer
             Get
                 Return GetProperty(_IdProperty)
@@ -362,7 +371,7 @@ Namespace Creditors.Transaction
 
             If Not String.IsNullOrWhiteSpace(MissingCols) Then
 
-                Throw New Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", _
+                Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", _
                                                   Environment.NewLine, _
                                                   MissingCols.Substring(0, MissingCols.Length - 1)))
 
@@ -381,7 +390,7 @@ Namespace Creditors.Transaction
             Dim projects As Dictionary(Of String, Integer) = ProjectLookupInfoList.GetDictionary
             Dim analysis As Dictionary(Of String, Integer) = AnalysisCodeLookupInfoList.GetDictionary
 
-            Dim taxCodeLookup As Dictionary(Of String, Integer) = TaxCodeLookupInfoList.GetDictionary
+            Dim taxCodeLookup As Dictionary(Of String, Integer) = Core.TaxCodeLookupInfoList.GetDictionary
 
             ' The caller's table must not already contain an Error column, because
             ' DataColumnCollection.Add throws on a duplicate name. The table is changed in place
@@ -466,7 +475,7 @@ Namespace Creditors.Transaction
 
                                     End If
 
-                                Catch childex As Exception
+                                Catch childex As System.Exception
                                     Me.Lines.Remove(sjLine)
 
                                     ErrorDescription.AppendLine(childex.Message)
@@ -475,7 +484,7 @@ Namespace Creditors.Transaction
 
                             End If
 
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             ErrorDescription.AppendLine(ex.Message)
                         End Try
 
@@ -614,7 +623,7 @@ Namespace Creditors.Transaction
 
             ' The rule only acts during normal editing, so fetch, update and clone states keep the
             ' stored flag.
-            If target.RuleState <> ValidationRuleState.Normal Then Return True
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
 
             ' LoadProperty clears the flag without raising a change notification or re-running
             ' rules. The rule always returns True, so it never reports a broken rule.

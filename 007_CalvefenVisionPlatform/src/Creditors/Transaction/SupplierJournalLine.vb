@@ -596,7 +596,7 @@ Namespace Creditors.Transaction
             ' to line level. This state also resets the rate to the buy rate and fixes it. When
             ' the currency is invalid, the rate falls back to 1 so the base amounts can still be
             ' divided.
-            If target.RuleState = ValidationRuleState.Default Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 If Not target.Parent Is Nothing Then
                     ' DirectCast requires the parent to be a SupplierJournalLineList. Any other
                     ' parent type throws here.
@@ -639,7 +639,7 @@ Namespace Creditors.Transaction
         ''' </summary>
         Private Shared Function UpdateOffsets(ByVal target As SupplierJournalLine, ByVal e As RuleArgs) As Boolean
 
-            If target.RuleState <> ValidationRuleState.Default Then
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged Then
                 Return True
             End If
 
@@ -890,6 +890,21 @@ Namespace Creditors.Transaction
 
 #End Region
 
+#Region " Ledger Postings "
+
+        ''' <summary>
+        ''' The journal line's own account takes the other side of the supplier: a debit to the
+        ''' supplier is a credit to the account, in base currency. The creditors control side is
+        ''' posted from the creditors ledger posting.
+        ''' </summary>
+        Friend Sub AddGeneralLedgerPostings(AutoPostings As AutoPostingList, Postings As List(Of IPostGLTransactionLine))
+            Dim parentJournal As ISupplierJournalTransaction = DirectCast(Parent, ISupplierJournalTransactionLineList).RootParent
+            Postings.Add(GLPosting.NewObject(Account, BaseCredit, BaseDebit, Description, Reference, parentJournal.TransactionNumber,
+                                             TransactionDate, TransactionType, Project))
+        End Sub
+
+#End Region
+
 #Region " ITransactionLine "
 
         ''' <summary>
@@ -925,7 +940,7 @@ Namespace Creditors.Transaction
         End Property
 
 
-        Private Sub ITransactionLine_MarkAsDirty() Implements ITransactionLine.MarkAsDirty
+        Friend Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
             MyBase.MarkDirty(True)
         End Sub
 

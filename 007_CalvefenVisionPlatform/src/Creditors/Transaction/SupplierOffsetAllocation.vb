@@ -27,6 +27,19 @@ Namespace Creditors.Transaction
 
 #Region "Properties"
 
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+        Private Shared ReadOnly _SupplierProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Supplier"))
+        Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Reference", "Reference", String.Empty))
+        Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Notes", "Notes", String.Empty))
+        Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("TransactionDate"))
+        Private Shared ReadOnly _ShowUnallocatedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("ShowUnallocated"))
+        Private Shared ReadOnly _ShowAllocatedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("ShowAllocated"))
+        Private Shared ReadOnly _AllocatedStartDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("AllocatedStartDate"))
+        Private Shared ReadOnly _AllocatedEndDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("AllocatedEndDate"))
+        Private Shared ReadOnly _UnAllocationsProperty As PropertyInfo(Of List(Of SupplierOffsetAllocationLine)) = RegisterProperty(Of List(Of SupplierOffsetAllocationLine))(New PropertyInfo(Of List(Of SupplierOffsetAllocationLine))("UnAllocations"))
+        Private Shared ReadOnly _AllocationsProperty As PropertyInfo(Of List(Of SupplierOffsetAllocationLine)) = RegisterProperty(Of List(Of SupplierOffsetAllocationLine))(New PropertyInfo(Of List(Of SupplierOffsetAllocationLine))("Allocations"))
+
+
         Public Overrides ReadOnly Property Id As Integer
             Get
                 Return GetProperty(_IdProperty)
@@ -473,7 +486,7 @@ Namespace Creditors.Transaction
         ''' fetched and processed lines survive.
         ''' </summary>
         Private Shared Function SupplierValueUpdated(ByVal target As SupplierOffsetAllocation, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> Validation.ValidationRuleState.OnPropertyChanged OrElse _
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged OrElse _
                 target.IsProcessed Then Return True
 
             target.LoadProperty(_LinesProperty, SupplierOffsetAllocationLineList.NewList())

@@ -422,6 +422,15 @@ Namespace Creditors.Transaction
             End Get
         End Property
 
+        ''' <summary>
+        ''' True when the allocation already shows this transaction as an unallocated line of its
+        ''' own, so moving an amount back does not need a new one.
+        ''' </summary>
+        Public Function HasUnallocatedTransaction() As Boolean
+            If RootParent Is Nothing Then Return False
+            Return DirectCast(RootParent, SupplierOffsetAllocation).Lines.Any(Function(obj) obj IsNot Me AndAlso obj.Id = Id AndAlso obj.IsUnAllocatedTransaction)
+        End Function
+
         Public ReadOnly Property IsAllocatedTransaction As Boolean
             Get
                 Return ParentTransactionId > 0 OrElse OffsetLines.Count > 0

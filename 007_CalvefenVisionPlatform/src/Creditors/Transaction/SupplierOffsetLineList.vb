@@ -23,7 +23,7 @@ Namespace Creditors.Transaction
         ''' </summary>
         Friend Sub RefreshTransactionOutstandingDetails()
 
-            Dim refresh As New RefreshTransactionOutstandingDetailsCommand((From obj In Me Select obj.TransactionId.ToString).ToList)
+            Dim refresh As New RefreshTransactionOutstandingDetailsCommand((From obj In Me Select transactionId = obj.TransactionId.ToString).ToList)
             DataPortal.Execute(refresh)
             For Each Line As SupplierOffsetLine In Me
                 Dim details As TransactionOffsetRefreshDetailInfo = refresh.RefreshList.FirstOrDefault(Function(obj) obj.TransactionId = Line.TransactionId)
@@ -103,6 +103,13 @@ Namespace Creditors.Transaction
         End Sub
 
 #End Region
+
+        ''' <summary>
+        ''' True when any offset is marked to be processed with the journal line.
+        ''' </summary>
+        Friend Function OffsetsMarkedForProcess() As Boolean
+            Return Me.Any(Function(obj) obj.Process)
+        End Function
 
         ''' <summary>
         ''' Removes offsets that are neither dirty nor marked Process. ToList is called before

@@ -322,7 +322,7 @@ Namespace Debtors.Enquiry
         Public ReadOnly Property JournalHistory() As JournalHistory
             Get
                 If Not FieldManager.FieldExists(_JournalHistoryProperty) Then
-                    LoadProperty(_JournalHistoryProperty, JournalHistory.GetObject(Id))
+                    LoadProperty(_JournalHistoryProperty, JournalHistory.GetObject(Id, False))
                 End If
                 Return GetProperty(_JournalHistoryProperty)
             End Get
@@ -397,7 +397,7 @@ Namespace Debtors.Enquiry
         Public ReadOnly Property CashbookHistory() As CashbookHistory
             Get
                 If Not FieldManager.FieldExists(_CashbookHistoryProperty) Then
-                    LoadProperty(_CashbookHistoryProperty, CashbookHistory.GetObject(Id))
+                    LoadProperty(_CashbookHistoryProperty, CashbookHistory.GetObject(Id, False))
                 End If
                 Return GetProperty(_CashbookHistoryProperty)
             End Get
@@ -465,7 +465,7 @@ Namespace Debtors.Enquiry
             Get
                 If Not FieldManager.FieldExists(_PeriodicBillsProperty) Then
                     ' The type is qualified with its Platform.Debtors namespace in this call.
-                    LoadProperty(_PeriodicBillsProperty, Platform.Debtors.PeriodicBills.GetObject(Id))
+                    LoadProperty(_PeriodicBillsProperty, PeriodicBills.GetObject(Id))
                 End If
                 Return GetProperty(_PeriodicBillsProperty)
             End Get

@@ -128,17 +128,17 @@ Namespace Debtors.Enquiry
                 ' switch, because their AccountType is not set or is not used.
                 If TransactionType = transactionType.ServiceQuote Then
                     Select Case Me.ServiceLineAccountType
-                        Case ServiceLineType.Staff
+                        Case ServiceLineType.LB
                             LoadProperty(_AccountProperty, .GetInteger("StaffId"))
                             LoadProperty(_AccountCodeProperty, .GetString("StaffCode"))
                             LoadProperty(_AccountDescriptionProperty, .GetString("StaffDescription"))
                             LoadProperty(_ObjectTypeProperty, ObjectType.Staff)
-                        Case ServiceLineType.Account
+                        Case ServiceLineType.GL
                             LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                             LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                             LoadProperty(_AccountDescriptionProperty, .GetString("AccountDescription"))
                             LoadProperty(_ObjectTypeProperty, ObjectType.Account)
-                        Case ServiceLineType.Product
+                        Case ServiceLineType.IC
                             LoadProperty(_AccountProperty, .GetInteger("ProductId"))
                             LoadProperty(_AccountCodeProperty, .GetString("ProductCode"))
                             LoadProperty(_AccountDescriptionProperty, .GetString("ProductDescription"))

@@ -218,12 +218,12 @@ Public Class SpecialPriceInfo
             ' price precision. For example, with precision 2, 9.99 plus tax of 1.998 gives 11.988,
             ' which rounds to 11.99. Decimal.Round rounds midpoints to even, so 11.985 becomes
             ' 11.98.
-            LoadProperty(_IncludingNormalPriceProperty, Decimal.Round(normalPrice + Core.Transaction.TaxEngine.CalculateExclusiveTax(normalPrice, taxcodeId, CInt(Core.Transaction.TaxEngine.SourceModuleCodes.Quote)).TotalTax, Common.DefaultManager.GetManager.IC.SalesPricePrecision))
+            LoadProperty(_IncludingNormalPriceProperty, Decimal.Round(normalPrice + Core.Transaction.TaxEngine.CalculateExclusiveTax(normalPrice, taxcodeId, 28).TotalTax, Common.DefaultManager.GetManager.IC.SalesPricePrecision))
             Dim discountPrice As Decimal = .GetDecimal("DiscountPrice")
             LoadProperty(_ExcludingDiscountedPriceProperty, discountPrice)
             ' This uses the same tax code and rounding as the normal price, so the two inclusive
             ' prices can be compared directly.
-            LoadProperty(_IncludingDiscountedPriceProperty, Decimal.Round(discountPrice + Core.Transaction.TaxEngine.CalculateExclusiveTax(discountPrice, taxcodeId, CInt(Core.Transaction.TaxEngine.SourceModuleCodes.Quote)).TotalTax, Common.DefaultManager.GetManager.IC.SalesPricePrecision))
+            LoadProperty(_IncludingDiscountedPriceProperty, Decimal.Round(discountPrice + Core.Transaction.TaxEngine.CalculateExclusiveTax(discountPrice, taxcodeId, 28).TotalTax, Common.DefaultManager.GetManager.IC.SalesPricePrecision))
             LoadProperty(_DiscountProperty, .GetDecimal("Discount"))
             LoadProperty(_CurrencyCodeProperty, .GetString("CurrencyCode"))
             LoadProperty(_CurrencyDescriptionProperty, .GetString("CurrencyDescription"))

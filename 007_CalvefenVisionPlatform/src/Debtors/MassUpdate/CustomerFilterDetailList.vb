@@ -55,14 +55,14 @@ Namespace Debtors.MassUpdate
             Add(FilterDetail.GetObject("Accounting Methods", _
                                        "Calvefen.Vision.WinUI.Reporting.Controls.EnumerationCheckedComboBoxEdit", _
                                        "AccountingMethodsFilter", _
-                                       Core.Enumerations.AccountingMethod.Unspecified))
+                                       New Core.Enumerations.AccountingMethod()))
             Add(FilterDetail.GetObject("Trading Terms", _
                                        "Calvefen.Vision.WinUI.Reporting.Controls.CustomerTradingTermCheckedComboBoxEdit", _
                                        "TradingTermsFilter"))
             Add(FilterDetail.GetObject("Tax Status", _
                                        "Calvefen.Vision.WinUI.Reporting.Controls.EnumerationCheckedComboBoxEdit", _
                                        "TaxStatusFilter", _
-                                       Core.Enumerations.CustomerTaxStatus.Unspecified))
+                                       New Core.Enumerations.CustomerTaxStatus()))
             Add(FilterDetail.GetObject("Analysis Codes", _
                                        "Calvefen.Vision.WinUI.Reporting.Controls.CustomerAnalysisCodeCheckedComboBoxEdit", _
                                        "AnalysisCodesFilter"))

@@ -11,7 +11,20 @@ Namespace Debtors.Transaction
   <Serializable()>
   Partial Public NotInheritable Class CustomerJournal
     Inherits Core.Transaction.CalvefenTransactionBase(Of CustomerJournal, CustomerJournalLineList, CustomerJournalLine)
+
     Implements ICustomerJournalTransaction, Core.Transaction.ITransactionDocument, ICloneAsNew
+
+#Region " Property Registration "
+
+    Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+    Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Description", "Description", String.Empty))
+    Private Shared ReadOnly _OffsetMethodProperty As PropertyInfo(Of Enumerations.OffsetMethod) = RegisterProperty(Of Enumerations.OffsetMethod)(New PropertyInfo(Of Enumerations.OffsetMethod)("OffsetMethod"))
+    Private Shared ReadOnly _IncrementReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("IncrementReference"))
+    Private Shared ReadOnly _CopyPreviousLinesDateProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CopyPreviousLinesDate"))
+    Private Shared ReadOnly _CopyPreviousLinesDescriptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CopyPreviousLinesDescription"))
+    Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CopyPreviousLinesReference"))
+
+#End Region
 
 
 #Region " Properties "
@@ -246,7 +259,7 @@ Namespace Debtors.Transaction
       If Not String.IsNullOrWhiteSpace(Msg) Then
         ' Msg ends with a comma, which is cut off here. With both columns missing the list reads
         ' "Customer,Account".
-        Throw New Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, Msg.Substring(0, Msg.Length - 1)))
+        Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, Msg.Substring(0, Msg.Length - 1)))
       End If
     End Sub
     Public Overrides Sub ImportTransactionLines(transactionLines As DataTable)
@@ -345,14 +358,14 @@ Namespace Debtors.Transaction
                     Else
                       Lines.Remove(line)
                     End If
-                  Catch ex As Exception
+                  Catch ex As System.Exception
                     ' Any failure while filling the line removes the half-built line, and the
                     ' message is recorded against the row.
                     Lines.Remove(line)
                     sb.AppendLine(ex.Message)
                   End Try
                 End If
-              Catch ex As Exception
+              Catch ex As System.Exception
                 sb.AppendLine(ex.Message)
               End Try
               If sb.Length > 0 Then

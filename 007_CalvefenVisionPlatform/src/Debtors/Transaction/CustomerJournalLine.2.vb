@@ -335,6 +335,15 @@ Namespace Debtors.Transaction
         ''' Drops offsets that were neither edited nor marked Process. They are gathered into a
         ''' separate list first, because removing while enumerating Items would break the loop.
         ''' </summary>
+        ''' <summary>
+        ''' True when any offset is marked to be processed.
+        ''' </summary>
+        Friend ReadOnly Property OffsetsMarkedForProcess As Boolean
+            Get
+                Return Me.Any(Function(obj) obj.Process)
+            End Get
+        End Property
+
         Friend Sub RemoveUnmodifiedOffsets()
             RaiseListChangedEvents = False
             Try

@@ -967,8 +967,17 @@ Namespace Debtors.Transaction
         End Property
 
 
-        Private Sub ITransactionLine_MarkAsDirty() Implements ITransactionLine.MarkAsDirty
+        Public Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
             MyBase.MarkDirty(True)
+        End Sub
+
+        ''' <summary>
+        ''' The general ledger side of the line: its account takes the opposite of what the
+        ''' customer is debited or credited.
+        ''' </summary>
+        Friend Sub AddGeneralLedgerPostings(AutoPostings As AutoPostingList, Postings As List(Of IPostGLTransactionLine))
+            Dim journal = DirectCast(Parent, ICustomerJournalTransactionLineList).RootParent
+            Postings.Add(GLPosting.NewObject(Account, BaseCredit, BaseDebit, Description, Reference, journal.TransactionNumber, TransactionDate, TransactionType, 0))
         End Sub
 
 #End Region

@@ -19,6 +19,22 @@ Partial Public NotInheritable Class CustomerOffsetAllocation
     Inherits CalvefenTransactionBase(Of CustomerOffsetAllocation, CustomerOffsetAllocationLineList, CustomerOffsetAllocationLine)
     Implements ICustomerOffsetAllocationTransaction
 
+#Region " Property Registration "
+
+    Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+    Private Shared ReadOnly _CustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Customer"))
+    Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Reference", "Reference", String.Empty))
+    Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Notes", "Notes", String.Empty))
+    Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("TransactionDate"))
+    Private Shared ReadOnly _ShowUnallocatedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("ShowUnallocated"))
+    Private Shared ReadOnly _ShowAllocatedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("ShowAllocated"))
+    Private Shared ReadOnly _AllocatedStartDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("AllocatedStartDate"))
+    Private Shared ReadOnly _AllocatedEndDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("AllocatedEndDate"))
+    Private Shared ReadOnly _UnAllocationsProperty As PropertyInfo(Of List(Of CustomerOffsetAllocationLine)) = RegisterProperty(Of List(Of CustomerOffsetAllocationLine))(New PropertyInfo(Of List(Of CustomerOffsetAllocationLine))("UnAllocations"))
+    Private Shared ReadOnly _AllocationsProperty As PropertyInfo(Of List(Of CustomerOffsetAllocationLine)) = RegisterProperty(Of List(Of CustomerOffsetAllocationLine))(New PropertyInfo(Of List(Of CustomerOffsetAllocationLine))("Allocations"))
+
+#End Region
+
 #Region "Properties"
 
 #Region "Business"

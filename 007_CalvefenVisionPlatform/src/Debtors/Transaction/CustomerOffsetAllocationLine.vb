@@ -836,6 +836,15 @@ Namespace Debtors.Transaction
 
 #Region "ITransactionLine - ICustomerCustomerOffsetAllocationTransactionLine"
 
+        ''' <summary>
+        ''' True when the allocation already lists this transaction as an unallocated line of its
+        ''' own.
+        ''' </summary>
+        Private Function HasUnallocatedTransaction() As Boolean
+            Return RootParent IsNot Nothing AndAlso DirectCast(RootParent, CustomerOffsetAllocation).Lines.
+                Any(Function(obj) obj IsNot Me AndAlso obj.Id = Id AndAlso obj.IsUnAllocatedTransaction)
+        End Function
+
         Private Sub ClearOffsetDetails()
             SetProperty(_ParentTransactionIdProperty, 0)
             SetProperty(_OffsetIdProperty, 0)

@@ -348,7 +348,7 @@ Public Class CustomerStatementWizard
         Dim LoadedPrinter As New System.Drawing.Printing.PrinterSettings
         Try
             LoadProperty(_PrinterProperty, LoadedPrinter.PrinterName)
-        Catch ex As Exception
+        Catch ex As System.Exception
             LoadProperty(_PrinterProperty, "")
         End Try
 

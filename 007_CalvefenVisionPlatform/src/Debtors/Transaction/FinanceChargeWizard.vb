@@ -430,7 +430,7 @@ Namespace Debtors.Transaction
         ''' None. An id of 0 means no project was chosen.
         ''' </summary>
         Private Shared Function ProjectRequired(ByVal target As FinanceChargeWizard, ByVal e As RuleArgs) As Boolean
-            If (DefaultManager.GetManager().DR.ForceProject AndAlso DefaultManager.GetManager.DR.ProjectLevel <> ProjectLevels.None) Then
+            If (DefaultManager.GetManager().DR.ForceProject AndAlso DefaultManager.GetManager.DR.ProjectLevel <> TransactionLevelMethod.None) Then
                 ' The description is set before the result so it is present whenever the rule
                 ' fails.
                 e.Description = "A project is required"
@@ -443,7 +443,7 @@ Namespace Debtors.Transaction
         ''' Same pattern as ProjectRequired, gated by the analysis code settings.
         ''' </summary>
         Private Shared Function AnalysisCodeRequired(ByVal target As FinanceChargeWizard, ByVal e As RuleArgs) As Boolean
-            If (DefaultManager.GetManager().DR.ForceAnalysisCode AndAlso DefaultManager.GetManager.DR.AnalysisCodeLevel <> AnalysisCodeLevels.None) Then
+            If (DefaultManager.GetManager().DR.ForceAnalysisCode AndAlso DefaultManager.GetManager.DR.AnalysisCodeLevel <> TransactionLevelMethod.None) Then
                 e.Description = "An analysis code is required"
                 Return target.AnalysisCodeId <> 0
             End If
@@ -454,7 +454,7 @@ Namespace Debtors.Transaction
         ''' Same pattern as ProjectRequired, gated by the sales representative settings.
         ''' </summary>
         Private Shared Function SalesRepresentativeRequired(ByVal target As FinanceChargeWizard, ByVal e As RuleArgs) As Boolean
-            If (DefaultManager.GetManager().DR.ForceSalesRep AndAlso DefaultManager.GetManager.DR.SalesRepLevel <> SalesRepresentativeLevel.None) Then
+            If (DefaultManager.GetManager().DR.ForceSalesRep AndAlso DefaultManager.GetManager.DR.SalesRepLevel <> TransactionLevelMethod.None) Then
                 e.Description = "A sales representative is required"
                 Return target.SalesRepresentativeId <> 0
             End If
@@ -578,7 +578,7 @@ Namespace Debtors.Transaction
             ' still be created.
             Try
                 LoadProperty(_PrinterProperty, printerSettings.PrinterName)
-            Catch ex As Exception
+            Catch ex As System.Exception
                 LoadProperty(_PrinterProperty, "")
             End Try
 

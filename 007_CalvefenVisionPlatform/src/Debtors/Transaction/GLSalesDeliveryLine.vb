@@ -41,11 +41,11 @@ Namespace Debtors.Transaction
 
             ' Important Fields
             ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf ValidateGLAccount, _AccountProperty)
-            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateGLRelatedProperties, _AccountProperty, RunMode.Prevent)
+            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateGLRelatedProperties, _AccountProperty, 1)
             ' The unit cost is recalculated when either charge or the tax code changes.
-            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateUnitCost, _UnitChargeExclusiveProperty, RunMode.Prevent)
-            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateUnitCost, _UnitChargeInclusiveProperty, RunMode.Prevent)
-            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateUnitCost, _TaxCodeProperty, RunMode.Prevent)
+            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateUnitCost, _UnitChargeExclusiveProperty, 1)
+            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateUnitCost, _UnitChargeInclusiveProperty, 1)
+            ValidationRules.AddRule(Of GLSalesDeliveryLine)(AddressOf UpdateUnitCost, _TaxCodeProperty, 1)
         End Sub
 
 #Region " Data Access "

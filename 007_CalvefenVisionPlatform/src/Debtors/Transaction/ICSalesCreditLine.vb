@@ -132,7 +132,7 @@ Namespace Debtors.Transaction
 
          '# Validation Rules
          ValidationRules.AddRule(AddressOf Validation.CommonRules.ValidSaleProduct, _AccountProperty)
-         ValidationRules.AddRule(AddressOf CheckGiftCard, _AccountProperty)
+         ValidationRules.AddRule(Of ICSalesCreditLine)(AddressOf CheckGiftCard, _AccountProperty)
          ValidationRules.AddRule(AddressOf CheckStopSalesOrder, _QuantityBackOrderProperty, 5)
 
          ' Priority 1 runs before the price rule at priority 2, so the price uses the newly

@@ -17,19 +17,19 @@ Namespace Debtors.Transaction
             Get
                 ' Every read goes through the cache keyed by the current product code, so the
                 ' details follow any change to Account.
-                Return Core.DetailInfoCache.GetCache(Of Inventory.ProductDetailInfo)(Me.Account)
+                Return Core.DetailInfoCache.GetCache().GetObject(Of Inventory.ProductDetailInfo)(Me.Account)
             End Get
         End Property
 
         Public ReadOnly Property LocationDetails As Inventory.LocationDetailInfo
             Get
-                Return Core.DetailInfoCache.GetCache(Of Inventory.LocationDetailInfo)(Me.Location)
+                Return Core.DetailInfoCache.GetCache().GetObject(Of Inventory.LocationDetailInfo)(Me.Location)
             End Get
         End Property
 
         Public ReadOnly Property UnitOfMeasureDetails As Inventory.UnitOfMeasureDetailInfo
             Get
-                Return Core.DetailInfoCache.GetCache(Of Inventory.UnitOfMeasureDetailInfo)(Me.UnitOfMeasure)
+                Return Core.DetailInfoCache.GetCache().GetObject(Of Inventory.UnitOfMeasureDetailInfo)(Me.UnitOfMeasure)
             End Get
         End Property
 
@@ -296,7 +296,7 @@ Namespace Debtors.Transaction
                 ' The supplier lookup is evaluated last, so it only runs once the ordering method
                 ' and a positive quantity have passed. Zero or negative quantities never produce a
                 ' back-to-back order.
-                Return Me.BackToBackOrderingMethod <> Core.Enumerations.BackToBackOrderingMethod.NoBackToBackOrdering AndAlso
+                Return Me.BackToBackOrderingMethod <> Core.Enumerations.BackToBackOrderingMethod.Never AndAlso
                         Me.QuantityOrder > 0 AndAlso Me.BackToBackSupplierId > 0
             End Get
         End Property

@@ -61,21 +61,21 @@ Namespace Debtors.Transaction
 
       MyBase.AddBusinessRules()
       ' Product-related values and the product check are both driven by changes to Account.
-      ValidationRules.AddRule(AddressOf UpdateProductRelatedProperties, SalesLine(Of PeriodicBillLine).AccountProperty, 1)
-      ValidationRules.AddRule(AddressOf Validation.CommonRules.ValidSaleProduct, SalesLine(Of PeriodicBillLine).AccountProperty)
-      ValidationRules.AddRule(AddressOf CheckStopSalesOrder, SalesLine(Of PeriodicBillLine).QuantityBackOrderProperty, 5)
-      ValidationRules.AddRule(AddressOf ValidateLocation, SalesLine(Of PeriodicBillLine).LocationProperty)
-      ValidationRules.AddRule(AddressOf ValidateUOM, SalesLine(Of PeriodicBillLine).UnitOfMeasureProperty)
+      ValidationRules.AddRule(AddressOf UpdateProductRelatedProperties, _AccountProperty, 1)
+      ValidationRules.AddRule(AddressOf Validation.CommonRules.ValidSaleProduct, _AccountProperty)
+      ValidationRules.AddRule(AddressOf CheckStopSalesOrder, _QuantityBackOrderProperty, 5)
+      ValidationRules.AddRule(AddressOf ValidateLocation, _LocationProperty)
+      ValidationRules.AddRule(AddressOf ValidateUOM, _UnitOfMeasureProperty)
       ' A change of product also re-runs the location and unit-of-measure rules on this line.
-      ValidationRules.AddDependentProperty(SalesLine(Of PeriodicBillLine).AccountProperty, SalesLine(Of PeriodicBillLine).LocationProperty)
-      ValidationRules.AddDependentProperty(SalesLine(Of PeriodicBillLine).AccountProperty, SalesLine(Of PeriodicBillLine).UnitOfMeasureProperty)
+      ValidationRules.AddDependentProperty(_AccountProperty, _LocationProperty)
+      ValidationRules.AddDependentProperty(_AccountProperty, _UnitOfMeasureProperty)
 
       'Cost Update rules
-      ValidationRules.AddRule(AddressOf UpdateUnitCost, SalesLine(Of PeriodicBillLine).QuantityOrderProperty, 1)
+      ValidationRules.AddRule(AddressOf UpdateUnitCost, _QuantityOrderProperty, 1)
       ' Unit cost is recalculated whenever quantity or either the exclusive or inclusive charge
       ' changes.
-      ValidationRules.AddRule(AddressOf UpdateUnitCost, SalesLine(Of PeriodicBillLine).UnitChargeExclusiveProperty, 1)
-      ValidationRules.AddRule(AddressOf UpdateUnitCost, SalesLine(Of PeriodicBillLine).UnitChargeInclusiveProperty, 1)
+      ValidationRules.AddRule(AddressOf UpdateUnitCost, _UnitChargeExclusiveProperty, 1)
+      ValidationRules.AddRule(AddressOf UpdateUnitCost, _UnitChargeInclusiveProperty, 1)
 
     End Sub
 
@@ -106,24 +106,24 @@ Namespace Debtors.Transaction
 
     Private Overloads Sub Child_Create()
       ' The line type is fixed to IR before the base class sets up the rest of the line.
-      LoadProperty(Of Core.Enumerations.SalesLineType)(SalesLine(Of PeriodicBillLine).AccountTypeProperty, Core.Enumerations.SalesLineType.IR)
+      LoadProperty(Of Core.Enumerations.SalesLineType)(_AccountTypeProperty, Core.Enumerations.SalesLineType.IR)
       MyBase.Child_Create()
     End Sub
 
     Private Overloads Sub Child_Create(ByVal source As ISalesTransactionLine)
 
-      LoadProperty(Of Core.Enumerations.SalesLineType)(SalesLine(Of PeriodicBillLine).AccountTypeProperty, Core.Enumerations.SalesLineType.IR)
-      LoadProperty(Of Decimal)(SalesLine(Of PeriodicBillLine).QuantityOrderProperty, source.QuantityOrder)
+      LoadProperty(Of Core.Enumerations.SalesLineType)(_AccountTypeProperty, Core.Enumerations.SalesLineType.IR)
+      LoadProperty(Of Decimal)(_QuantityOrderProperty, source.QuantityOrder)
       ' Product, description, location, unit of measure and tax code are copied only from another
       ' product line. Any other source leaves them unset, apart from the tax code, which falls
-      ' back to the company default.
+      ' back to the debtors taxable default.
       If TypeOf source Is Inventory.Transaction.IProductDetail Then
-        LoadProperty(Of Integer)(SalesLine(Of PeriodicBillLine).AccountProperty, source.Account)
-        LoadProperty(Of String)(SalesLine(Of PeriodicBillLine).DescriptionProperty, source.Description)
-        LoadProperty(Of Integer)(SalesLine(Of PeriodicBillLine).LocationProperty, source.Location)
-        LoadProperty(Of Integer)(SalesLine(Of PeriodicBillLine).UnitOfMeasureProperty, source.UnitOfMeasure)
-        LoadProperty(Of Integer)(SalesLine(Of PeriodicBillLine).TaxCodeProperty, source.TaxCode)
-      Else : LoadProperty(Of Integer)(SalesLine(Of PeriodicBillLine).TaxCodeProperty, Settings.Company.Details.DefaultTaxCode)
+        LoadProperty(Of Integer)(_AccountProperty, source.Account)
+        LoadProperty(Of String)(_DescriptionProperty, source.Description)
+        LoadProperty(Of Integer)(_LocationProperty, source.Location)
+        LoadProperty(Of Integer)(_UnitOfMeasureProperty, source.UnitOfMeasure)
+        LoadProperty(Of Integer)(_TaxCodeProperty, source.TaxCode)
+      Else : LoadProperty(Of Integer)(_TaxCodeProperty, Common.DefaultManager.GetManager.DR.TaxableTaxCode)
       End If
       ' The base create runs after these loads.
       MyBase.Child_Create(source)

@@ -81,7 +81,7 @@ Namespace Debtors.Transaction
             ValidationRules.AddRule(Of IRSalesCreditLine) _
               (AddressOf SalesLine(Of SalesCreditLine).UpdateProductRelatedProperties, SalesLine(Of SalesCreditLine)._AccountProperty, 1)
             ValidationRules.AddRule(Of IRSalesCreditLine) _
-                (AddressOf CommonRules.ValidSaleProduct, SalesLine(Of SalesCreditLine)._AccountProperty)
+                (AddressOf Validation.CommonRules.ValidSaleProduct, SalesLine(Of SalesCreditLine)._AccountProperty)
             ValidationRules.AddRule(Of IRSalesCreditLine) _
              (AddressOf SalesLine(Of SalesCreditLine).CheckStopSalesOrder, SalesLine(Of SalesCreditLine)._QuantityBackOrderProperty, 5)
             ValidationRules.AddRule(Of IRSalesCreditLine) _

@@ -36,6 +36,8 @@ Namespace Debtors.Transaction
             End Get
         End Property
 
+        Private Shared ReadOnly _SequenceIncrementCountProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("SequenceIncrementCount"))
+        Private GeneratedTransactionId As Integer
         Public Shared ReadOnly _CreateAsOrderProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(p) p.CreateAsOrder)
 
         Public Property CreateAsOrder As Boolean Implements IPeriodicBill.CreateAsOrder
@@ -553,6 +555,20 @@ Namespace Debtors.Transaction
         End Sub
 
 #End Region
+
+        Protected Overrides Sub AddMergeParameters(parameters As SqlParameterCollection)
+            With parameters
+                .AddWithValue("@StartDate", StartDate)
+                .AddWithValue("@NextDueOn", NextDueOn)
+                .AddWithValue("@ScheduleId", Schedule)
+                .AddWithValue("@ExpiryMethodId", ExpiryMethod)
+                .AddWithValue("@ExpiryDate", ExpiryDate)
+                .AddWithValue("@Occurences", Occurenences)
+                .AddWithValue("@RemainingOccurenes", RemainingOccureneces)
+                .AddWithValue("@CreateAsOrder", CreateAsOrder)
+                .AddWithValue("@IsFixedPrice", IsFixedPrice)
+            End With
+        End Sub
 
 #Region " Data Access "
 

@@ -94,7 +94,7 @@ Namespace Debtors.Transaction
         Protected Sub New()
         End Sub
 
-        Protected Shadows Sub Child_Create()
+        Protected Overloads Sub Child_Create()
             ' A new line gets its id from GetNextId and a quantity of 1 before the base create
             ' runs.
             LoadProperty(_IdProperty, GetNextId())
@@ -444,7 +444,7 @@ Namespace Debtors.Transaction
             newline.Notes = line.Notes
 
             ' Only the unit charge matching the header's price entry mode is copied.
-            If RootParent.PriceEntryMode = PriceEntryMode.ExTax Then
+            If RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
                 newline.UnitChargeExclusive = line.UnitChargeExclusive
             Else
                 newline.UnitChargeInclusive = line.UnitChargeInclusive

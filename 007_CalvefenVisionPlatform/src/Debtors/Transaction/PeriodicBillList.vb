@@ -58,7 +58,7 @@ Namespace Debtors.Transaction
             ' notified once per row; they are switched back on after the load.
             Me.RaiseListChangedEvents = False
 
-            Using mgr As ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using mgr As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
                 Using cmd As SqlClient.SqlCommand = mgr.Connection.CreateCommand
                     cmd.CommandType = CommandType.StoredProcedure

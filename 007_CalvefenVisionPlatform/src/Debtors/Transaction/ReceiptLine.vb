@@ -50,7 +50,7 @@ Partial Public Class ReceiptLine
 
     ' Every branch below reads the Receipt, so a line not yet placed in a ReceiptLineList is left
     ' untouched.
-    If target.RuleState <> RuleState.None OrElse Receipt Is Nothing Then Return True
+    If target.RuleState <> ValidationRuleState.None OrElse Receipt Is Nothing Then Return True
 
     ' A single line takes the whole transaction amount, whatever it held before.
     If target.RootParent.Lines.Count = 1 Then
@@ -109,16 +109,15 @@ Partial Public Class ReceiptLine
     Dim IsGiftCard As Boolean = target.ReceiptType.Equals(PayProcessDefaultAccountType.GiftCard)
 
     ' When there is no parent, SourceTransactionType is Nothing, the comparisons yield Nothing and
-    ' GetValueOrDefault treats the type as valid. Refunds and credit notes reject account, deposit
-    ' and gift card lines. Sales refunds and sales credit notes reject deposit and gift card
-    ' lines. Invoices reject account and gift card lines.
-    Dim TypeInvalid As Boolean? = ((SourceTransactionType = TransactionType.Refund OrElse
-                                    SourceTransactionType = TransactionType.CreditNote) AndAlso
+    ' GetValueOrDefault treats the type as valid. Job credits reject account, deposit and gift card
+    ' lines. Sales credits reject deposit and gift card lines. Invoices reject account and gift
+    ' card lines.
+    Dim TypeInvalid As Boolean? = (SourceTransactionType = TransactionType.JobCredit AndAlso
                                    (IsAccount OrElse IsDeposit OrElse IsGiftCard)) OrElse
-                                  ((SourceTransactionType = TransactionType.SalesRefund OrElse
-                                    SourceTransactionType = TransactionType.SalesCreditNote) AndAlso
+                                  (SourceTransactionType = TransactionType.SalesCredit AndAlso
                                    (IsDeposit OrElse IsGiftCard)) OrElse
-                                  (SourceTransactionType = TransactionType.Invoice AndAlso
+                                  ((SourceTransactionType = TransactionType.SalesInvoice OrElse
+                                    SourceTransactionType = TransactionType.JobCostedInvoice) AndAlso
                                    (IsAccount OrElse IsGiftCard))
 
     If TypeInvalid.GetValueOrDefault Then
@@ -602,7 +601,7 @@ Partial Public Class ReceiptLine
                                               Parent.Id,
                                               Parent.SourceTransactionType,
                                               Me.Id,
-                                              TaxPaymentType.Payment,
+                                              CType(Me.Parent, ReceiptLineList).IndexOf(Me) + 1,
                                               -(Parent.Total - Parent.Change - Parent.AccountTotal),
                                               String.Empty,
                                               Parent.TransactionNumber,
@@ -615,7 +614,7 @@ Partial Public Class ReceiptLine
                                               Parent.Id,
                                               Parent.SourceTransactionType,
                                               Me.Id,
-                                              TaxPaymentType.Payment, -(Parent.Total - Parent.Change - Parent.AccountTotal),
+                                              CType(Me.Parent, ReceiptLineList).IndexOf(Me) + 1, -(Parent.Total - Parent.Change - Parent.AccountTotal),
                                               String.Empty,
                                               Parent.TransactionNumber,
                                               Parent.Reference,

@@ -135,7 +135,7 @@ Public Class ReceiptLineList
     ''' the same amount. For example, three such defaults with amount 50 give three lines of 50.
     ''' When no rows match, nothing is added.
     ''' </summary>
-    Friend Sub Add(ByVal amount As Decimal)
+    Friend Overloads Sub Add(ByVal amount As Decimal)
 
         Using cnx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
             Using cmd = cnx.Connection.CreateCommand()

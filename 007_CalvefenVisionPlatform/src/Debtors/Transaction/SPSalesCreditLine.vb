@@ -140,7 +140,7 @@ Namespace Debtors.Transaction
                     ' Only serial costing passes the current BaseUnitCost through as a hint. Other
                     ' methods pass Nothing.
                     Dim tTempUnitCost As Decimal? = If(Me.ProductDetails.CostingMethod = InventoryCostingMethod.Serial, New Decimal?(Me.BaseUnitCost), Nothing)
-                    LoadProperty(Of Decimal)(_BaseUnitCostProperty, Decimal.Round(Me.ProductDetails.GetUnitCost(Me.Location, Me.BaseQuantity, unitCost:=tTempUnitCost, serialNumberIds:=TrackingCommon.GetSerialNumberIds(Me)), 4, MidpointRounding.AwayFromZero))
+                    LoadProperty(Of Decimal)(_BaseUnitCostProperty, Decimal.Round(Me.ProductDetails.GetUnitCost(Me.Location, Me.BaseQuantity, 0D, TransactionUnitCost:=tTempUnitCost, SerialNumberIds:=TrackingCommon.GetSerialNumberIds(Me)), 4, MidpointRounding.AwayFromZero))
                 End If
             End If
 
@@ -221,7 +221,7 @@ Namespace Debtors.Transaction
                 ' QuantityCredit cannot be zero here because of the guard above. The blended cost
                 ' per credited unit is passed as a unit-cost hint, for example tCost 90 /
                 ' QuantityCredit 3 / factor 6 = 5.0000 per base unit.
-                LoadProperty(_BaseUnitCostProperty, ProductDetails.GetUnitCost(Me.Location, Me.BaseQuantity, unitCost:=Math.Round((tCost / Me.QuantityCredit).SafeDivide(Me.UnitOfMeasureFactor, 0D), 4, MidpointRounding.AwayFromZero), serialNumberIds:=TrackingCommon.GetSerialNumberIds(Me)))
+                LoadProperty(_BaseUnitCostProperty, ProductDetails.GetUnitCost(Me.Location, Me.BaseQuantity, 0D, TransactionUnitCost:=Math.Round((tCost / Me.QuantityCredit).SafeDivide(Me.UnitOfMeasureFactor, 0D), 4, MidpointRounding.AwayFromZero), SerialNumberIds:=TrackingCommon.GetSerialNumberIds(Me)))
             End If
         End Sub
 

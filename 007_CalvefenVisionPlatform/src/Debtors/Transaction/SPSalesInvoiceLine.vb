@@ -416,9 +416,9 @@ Namespace Debtors.Transaction
             ' validated and before its properties, price and unit cost are updated at 1, 2 and 3.
             Me.ValidationRules.AddRule(AddressOf Account2Required, _Account2Property, -1)
 
-            Me.ValidationRules.AddRule(AddressOf CommonRules.ValidSaleProduct, _Account2Property, 1)
+            Me.ValidationRules.AddRule(AddressOf Validation.CommonRules.ValidSaleProduct, _Account2Property, 1)
             Me.ValidationRules.AddRule(AddressOf CheckStopSalesOrder, _QuantityOrderProperty, 15)
-            Me.ValidationRules.AddRule(AddressOf CommonRules.ValidStructuredProduct, _AccountProperty, 0)
+            Me.ValidationRules.AddRule(AddressOf Validation.CommonRules.ValidStructuredProduct, _AccountProperty, 0)
             Me.ValidationRules.AddRule(AddressOf UpdateProductRelatedProperties, _Account2Property, 1)
             Me.ValidationRules.AddRule(AddressOf UpdateProductPrice, _Account2Property, 2)
             Me.ValidationRules.AddRule(AddressOf UpdateProductPrice, _QuantityOrderProperty, 1)

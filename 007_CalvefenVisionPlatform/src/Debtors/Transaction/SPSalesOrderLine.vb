@@ -315,7 +315,7 @@ Namespace Debtors.Transaction
             Get
                 ' Zero or negative quantities are never ordered back-to-back, even when the
                 ' product has a method and an active supplier.
-                Return Me.ProductDetails.BackToBackOrderingMethodId <> Core.Enumerations.BackToBackOrderingMethod.None AndAlso Me.QuantityOrder > 0 AndAlso Me.BackToBackSupplierId > 0
+                Return Me.ProductDetails.BackToBackOrderingMethodId <> Core.Enumerations.BackToBackOrderingMethod.Never AndAlso Me.QuantityOrder > 0 AndAlso Me.BackToBackSupplierId > 0
             End Get
         End Property
 

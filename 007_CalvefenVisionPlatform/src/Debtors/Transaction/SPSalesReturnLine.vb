@@ -468,7 +468,7 @@ Namespace Debtors.Transaction
 
                 Using cm As SqlClient.SqlCommand = ccm.Connection.CreateCommand()
 
-                    cm.CommandType = Data.CommandType.StoredProcedure
+                    cm.CommandType = CommandType.StoredProcedure
                     cm.CommandText = "[dr].[updateSalesReturnLine]"
                     With cm.Parameters
 

@@ -294,7 +294,7 @@ Namespace Debtors.Transaction
         Private Shared Function InvoiceCustomerUpdated(target As SalesCredit, e As Csla.Validation.RuleArgs) As Boolean
 
             'Dont do this rule when processed
-            If target.RuleState <> RWLib.Tracking.ObjectState.None OrElse target.IsProcessed Then
+            If target.RuleState <> Validation.ValidationRuleState.None OrElse target.IsProcessed Then
                 Return True
             End If
 

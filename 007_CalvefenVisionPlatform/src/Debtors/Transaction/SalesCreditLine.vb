@@ -353,7 +353,7 @@ Namespace Debtors.Transaction
 #Region " Create "
 
         'Create a default instance
-        Protected Sub Child_Create()
+        Protected Overloads Sub Child_Create()
 
             LoadProperty(_IdProperty, GetNextId())
             LoadProperty(_QuantityCreditProperty, 1D)

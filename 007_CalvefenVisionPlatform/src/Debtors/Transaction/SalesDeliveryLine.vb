@@ -1,6 +1,8 @@
 Imports Csla.Validation
 Imports Csla
 Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.ExtendedProperties
 Imports Calvefen.Vision.Platform.Core.Validation
 Imports Calvefen.Vision.Platform.Extensions
 Imports Calvefen.Vision.Platform.Common
@@ -194,7 +196,7 @@ Namespace Debtors.Transaction
                 LoadProperty(_ChargeInclusiveProperty, .GetDecimal("ForeignChargeIncl"))
                 LoadProperty(_UnitChargeExclusiveProperty, .GetDecimal("ForeignUnitCharge"))
                 LoadProperty(_UnitChargeInclusiveProperty, .GetDecimal("ForeignUnitChargeIncl"))
-                LoadProperty(_DiscountPercentageProperty, .GetDecimal("DiscountPercentage").Round(2))
+                LoadProperty(_DiscountPercentageProperty, Decimal.Round(.GetDecimal("DiscountPercentage"), 2, MidpointRounding.AwayFromZero))
                 LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))
                 LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
                 LoadProperty(_BaseTaxProperty, .GetDecimal("Tax"))
@@ -213,9 +215,9 @@ Namespace Debtors.Transaction
                 ' The stored unit cost is per unit of measure; the line holds it per base unit.
                 LoadProperty(_BaseUnitCostProperty, .GetDecimal("UnitCost").SafeDivide(.GetDecimal("UnitOfMeasureFactor")))
                 ' The stored charge wins when unit charge times quantity no longer gives it.
-                LoadProperty(_UnitChargeExclusiveProperty, If(Me.Quantity = 0 OrElse (Me.UnitChargeExclusive * Me.Quantity).Round(currencyDetails.Decimals) = Me.ChargeExclusive,
+                LoadProperty(_UnitChargeExclusiveProperty, If(Me.Quantity = 0 OrElse Decimal.Round(Me.UnitChargeExclusive * Me.Quantity, currencyDetails.Decimals, MidpointRounding.AwayFromZero) = Me.ChargeExclusive,
                                                       Me.UnitChargeExclusive, Me.ChargeExclusive.SafeDivide(Me.Quantity)))
-                LoadProperty(_UnitChargeInclusiveProperty, If(Me.Quantity = 0 OrElse (Me.UnitChargeInclusive * Me.Quantity).Round(currencyDetails.Decimals) = Me.ChargeInclusive,
+                LoadProperty(_UnitChargeInclusiveProperty, If(Me.Quantity = 0 OrElse Decimal.Round(Me.UnitChargeInclusive * Me.Quantity, currencyDetails.Decimals, MidpointRounding.AwayFromZero) = Me.ChargeInclusive,
                                                       Me.UnitChargeInclusive, Me.ChargeInclusive.SafeDivide(Me.Quantity)))
             End With
 
@@ -347,7 +349,7 @@ Namespace Debtors.Transaction
             LoadProperty(_QuantityInvoiceProperty, 0D)
             LoadProperty(_QuantityReturnProperty, 0D)
             LoadProperty(_QuantityCreditProperty, 0D)
-            CheckRules(ValidationRuleState.OnFetch)
+            CheckRules(Validation.ValidationRuleState.OnFetch)
         End Sub
 
 #End Region

@@ -118,7 +118,7 @@ Namespace Debtors.Transaction
 
             ' Materials are cloned and then marked as new so they save as rows of this delivery.
             ' They still point at source line ids until AddNewDeliveryLine remaps each one.
-            delivery.LoadProperty(Of ManufactureMaterialLineList)(_MaterialsProperty, Transaction.Materials.Clone)
+            delivery.LoadProperty(Of Common.Transaction.ManufactureMaterialLineList)(_MaterialsProperty, Transaction.Materials.Clone)
             delivery.Materials.CloneAsNew()
 
             ' The OnFetch rule state makes DeliveryCustomerUpdated return early, so the copied
@@ -387,9 +387,9 @@ Namespace Debtors.Transaction
 
                 Next
 
-                For Each materials As Integer In (From mat In Materials Select mat.Product).ToList.Distinct().ToList
+                For Each materialProduct As Integer In (From mat In Materials Select mat.Product).ToList.Distinct().ToList
 
-                    products.Add(materials)
+                    products.Add(materialProduct)
 
                 Next
 
@@ -832,7 +832,7 @@ Namespace Debtors.Transaction
 
                                 'Load Materials
                                 dataReader.NextResult()
-                                Me.LoadProperty(_MaterialsProperty, ManufactureMaterialLineList.GetList(dataReader, TransactionType.SalesDelivery))
+                                Me.LoadProperty(_MaterialsProperty, Common.Transaction.ManufactureMaterialLineList.GetList(dataReader, TransactionType.SalesDelivery))
 
 
                             End With

@@ -1,6 +1,8 @@
 Imports Csla.Validation
 Imports Csla
 Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.ExtendedProperties
 Imports Calvefen.Vision.Platform.Core.Validation
 Imports Calvefen.Vision.Platform.Extensions
 Imports Calvefen.Vision.Platform.Common
@@ -62,7 +64,7 @@ Namespace Debtors.Transaction
                 ' Delivered cost is held in the document currency; dividing by the exchange rate
                 ' gives the base amount. For example, 110 at a rate of 1.1 gives 100. Decimal
                 ' division by a zero rate throws.
-                Return (Me.DeliveredCost / Me.ExchangeRate).Round
+                Return Decimal.Round(Me.DeliveredCost / Me.ExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
             End Get
         End Property
 
@@ -281,7 +283,7 @@ Namespace Debtors.Transaction
         ''' therefore starts with order, deliver and invoice all at 1 and already consistent. The
         ''' base Child_Create runs after these defaults are loaded.
         ''' </summary>
-        Protected Sub Child_Create()
+        Protected Overloads Sub Child_Create()
             LoadProperty(_IdProperty, GetNextId())
             LoadProperty(_QuantityInvoiceProperty, Decimal.One)
             LoadProperty(_QuantityDeliverProperty, Decimal.One)
@@ -344,7 +346,7 @@ Namespace Debtors.Transaction
                 LoadProperty(_ChargeInclusiveProperty, .GetDecimal("ForeignChargeIncl"))
                 LoadProperty(_UnitChargeExclusiveProperty, .GetDecimal("ForeignUnitCharge"))
                 LoadProperty(_UnitChargeInclusiveProperty, .GetDecimal("ForeignUnitChargeIncl"))
-                LoadProperty(_DiscountPercentageProperty, .GetDecimal("DiscountPercentage").Round(2))
+                LoadProperty(_DiscountPercentageProperty, Decimal.Round(.GetDecimal("DiscountPercentage"), 2, MidpointRounding.AwayFromZero))
                 LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))
                 LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
                 LoadProperty(_BaseTaxProperty, .GetDecimal("Tax"))
@@ -370,9 +372,9 @@ Namespace Debtors.Transaction
                 ' is rederived from it. A charge of 10.00 on 3 units with a unit of 3.33 gives
                 ' 9.99, so the unit becomes 10.00 / 3. A zero quantity keeps the stored unit. This
                 ' must follow the loads of the quantities and charges above.
-                LoadProperty(_UnitChargeExclusiveProperty, If(Me.Quantity = 0 OrElse (Me.UnitChargeExclusive * Me.Quantity).Round(currencyDetails.Decimals) = Me.ChargeExclusive,
+                LoadProperty(_UnitChargeExclusiveProperty, If(Me.Quantity = 0 OrElse Decimal.Round(Me.UnitChargeExclusive * Me.Quantity, currencyDetails.Decimals, MidpointRounding.AwayFromZero) = Me.ChargeExclusive,
                                                       Me.UnitChargeExclusive, Me.ChargeExclusive.SafeDivide(Me.Quantity)))
-                LoadProperty(_UnitChargeInclusiveProperty, If(Me.Quantity = 0 OrElse (Me.UnitChargeInclusive * Me.Quantity).Round(currencyDetails.Decimals) = Me.ChargeInclusive,
+                LoadProperty(_UnitChargeInclusiveProperty, If(Me.Quantity = 0 OrElse Decimal.Round(Me.UnitChargeInclusive * Me.Quantity, currencyDetails.Decimals, MidpointRounding.AwayFromZero) = Me.ChargeInclusive,
                                                       Me.UnitChargeInclusive, Me.ChargeInclusive.SafeDivide(Me.Quantity)))
             End With
 
@@ -396,7 +398,7 @@ Namespace Debtors.Transaction
                             Dim lineId As SqlClient.SqlParameter = .AddWithValue("@SalesInvoiceLineId", Id)
                             ' For a new line the procedure returns the saved Id through this
                             ' parameter.
-                            lineId.Direction = Data.ParameterDirection.InputOutput
+                            lineId.Direction = ParameterDirection.InputOutput
                             .AddWithValue("@SalesInvoiceId", parent.Id)
                             Select Case AccountType
                                 Case Enumerations.SalesLineType.GL

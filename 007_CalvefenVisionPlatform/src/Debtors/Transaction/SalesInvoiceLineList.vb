@@ -215,10 +215,10 @@ Namespace Debtors.Transaction
 
         Friend Function ContainsDeleted() As Boolean
 
-            For Each item In Me.DeletedList
+            For Each deleted In Me.DeletedList
                 ' Lines added and removed before any save do not count. An empty DeletedList gives
                 ' False.
-                If item.IsNew = False Then
+                If deleted.IsNew = False Then
                     Return True
                 End If
             Next

@@ -108,7 +108,7 @@ Namespace Debtors.Transaction
 			End If
 		End Sub
 
-		Private Sub ISalesTransactionLine_RecalculateTax() Implements ISalesTransactionLine.RecalculateTax
+		Friend Sub RecalculateTax() Implements ISalesTransactionLine.RecalculateTax
 			CalculateTax(DirectCast(Me, T), New RuleArgs(_TaxCodeProperty))
 		End Sub
 
@@ -361,7 +361,7 @@ Namespace Debtors.Transaction
 			LoadProperty(_PurchaseOrderNumberProperty, purchaseOrderNumber)
 		End Sub
 
-		Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
+		Public Overrides Function CanWriteProperty(propertyName As String) As Boolean Implements ISalesTransactionLine.CanWriteProperty
 			Dim result As Boolean
 			' AndAlso binds tighter than OrElse, so Location and UnitOfMeasure lock once anything
 			' is net delivered or net invoiced, or when the line came from an order line and this

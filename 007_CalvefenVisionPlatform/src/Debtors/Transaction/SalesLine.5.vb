@@ -193,7 +193,7 @@ Namespace Debtors.Transaction
                         End If
                     Case CustomerTaxStatus.Export
                         target.TaxCode = target.RootParent.Defaults.DR.ExportTaxCode
-                    Case CustomerTaxStatus.Exempt
+                    Case CustomerTaxStatus.NonTaxable
                         target.TaxCode = target.RootParent.Defaults.DR.NonTaxableTaxCode
                 End Select
 
@@ -482,7 +482,7 @@ Namespace Debtors.Transaction
             ' The price scale warning is only reached when the markup check above did not already
             ' return.
             If vProduct.IsValid Then
-                If vProduct.Active AndAlso vProduct.ProductPrices.Any(Function(price) price.HasInvalidRangeMargins) Then
+                If vProduct.Active AndAlso vProduct.ProductPrices.Any(Function(price) price.UseMarkupRange AndAlso price.MarkupPercentage.HasValue AndAlso (price.MarkupPercentage.Value < price.MinimumMarkupPercentage.GetValueOrDefault(Decimal.MinValue) OrElse price.MarkupPercentage.Value > price.MaximumMarkupPercentage.GetValueOrDefault(Decimal.MaxValue))) Then
 
                     e.Severity = Csla.Validation.RuleSeverity.Warning
                     e.Description = $"Warning, There are some price scales for this product using range markup that fall outside of their minimum and maximum range."
@@ -609,7 +609,7 @@ Namespace Debtors.Transaction
                             Return False
                         End If
 
-                    Case SalesLineType.IC, SalesLineType.IP
+                    Case SalesLineType.IC, SalesLineType.IR
 
                         If Vision.Platform.Licensing.LicenseRights.ModuleRights.HasInventoryLedgerMaintenance = False Then
                             e.Description = "An inventory ledger line cannot be used as you do not have license rights to do so"
@@ -623,7 +623,7 @@ Namespace Debtors.Transaction
                             Return False
                         End If
 
-                    Case SalesLineType.SN, SalesLineType.SV
+                    Case SalesLineType.SB, SalesLineType.SV
 
                         If Vision.Platform.Licensing.LicenseRights.ModuleRights.HasServiceModule = False Then
                             e.Description = "A service line cannot be used as you do not have license rights to do so"
@@ -636,7 +636,7 @@ Namespace Debtors.Transaction
                             Return False
                         End If
 
-                    Case SalesLineType.SDD
+                    Case SalesLineType.DP
                         If Vision.Platform.Licensing.LicenseRights.ModuleRights.HasSalesOrders = False Then
                             e.Description = "A depost line cannot be used as you do not have license rights to do so"
                             Return False

@@ -1,5 +1,6 @@
 Imports Csla
 Imports RuleArgs = Csla.Validation.RuleArgs
+Imports RuleSeverity = Csla.Validation.RuleSeverity
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
@@ -119,7 +120,7 @@ Namespace Debtors.Transaction
             If target.RuleState <> ValidationRuleState.Default OrElse target.RootParent Is Nothing Then Return True
 
             Dim product = TryCast(target, IProductDetail)?.ProductDetails
-            If product IsNot Nothing AndAlso product.ProductPrices.FirstOrDefault(Function(p) p.SalesChargeExclusive = target.BaseChargeExclusive) IsNot Nothing Then
+            If product IsNot Nothing AndAlso product.ProductPrices.FirstOrDefault(Function(p) p.ExclusiveCharge = target.BaseChargeExclusive) IsNot Nothing Then
                 target.PricingMethod = PricingMethod.System
                 Return True
             End If
@@ -280,6 +281,122 @@ Namespace Debtors.Transaction
 
 #End Region
 
+#Region " Product Rules "
+
+        ''' <summary>
+        ''' A stock line costs what the product's costing gives for the quantity at its location (the
+        ''' average cost while the quantity is zero). Any other line costs its charge excluding tax.
+        ''' </summary>
+        Protected Shared Function UpdateUnitCost(target As T, e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse (target.RootParent.IsProcessed AndAlso Not target.RootParent.AllowWriteAfterProcess) Then Return True
+            Dim product = TryCast(target, IProductDetail)?.ProductDetails
+            If product IsNot Nothing AndAlso product.IsDiminishingStock Then
+                target.LoadProperty(_BaseUnitCostProperty, If(target.BaseQuantity = 0D, target.GetAverageCost(),
+                                                              product.GetUnitCost(target.Location, 0D, target.BaseQuantity, Nothing, Nothing)))
+            Else
+                target.LoadProperty(_BaseUnitCostProperty, target.BaseUnitChargeExclusive.SafeDivide(target.UnitOfMeasureFactor))
+            End If
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' On a change of product the line takes its description, a location it can be sold from,
+        ''' the base sellable unit (else the last sellable one) and the customer's tax code.
+        ''' </summary>
+        Protected Shared Function UpdateProductRelatedProperties(target As T, e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
+            Dim product = TryCast(target, IProductDetail)?.ProductDetails
+            If product Is Nothing Then Return True
+            If Not target.FieldManager.IsFieldDirty(If(target.AccountType = SalesLineType.SP, _Account2Property, _AccountProperty)) Then Return True
+
+            target.Description = product.Description
+            target.UnitChargeExclusive = 0D
+            target.UnitChargeInclusive = 0D
+
+            ' The header location is kept when the product can be sold from it.
+            Dim location = product.ProductLocations.FirstOrDefault(Function(obj) obj.AllowSales AndAlso obj.Id = target.RootParent.Location)
+            If location Is Nothing Then location = product.ProductLocations.FirstOrDefault(Function(obj) obj.AllowSales)
+            target.Location = If(location Is Nothing, 0, location.Id)
+
+            Dim unit = product.ProductUnitOfMeasures.FirstOrDefault(Function(obj) obj.CanSell AndAlso obj.Base)
+            If unit Is Nothing Then unit = product.ProductUnitOfMeasures.LastOrDefault(Function(obj) obj.CanSell)
+            target.UnitOfMeasure = If(unit Is Nothing, 0, unit.Id)
+
+            Select Case target.CustomerDetails.TaxStatus
+                Case CustomerTaxStatus.Taxable
+                    If target.CustomerDetails.TaxCode.Id <> 0 Then
+                        target.TaxCode = target.CustomerDetails.TaxCode.Id
+                    ElseIf product.SalesTaxCodeId <> 0 Then
+                        target.TaxCode = product.SalesTaxCodeId
+                    Else
+                        target.TaxCode = target.RootParent.Defaults.DR.TaxableTaxCode
+                    End If
+                Case CustomerTaxStatus.NonTaxable
+                    target.TaxCode = target.RootParent.Defaults.DR.NonTaxableTaxCode
+                Case CustomerTaxStatus.Export
+                    target.TaxCode = target.RootParent.Defaults.DR.ExportTaxCode
+            End Select
+
+            Return True
+        End Function
+
+        Protected Shared Function ValidateUOM(target As T, e As RuleArgs) As Boolean
+            Dim product = TryCast(target, IProductDetail)?.ProductDetails
+            If product Is Nothing Then Return True
+            If Not product.ProductUnitOfMeasures.Any(Function(obj) obj.Id = target.UnitOfMeasure AndAlso obj.CanSell) Then
+                e.Description = "A valid unit of measure that can be sold must be selected"
+                Return False
+            End If
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Stock taken out (delivered, or returned as a negative quantity) may not exceed what is on
+        ''' hand at the location less what the document's other lines take, unless the product
+        ''' allows negative stock, when it only warns if the defaults ask for it. A line built on
+        ''' delivery from a current assembly is not short.
+        ''' </summary>
+        Protected Shared Function ValidateStockOnHand(target As T, e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse target.RootParent.IsProcessed Then Return True
+            Dim product = TryCast(target, IProductDetail)?.ProductDetails
+            If product Is Nothing OrElse Not product.IsValid OrElse Not product.IsDiminishingStock OrElse Not product.Active Then Return True
+            If product.AllowNegativeStock AndAlso Not target.RootParent.Defaults.IC.WarnOnNegativeStockMovement Then Return True
+
+            Dim type = target.RootParent.TransactionType
+            Dim baseOut As Decimal = If(type = TransactionType.SalesCredit OrElse type = TransactionType.SalesReturn, -target.BaseQuantityReturn, target.BaseQuantityDeliver)
+            If baseOut <= 0D Then Return True
+
+            Dim assembly = DetailInfoCache.GetCache.GetObject(Of AssemblyDetailInfo)(target.Assembly)
+            If target.Assembly <> 0 AndAlso assembly.IsValid AndAlso assembly.CanManufacture AndAlso assembly.CanManufactureOnDelivery Then Return True
+
+            Dim stockOnHand As Decimal = product.GetStockOnHand(target.Location)
+            If stockOnHand - target.GetStockOnOrderForLocation(target.Location, target.LineNo) - baseOut >= 0D Then Return True
+
+            If product.AllowNegativeStock Then
+                e.Severity = RuleSeverity.Warning
+                e.Description = $"Stock will go into negative ({stockOnHand.SafeDivide(target.UnitOfMeasureFactor):0.00##} available)"
+            Else
+                e.Description = $"Stock will go into negative and is not allowed ({stockOnHand.SafeDivide(target.UnitOfMeasureFactor):0.00##} available)."
+            End If
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' An assembly line fails with the most severe broken rule among the materials generated
+        ''' for it.
+        ''' </summary>
+        Protected Shared Function ValidateMaterials(target As T, e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse target.Assembly = 0 Then Return True
+            Dim brokenRule = target.RootParent.Materials.Where(Function(obj) obj.TransactionLineId = target.Id).
+                SelectMany(Function(obj) obj.GetAllBrokenRules()).OrderBy(Function(rule) rule.Severity).FirstOrDefault()
+            If brokenRule Is Nothing Then Return True
+            e.Severity = brokenRule.Severity
+            e.Description = "Assembly materials require your attention"
+            Return False
+        End Function
+
+#End Region
+
 #Region " Validation Rules "
 
         ''' <summary>
@@ -409,7 +526,7 @@ Namespace Debtors.Transaction
 
         End Sub
 
-        Private Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
+        Public Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
             ' True suppresses the change notification while still marking the line dirty.
             MarkDirty(True)
         End Sub

@@ -49,7 +49,7 @@ Namespace Debtors.Transaction
         ReadOnly Property BaseQuantityReturn As Decimal
         ReadOnly Property BaseQuantityCredit As Decimal
         ReadOnly Property BaseQuantityBackOrder As Decimal
-        ReadOnly Property BaseQuantityManufacture As Decimal
+        Property BaseQuantityManufacture As Decimal
 
         Property Quantity As Decimal
         Property QuantityOrder As Decimal
@@ -166,6 +166,8 @@ Namespace Debtors.Transaction
         Sub TemplatePopulateLineData(ByVal template As SalesTemplate, ByVal line As SalesTemplateLine, ByVal currency As CurrencyDetailInfo, ByVal dfAnalysisCode As TransactionLevelMethod, ByVal dfProject As TransactionLevelMethod, ByVal dfSalesRep As TransactionLevelMethod)
 
         Sub RefreshCharge()
+
+        Function CanWriteProperty(ByVal propertyName As String) As Boolean
 
         ReadOnly Property TotalWeight() As Mass
         ReadOnly Property TotalVolume() As Volume

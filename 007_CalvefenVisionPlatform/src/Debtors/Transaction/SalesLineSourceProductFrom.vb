@@ -474,8 +474,8 @@ Namespace Debtors.Transaction
         ' LoadProperty sets the value without going back through the setter, so this rule does not
         ' re-enter itself.
         target.LoadProperty(_SourceFromQuantityProperty, Decimal.Zero)
-      ElseIf target.MethodChoice = SourceFromProductChoice.Automatic Then
-        ' Automatic sources the whole base quantity, using the ratio truncated to a whole number.
+      ElseIf target.MethodChoice = SourceFromProductChoice.AllFromSourceFromProduct Then
+        ' All from the source product sources the whole base quantity, using the ratio truncated to a whole number.
         ' For example, base 25 and ratio 12.5 give 25 / 12 = 2.083, which rounds up to 3.
         target.LoadProperty(_SourceFromQuantityProperty, _
                             Decimal.Ceiling(target.BaseQuantity / Decimal.Truncate(target.SourceFromProductRatio)))
@@ -777,12 +777,12 @@ Namespace Debtors.Transaction
           Dim header As ISalesTransaction
 
           ' calculate both stock values for the required objects
-          Me._SourceFromProductStockValue = Me.SourceFromProductDetails.GetStockCost(Me.SourceFromLocation, 0, Me.SourceFromQuantity)
+          Me._SourceFromProductStockValue = Me.SourceFromProductDetails.GetStockCost(Me.SourceFromLocation, 0, Me.SourceFromQuantity, Nothing, Nothing)
           ' Sold-product cost uses the source value spread over the converted quantity. For
           ' example, 3 source units at a ratio of 12 give 36 units, and a source value of 90 gives
           ' 2.5 per unit. The converted quantity repeats the expression in the posting below and
           ' in ValidateStockOnHand, so change all of them together.
-          Me._ProductStockValue = Me.ProductDetails.GetStockCost(Me.Location, Decimal.Round(Me.SourceFromQuantity * Me.SourceFromProductRatio, 4, MidpointRounding.AwayFromZero), 0, Me.SourceFromProductStockValue.SafeDivide(Decimal.Round(Me.SourceFromQuantity * Me.SourceFromProductRatio, 4, MidpointRounding.AwayFromZero)))
+          Me._ProductStockValue = Me.ProductDetails.GetStockCost(Me.Location, Decimal.Round(Me.SourceFromQuantity * Me.SourceFromProductRatio, 4, MidpointRounding.AwayFromZero), 0, Me.SourceFromProductStockValue.SafeDivide(Decimal.Round(Me.SourceFromQuantity * Me.SourceFromProductRatio, 4, MidpointRounding.AwayFromZero)), Nothing)
 
           ' The header supplies the number, reference, date and type shared by both postings. Both
           ' postings carry the same Id, which is always 1.

@@ -527,6 +527,28 @@ Namespace Debtors.Transaction
         End Function
 
         ''' <summary>
+        ''' The base quantity the document's lines of the given type already hold allocated for this
+        ''' line's product at its location.
+        ''' </summary>
+        Protected Function GetStockAllocatedForLocation(accountType As SalesLineType) As Decimal
+            If RootParent Is Nothing Then Return BaseQuantityAllocated
+            Return DirectCast(RootParent.TransactionLines, IEnumerable(Of T)).
+                Where(Function(line) line.AccountType = accountType AndAlso line.Account = Account AndAlso line.Location = Location).
+                Sum(Function(line) line.BaseQuantityAllocated)
+        End Function
+
+        ''' <summary>
+        ''' The base quantity the document's lines of the given type are now allocating for this
+        ''' line's product at its location.
+        ''' </summary>
+        Protected Function GetStockAllocateForLocation(accountType As SalesLineType) As Decimal
+            If RootParent Is Nothing Then Return Decimal.Round(QuantityAllocate * UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero)
+            Return DirectCast(RootParent.TransactionLines, IEnumerable(Of T)).
+                Where(Function(line) line.AccountType = accountType AndAlso line.Account = Account AndAlso line.Location = Location).
+                Sum(Function(line) Decimal.Round(line.QuantityAllocate * line.UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero))
+        End Function
+
+        ''' <summary>
         ''' Gets the total quantity of this Item manufactured
         ''' </summary>
         ''' <returns></returns>

@@ -89,6 +89,29 @@ Namespace Debtors.Transaction
         End Function
 
         ''' <summary>
+        ''' A processed order can be picked, delivered or invoiced while some line still has that
+        ''' much outstanding and the customer it goes to is active; picking also needs the
+        ''' inventory licence.
+        ''' </summary>
+        Private ReadOnly Property CanPick As Boolean
+            Get
+                Return Licensing.LicenseRights.ModuleRights.HasInventoryLedgerMaintenance AndAlso CanDeliver
+            End Get
+        End Property
+
+        Private ReadOnly Property CanDeliver As Boolean
+            Get
+                Return IsProcessed AndAlso DeliveryCustomerDetails.Active AndAlso Lines.Any(Function(obj) obj.QuantityOrdered > obj.QuantityNetDelivered)
+            End Get
+        End Property
+
+        Private ReadOnly Property CanInvoice As Boolean
+            Get
+                Return IsProcessed AndAlso InvoiceCustomerDetails.Active AndAlso Lines.Any(Function(obj) obj.QuantityOrdered > obj.QuantityNetInvoiced)
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Only the first broken rule with Error severity is added, so warnings are left out. A
         ''' supplier id of 0 or less is reported as invalid without being looked up.
         ''' </summary>
@@ -280,6 +303,31 @@ Namespace Debtors.Transaction
         End Sub
 
         ''' <summary>
+        ''' Puts what a document leaves on order, from its lines not drawn from an order, onto a
+        ''' new sales order generated from it and saves that order. With linkLines the document's
+        ''' lines are pointed at the order lines made for them, so that UpdateQuantities records
+        ''' what they transact against the order. Returns the new order's id, or 0 when nothing is
+        ''' left on order.
+        ''' </summary>
+        Private Shared Function UpdateOrder(Transaction As ISalesTransaction, linkLines As Boolean, OverrideAutomaticNumbering As Boolean, ForceSequenceNumberIncrement As Boolean) As Integer
+            Dim lines = Transaction.Lines.Cast(Of ISalesTransactionLine).Where(Function(obj) obj.Account <> 0 AndAlso obj.SourceOrderLineId = 0 AndAlso obj.QuantityForOrder <> 0).ToList()
+            If lines.Count = 0 Then Return 0
+
+            Dim order As SalesOrder = CreateSalesOrderHeader(Transaction, OverrideAutomaticNumbering, ForceSequenceNumberIncrement)
+            lines.ForEach(Sub(line) AddNewOrderLine(order, line, Transaction))
+            order = order.Save()
+
+            If linkLines Then
+                For index As Integer = 0 To lines.Count - 1
+                    lines(index).SourceOrderId = order.Id
+                    lines(index).SourceOrderLineId = order.Lines(index).Id
+                Next
+            End If
+
+            Return order.Id
+        End Function
+
+        ''' <summary>
         ''' Creates the base UoM Sales Order object. This object will contain no lines.
         ''' </summary>
         ''' <param name="Transaction">Source transaction.</param>
@@ -378,7 +426,7 @@ Namespace Debtors.Transaction
 
                 ' Only the unit charge that matches the order's price-entry mode is copied. The
                 ' other one is not taken from the source.
-                If order.PriceEntryMode = PriceEntryMode.Exclusive Then
+                If order.PriceEntryMode = TransactionPriceMode.Exclusive Then
                     .UnitChargeExclusive = line.UnitChargeExclusive
                 Else
                     .UnitChargeInclusive = line.UnitChargeInclusive
@@ -562,6 +610,62 @@ Namespace Debtors.Transaction
 
         Protected Overrides Sub OnCreate()
             MyBase.LoadProperty(_LinesProperty, SalesOrderLineList.NewList())
+        End Sub
+
+        Protected Overrides Sub OnFetch(Id As Integer)
+            Using manager = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using command As SqlCommand = manager.Connection.CreateCommand()
+                    command.CommandType = CommandType.StoredProcedure
+                    command.CommandText = "[dr].[getSalesOrder]"
+                    command.Parameters.AddWithValue("@SalesOrderId", Id)
+
+                    Using dataReader As New ExtendedSafeDataReader(command.ExecuteReader)
+                        ' The result sets come in the order header, lines, materials.
+                        If Not dataReader.Read Then Throw New Core.Exception.DoesNotExistException(GetType(SalesOrder))
+
+                        With dataReader
+                            LoadProperty(_IdProperty, .GetInteger("SalesOrderId"))
+                            LoadProperty(_TransactionNumberProperty, .GetString("SalesOrderNumber"))
+                            If UseAutomaticNumbering Then LoadProperty(_IsAutomaticProperty, True)
+                            LoadProperty(_OrderCustomerProperty, .GetInteger("OrderCustomerId"))
+                            LoadProperty(_DeliveryCustomerProperty, .GetInteger("DeliveryCustomerId"))
+                            LoadProperty(_InvoiceCustomerProperty, .GetInteger("InvoiceCustomerId"))
+                            LoadProperty(_ReferenceProperty, .GetString("Reference"))
+                            LoadProperty(_TransactionDateProperty, .GetDateTime("TransactionDate"))
+                            LoadProperty(_DeliveryDateProperty, .GetDateTime("DeliveryDate"))
+                            LoadProperty(_DiscountPercentageProperty, .GetDecimal("DiscountPercentage"))
+                            LoadProperty(_AnalysisCodeProperty, .GetInteger("AnalysisCodeId"))
+                            LoadProperty(_SalesRepresentativeProperty, .GetInteger("SalesRepresentativeId"))
+                            LoadProperty(_ProjectProperty, .GetInteger("ProjectId"))
+                            LoadProperty(_LocationProperty, .GetInteger("LocationId"))
+                            LoadProperty(_NotesProperty, .GetString("Notes"))
+                            LoadProperty(_ExchangeRateProperty, .GetDecimal("ExchangeRate"))
+                            LoadProperty(_ExchangeRateIsFixedProperty, .GetBoolean("ExchangeRateIsFixed"))
+                            LoadProperty(_DeliveryAddressIdProperty, .GetInteger("DeliveryAddressId"))
+                            LoadProperty(_InstructionsProperty, .GetString("DeliveryInstructions"))
+                            LoadProperty(_DeliveryMethodProperty, .GetInteger("DeliveryMethodId"))
+                            LoadProperty(_SignatureProperty, DirectCast(.GetValue("Signature"), Byte()))
+                            If .GetBoolean("IsPosted") Then MarkProcessed()
+                            LoadProperty(_PriceEntryModeProperty, If(.GetBoolean("TaxInclusive"), TransactionPriceMode.Inclusive, TransactionPriceMode.Exclusive))
+
+                            For Each address As DeliveryAddressDetailInfo In DeliveryAddressList
+                                If address.Id = DeliveryAddressId Then LoadProperty(_DeliveryAddressProperty, address.ToString)
+                            Next
+
+                            _CreatedBy = .GetString("CreatedBy")
+                            _CreationDateTime = .GetDateTime("CreatedOn")
+                            _LastModifiedBy = .GetString("LastModifiedBy")
+                            _LastModifiedDateTime = .GetDateTime("LastModifiedOn")
+
+                            .NextResult()
+                            LoadProperty(_LinesProperty, SalesOrderLineList.GetList(dataReader, CurrencyDetails))
+
+                            .NextResult()
+                            LoadProperty(_MaterialsProperty, Common.Transaction.ManufactureMaterialLineList.GetList(dataReader, TransactionType.SalesOrder))
+                        End With
+                    End Using
+                End Using
+            End Using
         End Sub
 
         Protected Overrides Sub OnDelete(Id As Integer)

@@ -229,12 +229,9 @@ Namespace Debtors.Transaction
 
                 End If
 
+                ' Customers carry no project, so a project is defaulted only by header.
                 If RootParent.Defaults.DR.ProjectLevel = TransactionLevelMethod.ByHeader Then
                     Me.Item(e.NewIndex).Project = RootParent.Project
-                ElseIf RootParent.Defaults.DR.ProjectLevel = TransactionLevelMethod.ByLine Then
-                    If Me.Item(e.NewIndex).Account = 0 Then
-                        Me.Item(e.NewIndex).Project = RootParent.OrderCustomerDetails.Project
-                    End If
                 End If
 
             End If
@@ -368,7 +365,7 @@ Namespace Debtors.Transaction
             newLine.Notes = line.Notes
             ' Only the unit price in the order's entry mode is copied, either exclusive or
             ' inclusive of tax.
-            If RootParent.PriceEntryMode = TransactionChargeMode.ChargeExclusiveUnitPrices Then
+            If RootParent.PriceEntryMode = TransactionPriceMode.Exclusive Then
                 newLine.UnitChargeExclusive = line.UnitChargeExclusive
             Else
                 newLine.UnitChargeInclusive = line.UnitChargeInclusive

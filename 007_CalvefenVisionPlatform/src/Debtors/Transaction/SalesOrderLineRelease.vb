@@ -682,7 +682,7 @@ Namespace Debtors.Transaction
     Private Shared Function SelectedChanged(ByVal target As SalesOrderLineRelease, _
                                            ByVal e As RuleArgs) As Boolean
       ' The rule does nothing unless RuleState is None.
-      If target.RuleState <> RuleState.None Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.None Then Return True
 
       If target.QuantityToPick = 0 AndAlso target.Selected Then
         ' Selecting a line with no quantity fills it in. When only full lines may be picked it

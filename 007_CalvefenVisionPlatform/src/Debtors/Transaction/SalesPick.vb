@@ -11,6 +11,21 @@ Partial Public NotInheritable Class SalesPick
     Inherits Core.Transaction.CalvefenTransactionBase(Of SalesPick, SalesPickLineList, SalesPickLine)
     Implements Core.Transaction.ITransactionDocument, Common.Transaction.IMaterials
 
+#Region " Property Registration "
+
+    Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+    Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Reference", "Reference", String.Empty))
+    Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Description", "Description", String.Empty))
+    Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Notes", "Notes", String.Empty))
+    Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("TransactionDate"))
+    Private Shared ReadOnly _DeliveryDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("DeliveryDate"))
+    Private Shared ReadOnly _PickerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Picker"))
+    Private Shared ReadOnly _StatusProperty As PropertyInfo(Of Core.Enumerations.SalesPickStatus) = RegisterProperty(Of Core.Enumerations.SalesPickStatus)(New PropertyInfo(Of Core.Enumerations.SalesPickStatus)("Status"))
+    Private Shared ReadOnly _AllowWriteAfterProcessProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("AllowWriteAfterProcess"))
+    Private Shared ReadOnly _MaterialsProperty As PropertyInfo(Of Common.Transaction.ManufactureMaterialLineList) = RegisterProperty(Of Common.Transaction.ManufactureMaterialLineList)(New PropertyInfo(Of Common.Transaction.ManufactureMaterialLineList)("Materials"))
+
+#End Region
+
 #Region " Business Methods "
 
 #Region " Properties "

@@ -156,7 +156,7 @@ Namespace Debtors.Transaction
             Return Nothing
         End Function
 
-        Private Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
+        Public Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
             MarkDirty(True)
         End Sub
 

@@ -246,11 +246,15 @@ Namespace Debtors.Transaction
             LoadProperty(Of SalesQuoteLineList)(_LinesProperty, SalesQuoteLineList.NewList())
         End Sub
 
+        Protected Overrides Sub AddMergeParameters(parameters As SqlClient.SqlParameterCollection)
+            parameters.AddWithValue("@SalesQuoteStatusId", SalesQuoteStatus)
+        End Sub
+
         ''' <summary>
         ''' Retrieves the current object instance from the underlying database source.
         ''' </summary>
         Protected Overrides Sub OnFetch(ByVal Id As Integer)
-            Using mgr As ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using mgr As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
                 Using cmd As SqlClient.SqlCommand = mgr.Connection.CreateCommand
                     cmd.CommandType = CommandType.StoredProcedure
@@ -336,7 +340,7 @@ Namespace Debtors.Transaction
         ''' Deletes the current instance from the underlying database.
         ''' </summary>
         Protected Overrides Sub OnDelete(ByVal Id As Integer)
-            Using mgr As ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using mgr As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
                 'Log object 
                 ApplicationLog.WriteEntry(Id, Me.GetType(), ApplicationLogAction.Delete)

@@ -59,7 +59,7 @@ Namespace Debtors.Transaction
 
         Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
             ' A used line rejects every write while rules are disabled.
-            If Me.LineUsed AndAlso Me.RuleState = VisionRuleState.DisableRules _
+            If Me.LineUsed AndAlso Me.RuleState = Validation.ValidationRuleState.DoNotValidate _
             Then Return False
 
             ' Delivered, invoiced, credited, returned and back-ordered quantities can never be
@@ -103,7 +103,7 @@ Namespace Debtors.Transaction
 
 #Region " Data Access "
 
-        Protected Sub Child_Create()
+        Protected Overloads Sub Child_Create()
 
             LoadProperty(Of Integer)(_IdProperty, Me.GetNextId)
             ' New lines start with a quantity of 1.

@@ -15,6 +15,7 @@ Imports Calvefen.Vision.Platform.Licensing
 Imports Calvefen.Vision.Platform.Validation
 Imports Csla.Validation
 Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Validation.CommonRules
 
 Namespace Debtors.Transaction
 
@@ -69,7 +70,7 @@ Namespace Debtors.Transaction
 
     ''' <summary>
     ''' All product ids are locked through the procedure before the base rule checks run. Products
-    ''' come from product lines, from Account2 on service item lines, and from the materials.
+    ''' come from stock lines, from Account2 on structured product lines, and from the materials.
     ''' </summary>
     Protected Overrides Sub DoCheckRulesWithLocking()
       Dim prodids = New List(Of Integer)
@@ -77,8 +78,8 @@ Namespace Debtors.Transaction
         tDt.Columns.Add("ProductId", GetType(Int32))
 
         For Each pId In (From ln As ISalesTransactionLine In [Lines]
-                         Select If(ln.AccountType = AccountType.Product, ln.Account,
-                                   If(ln.AccountType = AccountType.Service_Item, ln.Account2, 0))).ToList.Distinct.ToList
+                         Select If(ln.AccountType = SalesLineType.IC, ln.Account,
+                                   If(ln.AccountType = SalesLineType.SP, ln.Account2, 0))).ToList.Distinct.ToList
           prodids.Add(pId)
         Next
         'SD-4041 locking products

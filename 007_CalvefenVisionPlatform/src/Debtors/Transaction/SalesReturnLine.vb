@@ -71,7 +71,7 @@ Namespace Debtors.Transaction
 
         Private Function UpdateQuantities(propertyName As String) As Boolean
             ' Quantities on a processed return are left as they are.
-            If (Me.Parent IsNot Nothing) AndAlso Me.Parent.RootParent.IsProcessed Then Return True
+            If (Me.Parent IsNot Nothing) AndAlso Me.RootParent.IsProcessed Then Return True
 
             ' A line taken from an order backorders its whole return quantity.
             If (Me.Parent IsNot Nothing) AndAlso (Me.SourceOrderLineId > 0) Then
@@ -83,7 +83,7 @@ Namespace Debtors.Transaction
             ' 0.
             If Not LicenseRights.ModuleRights.HasSalesOrders Then
                 QuantityBackOrder = 0
-            ElseIf (Me.Parent IsNot Nothing) AndAlso (Me.SourceOrderLineId <= 0) AndAlso (Me.Parent.RootParent.OrderCustomerDetails.StopOrders) Then
+            ElseIf (Me.Parent IsNot Nothing) AndAlso (Me.SourceOrderLineId <= 0) AndAlso (Me.RootParent.OrderCustomerDetails.StopOrders) Then
                 QuantityBackOrder = 0
             End If
 
@@ -139,7 +139,7 @@ Namespace Debtors.Transaction
         Private Shared Function ValidateQuantityBackOrderBasedOnLicensingAndStops(ByVal target As SalesReturnLine, ByVal e As RuleArgs) As Boolean
 
             ' A processed return always passes this check.
-            If (target.Parent IsNot Nothing) AndAlso (target.Parent.RootParent.IsProcessed) Then Return True
+            If (target.Parent IsNot Nothing) AndAlso (target.RootParent.IsProcessed) Then Return True
 
             With target
                 ' #6857 - original fix
@@ -147,7 +147,7 @@ Namespace Debtors.Transaction
                     e.Description = "Quantity back order must be zero as there is no licensing for sales orders."
                     Return False
                     ' #6857 - addition to fix
-                ElseIf (.QuantityBackOrder <> 0) AndAlso (.Parent IsNot Nothing) AndAlso (.SourceOrderLineId <= 0) AndAlso (.Parent.RootParent.OrderCustomerDetails.StopOrders) Then
+                ElseIf (.QuantityBackOrder <> 0) AndAlso (.Parent IsNot Nothing) AndAlso (.SourceOrderLineId <= 0) AndAlso (.RootParent.OrderCustomerDetails.StopOrders) Then
                     e.Description = "This is a new line and stop orders is turned on, so quantity back order must be zero."
                     Return False
                 End If

@@ -51,8 +51,7 @@ Namespace Debtors.Transaction
 
         Public ReadOnly Property Total As Decimal Implements ISalesTransaction.Total
             Get
-                ' MI lines add nothing to Total. Tax below still sums every line, MI included.
-                Return (From ln In Lines Let lineValue = If(ln.AccountType = SalesLineType.MI, 0, ln.Total) Select lineValue).Sum()
+                Return Lines.Sum(Function(ln) ln.Total)
 
             End Get
         End Property
@@ -430,8 +429,8 @@ Namespace Debtors.Transaction
             Dim pre = Me.Lines.RaiseListChangedEvents
             Try
                 Me.Lines.RaiseListChangedEvents = False
-                ' DC lines are left out, so they keep their current charge.
-                For Each ln As ISalesTransactionLine In From obj In Lines Where obj.AccountType <> SalesLineType.DC
+                ' Deposit lines are left out, so they keep their current charge.
+                For Each ln As ISalesTransactionLine In From obj In Lines Where obj.AccountType <> SalesLineType.DP
                     ln.RefreshCharge()
                 Next
 
@@ -529,9 +528,8 @@ Namespace Debtors.Transaction
             Try
                 Me.Lines.RaiseListChangedEvents = False
                 ' The matches are copied with ToList first because removing from Lines while
-                ' enumerating it would fail. A line is removed when it has no account, or when it
-                ' is an MI line with a zero exclusive unit charge.
-                Call (From obj In Me.Lines Where (obj.Account = 0 OrElse (obj.AccountType = SalesLineType.MI AndAlso obj.UnitChargeExclusive = 0)) Select obj).ToList.ForEach(Sub(ln) Me.Lines.Remove(ln))
+                ' enumerating it would fail. A line is removed when it has no account.
+                Call (From obj In Me.Lines Where obj.Account = 0 Select obj).ToList.ForEach(Sub(ln) Me.Lines.Remove(ln))
             Finally
 
                 ' Restores the caller's event setting even if a removal throws, then raises a

@@ -90,7 +90,7 @@ Namespace Debtors.Transaction
                     Lines.RaiseListChangedEvents = False
 
                     Lines.Where(Function(ln) Not linesToPick.Contains(ln.SourceOrderLineId) AndAlso (TypeOf (ln) Is IProductDetail) AndAlso DirectCast((ln), IProductDetail).ProductDetails.AllowSalesPick).ToList.ForEach(Sub(ln)
-                                                                                                                                                                                                                                DirectCast((ln), IProductDetail).ProductDetails.AllowSalesPick = True
+                                                                                                                                                                                                                                ln.Quantity = 0D
                                                                                                                                                                                                                             End Sub)
 
                     For Each salesPickLine In .Lines
@@ -124,6 +124,49 @@ Namespace Debtors.Transaction
             ' none.
             Return (From p In Lines Where p.SourceDocumentId <> 0).Count > 0
         End Function
+
+        ''' <summary>
+        ''' Copies a source document's lines onto this one; the first source, on an empty
+        ''' document, also sets the customers and header values. Each source line becomes a line of
+        ''' the same type filled by PopulateLineData.
+        ''' </summary>
+        Friend Overloads Sub AddSourceDocument(source As ISalesTransaction)
+            If Not HasSourceDocument AndAlso Lines.Count = 0 Then
+                OrderCustomer = source.OrderCustomer
+                LoadProperty(_DeliveryCustomerProperty, source.DeliveryCustomer)
+                LoadProperty(_InvoiceCustomerProperty, source.InvoiceCustomer)
+                Reference = source.Reference
+                Instructions = source.Instructions
+                PriceEntryMode = source.PriceEntryMode
+                DiscountPercentage = source.DiscountPercentage
+                If Defaults.DR.AnalysisCodeLevel = TransactionLevelMethod.ByHeader Then AnalysisCode = source.AnalysisCode
+                If Defaults.DR.ProjectLevel = TransactionLevelMethod.ByHeader Then Project = source.Project
+                If Defaults.DR.SalesRepLevel = TransactionLevelMethod.ByHeader Then SalesRepresentative = source.SalesRepresentative
+                Location = source.Location
+                LoadProperty(_DeliveryAddressIdProperty, source.DeliveryAddressId)
+                LoadProperty(_DeliveryAddressProperty, source.DeliveryAddress)
+                If source.CurrencyDetails.IsValid AndAlso Not source.CurrencyDetails.IsBaseCurrency Then
+                    Using BypassPropertyChecks
+                        ExchangeRateIsFixed = source.ExchangeRateIsFixed
+                        ExchangeRate = source.ExchangeRate
+                    End Using
+                End If
+                ExtendedProperties.CopyExtendedProperties(DirectCast(source, IExtendedProperty))
+            End If
+
+            Dim raiseEvents As Boolean = Lines.RaiseListChangedEvents
+            Try
+                Lines.RaiseListChangedEvents = False
+                For Each sourceLine As ISalesTransactionLine In source.Lines
+                    Dim line = DirectCast(Lines, ISalesTransactionLineList).AddNew(sourceLine.AccountType, False)
+                    line.PopulateLineData(source, Me.GetType, sourceLine)
+                Next
+            Finally
+                Lines.RaiseListChangedEvents = raiseEvents
+                CheckRules(ValidationRuleState.OnFetch)
+                PropertyHasChanged(CalvefenTransactionBase(Of T, L, C)._LinesProperty.Name)
+            End Try
+        End Sub
 
         Private Sub AddTemplateDocument(templateId As Integer) Implements ISalesTransaction.AddTemplateDocument
 
@@ -192,7 +235,7 @@ Namespace Debtors.Transaction
                 PropertyHasChanged(_ExtendedPropertiesProperty.Name)
             End If
 
-            If TypeOf e.ChildObject Is ManufactureMaterialLineList OrElse
+            If TypeOf e.ChildObject Is Common.Transaction.ManufactureMaterialLineList OrElse
                 TypeOf e.ChildObject Is ManufactureMaterialLine Then
                 PropertyHasChanged(_MaterialsProperty.Name)
                 ' 028969 If a material changes the associated material line we need to update the line state

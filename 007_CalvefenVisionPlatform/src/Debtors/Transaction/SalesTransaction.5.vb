@@ -47,7 +47,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
                         'Calculate the outstanding balance for the invoice customer.  This balance will
                         'include the value of the current invoice with changes in the database
                         Dim outstandingBalance As Decimal = target.InvoiceCustomerDetails.OutstandingBalance
-                        If target.TransactionType <> TransactionType.SalesInvoice Then
+                        If target.TransactionType <> Core.Enumerations.TransactionType.SalesInvoice Then
                             ' For every type but invoices, lines with a positive quantity take
                             ' their net invoiced value off the balance before this document's
                             ' totals are added back below. Lines with zero or negative quantity
@@ -239,7 +239,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
 
             ' Only orders and quotes may leave the delivery customer at zero; every other type
             ' needs one.
-            If target.TransactionType = TransactionType.SalesOrder OrElse target.TransactionType = TransactionType.SalesQuote Then
+            If target.TransactionType = Core.Enumerations.TransactionType.SalesOrder OrElse target.TransactionType = Core.Enumerations.TransactionType.SalesQuote Then
                 ' the delivery customer is not required for orders or quotes
                 Return True
             ElseIf target.DeliveryCustomer = 0 Then
@@ -260,7 +260,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
         Private Shared Function InvoiceAccountRequired(ByVal target As T, ByVal e As RuleArgs) As Boolean
 
             ' Only invoices and credits need an invoice customer; zero means none is nominated.
-            If target.TransactionType <> TransactionType.SalesCredit AndAlso target.TransactionType <> TransactionType.SalesInvoice Then
+            If target.TransactionType <> Core.Enumerations.TransactionType.SalesCredit AndAlso target.TransactionType <> Core.Enumerations.TransactionType.SalesInvoice Then
                 ' The invocie customer is not required for anything but invoices or credits
                 Return True
             ElseIf target.InvoiceCustomer = 0 Then
@@ -303,7 +303,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
 
             ' Credits and returns may carry any delivery date, as may processed documents and
             ' checks outside the Valid state.
-            If target.IsProcessed OrElse target.RuleState <> ValidationRuleState.Valid OrElse target.TransactionType = TransactionType.SalesCredit OrElse target.TransactionType = TransactionType.SalesReturn Then
+            If target.IsProcessed OrElse target.RuleState <> ValidationRuleState.Valid OrElse target.TransactionType = Core.Enumerations.TransactionType.SalesCredit OrElse target.TransactionType = Core.Enumerations.TransactionType.SalesReturn Then
                 Return True
             End If
 
@@ -410,7 +410,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
         Protected Overrides Sub DataPortal_Create()
             ' A new document has no saved id yet, so the extended properties are listed for id 0
             ' under the transaction type's enum name.
-            LoadProperty(_ExtendedPropertiesProperty, ExtendedProperties.ExtendedPropertyList.GetList(System.Enum.GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType), 0))
+            LoadProperty(_ExtendedPropertiesProperty, Core.ExtendedProperties.ExtendedPropertyList.GetList(System.Enum.GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType), 0))
             LoadProperty(_IdProperty, GetNextId())
             ' All three dates come from the system date in the user defaults, not from the machine
             ' clock.
@@ -449,7 +449,7 @@ Partial Public MustInherit Class SalesTransaction(Of T As SalesTransaction(Of T,
 			' These defaults are set before OnFetch, so any value OnFetch loads replaces them.
 			LoadProperty(_HeadBranchOfficeSettingProperty, Core.Enumerations.HeadBranchOfficeSetting.[Default])
 			LoadProperty(_PriceEntryModeProperty, Core.Enumerations.TransactionPriceMode.Exclusive)
-			LoadProperty(_ExtendedPropertiesProperty, ExtendedProperties.ExtendedPropertyList.GetList(System.Enum.GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType), criteria.Value))
+			LoadProperty(_ExtendedPropertiesProperty, Core.ExtendedProperties.ExtendedPropertyList.GetList(System.Enum.GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType), criteria.Value))
             OnFetch(criteria.Value)
 
             ' In read-object mode no rules run, so the loaded document is not validated.

@@ -22,7 +22,7 @@ Namespace Debtors.Transaction
     ''' the line's rule results follow the document's state at call time and must be rerun when that
     ''' state changes.
     ''' </summary>
-    Private Sub CheckMaterialRules(mat As ManufactureMaterialLine)
+    Private Sub CheckMaterialRules(mat As Inventory.Transaction.ManufactureMaterialLine)
       mat.CheckRules(RuleState)
     End Sub
 

@@ -122,9 +122,9 @@ Namespace Debtors.Transaction
             For Each Sn In mLine.Tracking?.SerialNumbers
 
               Try
-                LineTracking.Add(If(Sn.SourceId > 0, Sn.SourceId, Sn.Id), m.TransactionLineNo)
+                LineTracking.Add(If(Sn.SourceId > 0, Sn.SourceId, Sn.Id), m.ManufactureTransactionLineNo)
               Catch ex As Exception
-                SB.AppendLine(String.Format("Materials for line {0} has a duplicate serial number of {1} on line {2}", m.TransactionLineNo, Sn.SerialNumber, LineTracking(If(Sn.SourceId > 0, Sn.SourceId, Sn.Id))))
+                SB.AppendLine(String.Format("Materials for line {0} has a duplicate serial number of {1} on line {2}", m.ManufactureTransactionLineNo, Sn.SerialNumber, LineTracking(If(Sn.SourceId > 0, Sn.SourceId, Sn.Id))))
               End Try
 
             Next
@@ -214,7 +214,7 @@ Namespace Debtors.Transaction
         If target.Lines.Count <> 0 Then
           ' A project is demanded only when at least one line is not an Account line. With no
           ' lines, or only Account lines, control falls through to ValidProject.
-          If (From obj In target.Lines Where obj.AccountType <> Core.Enumerations.TransactionLineType.Account).Any() Then
+          If (From obj In target.Lines Where obj.AccountType <> Core.Enumerations.SalesLineType.GL).Any() Then
             If target.Project = 0 Then
               e.Description = "A project is required"
               Return False

@@ -24,6 +24,51 @@ Namespace Debtors.Transaction
         Implements ISalesTransaction, IExtendedProperty, Core.Transaction.IForeignExchange,
         Core.Transaction.ITransactionDocument, ICloneAsNew, IMaterials
 
+#Region " Property Registration "
+
+        Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+        Protected Shared ReadOnly _OrderCustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("OrderCustomer"))
+        Protected Shared ReadOnly _DeliveryCustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("DeliveryCustomer"))
+        Protected Shared ReadOnly _InvoiceCustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("InvoiceCustomer"))
+        Protected Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Reference", "Reference", String.Empty))
+        Protected Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("TransactionDate"))
+        Protected Shared ReadOnly _DeliveryDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("DeliveryDate"))
+        Protected Shared ReadOnly _AgingDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("AgingDate"))
+        Protected Shared ReadOnly _DiscountPercentageProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(New PropertyInfo(Of Decimal)("DiscountPercentage"))
+        Protected Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("AnalysisCode"))
+        Protected Shared ReadOnly _ProjectProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Project"))
+        Protected Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("SalesRepresentative"))
+        Protected Shared ReadOnly _LocationProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Location"))
+        Protected Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Notes", "Notes", String.Empty))
+        Protected Shared ReadOnly _ExchangeRateIsFixedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("ExchangeRateIsFixed"))
+        Protected Shared ReadOnly _ExchangeRateProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(New PropertyInfo(Of Decimal)("ExchangeRate", "ExchangeRate", 1D))
+        Protected Shared ReadOnly _DeliveryAddressIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("DeliveryAddressId"))
+        Protected Shared ReadOnly _DeliveryAddressProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("DeliveryAddress", "DeliveryAddress", String.Empty))
+        Protected Shared ReadOnly _InstructionsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Instructions", "Instructions", String.Empty))
+        Protected Shared ReadOnly _DeliveryMethodProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("DeliveryMethod"))
+        Protected Shared ReadOnly _PriceEntryModeProperty As PropertyInfo(Of TransactionPriceMode) = RegisterProperty(Of TransactionPriceMode)(New PropertyInfo(Of TransactionPriceMode)("PriceEntryMode"))
+        Protected Shared ReadOnly _HeadBranchOfficeSettingProperty As PropertyInfo(Of HeadBranchOfficeSetting) = RegisterProperty(Of HeadBranchOfficeSetting)(New PropertyInfo(Of HeadBranchOfficeSetting)("HeadBranchOfficeSetting"))
+        Protected Shared ReadOnly _CustomerNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("CustomerName", "CustomerName", String.Empty))
+        Protected Shared ReadOnly _StreetProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Street", "Street", String.Empty))
+        Protected Shared ReadOnly _SuburbProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Suburb", "Suburb", String.Empty))
+        Protected Shared ReadOnly _StateProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("State", "State", String.Empty))
+        Protected Shared ReadOnly _PostCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("PostCode", "PostCode", String.Empty))
+        Protected Shared ReadOnly _CountryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Country", "Country", String.Empty))
+        Protected Shared ReadOnly _TaxNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("TaxNumber", "TaxNumber", String.Empty))
+        Protected Shared ReadOnly _SignatureProperty As PropertyInfo(Of Byte()) = RegisterProperty(Of Byte())(New PropertyInfo(Of Byte())("Signature"))
+        Protected Shared ReadOnly _AllowWriteAfterProcessProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("AllowWriteAfterProcess"))
+        Protected Shared ReadOnly _ValidationOverriddenProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("ValidationOverridden"))
+        Protected Shared ReadOnly _PricedViaNewFromProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("PricedViaNewFrom"))
+        Protected Shared ReadOnly _UsingBackToBackOrderingProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("UsingBackToBackOrdering"))
+        Protected Shared ReadOnly _UnitValueProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(New PropertyInfo(Of Decimal)("UnitValue"))
+        Protected Shared ReadOnly _InvoiceOffsetProperty As PropertyInfo(Of SalesOffset) = RegisterProperty(Of SalesOffset)(New PropertyInfo(Of SalesOffset)("InvoiceOffset"))
+        Protected Shared ReadOnly _ReceiptProperty As PropertyInfo(Of Receipt) = RegisterProperty(Of Receipt)(New PropertyInfo(Of Receipt)("Receipt"))
+        Protected Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterProperty(Of ExtendedPropertyList)(New PropertyInfo(Of ExtendedPropertyList)("ExtendedProperties"))
+        Protected Shared ReadOnly _LinesExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyTemplateItemInfoList) = RegisterProperty(Of ExtendedPropertyTemplateItemInfoList)(New PropertyInfo(Of ExtendedPropertyTemplateItemInfoList)("LinesExtendedProperties"))
+        Protected Shared ReadOnly _MaterialsProperty As PropertyInfo(Of Common.Transaction.ManufactureMaterialLineList) = RegisterProperty(Of Common.Transaction.ManufactureMaterialLineList)(New PropertyInfo(Of Common.Transaction.ManufactureMaterialLineList)("Materials"))
+
+#End Region
+
 #Region " Properties & Methods "
 
 #Region " ISalesTransaction "
@@ -32,7 +77,7 @@ Namespace Debtors.Transaction
 
         Public Overrides ReadOnly Property Id As Integer Implements IExtendedProperty.ParentID
             Get
-                Return MyBase.Id
+                Return GetProperty(_IdProperty)
             End Get
         End Property
 
@@ -559,7 +604,7 @@ Namespace Debtors.Transaction
                     ' Cast throws if any income line on an invoice is not a JCSalesInvoiceLine.
                     ' Amounts are net of tax.
                     For Each line In (From obj As C In Me.Lines
-                                      Where obj.AccountType = Enumerations.AccountType.Income).Cast(Of JCSalesInvoiceLine)
+                                      Where obj.AccountType = SalesLineType.JC).Cast(Of JCSalesInvoiceLine)
 
                         ' Invoice income goes in the second amount argument.
                         temp.Add(JCPosting.NewIncome(line.Account, Me.Customer, line.Id, Me.Id, Me.TransactionType,
@@ -571,7 +616,7 @@ Namespace Debtors.Transaction
 
                 If Me.GetType Is GetType(SalesCredit) Then
                     For Each line In (From obj As C In Me.Lines
-                                      Where obj.AccountType = Enumerations.AccountType.Income).Cast(Of JCSalesCreditLine)
+                                      Where obj.AccountType = SalesLineType.JC).Cast(Of JCSalesCreditLine)
 
                         ' Credit income goes in the first amount argument, mirroring the invoice
                         ' posting.
@@ -591,6 +636,133 @@ Namespace Debtors.Transaction
 #End Region
 
 #End Region 'Generate Ledger Postings
+
+#Region " Data Access Members "
+
+        Protected MustOverride Sub OnCreate()
+        Protected MustOverride Sub OnFetch(Id As Integer)
+        Protected MustOverride Sub OnDelete(Id As Integer)
+
+        ''' <summary>
+        ''' The parameters a document type's merge procedure takes beyond the shared header ones.
+        ''' </summary>
+        Protected Overridable Sub AddMergeParameters(parameters As SqlClient.SqlParameterCollection)
+        End Sub
+
+        ''' <summary>
+        ''' Saves the header through [dr].[merge&lt;type&gt;], then the lines and other children. Each
+        ''' type's procedure takes only the header parameters Core.Data.Constants lists for it.
+        ''' </summary>
+        Protected Overridable Sub OnInsertUpdate(IsPosted As Boolean)
+            Dim type As TransactionType = TransactionType
+            Dim name As String = [Enum].GetName(GetType(TransactionType), type)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                If IsAutomatic AndAlso IsNew Then LoadProperty(_TransactionNumberProperty, TransactionAutoNumber.GetNext(Me.GetType))
+
+                ' What a posted document leaves on order goes onto a generated order first, as a
+                ' purchase delivery does with purchase orders.
+                If IsPosted AndAlso Not AutoGeneratedTransaction Then
+                    Select Case type
+                        Case TransactionType.SalesDelivery : SalesOrder.UpdateOrder(DirectCast(CObj(Me), SalesDelivery))
+                        Case TransactionType.SalesInvoice : SalesOrder.UpdateOrder(DirectCast(CObj(Me), SalesInvoice))
+                        Case TransactionType.SalesCredit : SalesOrder.UpdateOrder(DirectCast(CObj(Me), SalesCredit))
+                    End Select
+                End If
+
+                Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandText = String.Format("[dr].[merge{0}]", name)
+                    Dim idParameter = cmd.Parameters.AddWithValue(String.Format("@{0}Id", name), Id)
+                    idParameter.Direction = ParameterDirection.InputOutput
+                    Dim lastModified = cmd.Parameters.AddWithValue("@LastModifiedOn", DateTime.Now)
+                    lastModified.Direction = ParameterDirection.InputOutput
+                    With cmd.Parameters
+                        .AddWithValue(String.Format("@{0}Number", name), TransactionNumber)
+                        If type = TransactionType.SalesQuote Then
+                            .AddWithValue("@CustomerId", Customer)
+                        Else
+                            .AddWithValue("@OrderCustomerId", OrderCustomer)
+                            .AddWithValue("@DeliveryCustomerId", DeliveryCustomer)
+                            .AddWithValue("@InvoiceCustomerId", InvoiceCustomer)
+                        End If
+                        .AddWithValue("@Reference", Reference)
+                        .AddWithValue("@UserId", Security.Principal.CurrentPrincipal.UserId)
+                        .AddWithValue("@TaxInclusive", PriceEntryMode = TransactionPriceMode.Inclusive)
+                        .AddWithValue("@DiscountPercentage", DiscountPercentage)
+                        .AddWithValue("@Total", BaseTotal)
+                        .AddWithValue("@AnalysisCodeId", AnalysisCode)
+                        .AddWithValue("@SalesRepresentativeId", SalesRepresentative)
+                        .AddWithValue("@ProjectId", Project)
+                        .AddWithValue("@LocationId", Location)
+                        .AddWithValue("@DeliveryAddressId", DeliveryAddressId)
+                        .AddWithValue("@DeliveryInstructions", Instructions)
+                        .AddWithValue("@Notes", Notes)
+                        .AddWithValue("@LastModifiedBy", Security.Principal.CurrentPrincipal.UserName)
+                        .AddWithValue("@ApplicationKey", "APPLICATION_KEY_PLACEHOLDER")
+                        ' A periodic bill is a template: it has no date, posting or currency of its own.
+                        If type <> TransactionType.PeriodicBill Then
+                            .AddWithValue("@TransactionDate", TransactionDate)
+                            .AddWithValue("@IsPosted", IsPosted)
+                            .AddWithValue("@ForeignTotal", Total)
+                            .AddWithValue("@CurrencyId", CurrencyDetails.Id)
+                            .AddWithValue("@ExchangeRateIsFixed", ExchangeRateIsFixed)
+                            .AddWithValue("@ExchangeRate", ExchangeRate)
+                        End If
+                        If type = TransactionType.SalesQuote OrElse type = TransactionType.SalesOrder OrElse
+                           type = TransactionType.SalesDelivery OrElse type = TransactionType.SalesInvoice Then
+                            .AddWithValue("@DeliveryDate", DeliveryDate)
+                        End If
+                        If type = TransactionType.SalesOrder OrElse type = TransactionType.SalesDelivery OrElse type = TransactionType.SalesInvoice Then
+                            .AddWithValue("@DeliveryMethodId", DeliveryMethod)
+                            .Add("@Signature", SqlDbType.Image).Value = If(Signature, CObj(DBNull.Value))
+                        End If
+                        If type = TransactionType.SalesOrder OrElse type = TransactionType.SalesDelivery OrElse type = TransactionType.SalesReturn Then
+                            .AddWithValue("@AutoGenerated", AutoGeneratedTransaction)
+                        End If
+                        ' Invoices and credits post to the customer's account, so they carry the aging
+                        ' date and the customer details printed on the tax document.
+                        If type = TransactionType.SalesInvoice OrElse type = TransactionType.SalesCredit Then
+                            .AddWithValue("@AgingDate", AgingDate)
+                            .AddWithValue("@CustomerName", CustomerName)
+                            .AddWithValue("@Street", Street)
+                            .AddWithValue("@Suburb", Suburb)
+                            .AddWithValue("@State", State)
+                            .AddWithValue("@PostCode", PostCode)
+                            .AddWithValue("@Country", Country)
+                            .AddWithValue("@TaxNumber", TaxNumber)
+                        End If
+                        If IsPosted AndAlso (type = TransactionType.SalesDelivery OrElse type = TransactionType.SalesInvoice OrElse
+                                             type = TransactionType.SalesCredit OrElse type = TransactionType.SalesReturn) Then
+                            .AddWithValue("@BatchNo", BatchNo)
+                            .AddWithValue("@SequenceNo", SequenceNo)
+                        End If
+                    End With
+                    AddMergeParameters(cmd.Parameters)
+                    cmd.ExecuteNonQuery()
+
+                    _LastModifiedBy = Security.Principal.CurrentPrincipal.UserName
+                    _LastModifiedDateTime = Convert.ToDateTime(lastModified.Value)
+                    If IsPosted Then
+                        Admin.ApplicationLog.WriteEntry(Convert.ToInt32(idParameter.Value), Me.GetType, ApplicationLogAction.Process)
+                    Else
+                        Admin.ApplicationLog.WriteEntry(Convert.ToInt32(idParameter.Value), Me.GetType, If(IsNew, ApplicationLogAction.Add, ApplicationLogAction.Edit))
+                    End If
+                    If IsNew Then
+                        LoadProperty(_IdProperty, Convert.ToInt32(idParameter.Value))
+                        _CreatedBy = _LastModifiedBy
+                        _CreationDateTime = _LastModifiedDateTime
+                    End If
+                End Using
+
+                ' Lines are saved once the header row and its id exist.
+                FieldManager.UpdateChildren(Me, IsPosted)
+
+                ' The order lines the document was drawn from record what it transacted.
+                If IsPosted AndAlso Not AutoGeneratedTransaction Then SalesOrder.UpdateQuantities(Me)
+            End Using
+        End Sub
+
+#End Region
 
 #Region " Document Members "
 

@@ -29,7 +29,7 @@ Namespace Debtors.Transaction
             If TransactionType = TransactionType.SalesReturn OrElse _
                TransactionType = TransactionType.SalesCredit Then
                 If Lines(index).SourceOrderId > 0 Then
-                    Throw New Exception($"Can not create SP Lines with a SourceOrderId for {TransactionType.ToString.ToFriendlyName}")
+                    Throw New System.Exception($"Can not create SP Lines with a SourceOrderId for {TransactionType.ToString.ToFriendlyName}")
                 End If
             End If
 
@@ -49,7 +49,7 @@ Namespace Debtors.Transaction
                                                                             obj.Location = lineLocation).ToList
                 ' These are the product ids already present as SP lines at this location, joined
                 ' with commas and passed to the procedure as a table parameter.
-                Dim existingProductIds As String = (From obj In existingLines Select obj.Account2.ToString).Distinct.ToList.ToDelimeterSeparatedString(",")
+                Dim existingProductIds As String = (From obj In existingLines Select productId = obj.Account2.ToString).Distinct.ToList.ToDelimeterSeparatedString(",")
 
                 Using cm As Csla.Data.ConnectionManager(Of System.Data.SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                     Using cmd As System.Data.SqlClient.SqlCommand = cm.Connection.CreateCommand
@@ -178,8 +178,8 @@ Namespace Debtors.Transaction
             Dim rlConcludeState As Boolean = Lines.RaiseListChangedEvents
             Try
                 Lines.RaiseListChangedEvents = False
-                For Each line As ISalesTransactionLine In (From o As C In Lines Where (o.AccountType = SalesLineType.Product OrElse
-                                                                                       o.AccountType = SalesLineType.Inventory OrElse
+                For Each line As ISalesTransactionLine In (From o As C In Lines Where (o.AccountType = SalesLineType.IC OrElse
+                                                                                       o.AccountType = SalesLineType.IR OrElse
                                                                                        o.AccountType = SalesLineType.SP) AndAlso
                                                                                        o.Location = 0)
 
@@ -210,9 +210,9 @@ Namespace Debtors.Transaction
             Dim rlConcludeState As Boolean = Lines.RaiseListChangedEvents
             Try
                 Lines.RaiseListChangedEvents = False
-                ' Unlike the empty-location pass, this one only touches Product lines, not
-                ' Inventory or SP lines.
-                For Each line As ISalesTransactionLine In (From o As C In Lines Where o.AccountType = SalesLineType.Product AndAlso
+                ' Unlike the empty-location pass, this one only touches stock (IC) lines, not
+                ' markup (IR) or SP lines.
+                For Each line As ISalesTransactionLine In (From o As C In Lines Where o.AccountType = SalesLineType.IC AndAlso
                                                                                       o.LocationIsValid = False)
 
                     Dim productDetail = TryCast(line, Platform.Inventory.Transaction.IProductDetail)
@@ -264,11 +264,6 @@ Namespace Debtors.Transaction
             ' customer details are invalid.
             If (Me.IsProcessed AndAlso Not Me.AllowWriteAfterProcess) OrElse _
                Me.HasSourceDocument OrElse Not Me.CustomerDetails.IsValid Then Return False
-
-            'Check if the transaction is using any charge lines
-            If Lines.Any(Function(obj) obj.AccountType = SalesLineType.Charge OrElse _
-                                       obj.AccountType = SalesLineType.MiscellaneousCharge OrElse _
-                                       obj.AccountType = SalesLineType.FreightCharge) Then Return False
 
             ' For orders and quotes, a line that has already been used by another document locks
             ' the customer.

@@ -20,13 +20,13 @@ Namespace FixedAssets.Enquiry
 #Region " Business Properties "
 
 
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
 
         Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
 
         Public ReadOnly Property TransactionType As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
 
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' The display text comes from the enum member name, so renaming the member changes
                 ' what users see.

@@ -27,14 +27,14 @@ Namespace FixedAssets.Enquiry
         ''' fields. Each is registered once per closed generic type T.
         ''' </summary>
         Protected Shared ReadOnly _IdProperty As Csla.PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return MyBase.GetProperty(_IdProperty)
             End Get
         End Property
 
         Protected Shared ReadOnly _TransactionTypeProperty As Csla.PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(p) p.TransactionType)
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return MyBase.GetProperty(_TransactionTypeProperty)
             End Get
@@ -44,7 +44,7 @@ Namespace FixedAssets.Enquiry
         ''' This registered field is never loaded. The getter below works its value out instead.
         ''' </summary>
         Protected Shared ReadOnly _TransactionTypeNameProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.TransactionTypeName)
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' Built from the enum member name on every read, so renaming a TransactionType
                 ' member changes the text shown. Nothing is read from the database for this.
@@ -53,7 +53,7 @@ Namespace FixedAssets.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.TransactionId)
-        Public ReadOnly Property TransactionId() As Integer
+        Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return MyBase.GetProperty(_TransactionIdProperty)
             End Get

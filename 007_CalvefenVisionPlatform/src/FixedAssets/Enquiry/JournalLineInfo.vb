@@ -62,13 +62,13 @@ Namespace FixedAssets.Enquiry
 
 #Region "  Public Properties  "
 
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionLineId
       Get
         Return GetProperty(Of Integer)(_IdProperty)
       End Get
     End Property
 
-    Public ReadOnly Property TransactionId As Integer
+    Public ReadOnly Property TransactionId As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionId
       Get
         Return GetProperty(_TransactionIdProperty)
       End Get
@@ -80,7 +80,7 @@ Namespace FixedAssets.Enquiry
       End Get
     End Property
 
-    Public ReadOnly Property TransactionType As TransactionType
+    Public ReadOnly Property TransactionType As TransactionType Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionType
       Get
         Return GetProperty(_TransactionTypeProperty)
       End Get
@@ -158,7 +158,7 @@ Namespace FixedAssets.Enquiry
       End Get
     End Property
 
-    Public ReadOnly Property TransactionTypeName As String
+    Public ReadOnly Property TransactionTypeName As String Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionTypeName
       Get
         ' The display text comes from the enum member's name, so renaming a TransactionType member
         ' changes what the enquiry shows.

@@ -90,6 +90,16 @@ Namespace FixedAssets.Enquiry
             Me.IsCompanyBook = True
         End Sub
 
+        ''' <summary>
+        ''' The company book view of the asset's transactions.
+        ''' </summary>
+        Public Shared Function GetObject(ByVal id As Integer) As TransactionHistory
+            If Not CanEdit() AndAlso Not CanAccess() Then
+                Throw New System.Security.SecurityException(String.Format("User not authorised to {0} a {1}", "Edit", GetType(TransactionHistory).Name))
+            End If
+            Return DataPortal.Fetch(Of TransactionHistory)(New SingleCriteria(Of TransactionHistory, Integer)(id))
+        End Function
+
         Public Shared Function GetObject(ByVal id As Integer, ByVal NotCompanyBookViewer As Boolean) As TransactionHistory
             ' An id of zero or below creates a new object, which needs Add rights, instead of
             ' fetching one.

@@ -372,7 +372,7 @@ Namespace FixedAssets.Transaction
             ' The trailing comma is cut off. For example, missing DepreciationBook and
             ' PostingMethod reports "DepreciationBook,PostingMethod".
             If Not String.IsNullOrWhiteSpace(missingColumns) Then
-                Throw New Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, missingColumns.Substring(0, missingColumns.Length - 1)))
+                Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, missingColumns.Substring(0, missingColumns.Length - 1)))
             End If
         End Sub
 
@@ -503,13 +503,13 @@ Namespace FixedAssets.Transaction
                                             Lines.Remove(line)
                                         End If
 
-                                    Catch ex As Exception
+                                    Catch ex As System.Exception
                                         Lines.Remove(line)
                                         sb.AppendLine(ex.Message)
                                     End Try
 
                                 End If
-                            Catch ex As Exception
+                            Catch ex As System.Exception
                                 sb.AppendLine(ex.Message)
                             End Try
 

@@ -20,7 +20,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' Loaded from LineId. LineNumber is loaded from the same column.
         ''' </summary>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -30,7 +30,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The header transaction Id
         ''' </summary>
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -40,7 +40,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The TransactionType
         ''' </summary>
-        Public ReadOnly Property TransactionType As Enumerations.TransactionType
+        Public ReadOnly Property TransactionType As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -192,7 +192,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The Transaction type name
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' Friendly name of the row's own TransactionType, so it can differ from line to
                 ' line.

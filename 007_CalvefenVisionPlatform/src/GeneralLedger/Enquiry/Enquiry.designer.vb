@@ -17,14 +17,14 @@ Namespace GeneralLedger.Enquiry
 #Region " Properties "
 
         Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
         End Property
 
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.TransactionId)
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             <DebuggerStepThrough()> Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -281,13 +281,13 @@ Namespace GeneralLedger.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property TransactionType As TransactionType Implements Calvefen.Vision.Platform.Common.Enquiry.ITransactionLineViewerInfo.TranasctionType
+        Public ReadOnly Property TransactionType As TransactionType Implements Calvefen.Vision.Platform.Common.Enquiry.ITransactionLineViewerInfo.TransactionType
             Get
                 Return TransactionType.PurchaseRequisition
             End Get
         End Property
 
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             <DebuggerStepThrough()> Get
                 Return Me.TransactionType.ToString().ToFriendlyName()
             End Get

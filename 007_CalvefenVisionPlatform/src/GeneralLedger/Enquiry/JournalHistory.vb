@@ -177,7 +177,7 @@ Namespace GeneralLedger.Enquiry
         ''' An id of zero or less creates a new object and needs add rights. Otherwise a fetch needs
         ''' edit or access rights.
         ''' </summary>
-        Public Shared Function GetObject(ByVal id As Integer, ByVal StructuredProduct As Boolean) As JournalHistory
+        Public Shared Function GetObject(ByVal id As Integer, Optional ByVal StructuredProduct As Boolean = False) As JournalHistory
 
             If id <= 0 Then
                 If Not CanAdd() Then

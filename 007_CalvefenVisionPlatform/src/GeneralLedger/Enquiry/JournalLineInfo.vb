@@ -20,7 +20,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The Journal Line Id
         ''' </summary>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -34,7 +34,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The header transaction Id
         ''' </summary>
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -58,7 +58,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The Transaction Type
         ''' </summary>
-        Public ReadOnly Property TransactionType As Vision.Platform.Core.Enumerations.TransactionType
+        Public ReadOnly Property TransactionType As Vision.Platform.Core.Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -211,7 +211,7 @@ Namespace GeneralLedger.Enquiry
         ''' <summary>
         ''' The Type Name
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' Derived on each read, not stored. TransactionType is always Journal here, so
                 ' every line returns the same friendly name.

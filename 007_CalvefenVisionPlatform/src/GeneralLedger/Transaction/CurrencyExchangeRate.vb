@@ -242,7 +242,7 @@ Namespace GeneralLedger.Transaction
 
         Private Sub DoInsertUpdate()
             ' we always call the fieldmanager update as we will not just be used for inserts
-            Using ctx As Platform.Core.Data.ConnectionManager = Platform.Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
+            Using ctx = Platform.Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
                 ' Children are updated inside the company connection scope so that all line
                 ' updates share one connection.
                 MyBase.FieldManager.UpdateChildren(Me)

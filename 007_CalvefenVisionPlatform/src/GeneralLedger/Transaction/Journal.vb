@@ -365,7 +365,7 @@ Namespace GeneralLedger.Transaction
             If Not String.IsNullOrWhiteSpace(Msg) Then
                 ' Msg collects the missing names, each followed by a comma. The Substring drops
                 ' the last comma.
-                Throw New Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, Msg.Substring(0, Msg.Length - 1)))
+                Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}", Environment.NewLine, Msg.Substring(0, Msg.Length - 1)))
             End If
         End Sub
 
@@ -381,7 +381,7 @@ Namespace GeneralLedger.Transaction
                 Dim Accounts = AccountLookupInfoList.GetDictionary()
                 Dim Projects = ProjectLookupInfoList.GetDictionary()
                 Dim AnalysisCodes = AnalysisCodeLookupInfoList.GetDictionary()
-                Dim TaxCodes = TaxCodeLookupInfoList.GetDictionary()
+                Dim TaxCodes = Common.TaxCodeLookupInfoList.GetDictionary()
 
                 Dim Err As New DataColumn("Error", GetType(String))
                 ' This adds an Error column to the caller's table, so the table must not already
@@ -444,14 +444,14 @@ Namespace GeneralLedger.Transaction
                                             Lines.Remove(NewRecord)
                                         End If
 
-                                    Catch ex As Exception
+                                    Catch ex As System.Exception
                                         ' If a line was added and then failed, it is removed so no
                                         ' partial line stays in the journal.
                                         Lines.Remove(NewRecord)
                                         Sb.AppendLine(ex.Message)
                                     End Try
                                 End If
-                            Catch ex As Exception
+                            Catch ex As System.Exception
                                 Sb.AppendLine(ex.Message)
                             End Try
                             If Sb.Length > 0 Then
@@ -754,7 +754,7 @@ Namespace GeneralLedger.Transaction
 
             ' The loaded journal is cloned as new, which goes through CloneAsNew to get a fresh
             ' id, number and date.
-            Dim clonedJournal = ObjectCloner.CloneAsNew(Of Journal)(originalJournal)
+            Dim clonedJournal = Core.ObjectCloner.CloneAsNew(Of Journal)(originalJournal)
             Return clonedJournal
         End Function
 

@@ -71,7 +71,7 @@ Namespace Inventory.Enquiry
                         ' The empty table has to be stored first, because SalesChart reads it back
                         ' from the property before Load fills it.
                         LoadProperty(_SalesChartProperty, New DataTable)
-                        SalesChart.Load(.ExecuteReader, Data.LoadOption.OverwriteChanges)
+                        SalesChart.Load(.ExecuteReader, LoadOption.OverwriteChanges)
                     End With
                 End Using
             End Using

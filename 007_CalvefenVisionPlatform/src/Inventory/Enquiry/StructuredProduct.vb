@@ -667,7 +667,7 @@ Namespace Inventory.Enquiry
             ' Runs for every instance the data portal creates, before DataPortal_Fetch, so every
             ' fetch also refreshes the tax list. The constructor is private, so GetObject is the
             ' only way to get an instance.
-            Transaction.TaxEngine.RefreshTaxList(True)
+            Core.Transaction.TaxEngine.RefreshTaxList(True)
         End Sub
 
         ''' <summary>

@@ -42,7 +42,7 @@ Namespace Inventory.Enquiry
             IsReadOnly = False
             RaiseListChangedEvents = False
 
-            Using cm As ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
                     With cmd
                         .CommandType = CommandType.Text
@@ -72,7 +72,7 @@ Namespace Inventory.Enquiry
             RaiseListChangedEvents = False
 
 
-            Using cm As ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
                     With cmd
                         .CommandType = CommandType.Text

@@ -102,7 +102,7 @@ Namespace Inventory.Enquiry
 
             With ValidationRules
 
-                CommonRules.AddFinancialDateRangeRules(Of TransactionHistory)( _
+                Validation.CommonRules.AddFinancialDateRangeRules(Of TransactionHistory)( _
                     ValidationRules, _
                     _StartDateProperty, _
                     _EndDateProperty, _
@@ -118,7 +118,7 @@ Namespace Inventory.Enquiry
         ''' </summary>
         Private Shared Function UpdatePeriodChoice(ByVal target As TransactionHistory, ByVal e As Csla.Validation.RuleArgs) As Boolean
             Using target.BypassPropertyChecks
-                Return CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
         End Function
 

@@ -214,7 +214,7 @@ Namespace Inventory.Enquiry
                 If Me.ParentSourceId = 0 AndAlso Me.SourceId = 0 Then
                     ' With no source id from the reader, the header is found from the audit
                     ' number.
-                    Me.LoadProperty(_ParentSourceIdProperty, CommonCommands.GetIdFromAuditNo(TransactionTypeId, Me.AuditNo))
+                    Me.LoadProperty(_ParentSourceIdProperty, CommonCommands.GetIdFromAuditNo(TransactionTypeId, Me.AuditNo, True, String.Empty))
                 ElseIf Me.ParentSourceId = 0 And Me.SourceId <> 0 Then
                     ' We just have a reference to the line - need to go back and find the header
                     Dim dic As New Dictionary(Of String, Object)

@@ -222,7 +222,7 @@ Namespace Inventory.Manufacture
 
 #Region " Manufacture Location "
         ' Work orders may only be switched on when manufacturing is licensed.
-        .AddRule(AddressOf CommonRules.ManufacturingIsLicensed, _UseWorkOrdersProperty)
+        .AddRule(AddressOf Validation.CommonRules.ManufacturingIsLicensed, _UseWorkOrdersProperty)
         .AddRule(AddressOf ValidLocation, _ManufactureLocationProperty)
 #End Region
 
@@ -234,7 +234,7 @@ Namespace Inventory.Manufacture
 #Region " Default Costing Location "
         ' This rule has Information severity, so an invalid costing location is reported to the
         ' user but, under CSLA, does not make the object invalid or block a save.
-        .AddRule(AddressOf CommonRules.ValidLocation, _DefaultCostingLocationProperty, RuleSeverity.Information)
+        .AddRule(AddressOf Validation.CommonRules.ValidLocation, _DefaultCostingLocationProperty, RuleSeverity.Information)
 #End Region
 
 #Region " Dependent Properties "
@@ -271,7 +271,7 @@ Namespace Inventory.Manufacture
           valid = New RequiredAttribute().IsValid(CallByName(target, e.PropertyName, CallType.Get))
         End If
         If valid Then
-          valid = CommonRules.ValidLocation(target, e)
+          valid = Validation.CommonRules.ValidLocation(target, e)
         End If
       End If
 

@@ -23,7 +23,7 @@ Namespace JobCosting.Enquiry
         ''' TransactionType when matching lines.
         ''' </summary>
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -34,7 +34,7 @@ Namespace JobCosting.Enquiry
         ''' line itself.
         ''' </summary>
         Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("TransactionId"))
-        Public ReadOnly Property TransactionId() As Integer
+        Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -45,7 +45,7 @@ Namespace JobCosting.Enquiry
         ''' ran and which columns were read.
         ''' </summary>
         Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of Enumerations.TransactionType) = RegisterProperty(Of Enumerations.TransactionType)(New PropertyInfo(Of Enumerations.TransactionType)("TransactionType"))
-        Public ReadOnly Property TransactionType() As Enumerations.TransactionType
+        Public ReadOnly Property TransactionType() As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -364,7 +364,7 @@ Namespace JobCosting.Enquiry
         ''' Built from the enum member name, so renaming a TransactionType member changes the text
         ''' shown here.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return TransactionType.ToString.ToFriendlyName
             End Get

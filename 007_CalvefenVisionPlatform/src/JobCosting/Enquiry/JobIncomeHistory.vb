@@ -213,19 +213,19 @@ Public Class JobIncomeLineInfo
     Private Shared ReadOnly _ProjectDescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProjectDescription)
     Protected Shared ReadOnly _ObjectIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.ObjectId)
 
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
         Get
             Return GetProperty(_IdProperty)
         End Get
     End Property
 
-    Public ReadOnly Property TransactionId() As Integer
+    Public ReadOnly Property TransactionId() As Integer Implements ITransactionLineViewerInfo.TransactionId
         Get
             Return GetProperty(_TransactionIdProperty)
         End Get
     End Property
 
-    Public ReadOnly Property TransactionDate() As Date Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.TransactionDate
+    Public ReadOnly Property TransactionDate() As Date
         Get
             Return GetProperty(_TransactionDateProperty)
         End Get
@@ -237,19 +237,19 @@ Public Class JobIncomeLineInfo
         End Get
     End Property
 
-    Public ReadOnly Property Reference() As String Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.ExternalReference
+    Public ReadOnly Property Reference() As String
         Get
             Return GetProperty(_ReferenceProperty)
         End Get
     End Property
 
-    Public ReadOnly Property Description() As String Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.Description
+    Public ReadOnly Property Description() As String
         Get
             Return GetProperty(_DescriptionProperty)
         End Get
     End Property
 
-    Public ReadOnly Property TransactionNumber() As String Implements ITransactionLineViewerInfo.TransactionNumber
+    Public ReadOnly Property TransactionNumber() As String
         Get
             Return GetProperty(_TransactionNumberProperty)
         End Get
@@ -273,21 +273,21 @@ Public Class JobIncomeLineInfo
         End Get
     End Property
 
-    Public ReadOnly Property BatchNo() As Integer Implements ITransactionLineViewerInfo.BatchNo
+    Public ReadOnly Property BatchNo() As Integer
         Get
             Return GetProperty(_BatchNoProperty)
         End Get
     End Property
 
 
-    Public ReadOnly Property SequenceNo() As Integer Implements ITransactionLineViewerInfo.SequenceNo
+    Public ReadOnly Property SequenceNo() As Integer
         Get
             Return GetProperty(_SequenceNoProperty)
         End Get
     End Property
 
 
-    Public ReadOnly Property AuditNo() As String Implements ITransactionLineViewerInfo.AuditNo
+    Public ReadOnly Property AuditNo() As String
         Get
             Return GetProperty(_AuditNoProperty)
         End Get
@@ -298,13 +298,13 @@ Public Class JobIncomeLineInfo
         End Get
     End Property
 
-    Public ReadOnly Property CustomerCode() As String Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.CustomerCode
+    Public ReadOnly Property CustomerCode() As String
         Get
             Return GetProperty(_CustomerCodeProperty)
         End Get
     End Property
 
-    Public ReadOnly Property CustomerName() As String Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.CustomerName
+    Public ReadOnly Property CustomerName() As String
         Get
             Return GetProperty(_CustomerNameProperty)
         End Get
@@ -315,12 +315,12 @@ Public Class JobIncomeLineInfo
             Return GetProperty(_CostOffsetProperty)
         End Get
     End Property
-    Public ReadOnly Property ProjectCode() As String Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.ProjectCode
+    Public ReadOnly Property ProjectCode() As String
         Get
             Return GetProperty(_ProjectCodeProperty)
         End Get
     End Property
-    Public ReadOnly Property ProjectDescription() As String Implements Platform.Common.Enquiry.ITransactionLineViewerInfo.ProjectDescription
+    Public ReadOnly Property ProjectDescription() As String
         Get
             Return GetProperty(_ProjectDescriptionProperty)
         End Get

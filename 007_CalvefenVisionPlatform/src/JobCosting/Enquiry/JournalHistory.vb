@@ -188,21 +188,21 @@ Namespace JobCosting.Enquiry
 
 #Region "Field Properties"
 
-    Public Overrides ReadOnly Property Id As Integer
+    Public Overrides ReadOnly Property Id As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionLineId
       Get
         Return GetProperty(_IdProperty)
       End Get
     End Property
     Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
 
-    Public Shadows ReadOnly Property TransactionId As Integer
+    Public Shadows ReadOnly Property TransactionId As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionId
       Get
         Return GetProperty(_TransactionIdProperty)
       End Get
     End Property
     Private Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
 
-    Public Shadows ReadOnly Property TransactionType As TransactionType
+    Public Shadows ReadOnly Property TransactionType As TransactionType Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionType
       Get
         Return GetProperty(_TransactionTypeProperty)
       End Get
@@ -287,7 +287,7 @@ Namespace JobCosting.Enquiry
       End Get
     End Property
 
-    Public ReadOnly Property AuditNo As String Implements Common.Enquiry.ITransactionLineViewerInfo.AuditNo
+    Public ReadOnly Property AuditNo As String
       Get
         Return GetProperty(_AuditNoProperty)
       End Get
@@ -315,7 +315,7 @@ Namespace JobCosting.Enquiry
     End Property
     Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
 
-    Public ReadOnly Property HasDocument As Boolean Implements Common.Enquiry.ITransactionLineViewerInfo.HasDocument
+    Public ReadOnly Property HasDocument As Boolean
       Get
         Return GetProperty(_HasDocumentProperty)
       End Get

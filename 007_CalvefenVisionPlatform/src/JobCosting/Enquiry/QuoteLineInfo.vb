@@ -24,7 +24,7 @@ Namespace JobCosting.Enquiry
         ''' The quote line id (SalesQuoteLineId). IEnquiryDetail also reports it as the transaction
         ''' id.
         ''' </summary>
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -116,7 +116,7 @@ Namespace JobCosting.Enquiry
         End Property
 
         Private Shared ReadOnly _PartyIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.PartyId)
-        Public ReadOnly Property PartyId() As Integer Implements ITransactionLineViewerInfo.PartyId
+        Public ReadOnly Property PartyId() As Integer
             Get
                 Return GetProperty(_PartyIdProperty)
             End Get
@@ -263,7 +263,7 @@ Namespace JobCosting.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' Built from the enum member's name, so renaming a TransactionType member changes
                 ' this display text.

@@ -74,7 +74,7 @@ Namespace JobCosting.Enquiry
 
 #Region " Public Properties "
 
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -96,133 +96,133 @@ Namespace JobCosting.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property TransactionNumber() As String Implements ITransactionLineViewerInfo.TransactionNumber
+        Public ReadOnly Property TransactionNumber() As String
             Get
                 Return GetProperty(_TransactionNumberProperty)
             End Get
         End Property
 
-        Public ReadOnly Property TransactionDate() As Date Implements ITransactionLineViewerInfo.TransactionDate
+        Public ReadOnly Property TransactionDate() As Date
             Get
                 Return GetProperty(_TransactionDateProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Quantity() As Decimal Implements ITransactionLineViewerInfo.Quantity
+        Public ReadOnly Property Quantity() As Decimal
             Get
                 Return GetProperty(_QuantityProperty)
             End Get
         End Property
 
-        Public ReadOnly Property UnitPriceExclusive() As Decimal Implements ITransactionLineViewerInfo.UnitPriceExclusive
+        Public ReadOnly Property UnitPriceExclusive() As Decimal
             Get
                 Return GetProperty(_UnitPriceExclusiveProperty)
             End Get
         End Property
 
-        Public ReadOnly Property ExtendedPrice() As Decimal Implements ITransactionLineViewerInfo.ExtendedPrice
+        Public ReadOnly Property ExtendedPrice() As Decimal
             Get
                 Return GetProperty(_ExtendedPriceProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Total() As Decimal Implements ITransactionLineViewerInfo.Total
+        Public ReadOnly Property Total() As Decimal
             Get
                 Return GetProperty(_TotalProperty)
             End Get
         End Property
 
-        Public ReadOnly Property SupplierId() As Integer Implements ITransactionLineViewerInfo.SupplierId
+        Public ReadOnly Property SupplierId() As Integer
             Get
                 Return GetProperty(_SupplierIdProperty)
             End Get
         End Property
 
-        Public ReadOnly Property LineNumber() As Integer Implements ITransactionLineViewerInfo.LineNumber
+        Public ReadOnly Property LineNumber() As Integer
             Get
                 Return GetProperty(_LineNumberProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Description() As String Implements ITransactionLineViewerInfo.Description
+        Public ReadOnly Property Description() As String
             Get
                 Return GetProperty(_DescriptionProperty)
             End Get
         End Property
 
-        Public ReadOnly Property TaxCode() As Integer Implements ITransactionLineViewerInfo.TaxCode
+        Public ReadOnly Property TaxCode() As Integer
             Get
                 Return GetProperty(_TaxCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property CreatedBy() As String Implements ITransactionLineViewerInfo.CreatedBy
+        Public ReadOnly Property CreatedBy() As String
             Get
                 Return GetProperty(_CreatedByProperty)
             End Get
         End Property
 
-        Public ReadOnly Property CreatedOn() As Date Implements ITransactionLineViewerInfo.CreatedOn
+        Public ReadOnly Property CreatedOn() As Date
             Get
                 Return GetProperty(_CreatedOnProperty)
             End Get
         End Property
 
-        Public ReadOnly Property DeliveryDate() As Date Implements ITransactionLineViewerInfo.DeliveryDate
+        Public ReadOnly Property DeliveryDate() As Date
             Get
                 Return GetProperty(_DeliveryDateProperty)
             End Get
         End Property
 
-        Public ReadOnly Property DiscountPercentage() As Decimal Implements ITransactionLineViewerInfo.DiscountPercentage
+        Public ReadOnly Property DiscountPercentage() As Decimal
             Get
                 Return GetProperty(_DiscountPercentageProperty)
             End Get
         End Property
 
-        Public ReadOnly Property DiscountAmount() As Decimal Implements ITransactionLineViewerInfo.DiscountAmount
+        Public ReadOnly Property DiscountAmount() As Decimal
             Get
                 Return GetProperty(_DiscountAmountProperty)
             End Get
         End Property
 
-        Public ReadOnly Property LastModifiedBy() As String Implements ITransactionLineViewerInfo.LastModifiedBy
+        Public ReadOnly Property LastModifiedBy() As String
             Get
                 Return GetProperty(_LastModifiedByProperty)
             End Get
         End Property
 
-        Public ReadOnly Property LastModifiedOn() As Date Implements ITransactionLineViewerInfo.LastModifiedOn
+        Public ReadOnly Property LastModifiedOn() As Date
             Get
                 Return GetProperty(_LastModifiedOnProperty)
             End Get
         End Property
 
-        Public ReadOnly Property UnitPriceInclusive() As Decimal Implements ITransactionLineViewerInfo.UnitPriceInclusive
+        Public ReadOnly Property UnitPriceInclusive() As Decimal
             Get
                 Return GetProperty(_UnitPriceInclusiveProperty)
             End Get
         End Property
 
-        Public ReadOnly Property AnalysisCode() As Integer Implements ITransactionLineViewerInfo.AnalysisCode
+        Public ReadOnly Property AnalysisCode() As Integer
             Get
                 Return GetProperty(_AnalysisCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Project() As Integer Implements ITransactionLineViewerInfo.Project
+        Public ReadOnly Property Project() As Integer
             Get
                 Return GetProperty(_ProjectProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Reference() As String Implements ITransactionLineViewerInfo.Reference
+        Public ReadOnly Property Reference() As String
             Get
                 Return GetProperty(_ReferenceProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Tax() As Decimal Implements ITransactionLineViewerInfo.Tax
+        Public ReadOnly Property Tax() As Decimal
             Get
                 Return GetProperty(_TaxProperty)
             End Get
@@ -237,67 +237,67 @@ Namespace JobCosting.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property SupplierCode() As String Implements ITransactionLineViewerInfo.SupplierCode
+        Public ReadOnly Property SupplierCode() As String
             Get
                 Return GetProperty(_SupplierCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property SupplierDescription() As String Implements ITransactionLineViewerInfo.SupplierDescription
+        Public ReadOnly Property SupplierDescription() As String
             Get
                 Return GetProperty(_SupplierDescriptionProperty)
             End Get
         End Property
 
-        Public ReadOnly Property TaxCodeCode() As String Implements ITransactionLineViewerInfo.TaxCodeCode
+        Public ReadOnly Property TaxCodeCode() As String
             Get
                 Return GetProperty(_TaxCodeCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property TaxCodeDescription() As String Implements ITransactionLineViewerInfo.TaxCodeDescription
+        Public ReadOnly Property TaxCodeDescription() As String
             Get
                 Return GetProperty(_TaxCodeDescriptionProperty)
             End Get
         End Property
 
-        Public ReadOnly Property AnalysisCodeCode() As String Implements ITransactionLineViewerInfo.AnalysisCodeCode
+        Public ReadOnly Property AnalysisCodeCode() As String
             Get
                 Return GetProperty(_AnalysisCodeCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property AnalysisCodeDescription() As String Implements ITransactionLineViewerInfo.AnalysisCodeDescription
+        Public ReadOnly Property AnalysisCodeDescription() As String
             Get
                 Return GetProperty(_AnalysisCodeDescriptionProperty)
             End Get
         End Property
 
-        Public ReadOnly Property ProjectCode() As String Implements ITransactionLineViewerInfo.ProjectCode
+        Public ReadOnly Property ProjectCode() As String
             Get
                 Return GetProperty(_ProjectCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property ProjectDescription() As String Implements ITransactionLineViewerInfo.ProjectDescription
+        Public ReadOnly Property ProjectDescription() As String
             Get
                 Return GetProperty(_ProjectDescriptionProperty)
             End Get
         End Property
 
-        Public ReadOnly Property UnitOfMeasureCode() As String Implements ITransactionLineViewerInfo.UnitOfMeasureCode
+        Public ReadOnly Property UnitOfMeasureCode() As String
             Get
                 Return GetProperty(_UnitOfMeasureCodeProperty)
             End Get
         End Property
 
-        Public ReadOnly Property UnitOfMeasureDescription() As String Implements ITransactionLineViewerInfo.UnitOfMeasureDescription
+        Public ReadOnly Property UnitOfMeasureDescription() As String
             Get
                 Return GetProperty(_UnitOfMeasureDescriptionProperty)
             End Get
         End Property
 
-        Public ReadOnly Property Notes() As String Implements ITransactionLineViewerInfo.Notes
+        Public ReadOnly Property Notes() As String
             Get
                 Return GetProperty(_NotesProperty)
             End Get
@@ -330,13 +330,13 @@ Namespace JobCosting.Enquiry
             End Get
         End Property
 
-        Public ReadOnly Property SourceOrderNumber() As String Implements ITransactionLineViewerInfo.SourceOrderNumber
+        Public ReadOnly Property SourceOrderNumber() As String
             Get
                 Return GetProperty(_SourceOrderNumberProperty)
             End Get
         End Property
 
-        Public ReadOnly Property SourceOrderReference() As String Implements ITransactionLineViewerInfo.SourceOrderReference
+        Public ReadOnly Property SourceOrderReference() As String
             Get
                 Return GetProperty(_SourceOrderReferenceProperty)
             End Get

@@ -7,7 +7,7 @@ Namespace JobCosting.MassUpdate
 
     <Serializable()>
     Partial Public Class JobMassUpdateWizard
-        Inherits MassUpdateWizardBase(Of JobMassUpdateWizard)
+        Inherits Core.MassUpdate.MassUpdateWizardBase(Of JobMassUpdateWizard)
         Implements ILockableObject
 
         ''' <summary>

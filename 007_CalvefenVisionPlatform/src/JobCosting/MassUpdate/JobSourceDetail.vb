@@ -141,7 +141,7 @@ Namespace JobCosting.MassUpdate
         ''' Asks InactiveDeleteRule whether the Job with this Id may be made inactive; the check
         ''' looks only at Id, so it gives the same answer whether Active is being set True or False.
         ''' </summary>
-        Private Shared Function CanMakeRecordInactive(target As JobSourceDetail, e As Validation.RuleArgs) As Boolean
+        Private Shared Function CanMakeRecordInactive(target As JobSourceDetail, e As Csla.Validation.RuleArgs) As Boolean
 
             Dim result = InactiveDeleteRule.CanMakeRecordInactive(GetType(Vision.Job), target.Id)
             If Not result Then

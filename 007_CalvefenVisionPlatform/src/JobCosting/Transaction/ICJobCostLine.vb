@@ -562,6 +562,74 @@ Namespace JobCosting.Transaction
 
 #End Region
 
+#Region " Product Cost and Materials "
+
+        ''' <summary>
+        ''' The unit cost follows the product's stock cost at the location while the job cost is not
+        ''' processed or when the product itself changed; lines outside a list are not priced.
+        ''' </summary>
+        Friend Shared Function UpdateProductCost(ByVal target As ICJobCostLine, ByVal e As RuleArgs) As Boolean
+            If target.Parent Is Nothing OrElse Not target.ProductDetails.IsValid Then Return True
+            If DirectCast(target.RootParent, IProcessable).IsProcessed AndAlso Not target.FieldManager.IsFieldDirty(_AccountProperty) Then Return True
+            If target.Quantity = 0 Then Return True
+            target.UnitCost = target.ProductDetails.GetStockCost(target.Location, 0D, Math.Abs(target.BaseQuantity), Nothing, Core.Tracking.TrackingCommon.GetSerialNumberIds(target)).SafeDivide(Math.Abs(target.Quantity))
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' An assembly line fails with the most severe broken rule among the materials generated
+        ''' for it.
+        ''' </summary>
+        Private Shared Function ValidateMaterials(ByVal target As ICJobCostLine, ByVal e As RuleArgs) As Boolean
+            Dim trans = TryCast(target.RootParent, IMaterials)
+            If trans Is Nothing OrElse target.Assembly = 0 Then Return True
+            Dim brokenRule = trans.Materials.Where(Function(obj) obj.TransactionLineId = target.Id).
+                SelectMany(Function(obj) obj.GetAllBrokenRules()).OrderBy(Function(rule) rule.Severity).FirstOrDefault()
+            If brokenRule Is Nothing Then Return True
+            e.Severity = brokenRule.Severity
+            e.Description = "Assembly materials require your attention"
+            Return False
+        End Function
+
+#End Region
+
+#Region " Inventory Posting "
+
+        ''' <summary>
+        ''' An issue to the job takes the stock out of the line's location at its base cost; a
+        ''' negative quantity puts it back.
+        ''' </summary>
+        Public ReadOnly Property InventoryPosting As IEnumerable(Of IPostICTransactionLine) Implements IICTransactionLine.InventoryPosting
+            Get
+                Dim result As New List(Of IPostICTransactionLine)
+                Dim trans = Me.RootParent
+                If trans Is Nothing OrElse BaseQuantity = 0 Then Return result
+                Dim value As Decimal = Math.Abs(BaseCost)
+                Dim quantity As Decimal = Math.Abs(BaseQuantity)
+                If BaseQuantity > 0 Then
+                    result.Add(ICPosting.NewObject(Account, Location, 0, value, 0, value, 0, quantity,
+                                                   Description, trans.TransactionNumber, trans.Reference, trans.TransactionDate, TransactionType.JobCost, Id))
+                Else
+                    result.Add(ICPosting.NewObject(Account, Location, value, 0, value, 0, quantity, 0,
+                                                   Description, trans.TransactionNumber, trans.Reference, trans.TransactionDate, TransactionType.JobCost, Id))
+                End If
+                Return result
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The material lines generated for this line, posted before the line itself.
+        ''' </summary>
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                Dim trans = TryCast(Me.RootParent, IMaterials)
+                If trans Is Nothing Then Return New List(Of IICTransactionLine)
+                Return trans.Materials.Where(Function(m) m.TransactionLineId = Id).Cast(Of IICTransactionLine)().ToList
+            End Get
+        End Property
+
+#End Region
+
 #Region " Materials Interface "
 
         Private ReadOnly Property Id1 As Integer Implements IMaterialsLine.Id

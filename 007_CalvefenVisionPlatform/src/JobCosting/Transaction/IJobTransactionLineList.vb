@@ -3,6 +3,7 @@ Imports Calvefen.Vision.Platform.Core.Enumerations
 Namespace JobCosting.Transaction
 
     Public Interface IJobTransactionLineList
+        Inherits IEnumerable
         ReadOnly Property RootParent() As IJobTransaction
         ''' <summary>
         ''' runLineValidationRules defaults to True and is compiled into callers, so changing the

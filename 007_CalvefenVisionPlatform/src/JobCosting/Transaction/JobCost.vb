@@ -419,19 +419,19 @@ Namespace JobCosting.Transaction
         End Sub
 
 
-        ReadOnly Property IMaterials_Defaults() As Common.DefaultManager Implements IMaterials.Defaults, ITransaction.Defaults
+        ReadOnly Property IMaterials_Defaults() As Common.DefaultManager Implements IMaterials.Defaults
             Get
                 Return Defaults
             End Get
         End Property
 
-        ReadOnly Property IMaterials_Lines() As IEnumerable(Of Core.Transaction.ITransactionLine) Implements IMaterials.Lines, ITransaction.Lines
+        ReadOnly Property IMaterials_Lines() As IEnumerable(Of Core.Transaction.ITransactionLine) Implements IMaterials.Lines
             Get
                 Return Lines
             End Get
         End Property
 
-        Private ReadOnly Property IMaterials_TransactionType() As Core.Enumerations.TransactionType Implements IMaterials.TransactionType, ITransaction.TransactionType
+        Private ReadOnly Property IMaterials_TransactionType() As Core.Enumerations.TransactionType Implements IMaterials.TransactionType
             Get
                 Return TransactionType
             End Get
@@ -443,7 +443,7 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
-        Private ReadOnly Property IMaterials_AllowWriteAfterProcess() As Boolean Implements IMaterials.AllowWriteAfterProcess, ITransaction.AllowWriteAfterProcess
+        Private ReadOnly Property IMaterials_AllowWriteAfterProcess() As Boolean Implements IMaterials.AllowWriteAfterProcess
             Get
                 Return AllowWriteAfterProcess
             End Get
@@ -455,7 +455,7 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
-        Private ReadOnly Property IMaterials_IsProcessed() As Boolean Implements IMaterials.IsProcessed, ITransaction.IsProcessed
+        Private ReadOnly Property IMaterials_IsProcessed() As Boolean Implements IMaterials.IsProcessed
             Get
                 Return IsProcessed
             End Get
@@ -468,7 +468,7 @@ Namespace JobCosting.Transaction
         End Property
 
 
-        Public ReadOnly Property Customer As Integer
+        Public ReadOnly Property Customer As Integer Implements IMaterials.Customer
             Get
                 Return Me.JobCustomerId
             End Get

@@ -93,7 +93,7 @@ Namespace JobCosting.Transaction
         End Sub
 
         Private Shared Function TaxCodeRequired(ByVal target As JobCostLine,
-                                             ByVal e As Validation.RuleArgs) As Boolean
+                                             ByVal e As Csla.Validation.RuleArgs) As Boolean
             If Not TypeOf target Is CBJobCostLine Then Return True
 
             If target.Parent IsNot Nothing AndAlso CType(CType(target.Parent, JobCostLineList).RootParent, IProcessable).IsProcessed Then Return True
@@ -108,7 +108,7 @@ Namespace JobCosting.Transaction
         End Function
 
         Private Shared Function SetDefaultTransactionNumberText(ByVal target As JobCostLine,
-                                             ByVal e As Validation.RuleArgs) As Boolean
+                                             ByVal e As Csla.Validation.RuleArgs) As Boolean
 
 
             If Not target.RuleState = Validation.ValidationRuleState.OnFetch Then Return True
@@ -194,7 +194,7 @@ Namespace JobCosting.Transaction
             LoadProperty(_NotesProperty, edr.GetString("Notes"))
             LoadProperty(_MarkupProperty, Math.Round(If(Cost = 0, 0, ((Charge / Cost) - 1) * 100), 2, MidpointRounding.AwayFromZero))
 
-            RefreshOrMarkupUpdated(Me, New Validation.RuleArgs(_UnitCostProperty), True, False)
+            RefreshOrMarkupUpdated(Me, New Csla.Validation.RuleArgs(_UnitCostProperty), True, False)
 
         End Sub
 
@@ -310,7 +310,7 @@ Namespace JobCosting.Transaction
 
 #End Region
 
-        Public Shadows ReadOnly Property CurrencyDetails As Common.CurrencyDetailInfo Implements IForeignExchange.CurrencyDetails
+        Private ReadOnly Property IForeignExchange_CurrencyDetails As Common.CurrencyDetailInfo Implements IForeignExchange.CurrencyDetails
             Get
                 Return DirectCast(Me, JobLine(Of JobCostLine)).CurrencyDetails
             End Get

@@ -34,7 +34,7 @@ Namespace JobCosting.Transaction
 
 #Region "Properties"
 
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -33,7 +33,7 @@ Namespace JobCosting.Transaction
         ''' Returns the line id.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get

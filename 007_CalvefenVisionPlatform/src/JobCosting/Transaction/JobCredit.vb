@@ -37,7 +37,7 @@ Namespace JobCosting.Transaction
     ''' <summary>
     ''' The <see cref="JobCreditLine">Job Credit</see>'s Identifier
     ''' </summary>
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements IExtendedProperty.ParentID
       Get
         Return GetProperty(_IdProperty)
       End Get

@@ -20,7 +20,7 @@ Public NotInheritable Class JobCreditLine
 #Region " Primary Transaction Data "
 
     Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(f) f.Id)
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
         Get
             Return Me.GetProperty(_IdProperty)
         End Get

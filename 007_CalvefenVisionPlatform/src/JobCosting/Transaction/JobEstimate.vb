@@ -43,6 +43,9 @@ Namespace JobCosting.Transaction
 
 #Region "Extended Properties"
 
+		Private Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterProperty(Of ExtendedPropertyList)(Function(c) c.ExtendedProperties)
+		Private Shared ReadOnly _LinesExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyTemplateItemInfoList) = RegisterProperty(Of ExtendedPropertyTemplateItemInfoList)(Function(c) c.LinesExtendedProperties)
+
 		Public Overloads ReadOnly Property ExtendedProperties() As ExtendedPropertyList Implements IExtendedProperty.ExtendedProperties
 			Get
 				Return GetProperty(Of ExtendedPropertyList)(_ExtendedPropertiesProperty)

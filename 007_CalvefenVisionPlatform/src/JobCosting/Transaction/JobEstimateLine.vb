@@ -328,7 +328,7 @@ Namespace JobCosting.Transaction
             End Set
         End Property
 
-        Public ReadOnly Property CurrencyDetails() As CurrencyDetailInfo Implements IForeignExchange.CurrencyDetails
+        Private ReadOnly Property IForeignExchange_CurrencyDetails() As CurrencyDetailInfo Implements IForeignExchange.CurrencyDetails
             Get
                 Return MyBase.CurrencyDetails
             End Get

@@ -267,7 +267,7 @@ Namespace JobCosting.Transaction
 
 #Region " Data Access "
 
-        Private Shared Function IncrementReferenceAllowed(target As JobJournal, e As Validation.RuleArgs) As Boolean
+        Private Shared Function IncrementReferenceAllowed(target As JobJournal, e As Csla.Validation.RuleArgs) As Boolean
             ' The rule does nothing outside the update state, and it never reports a broken rule
             ' because it always returns True.
             If target.RuleState <> Validation.ValidationRuleState.OnUpdate Then Return True

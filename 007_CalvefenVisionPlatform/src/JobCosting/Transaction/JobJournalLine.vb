@@ -7,6 +7,332 @@ Imports Csla
 
 Namespace JobCosting.Transaction
 
+    ''' <summary>
+    ''' A job journal line: it offsets the job's outstanding transactions (its offset lines), and
+    ''' its debit or credit is the sum of the amounts offset.
+    ''' </summary>
+    <Serializable()>
+    Public NotInheritable Class JobJournalLine
+        Inherits CalvefenGeneralBusinessBase(Of JobJournalLine)
+        Implements ITransactionLine
+
+#Region " Properties "
+
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Public Overrides ReadOnly Property Id As Integer
+            Get
+                Return GetProperty(_IdProperty)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The one-based position in the owning list, or 0 outside one.
+        ''' </summary>
+        Public ReadOnly Property LineNo As Integer
+            Get
+                If TypeOf Parent Is JobJournalLineList Then Return DirectCast(Parent, JobJournalLineList).IndexOf(Me) + 1
+                Return 0
+            End Get
+        End Property
+
+        Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
+        Public Property TransactionDate As Date
+            Get
+                Return GetProperty(_TransactionDateProperty)
+            End Get
+            Set(value As Date)
+                SetProperty(_TransactionDateProperty, value)
+            End Set
+        End Property
+
+        Private Shared ReadOnly _JobProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Job)
+        Public Property Job As Integer
+            Get
+                Return GetProperty(_JobProperty)
+            End Get
+            Set(value As Integer)
+                SetProperty(_JobProperty, value)
+            End Set
+        End Property
+
+        Public ReadOnly Property JobDetails As JobDetailInfo
+            Get
+                Return DetailInfoCache.GetCache().GetObject(Of JobDetailInfo)(Job)
+            End Get
+        End Property
+
+        Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Reference)
+        Public Property Reference As String
+            Get
+                Return GetProperty(_ReferenceProperty)
+            End Get
+            Set(value As String)
+                SetProperty(_ReferenceProperty, value)
+            End Set
+        End Property
+
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Public Property Description As String
+            Get
+                Return GetProperty(_DescriptionProperty)
+            End Get
+            Set(value As String)
+                SetProperty(_DescriptionProperty, value)
+            End Set
+        End Property
+
+        Private Shared ReadOnly _DebitProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Debit)
+        Public ReadOnly Property Debit As Decimal
+            Get
+                Return GetProperty(_DebitProperty)
+            End Get
+        End Property
+
+        Private Shared ReadOnly _CreditProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Credit)
+        Public ReadOnly Property Credit As Decimal
+            Get
+                Return GetProperty(_CreditProperty)
+            End Get
+        End Property
+
+        Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
+        Public Property Notes As String Implements ITransactionLine.Notes
+            Get
+                Return GetProperty(_NotesProperty)
+            End Get
+            Set(value As String)
+                SetProperty(_NotesProperty, value)
+            End Set
+        End Property
+
+        Private Shared ReadOnly _OffsetLinesProperty As PropertyInfo(Of JobOffsetLineList) = RegisterProperty(Of JobOffsetLineList)(Function(c) c.OffsetLines)
+        ''' <summary>
+        ''' The job's outstanding transactions, loaded when the job is set or the line is fetched.
+        ''' </summary>
+        Public ReadOnly Property OffsetLines As JobOffsetLineList
+            Get
+                If Not FieldManager.FieldExists(_OffsetLinesProperty) Then LoadProperty(_OffsetLinesProperty, JobOffsetLineList.NewList)
+                Return GetProperty(_OffsetLinesProperty)
+            End Get
+        End Property
+
+        Public ReadOnly Property OffsetAmount As Decimal
+            Get
+                Return OffsetLines.Sum(Function(obj) obj.Amount)
+            End Get
+        End Property
+
+        Private ReadOnly Property RootParent As IJobJournalTransaction
+            Get
+                If Parent Is Nothing Then Return Nothing
+                Return DirectCast(Parent, IJobJournalTransactionLineList).RootParent
+            End Get
+        End Property
+
+#End Region
+
+#Region " Methods "
+
+        Friend Sub RunLineValidationRefreshRules()
+            CheckRules(Validation.ValidationRuleState.OnFetch)
+        End Sub
+
+        ''' <summary>
+        ''' A positive offset total is a credit, a negative one a debit.
+        ''' </summary>
+        Private Sub UpdateAmounts()
+            Dim total As Decimal = OffsetAmount
+            LoadProperty(_DebitProperty, If(total < 0, -total, 0D))
+            LoadProperty(_CreditProperty, If(total >= 0, total, 0D))
+        End Sub
+
+        Protected Overrides Sub OnChildChanged(e As Csla.Core.ChildChangedEventArgs)
+            If TypeOf e.ChildObject Is JobOffsetLine Then UpdateAmounts()
+            MyBase.OnChildChanged(e)
+            If TypeOf e.ChildObject Is JobOffsetLine Then
+                PropertyHasChanged(_DebitProperty.Name)
+                PropertyHasChanged(_CreditProperty.Name)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Each offset moves its amount out of its cost centre's work in progress into closing
+        ''' work in progress; an accrued stock cost also moves from the accrual control to the
+        ''' closing inventory control.
+        ''' </summary>
+        Friend Sub AddGeneralLedgerPostings(AutoPostings As AutoPostingList, Postings As List(Of IPostGLTransactionLine))
+            Dim journalNumber As String = RootParent.TransactionNumber
+            For Each line In OffsetLines
+                If line.Amount = 0 Then Continue For
+                Postings.Add(GLPosting.NewObject(line.CostCentreDetail.WorkInProgressControl.Id, 0, line.Amount, Description, Reference, journalNumber, TransactionDate, TransactionType.JobJournal, JobDetails.ProjectId))
+                Postings.Add(GLPosting.NewObject(line.CostCentreDetail.ClosingWorkInProgressControl.Id, line.Amount, 0, Description, Reference, journalNumber, TransactionDate, TransactionType.JobJournal, JobDetails.ProjectId))
+                If line.AccrualControl.IsValid Then
+                    Dim multiplier As Integer = If(line.Quantity >= 0, 1, -1)
+                    AutoPostings.Add(GLPosting.NewObject(line.AccrualControl.Id, 0, multiplier * line.AccrualAmount, "AUTOPOSTING", Reference, journalNumber, TransactionDate, TransactionType.JobJournal, 0))
+                    AutoPostings.Add(GLPosting.NewObject(line.ClosingInventoryControl.Id, multiplier * line.AccrualAmount, 0, "AUTOPOSTING", Reference, journalNumber, TransactionDate, TransactionType.JobJournal, 0))
+                End If
+            Next
+        End Sub
+
+        Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
+            If RootParent IsNot Nothing AndAlso RootParent.IsProcessed AndAlso Not RootParent.AllowWriteAfterProcess Then Return False
+            Return MyBase.CanWriteProperty(propertyName)
+        End Function
+
+#End Region
+
+#Region " Validation Rules "
+
+        Protected Overrides Sub AddBusinessRules()
+            MyBase.AddBusinessRules()
+            ValidationRules.AddRule(Of JobJournalLine)(AddressOf ValidJob, _JobProperty, 0)
+            ValidationRules.AddRule(Of JobJournalLine)(AddressOf UpdateOffsets, _JobProperty, 1)
+            ValidationRules.AddRule(Of JobJournalLine)(AddressOf HasOffsets, _OffsetLinesProperty)
+        End Sub
+
+        Private Shared Function ValidJob(target As JobJournalLine, e As Csla.Validation.RuleArgs) As Boolean
+            If target.Job = 0 Then
+                e.Description = "A job is required"
+                Return False
+            ElseIf Not target.JobDetails.IsValid Then
+                e.Description = "This job does not exist"
+                Return False
+            ElseIf Not target.JobDetails.Active Then
+                e.Description = "This job is inactive"
+                Return False
+            End If
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' A changed job brings that job's outstanding transactions; on fetch the loaded ones stay.
+        ''' </summary>
+        Private Shared Function UpdateOffsets(target As JobJournalLine, e As Csla.Validation.RuleArgs) As Boolean
+            If target.RuleState = Validation.ValidationRuleState.OnFetch OrElse (target.RootParent IsNot Nothing AndAlso target.RootParent.IsProcessed) Then Return True
+            target.LoadProperty(_OffsetLinesProperty, If(target.Job = 0, JobOffsetLineList.NewList, JobOffsetLineList.GetList(target.Id, target.Job)))
+            target.UpdateAmounts()
+            Return True
+        End Function
+
+        Private Shared Function HasOffsets(target As JobJournalLine, e As Csla.Validation.RuleArgs) As Boolean
+            If Not target.OffsetLines.Any(Function(obj) obj.Process) Then
+                e.Description = "There are no offsets for this journal line"
+                Return False
+            End If
+            Return True
+        End Function
+
+#End Region
+
+#Region " Factory Methods "
+
+        Private Sub New()
+            ' require use of factory methods
+        End Sub
+
+        Friend Shared Function NewObject() As JobJournalLine
+            Return DataPortal.CreateChild(Of JobJournalLine)()
+        End Function
+
+        Friend Shared Function GetObject(edr As ExtendedSafeDataReader) As JobJournalLine
+            Return DataPortal.FetchChild(Of JobJournalLine)(edr)
+        End Function
+
+#End Region
+
+#Region " Data Access "
+
+        Private Sub Child_Create()
+            LoadProperty(_IdProperty, GetNextId())
+            LoadProperty(_TransactionDateProperty, Common.UserDefaultManager.GetManager.CM.SystemDate)
+            MyBase.Child_Create()
+        End Sub
+
+        Private Sub Child_Fetch(edr As ExtendedSafeDataReader)
+            With edr
+                LoadProperty(_IdProperty, .GetInteger("JobJournalLineId"))
+                LoadProperty(_TransactionDateProperty, .GetDateTime("TransactionDate"))
+                LoadProperty(_JobProperty, .GetInteger("JobId"))
+                LoadProperty(_ReferenceProperty, .GetString("Reference"))
+                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                LoadProperty(_DebitProperty, .GetDecimal("Debit"))
+                LoadProperty(_CreditProperty, .GetDecimal("Credit"))
+                LoadProperty(_NotesProperty, .GetString("Notes"))
+            End With
+            LoadProperty(_OffsetLinesProperty, JobOffsetLineList.GetList(Id, Job))
+        End Sub
+
+        Private Sub Child_Insert(parent As JobJournal)
+            OnInsertUpdate(parent)
+        End Sub
+
+        Private Sub Child_Update(parent As JobJournal)
+            OnInsertUpdate(parent)
+        End Sub
+
+        Private Sub Child_DeleteSelf(parent As JobJournal)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using cmd = cm.Connection.CreateCommand
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandText = "[jc].[deleteJobJournalLine]"
+                    cmd.Parameters.AddWithValue("@JobJournalLineId", Id)
+                    cmd.ExecuteNonQuery()
+                End Using
+            End Using
+        End Sub
+
+        Private Sub OnInsertUpdate(parent As JobJournal)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using cmd = cm.Connection.CreateCommand
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandText = "[jc].[mergeJobJournalLine]"
+                    With cmd.Parameters
+                        Dim idParameter = .AddWithValue("@JobJournalLineId", Id)
+                        idParameter.Direction = ParameterDirection.InputOutput
+                        .AddWithValue("@JobJournalId", parent.Id)
+                        .AddWithValue("@TransactionDate", TransactionDate)
+                        .AddWithValue("@JobId", Job)
+                        .AddWithValue("@LineNo", LineNo)
+                        .AddWithValue("@Reference", Reference)
+                        .AddWithValue("@Description", Description)
+                        .AddWithValue("@Debit", Debit)
+                        .AddWithValue("@Credit", Credit)
+                        .AddWithValue("@ProjectId", JobDetails.ProjectId)
+                        .AddWithValue("@Notes", Notes)
+                        .AddWithValue("@ApplicationKey", "APPLICATION_KEY_PLACEHOLDER")
+                        cmd.ExecuteNonQuery()
+                        If IsNew Then LoadProperty(_IdProperty, Convert.ToInt32(idParameter.Value))
+                    End With
+                End Using
+            End Using
+            ' Offsets are saved against the id just stored.
+            FieldManager.UpdateChildren(parent, Me)
+        End Sub
+
+#End Region
+
+#Region " ITransactionLine "
+
+        Private Function Copy() As ITransactionLine Implements ITransactionLine.Copy
+            Dim copiedLine As JobJournalLine = Clone()
+            copiedLine.LoadProperty(_IdProperty, copiedLine.GetNextId)
+            copiedLine.MarkNew()
+            copiedLine.RunLineValidationRefreshRules()
+            Return copiedLine
+        End Function
+
+        Private Sub DoProcess() Implements ITransactionLine.DoProcess
+            ' The journal posts through its own AddGeneralLedgerPostings.
+        End Sub
+
+        Private Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
+            MarkDirty(True)
+        End Sub
+
+#End Region
+
+    End Class
+
     <Serializable()>
     Public NotInheritable Class JobJournalLineList
         Inherits CalvefenBusinessListBase(Of JobJournalLineList, JobJournalLine)
@@ -240,16 +566,16 @@ Namespace JobCosting.Transaction
 
 #Region " Object References "
 
-        Friend ReadOnly Property CostCentreDetail As Finance.CostCentreDetailInfo
+        Friend ReadOnly Property CostCentreDetail As CostCentreDetailInfo
             Get
-                Return DetailInfoCache.GetCache().GetObject(Of Finance.CostCentreDetailInfo)(Me.CostCentre)
+                Return DetailInfoCache.GetCache().GetObject(Of CostCentreDetailInfo)(Me.CostCentre)
             End Get
         End Property
 
 
-        Friend ReadOnly Property StageDetail As Inventory.StageDetailInfo
+        Friend ReadOnly Property StageDetail As StageDetailInfo
             Get
-                Return DetailInfoCache.GetCache().GetObject(Of Inventory.StageDetailInfo)(Me.Stage)
+                Return DetailInfoCache.GetCache().GetObject(Of StageDetailInfo)(Me.Stage)
             End Get
         End Property
 

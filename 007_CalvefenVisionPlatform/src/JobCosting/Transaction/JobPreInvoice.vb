@@ -28,7 +28,7 @@ Namespace JobCosting.Transaction
 
 #Region " Transaction "
 
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -11,6 +11,14 @@ Namespace JobCosting.Transaction
         Inherits Core.Transaction.CalvefenTransactionBase(Of T, L, C)
         Implements IJobTransaction, Core.Transaction.ITransactionDocument, ICloneAsNew
 
+        Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Id"))
+        Protected Shared ReadOnly _JobProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Job"))
+        Protected Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Reference"))
+        Protected Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(New PropertyInfo(Of Date)("TransactionDate"))
+        Protected Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(New PropertyInfo(Of String)("Notes"))
+        Protected Shared ReadOnly _LocationProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Location"))
+        Protected Shared ReadOnly _JobEstimateStatusProperty As PropertyInfo(Of JobEstimateStatus) = RegisterProperty(Of JobEstimateStatus)(New PropertyInfo(Of JobEstimateStatus)("JobEstimateStatus"))
+
         Public Overrides ReadOnly Property Id As Integer
             Get
                 Return GetProperty(_IdProperty)
@@ -104,6 +112,34 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
+        Public MustOverride ReadOnly Property AllowedSourceTransactionTypes As List(Of TransactionType) Implements IJobTransaction.AllowedSourceTransactionTypes
+
+        ''' <summary>
+        ''' The job's actual costs as a percentage of its estimated costs (0 without a valid job).
+        ''' </summary>
+        <Browsable(False)>
+        Public Overridable ReadOnly Property ActualCostVsEstimatedCostPercentage As Decimal Implements IJobTransaction.ActualCostVsEstimatedCostPercentage
+            Get
+                If Not JobDetails.IsValid Then Return 0D
+                Return Decimal.Round(JobDetails.TotalActualCosts.SafeDivide(JobDetails.TotalEstimatedCosts, 0D) * 100, 2, MidpointRounding.AwayFromZero)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The lines' charge as a percentage of their base cost.
+        ''' </summary>
+        <Browsable(False)>
+        Public Overridable ReadOnly Property EstimatedChargeToEstimatedCostPercentage As Decimal Implements IJobTransaction.EstimatedChargeToEstimatedCostPercentage
+            Get
+                Return Decimal.Round(TotalCharge.SafeDivide(TotalBaseCost, 0D) * 100, 2, MidpointRounding.AwayFromZero)
+            End Get
+        End Property
+
+        Protected MustOverride Sub OnCreate()
+        Protected MustOverride Sub OnFetch(ByVal id As Integer)
+        Protected MustOverride Sub OnInsertUpdate(ByVal isPosted As Boolean)
+        Protected MustOverride Sub OnDelete(ByVal id As Integer)
+
         Protected Overrides ReadOnly Property TransactionDatesToCheck As IEnumerable(Of Date)
             Get
                 ' When writing after processing is allowed, no transaction date is checked.
@@ -182,7 +218,7 @@ Namespace JobCosting.Transaction
                 ' A labour line with an account needs a positive LabourRate and a positive
                 ' LabourType. Lines with Account 0 are not checked.
                 If Lines.Any(Function(obj) obj.Account > 0 AndAlso
-                                           (obj.AccountType = JobCostLineType.Labour AndAlso (obj.LabourRate <= 0 OrElse obj.LabourType <= 0))) Then Return False
+                                           (obj.AccountType = JobLineType.LB AndAlso (obj.LabourRate <= 0 OrElse obj.LabourType <= 0))) Then Return False
                 Return MyBase.IsValid
             End Get
         End Property
@@ -276,7 +312,7 @@ Namespace JobCosting.Transaction
             ' This only applies when a header location is set. It fills product lines with
             ' location 0, and only where the product has that location with AllowJobs.
             If Location > 0 Then
-                For Each l As IJobTransactionLine In Lines.Where(Function(o) o.AccountType = JobCostLineType.product AndAlso
+                For Each l As IJobTransactionLine In Lines.Where(Function(o) o.AccountType = JobLineType.IC AndAlso
                                                                          DirectCast(o, IJobTransactionLine).Location = 0)
                     Dim obj As Inventory.Transaction.IProductDetail = TryCast(l, Inventory.Transaction.IProductDetail)
                     If obj IsNot Nothing Then
@@ -332,7 +368,7 @@ Namespace JobCosting.Transaction
                         For Each sn As Core.Transaction.Tracking.SerialNumberTransactionInfo In trackingLine.Tracking?.SerialNumbers
                             Try
                                 serialLines.Add(If(sn.SourceId > 0, sn.SourceId, sn.Id), line.LineNo)
-                            Catch ex As Exception
+                            Catch ex As System.Exception
                                 description.AppendLine(String.Format("Line {0} has a duplicate serial number of {1} on line {2}", line.LineNo, sn.SerialNumber, serialLines.Item(If(sn.SourceId > 0, sn.SourceId, sn.Id))))
                             End Try
                         Next

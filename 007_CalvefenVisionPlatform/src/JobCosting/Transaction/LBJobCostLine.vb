@@ -86,7 +86,7 @@ Namespace JobCosting.Transaction
         End Sub
 
         Public Shared Function UpdateStaffRelatedProperties(ByVal target As LBJobCostLine,
-                                                            ByVal e As Validation.RuleArgs) As Boolean
+                                                            ByVal e As Csla.Validation.RuleArgs) As Boolean
 
             If target.RuleState <> 0 Then Return True
 
@@ -103,7 +103,7 @@ Namespace JobCosting.Transaction
         End Function
 
         Private Shared Function ValidateAccount(ByVal target As LBJobCostLine,
-                                                ByVal e As Validation.RuleArgs) As Boolean
+                                                ByVal e As Csla.Validation.RuleArgs) As Boolean
             If Not target.StaffDetails.IsValid Then
                 e.Description = "This staff does not exist"
                 Return False

@@ -1,0 +1,83 @@
+Imports System.Data
+Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Core.UnitManagement
+Imports Calvefen.Vision.Platform.Core.UnitManagement.Enumerations
+Imports Calvefen.Vision.Platform.Security
+Imports Calvefen.Vision.Platform.Validation
+
+Public Class CoreTests
+
+    Private Class Period
+        Implements IDateRange
+        Public Property StartDate As Date Implements IDateRange.StartDate
+        Public Property EndDate As Date Implements IDateRange.EndDate
+        Public Property PeriodChoice As FinancialPeriodAndDateChoice Implements IDateRange.PeriodChoice
+    End Class
+
+    <Fact>
+    Public Sub MathsParserClampsPlainNumbersAndRefusesUnknownNames()
+        Dim parser As New MathsExpressionParser
+        Assert.Equal(922337203685477D, parser.Calculate("99999999999999999"))
+        Assert.Equal(2.5D, parser.Calculate("2.5"))
+        Assert.Equal(0D, parser.Calculate("1+System.IO.File.Delete(x)"))
+        Assert.Contains("unsupported", parser.Error)
+    End Sub
+
+    <Fact>
+    Public Sub DateRangeRuleFailsOnTheEditedDateOnly()
+        Dim range As New Period With {.StartDate = #3/1/2024#, .EndDate = #2/1/2024#}
+        Dim e As New Csla.Validation.RuleArgs("EndDate")
+        Assert.False(CommonRules.ValidFinancialDateRange(range, e))
+        Assert.Equal("This end date cannot be less than the start date.", e.Description)
+        range.EndDate = #3/1/2024#
+        Assert.True(CommonRules.ValidFinancialDateRange(range, New Csla.Validation.RuleArgs("StartDate")))
+    End Sub
+
+    <Fact>
+    Public Sub RequiredTreatsDefaultsAsMissingButNotFalse()
+        Dim required As New RequiredAttribute
+        Assert.False(required.IsValid(0))
+        Assert.False(required.IsValid("  "))
+        Assert.False(required.IsValid(CType(0, BudgetType)))
+        Assert.True(required.IsValid(False))
+        Assert.True(New ReportRequiredAttribute().IsValid("  "))
+    End Sub
+
+    <Fact>
+    Public Sub ReaderParsesBooleansAndRejectsOtherText()
+        Dim table As New DataTable
+        table.Columns.Add("A") : table.Columns.Add("B") : table.Columns.Add("C")
+        table.Rows.Add("false", "1", " 1")
+        Using reader As New ExtendedSafeDataReader(table.CreateDataReader())
+            reader.Read()
+            Assert.False(reader.ParseBoolean("A"))
+            Assert.True(reader.ParseBoolean("B"))
+            Assert.ThrowsAny(Of System.Exception)(Function() reader.ParseBoolean("C"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StoredConnectionTextDecodesBackToItself()
+        Dim text As String = "Server=127.0.0.1;Database=Common"
+        Assert.NotEqual(text, ConnectionManager.EncryptDecrypt(text))
+        Assert.Equal(text, ConnectionManager.EncryptDecrypt(ConnectionManager.EncryptDecrypt(text)))
+    End Sub
+
+    <Fact>
+    Public Sub LicenceHashFailsForChangedText()
+        Dim hash As String = PasswordHash.createSaltedSHA1Hash("<SiteLicense><Users>5</Users></SiteLicense>")
+        Assert.True(PasswordHash.compareHash("<SiteLicense><Users>5</Users></SiteLicense>", hash))
+        Assert.False(PasswordHash.compareHash("<SiteLicense><Users>50</Users></SiteLicense>", hash))
+    End Sub
+
+    <Fact>
+    Public Sub CubicCentimetresAreMetricAndCubic()
+        Dim manager As VolumeUnitManager = Units.Volume
+        Assert.True(manager.IsMetric(VolumeUnit.CubicCentimetre))
+        Assert.True(manager.IsCubic(VolumeUnit.CubicCentimetre))
+        Assert.False(manager.IsMetric(VolumeUnit.GallonUS))
+    End Sub
+
+End Class
