@@ -85,11 +85,6 @@ namespace Csla.Core
 
         protected object GetProperty(IPropertyInfo propertyInfo) { return ReadProperty(propertyInfo); }
 
-        protected F GetPropertyConvert<P, F>(PropertyInfo<P> propertyInfo)
-        {
-            return (F)Utilities.CoerceValue(typeof(F), typeof(P), null, GetProperty(propertyInfo));
-        }
-
         /// <summary>Stores a value without marking the object dirty or running rules.</summary>
         protected void LoadProperty<P>(PropertyInfo<P> propertyInfo, P newValue) { LoadProperty((IPropertyInfo)propertyInfo, newValue); }
 
@@ -200,11 +195,6 @@ namespace Csla.Core
         }
 
         protected void SetProperty(IPropertyInfo propertyInfo, object newValue) { SetPropertyValue(propertyInfo, newValue, NoAccessBehavior.ThrowException); }
-
-        protected void SetPropertyConvert<P, F>(PropertyInfo<P> propertyInfo, F newValue)
-        {
-            SetProperty(propertyInfo, (P)Utilities.CoerceValue(typeof(P), typeof(F), null, newValue));
-        }
 
         private int _bypassPropertyChecks;
 
@@ -582,17 +572,6 @@ namespace Csla
             if (!IsValid && !IsDeleted) throw new ValidationException("Object is not valid and can not be saved");
             if (IsBusy) throw new ValidationException("Object is busy and can not be saved");
             return IsDirty ? DataPortal.Update((T)this) : (T)this;
-        }
-
-        /// <summary>With forceUpdate, a new object is saved as an update of an existing one.</summary>
-        public T Save(bool forceUpdate)
-        {
-            if (forceUpdate && IsNew)
-            {
-                MarkOld();
-                MarkDirty(true);
-            }
-            return Save();
         }
 
         internal override object SaveObject() { return Save(); }

@@ -69,9 +69,6 @@ namespace Csla
             }
         }
 
-        /// <summary>DBNull for an empty date, else the date.</summary>
-        public object DBValue { get { return IsEmpty ? (object)DBNull.Value : _date; } }
-
         public DateTime? ToNullableDate() { return IsEmpty ? (DateTime?)null : _date; }
 
         public override string ToString() { return Text; }

@@ -91,16 +91,10 @@ namespace Csla.Validation
 
         public int ErrorCount { get { return this.Count(r => r.Severity == RuleSeverity.Error); } }
         public int WarningCount { get { return this.Count(r => r.Severity == RuleSeverity.Warning); } }
-        public int InformationCount { get { return this.Count(r => r.Severity == RuleSeverity.Information); } }
 
-        public BrokenRule GetFirstBrokenRule(string property) { return GetFirstMessage(property, RuleSeverity.Error); }
+        public BrokenRule GetFirstBrokenRule(string property) { return this.FirstOrDefault(r => r.Property == property && r.Severity == RuleSeverity.Error); }
 
         public BrokenRule GetFirstBrokenRule(IPropertyInfo property) { return GetFirstBrokenRule(property.Name); }
-
-        public BrokenRule GetFirstMessage(string property, RuleSeverity severity)
-        {
-            return this.FirstOrDefault(r => r.Property == property && r.Severity == severity);
-        }
 
         public string[] ToArray() { return this.Select(r => r.Description).ToArray(); }
 
@@ -158,7 +152,7 @@ namespace Csla.Validation
         }
 
         /// <summary>Once an Error rule breaks, rules of a higher priority than this are skipped.</summary>
-        public int ProcessThroughPriority { get; set; }
+        private const int ProcessThroughPriority = 0;
 
         private void Add(Delegate handler, Func<object, RuleArgs, bool> invoke, RuleArgs args, int priority)
         {

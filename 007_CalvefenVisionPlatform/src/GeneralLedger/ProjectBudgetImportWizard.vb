@@ -143,7 +143,7 @@ Namespace GeneralLedger
             Dim firstPeriodId As Integer? = Nothing
 
 
-            Dim gblProjects As ProjectLookupInfoList = ProjectLookupInfoList.GetList
+            Dim gblProjects As ProjectInfoList = ProjectInfoList.GetList
             Using mgr = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
                 'Get the periods
                 Using cmd As SqlCommand = mgr.Connection.CreateCommand()
@@ -211,7 +211,7 @@ Namespace GeneralLedger
                         Dim currentPeriodId As Integer = firstPeriodId.Value + n - 4
 
 
-                        ' Matched by Code against the first entry in ProjectLookupInfoList. A blank or
+                        ' Matched by Code against the first entry in ProjectInfoList. A blank or
                         ' unknown code stops the whole import.
                         Dim projectId As Integer? = gblProjects.FirstOrDefault(Function(obj) obj.Code = Convert.ToString(_dataRow("ProjectCode")))?.Id
 

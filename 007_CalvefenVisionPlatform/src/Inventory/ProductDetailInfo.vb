@@ -1038,8 +1038,8 @@ ORDER BY {4}, {5}",
         Public Function GetUnitCost(ByVal Location As Integer,
                                     ByVal QuantityIn As Decimal,
                                     ByVal QuantityOut As Decimal,
-                                    ByVal TransactionUnitCost As Decimal?,
-                                    ByVal SerialNumberIds As ObjectModel.ReadOnlyCollection(Of Integer)) As Decimal
+                                    Optional ByVal TransactionUnitCost As Decimal? = Nothing,
+                                    Optional ByVal SerialNumberIds As ObjectModel.ReadOnlyCollection(Of Integer) = Nothing) As Decimal
 
             ' Only the net quantity In − Out reaches the engine, with no sign handling here. In 0
             ' and out 3 passes −3.
@@ -1060,7 +1060,7 @@ ORDER BY {4}, {5}",
                 ' For a net outflow the engine is still given the negative net quantity, and its
                 ' result is sign-flipped. For example, in 2 and out 5 calls the engine with −3 and
                 ' negates what it returns.
-                Return -Transaction.CostingEngine.GetCost(Me, Location, QuantityIn - QuantityOut, TransactionUnitCost, SerialNumberIds)
+                Return -Core.Transaction.CostingEngine.GetCost(Me, Location, QuantityIn - QuantityOut, TransactionUnitCost, SerialNumberIds)
             End If
 
         End Function
@@ -1082,11 +1082,11 @@ ORDER BY {4}, {5}",
             ' HistoricalQuantity keep the values passed in.
             Select Case documentTransactionType
                 Case Enumerations.TransactionType.SalesInvoice
-                    Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesDeliveryCost](@SourceOrderLineId)",
+                    Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesDeliveryCost](@SourceOrderLineId)",
                                                                                                     SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
 
                 Case Enumerations.TransactionType.SalesDelivery
-                    Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesInvoiceCost](@SourceOrderLineId)",
+                    Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesInvoiceCost](@SourceOrderLineId)",
                                                                                                     SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
 
                 ' The default override, Journal, selects the Else branch in each paired case. Only
@@ -1098,10 +1098,10 @@ ORDER BY {4}, {5}",
                     If overrideTransactionType = Enumerations.TransactionType.SalesInvoice Then
                         ' Chosen only when the override is SalesInvoice; otherwise the sales
                         ' return cost function is used.
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesInvoiceCreditCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesInvoiceCreditCost](@SourceOrderLineId)",
                                                                                                     SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     Else
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesReturnCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesReturnCost](@SourceOrderLineId)",
                                                                                                         SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     End If
 
@@ -1112,19 +1112,19 @@ ORDER BY {4}, {5}",
                     If overrideTransactionType = Enumerations.TransactionType.SalesCredit Then
                         ' Chosen only when the override is SalesCredit; otherwise the delivery
                         ' return cost function is used.
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesCreditCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesCreditCost](@SourceOrderLineId)",
                                                                                                        SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     Else
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesDeliveryReturnCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesDeliveryReturnCost](@SourceOrderLineId)",
                                                                                                         SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     End If
 
                 Case Enumerations.TransactionType.PurchaseInvoice
-                    Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseDeliveryStockValue](@SourceOrderLineId)",
+                    Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseDeliveryStockValue](@SourceOrderLineId)",
                                                                                                 SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
 
                 Case Enumerations.TransactionType.PurchaseDelivery
-                    Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseInvoiceUnitCost](@SourceOrderLineId)",
+                    Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseInvoiceUnitCost](@SourceOrderLineId)",
                                                                                                     SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
 
                 Case Enumerations.TransactionType.PurchaseReturn
@@ -1133,10 +1133,10 @@ ORDER BY {4}, {5}",
                     If overrideTransactionType = Enumerations.TransactionType.PurchaseCredit Then
                         ' Chosen only when the override is PurchaseCredit; otherwise the delivery
                         ' return stock value is used.
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseCreditStockValue](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseCreditStockValue](@SourceOrderLineId)",
                                                                                                         SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     Else
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseDeliveryReturnStockValue](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseDeliveryReturnStockValue](@SourceOrderLineId)",
                                                                                                         SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     End If
 
@@ -1146,10 +1146,10 @@ ORDER BY {4}, {5}",
                     If overrideTransactionType = Enumerations.TransactionType.PurchaseInvoice Then
                         ' Chosen only when the override is PurchaseInvoice; otherwise the purchase
                         ' return stock value is used.
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseInvoiceCreditStockValue](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseInvoiceCreditStockValue](@SourceOrderLineId)",
                                                                                                        SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     Else
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseReturnStockValue](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseReturnStockValue](@SourceOrderLineId)",
                                                                                                        SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     End If
 
@@ -1182,11 +1182,11 @@ ORDER BY {4}, {5}",
                 Case Enumerations.TransactionType.SalesCredit
                     If sourceTransactionType = Enumerations.TransactionType.SalesInvoice Then
                         ' Passes sourceLineId, not SourceOrderLineId.
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesInvoiceSourceCreditCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesInvoiceSourceCreditCost](@SourceOrderLineId)",
                                                                                                     sourceLineId, Quantity, TotalCost, HistoricalQuantity)
 
                     Else
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesReturnCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesReturnCost](@SourceOrderLineId)",
                                                                                                        SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     End If
 
@@ -1194,10 +1194,10 @@ ORDER BY {4}, {5}",
                 Case Enumerations.TransactionType.PurchaseCredit
                     If sourceTransactionType = Enumerations.TransactionType.PurchaseInvoice Then
                         ' Passes sourceLineId, not SourceOrderLineId.
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseInvoiceSourceCreditStockValue](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseInvoiceSourceCreditStockValue](@SourceOrderLineId)",
                                                                                                        sourceLineId, Quantity, TotalCost, HistoricalQuantity)
                     Else
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseReturnStockValue](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseReturnStockValue](@SourceOrderLineId)",
                                                                                                        SourceOrderLineId, Quantity, TotalCost, HistoricalQuantity)
                     End If
 
@@ -1205,7 +1205,7 @@ ORDER BY {4}, {5}",
                 ' sourceLineId. Any other source throws.
                 Case Enumerations.TransactionType.SalesInvoice
                     If sourceTransactionType = Enumerations.TransactionType.SalesDelivery Then
-                        Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesDeliverySourceInvoiceCost](@SourceOrderLineId)",
+                        Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [dr].[getSalesDeliverySourceInvoiceCost](@SourceOrderLineId)",
                                                                                                    sourceLineId, Quantity, TotalCost, HistoricalQuantity)
                     Else
                         Throw New InvalidProgramException("This method should not be called except for sale and purchase credits as this time")

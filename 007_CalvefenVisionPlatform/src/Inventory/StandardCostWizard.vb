@@ -408,7 +408,7 @@ Partial Public Class StandardCostWizard
             Throw New Core.Exception.ProcessedException(Me.GetType().Name, _LastModifiedBy)
         End If
 
-        Dim retVal As StandardCostWizard = DirectCast(Transaction.ProcessingEngine.Execute(Me), StandardCostWizard)
+        Dim retVal As StandardCostWizard = DirectCast(Core.Transaction.ProcessingEngine.Execute(Me), StandardCostWizard)
         retVal.LoadProperty(_IsProcessedProperty, True)
         Return retVal
     End Function

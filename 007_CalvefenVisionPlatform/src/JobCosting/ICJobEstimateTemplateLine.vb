@@ -160,6 +160,14 @@ Namespace JobCosting
             Return isValid
         End Function
 
+        ''' <summary>
+        ''' Base quantity of the same product at the location on the template's earlier lines.
+        ''' </summary>
+        Private Function GetStockUsedForLocation(ByVal locationId As Integer) As Decimal
+            If Parent Is Nothing Then Return 0D
+            Return DirectCast(Parent, JobEstimateTemplateLineList).Where(Function(obj) obj.LineNo < Me.LineNo AndAlso obj.AccountType = JobLineType.IC AndAlso obj.Location = locationId AndAlso obj.Account = Me.Account).Sum(Function(obj) obj.BaseQuantity)
+        End Function
+
         Private Shared Function UpdateProductCost(target As ICJobEstimateTemplateLine, e As Csla.Validation.RuleArgs) As Boolean
             ' Cost is set only for new lines that have a parent, so saved lines keep their stored
             ' cost.
@@ -178,7 +186,7 @@ Namespace JobCosting
                     ' per line unit; for example, 60.00 for 24 base units over 2 units gives
                     ' 30.00. Absolute values make negative quantities cost the same as positive
                     ' ones.
-                    target.UnitCost = target.ProductDetails.GetStockCost(target.Location, , Math.Abs(target.BaseQuantity), serialNumberIds:=target.GetSerialNumberIds()).SafeDivide(Math.Abs(target.Quantity))
+                    target.UnitCost = target.ProductDetails.GetStockCost(target.Location, 0D, Math.Abs(target.BaseQuantity), Nothing, Nothing).SafeDivide(Math.Abs(target.Quantity))
                 End If
             End If
             Return True

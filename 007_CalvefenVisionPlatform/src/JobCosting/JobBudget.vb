@@ -312,7 +312,7 @@ Namespace JobCosting
                             ' to the transaction collection
                             lines.Rows.RemoveAt(lineIndex)
 
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             ' record in error, update the error column and keep the line, so the 
                             ' calling code is returned any rows that could not be accepted
                             lines.Rows(lineIndex).Item(col) = String.Format("{0}", ex.Message)
@@ -371,7 +371,7 @@ Namespace JobCosting
             ' Every missing column is reported in one exception rather than stopping at the first
             ' one found.
             If Not String.IsNullOrWhiteSpace(missing) Then
-                Throw New Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", missing.Substring(0, missing.Length - 1)))
+                Throw New System.Exception(String.Format("Error in import file. The following column(s) could not be found : {0}", missing.Substring(0, missing.Length - 1)))
             End If
         End Sub
 

@@ -164,9 +164,9 @@ Namespace JobCosting
         End Sub
 
         Private Shared Function MarkupOrCostEdited(ByVal target As JobBudgetLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            ' Values are only worked out again while RuleState is Success. Otherwise the rule
+            ' Values are only worked out again in the Normal rule state. Otherwise the rule
             ' passes and changes nothing.
-            If target.RuleState <> RuleState.Success Then Return True
+            If target.RuleState <> ValidationRuleState.Normal Then Return True
 
             ' Revenue is cost times (1 + markup/100). For example, cost 200 with markup 25 gives
             ' 250.
@@ -175,7 +175,7 @@ Namespace JobCosting
         End Function
 
         Private Shared Function RevenueEdited(ByVal target As JobBudgetLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> RuleState.Success Then Return True
+            If target.RuleState <> ValidationRuleState.Normal Then Return True
 
             ' When cost is zero the markup is 0, which avoids dividing by zero. For example, cost
             ' 200 with revenue 250 gives (250/200 - 1) * 100 = 25.

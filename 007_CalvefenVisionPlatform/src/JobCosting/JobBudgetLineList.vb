@@ -64,7 +64,7 @@ Namespace JobCosting
                                                                                If(Not String.IsNullOrWhiteSpace(CostCentre), String.Format(" and Cost Centre {0}", CostCentre), String.Empty)))
                 ' All the messages are joined into one exception, and the matched line is left
                 ' unchanged.
-                Throw New Exception(strErrors)
+                Throw New System.Exception(strErrors)
             End If
 
         End Sub

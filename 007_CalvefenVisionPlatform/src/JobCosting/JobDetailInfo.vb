@@ -438,7 +438,7 @@ Namespace JobCosting
                              "INNER JOIN [jc].[JobEstimate] JE ON JE.JobEstimateId = JEL.JobEstimateId " & _
                              "AND JE.JobEstimateStatusId = @JobEstimateStatusId AND JE.JobId = @JobId", _
                              New Dictionary(Of String, Object) From {{"@JobId", Id},
-                             {"@JobEstimateStatusId", Convert.ToInt32(JobEstimateStatusId.Posted)}})
+                             {"@JobEstimateStatusId", Convert.ToInt32(JobEstimateStatus.Accepted)}})
                         ' This uses the same floor as the fixed branch, applied to posted estimate
                         ' lines valued at outstanding quantity times unit charge. Example: 3
                         ' outstanding at 50.00 with 100.00 invoiced gives 50.00.
@@ -673,11 +673,11 @@ Namespace JobCosting
                 ' product, and contract labour pricing only for Labour with a rate.
                 If Not productDetails Is Nothing AndAlso costCategoryDetails.BaseCategory = BaseCostCategory.Materials Then
                     'Get the current price
-                    Dim ph As PriceInfo = productDetails.GetSalesPrice(jobDetails, TransactionDate, Math.Abs(baseQuantity), 0, ProductPricingUnitOption.NoUOM,
+                    Dim ph As PriceInfo = productDetails.GetSalesPrice(jobDetails, TransactionDate, Math.Abs(baseQuantity), 0, 4,
                                                                        DefaultManager.GetManager.DR.AlwaysUseSpecialPrices, baseCurrencyDetails.BuyRate, Nothing, True)
                     hasContractRates = ph.PricingMethod = PricingMethod.Contract
                 ElseIf Not labourRateDetails Is Nothing AndAlso costCategoryDetails.BaseCategory = BaseCostCategory.Labour Then
-                    Dim ph As PriceInfo = labourRateDetails.GetContractLabourPrice(jobDetails, TransactionDate, PriceValuationOption.PriceValuationCharge, Nothing)
+                    Dim ph As PriceInfo = labourRateDetails.GetContractLabourPrice(jobDetails, TransactionDate, 4, Nothing)
                     hasContractRates = ph.PricingMethod = PricingMethod.Contract
                 End If
                 markupTotal = costCategoryDetails.MarkUp
@@ -711,7 +711,7 @@ Namespace JobCosting
             'Generate the charge amount.
             If markupTotal = 0 Then
                 If Not productDetails Is Nothing AndAlso costCategoryDetails.BaseCategory = BaseCostCategory.Materials Then
-                    Dim pricingDetails As PriceInfo = productDetails.GetSalesPrice(jobDetails, TransactionDate, Math.Abs(baseQuantity), 0, ProductPricingUnitOption.NoUOM, _
+                    Dim pricingDetails As PriceInfo = productDetails.GetSalesPrice(jobDetails, TransactionDate, Math.Abs(baseQuantity), 0, 4, _
                                                                                    DefaultManager.GetManager.DR.AlwaysUseSpecialPrices, baseCurrencyDetails.BuyRate, Nothing, False)
                     ' Customer or contract pricing applies only when the customer is set and the
                     ' price is non-zero, or when the price is a contract price; otherwise the base
@@ -731,7 +731,7 @@ Namespace JobCosting
                         returnValue = baseCost
                     End If
                 ElseIf Not labourRateDetails Is Nothing AndAlso costCategoryDetails.BaseCategory = BaseCostCategory.Labour Then
-                    Dim pricingDetails As PriceInfo = labourRateDetails.GetContractLabourPrice(jobDetails, TransactionDate, PriceValuationOption.PriceValuationCharge, Nothing)
+                    Dim pricingDetails As PriceInfo = labourRateDetails.GetContractLabourPrice(jobDetails, TransactionDate, 4, Nothing)
                     IsContractPrice = pricingDetails.PricingMethod = PricingMethod.Contract
                     ' Labour multiplies quantity, not baseQuantity, by the contract price or,
                     ' without a contract, by the supplied unitCharge. Example: 7.5 hours at 40.00
@@ -743,7 +743,7 @@ Namespace JobCosting
             Else
                 'Get the Charge amount factoring in the unit charge value.
                 If Not productDetails Is Nothing AndAlso costCategoryDetails.BaseCategory = BaseCostCategory.Materials Then
-                    Dim pricingDetails As PriceInfo = productDetails.GetSalesPrice(jobDetails, TransactionDate, Math.Abs(baseQuantity), 0, ProductPricingUnitOption.NoUOM, _
+                    Dim pricingDetails As PriceInfo = productDetails.GetSalesPrice(jobDetails, TransactionDate, Math.Abs(baseQuantity), 0, 4, _
                                                                                    DefaultManager.GetManager.DR.AlwaysUseSpecialPrices, baseCurrencyDetails.BuyRate, Nothing, True)
                     If pricingDetails.PricingMethod = PricingMethod.Contract Then
                         IsContractPrice = True
@@ -754,7 +754,7 @@ Namespace JobCosting
                         Return returnValue
                     End If
                 ElseIf Not labourRateDetails Is Nothing AndAlso costCategoryDetails.BaseCategory = BaseCostCategory.Labour Then
-                    Dim pricingDetails As PriceInfo = labourRateDetails.GetContractLabourPrice(jobDetails, TransactionDate, PriceValuationOption.PriceValuationCharge, Nothing)
+                    Dim pricingDetails As PriceInfo = labourRateDetails.GetContractLabourPrice(jobDetails, TransactionDate, 4, Nothing)
                     If pricingDetails.PricingMethod = PricingMethod.Contract Then
                         IsContractPrice = True
                         returnValue = Math.Round(quantity * pricingDetails.ExclusiveUnitPrice, baseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)

@@ -152,7 +152,7 @@ Namespace JobCosting
                 e.Description = JobEnterpriseValidationMessages.AccountNonExistent
                 Return False
 
-            ElseIf Not target.StaffDetails.JobActive AndAlso target.StaffDetails.JobEndDate <> New SmartDate Then
+            ElseIf Not target.StaffDetails.JobActive Then
                 e.Description = JobEnterpriseValidationMessages.InactiveStaff
                 Return False
             End If
@@ -486,7 +486,7 @@ Namespace JobCosting
 
                 ' Priced at the user's system date for the absolute quantity in base units. For
                 ' example, a quantity of -3 with factor 12 is priced as 36.
-                Dim price = target.ProductDetails.GetPurchasePrice(target.SupplierDetails, UserDefaultManager.GetManager().CM.SystemDate, Math.Abs(target.Quantity * target.UnitOfMeasureFactor), target.UnitOfMeasure, target.UnitOfMeasureFactor, PlatformEnumerations.CurrencyConversionMethod.Div, target.ExchangeRate, target.TaxCode, False, target.Location)
+                Dim price = target.ProductDetails.GetPurchasePrice(target.SupplierDetails, UserDefaultManager.GetManager().CM.SystemDate, Math.Abs(target.Quantity * target.UnitOfMeasureFactor), target.UnitOfMeasure, target.UnitOfMeasureFactor, 4, target.ExchangeRate, target.TaxCode, False, target.Location)
                 ' The exclusive price is scaled by the factor. For example, 2.50 with factor 12
                 ' gives a unit cost of 30.00.
                 target.UnitCost = price.ExclusiveUnitPrice * target.UnitOfMeasureFactor

@@ -250,7 +250,7 @@ Public NotInheritable Class JobTemplate
         End Get
     End Property
 
-    Protected Shared ReadOnly _LinesExtendedPropertiesProperty As PropertyInfo(Of Core.ExtendedProperties.ExtendedPropertyTemplateItemInfoList) = RegisterProperty(Of Core.ExtendedProperties.ExtendedPropertyTemplateItemInfoList)(Function(c) c.LinesExtendedProperties, Core.ExtendedProperties.ExtendedPropertyTemplateItemInfoList.NewList())
+    Protected Shared ReadOnly _LinesExtendedPropertiesProperty As PropertyInfo(Of Core.ExtendedProperties.ExtendedPropertyTemplateItemInfoList) = RegisterProperty(Of Core.ExtendedProperties.ExtendedPropertyTemplateItemInfoList)(Function(c) c.LinesExtendedProperties)
     Public ReadOnly Property LinesExtendedProperties() As Core.ExtendedProperties.ExtendedPropertyTemplateItemInfoList
         Get
             If Not FieldManager.FieldExists(_LinesExtendedPropertiesProperty) Then

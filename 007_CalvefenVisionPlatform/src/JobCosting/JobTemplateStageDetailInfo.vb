@@ -139,7 +139,7 @@ Namespace JobCosting
 
                     With cmd
 
-                        .CommandType = Data.CommandType.Text
+                        .CommandType = System.Data.CommandType.Text
 
                         ' Only fixed table and column names go into the format. The template id is
                         ' passed as a parameter. SELECT * must still return every column that

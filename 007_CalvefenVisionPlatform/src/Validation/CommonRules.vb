@@ -20,6 +20,17 @@ Namespace Validation
 Public Class CommonRules
 
     ''' <summary>
+    ''' The text property named by e must hold at least one character.
+    ''' </summary>
+    Public Shared Function StringRequired(target As Object, e As RuleArgs) As Boolean
+        If String.IsNullOrEmpty(Convert.ToString(Utilities.CallByName(target, e.PropertyName, CallType.Get))) Then
+            e.Description = String.Format("{0} required", e.PropertyName.ToFriendlyName)
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Nothing, integer 0 and whitespace-only strings count as missing. Any other type passes, so a
     ''' Decimal 0 or Date.MinValue counts as present.
     ''' </summary>

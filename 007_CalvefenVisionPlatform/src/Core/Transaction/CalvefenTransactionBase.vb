@@ -1059,6 +1059,16 @@ Namespace Core.Transaction
 
         Private ReadOnly Property ILockableObject_Id() As Integer Implements ILockableObject.Id
             Get
+                Return LockId
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The id the lock is taken on; the transaction's own id unless a transaction locks on
+        ''' something wider (an offset allocation locks its customer or supplier).
+        ''' </summary>
+        Protected Overridable ReadOnly Property LockId As Integer
+            Get
                 Return Me.Id
             End Get
         End Property

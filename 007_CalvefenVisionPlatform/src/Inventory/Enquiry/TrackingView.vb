@@ -39,7 +39,7 @@ Namespace Inventory.Enquiry
             ' Product details are fetched by their own call before this connection is opened.
             _ProductDetails = ProductDetailInfo.GetObject(productId)
 
-            Using cm As ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
                     With cmd
                         .CommandType = CommandType.StoredProcedure

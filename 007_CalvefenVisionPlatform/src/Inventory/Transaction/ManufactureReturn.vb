@@ -35,6 +35,11 @@ Namespace Inventory.Transaction
         End Property
 
         ''' <summary>
+        ''' Description of the automatic ledger postings, as on a manufacture issue.
+        ''' </summary>
+        Private Const _AUTOPOSTING As String = "AUTOPOSTING"
+
+        ''' <summary>
         ''' The base postings are added first. Each line below then adds a pair of postings of equal
         ''' amount on opposite sides, so every pair balances.
         ''' </summary>

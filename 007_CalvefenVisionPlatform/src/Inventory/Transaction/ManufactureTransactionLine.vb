@@ -701,6 +701,42 @@ Namespace Inventory.Transaction
         End Function
 
         ''' <summary>
+        ''' Choosing an assembly brings its product and choosing a product brings its current
+        ''' assembly; a new choice also takes the product's description and base unit of measure,
+        ''' and a zero quantity becomes 1. Fetch and update states leave stored values alone.
+        ''' </summary>
+        Private Shared Function UpdateAssemblyRelatedProperties(target As T, e As RuleArgs) As Boolean
+            If target.RuleState = ValidationRuleState.OnFetch OrElse target.RuleState = ValidationRuleState.OnUpdate Then Return True
+            If e.PropertyName = _AssemblyProperty.Name Then
+                target.LoadProperty(_ProductProperty, If(target.ReadProperty(_AssemblyProperty) = 0, 0, target.AssemblyDetails.ProductId))
+            Else
+                target.LoadProperty(_AssemblyProperty, If(target.ReadProperty(_ProductProperty) = 0, 0, AssemblyDetailInfo.GetObjectByProduct(target.ReadProperty(_ProductProperty)).Id))
+            End If
+            If target.ReadProperty(_ProductProperty) = 0 Then Return True
+
+            target.LoadProperty(_DescriptionProperty, target.ProductDetails.Description)
+            If target.Quantity = 0 AndAlso target.SourceOrderId = 0 Then target.LoadProperty(_QuantityProperty, 1D)
+            Dim baseUnit = target.ProductDetails.ProductUnitOfMeasures.FirstOrDefault(Function(obj) obj.Base)
+            If baseUnit IsNot Nothing Then target.UnitOfMeasure = baseUnit.Id
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Materials generated for this line were sized for MaterialBaseQuantity; a warning shows
+        ''' once the line's base quantity no longer matches, so the materials can be regenerated.
+        ''' </summary>
+        Private Shared Function WarnWhenQuantityChanged(target As T, e As RuleArgs) As Boolean
+            Dim root = target.RootParent
+            If root Is Nothing OrElse Not root.Materials.Any(Function(obj) obj.ManufactureTransactionLineId = target.Id) Then Return True
+            If target.MaterialBaseQuantity <> Decimal.Round(target.Quantity * target.UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero) Then
+                e.Severity = Csla.Validation.RuleSeverity.Warning
+                e.Description = "The quantity has changed since the materials were generated"
+                Return False
+            End If
+            Return True
+        End Function
+
+        ''' <summary>
         ''' Ensures that a job that is not processed can not have a value less than or equal to zero.
         ''' </summary>
         ''' <param name="target"></param>
@@ -1088,7 +1124,7 @@ Namespace Inventory.Transaction
 
         End Function
 
-        Private Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
+        Friend Sub MarkAsDirty() Implements ITransactionLine.MarkAsDirty
             MyBase.MarkDirty(True)
         End Sub
 
@@ -1291,6 +1327,27 @@ Namespace Inventory.Transaction
                 Return result
             End Get
         End Property
+
+#End Region
+
+#Region " Tracking Details "
+
+        ''' <summary>
+        ''' Tracking records are tied to the line's product and stock location; a change to either
+        ''' makes them stale, so they are deleted before new ones are written.
+        ''' </summary>
+        Protected Sub DeleteOldTrackingDetails()
+            If FieldManager.IsFieldDirty(_ProductProperty) OrElse
+               FieldManager.IsFieldDirty(_SourceLocationProperty) OrElse
+               FieldManager.IsFieldDirty(_DestinationLocationProperty) Then
+                Core.Data.ScalarCommand.ExecuteNonQuery("[ic].[deleteTransactionLineTrackingDetails]",
+                        New Dictionary(Of String, Object) From {{"@TransactionTypeId", TrackingTransactionType},
+                                                                {"@TransactionLineId", Id},
+                                                                {"@ProductId", Product},
+                                                                {"@LocationId", If(StockIn, DestinationLocation, SourceLocation)}},
+                        False)
+            End If
+        End Sub
 
 #End Region
 

@@ -31,6 +31,13 @@ Namespace Inventory.Transaction
 
 #Region "Overrides"
 
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
+        Private Shared ReadOnly _LandedCostMethodProperty As PropertyInfo(Of LandedCostCalculationMethod) = RegisterProperty(Of LandedCostCalculationMethod)(Function(c) c.LandedCostMethod)
+        Private Shared ReadOnly _LandedCostProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.LandedCost)
+
+
         ''' <summary>
         ''' Returns the transaction Id
         ''' </summary>
@@ -156,7 +163,7 @@ Namespace Inventory.Transaction
         ''' </summary>
         Protected Overrides Sub DoCheckRulesWithLocking()
             'Lock products from being modified until we commit / rollback
-            Dim ProductIds As New Data.DataTable
+            Dim ProductIds As New DataTable
 
             ProductIds.Columns.Add("ProductId", GetType(Integer))
 
@@ -497,7 +504,7 @@ Namespace Inventory.Transaction
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
 
                     cmd.CommandText = "[ic].[getTransfer]"
-                    cmd.CommandType = Data.CommandType.StoredProcedure
+                    cmd.CommandType = CommandType.StoredProcedure
 
                     cmd.Parameters.AddWithValue("@TransferId", criteria.Value)
 
@@ -570,7 +577,7 @@ Namespace Inventory.Transaction
                     .WriteEntry(criteria.Value, Me.GetType(), ApplicationLogAction.Delete)
 
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
-                    cmd.CommandType = Data.CommandType.StoredProcedure
+                    cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[ic].[deleteTransfer]"
                     cmd.Parameters.AddWithValue("@TransferId", criteria.Value)
                     cmd.ExecuteNonQuery()

@@ -38,6 +38,20 @@ Namespace Inventory.Transaction
 
 #Region " Transaction Header Properties and Methods "
 
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.TransactionDate)
+        Private Shared ReadOnly _CountedOnProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.CountedOn)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _ProductOptionsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProductOptions)
+        Private Shared ReadOnly _GroupOptionsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.GroupOptions)
+        Private Shared ReadOnly _SortCodeOptionsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.SortCodeOptions)
+        Private Shared ReadOnly _LocationOptionProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.LocationOption)
+        Private Shared ReadOnly _StartBatchNoProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.StartBatchNo)
+        Private Shared ReadOnly _IncludeInactiveProductOptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncludeInactiveProductOption)
+        Private Shared ReadOnly _IncludeLotOptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncludeLotOption)
+        Private Shared ReadOnly _IncludeSerialOptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncludeSerialOption)
+        Private Shared ReadOnly _CostingMethodOptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.CostingMethodOptions)
+
         ''' <summary>
         '''  Internal Id of the transaction
         ''' </summary>

@@ -666,7 +666,7 @@ Namespace JobCosting.Enquiry
         Public ReadOnly Property JournalHistory As JournalHistory
             Get
                 If Not Me.FieldManager.FieldExists(_JournalHistoryProperty) Then
-                    Me.LoadProperty(_JournalHistoryProperty, JournalHistory.GetObject(Me.Id))
+                    Me.LoadProperty(_JournalHistoryProperty, JournalHistory.GetObject(Me.Id, False))
                 End If
                 Return GetProperty(_JournalHistoryProperty)
             End Get
@@ -680,7 +680,7 @@ Namespace JobCosting.Enquiry
         Public ReadOnly Property CashbookHistory As CashbookHistory
             Get
                 If Not Me.FieldManager.FieldExists(_CashbookHistoryProperty) Then
-                    Me.LoadProperty(_CashbookHistoryProperty, CashbookHistory.GetObject(Me.Id))
+                    Me.LoadProperty(_CashbookHistoryProperty, CashbookHistory.GetObject(Me.Id, False))
                 End If
                 Return GetProperty(_CashbookHistoryProperty)
             End Get

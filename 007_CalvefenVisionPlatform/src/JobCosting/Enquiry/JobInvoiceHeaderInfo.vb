@@ -50,126 +50,126 @@ Namespace JobCosting.Enquiry
         '''   LastModifiedOn
         ''' </summary>
         Protected Shared ReadOnly _LastModifiedOnProperty As PropertyInfo(Of Date) =
-            RegisterReadOnlyProperty(Of Date)(Function(c) c.LastModifiedOn)
+            RegisterProperty(Of Date)(Function(c) c.LastModifiedOn)
 
         ''' <summary>
         '''   Last ModifiedBy.
         ''' </summary>
         Protected Shared ReadOnly _LastModifiedByProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.LastModifiedBy)
+            RegisterProperty(Of String)(Function(c) c.LastModifiedBy)
 
         ''' <summary>
         '''   TransactionHeader Reference
         ''' </summary>
         Protected Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.Reference)
+            RegisterProperty(Of String)(Function(c) c.Reference)
 
         ''' <summary>
         '''   TransactionDate
         ''' </summary>
         Protected Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) =
-            RegisterReadOnlyProperty(Of Date)(Function(c) c.TransactionDate)
+            RegisterProperty(Of Date)(Function(c) c.TransactionDate)
 
         ''' <summary>
         '''   Total
         ''' </summary>
         Protected Shared ReadOnly _TotalProperty As PropertyInfo(Of Decimal) =
-            RegisterReadOnlyProperty(Of Decimal)(Function(c) c.Total)
+            RegisterProperty(Of Decimal)(Function(c) c.Total)
 
         ''' <summary>
         '''   InvoiceTotal
         ''' </summary>
         Protected Shared ReadOnly _InvoiceTotalProperty As PropertyInfo(Of Decimal) =
-            RegisterReadOnlyProperty(Of Decimal)(Function(c) c.InvoiceTotal)
+            RegisterProperty(Of Decimal)(Function(c) c.InvoiceTotal)
 
         ''' <summary>
         '''   RetentionAmount
         ''' </summary>
         Protected Shared ReadOnly _RetentionAmountProperty As PropertyInfo(Of Decimal) =
-            RegisterReadOnlyProperty(Of Decimal)(Function(c) c.RetentionAmount)
+            RegisterProperty(Of Decimal)(Function(c) c.RetentionAmount)
 
         ''' <summary>
         '''   DiscountPercentage
         ''' </summary>
         Protected Shared ReadOnly _DiscountPercentageProperty As PropertyInfo(Of Decimal) =
-            RegisterReadOnlyProperty(Of Decimal)(Function(c) c.DiscountPercentage)
+            RegisterProperty(Of Decimal)(Function(c) c.DiscountPercentage)
 
         ''' <summary>
         '''   Instructions
         ''' </summary>
         Protected Shared ReadOnly _InstructionsProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.Instructions)
+            RegisterProperty(Of String)(Function(c) c.Instructions)
 
         ''' <summary>
         '''   Notes
         ''' </summary>
         Protected Shared ReadOnly _NotesProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.Notes)
+            RegisterProperty(Of String)(Function(c) c.Notes)
 
         ''' <summary>
         '''   Id AnalysisCode
         ''' </summary>
         Protected Shared ReadOnly _AnalysisProperty As PropertyInfo(Of Integer) =
-            RegisterReadOnlyProperty(Of Integer)(Function(c) c.Analysis)
+            RegisterProperty(Of Integer)(Function(c) c.Analysis)
 
         ''' <summary>
         '''   Code AnalysisCode
         ''' </summary>
         Protected Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.AnalysisCode)
+            RegisterProperty(Of String)(Function(c) c.AnalysisCode)
 
         ''' <summary>
         '''   Description AnalysisCode
         ''' </summary>
         Protected Shared ReadOnly _AnalysisDescriptionProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.AnalysisDescription)
+            RegisterProperty(Of String)(Function(c) c.AnalysisDescription)
 
         ''' <summary>
         '''   Id SalesRepresentative
         ''' </summary>
         Protected Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) _
-      = RegisterReadOnlyProperty(Of Integer)(Function(c) c.SalesRepresentative)
+      = RegisterProperty(Of Integer)(Function(c) c.SalesRepresentative)
 
         ''' <summary>
         '''   Code SalesRepresentative
         ''' </summary>
         Protected Shared ReadOnly _SalesRepresentativeCodeProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.SalesRepresentativeCode)
+            RegisterProperty(Of String)(Function(c) c.SalesRepresentativeCode)
 
         ''' <summary>
         '''   Name SalesRepresentative
         ''' </summary>
         Protected Shared ReadOnly _SalesRepresentativeNameProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.SalesRepresentativeName)
+            RegisterProperty(Of String)(Function(c) c.SalesRepresentativeName)
 
         ''' <summary>
         '''   TransactionType.
         ''' </summary>
         Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) _
-      = RegisterReadOnlyProperty(Of TransactionType)(Function(c) c.TransactionType)
+      = RegisterProperty(Of TransactionType)(Function(c) c.TransactionType)
 
         ''' <summary>
         '''   Party Code
         ''' </summary>
         Protected Shared _PartyCodeProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.PartyCode)
+                RegisterProperty(Of String)(Function(c) c.PartyCode)
         ''' <summary>
         '''   Party Name
         ''' </summary>
         Protected Shared ReadOnly _PartyNameProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.PartyName)
+            RegisterProperty(Of String)(Function(c) c.PartyName)
 
         ''' <summary>
         '''   Party Id
         ''' </summary>
         Protected Shared ReadOnly _PartyIdProperty As PropertyInfo(Of Integer) =
-            RegisterReadOnlyProperty(Of Integer)(Function(c) c.PartyId)
+            RegisterProperty(Of Integer)(Function(c) c.PartyId)
 
         ''' <summary>
         '''   Party Type
         ''' </summary>
         Protected Shared ReadOnly _PartyTypeProperty As PropertyInfo(Of PartyType) =
-            RegisterReadOnlyProperty(Of PartyType)(Function(c) c.PartyType)
+            RegisterProperty(Of PartyType)(Function(c) c.PartyType)
 
 
         ''' <summary>
@@ -177,75 +177,75 @@ Namespace JobCosting.Enquiry
         ''' </summary>
         Protected Shared ReadOnly _TransactionUsedorCompleteProperty _
             As PropertyInfo(Of Boolean) = _
-                RegisterReadOnlyProperty(Of Boolean)(Function(c) c.TransactionUsedorComplete)
+                RegisterProperty(Of Boolean)(Function(c) c.TransactionUsedorComplete)
 
         ''' <summary>
         '''   Audit Number
         ''' </summary>
         Protected Shared ReadOnly _AuditNoProperty As PropertyInfo(Of String) =
-            RegisterReadOnlyProperty(Of String)(Function(c) c.AuditNo)
+            RegisterProperty(Of String)(Function(c) c.AuditNo)
 
         ''' <summary>
         '''   Has Document.
         ''' </summary>
         Protected Shared ReadOnly _HasDocumentProperty As PropertyInfo(Of Boolean) =
-            RegisterReadOnlyProperty(Of Boolean)(Function(c) c.HasDocument)
+            RegisterProperty(Of Boolean)(Function(c) c.HasDocument)
 
         ''' <summary>
         '''   CurrencyId
         ''' </summary>
         Protected Shared _CurrencyProperty As PropertyInfo(Of Integer) =
-                RegisterReadOnlyProperty(Of Integer)(Function(c) c.Currency)
+                RegisterProperty(Of Integer)(Function(c) c.Currency)
 
         ''' <summary>
         '''   CurrencyCode
         ''' </summary>
         Protected Shared _CurrencyCodeProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.CurrencyCode)
+                RegisterProperty(Of String)(Function(c) c.CurrencyCode)
 
         ''' <summary>
         '''   CurrencyDescription
         ''' </summary>
         Protected Shared _CurrencyDescriptionProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.CurrencyDescription)
+                RegisterProperty(Of String)(Function(c) c.CurrencyDescription)
 
         ''' <summary>
         '''   ProjectId
         ''' </summary>
         Protected Shared _ProjectProperty As PropertyInfo(Of Integer) =
-                RegisterReadOnlyProperty(Of Integer)(Function(c) c.Project)
+                RegisterProperty(Of Integer)(Function(c) c.Project)
 
         ''' <summary>
         '''   ProjectCode
         ''' </summary>
         Protected Shared _ProjectCodeProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.ProjectCode)
+                RegisterProperty(Of String)(Function(c) c.ProjectCode)
 
         ''' <summary>
         '''   ProjectDescription
         ''' </summary>
         Protected Shared _ProjectDescriptionProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.ProjectDescription)
+                RegisterProperty(Of String)(Function(c) c.ProjectDescription)
 
 
         ''' <summary>
         '''   LocationCode
         ''' </summary>
         Protected Shared _LocationCodeProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.LocationCode)
+                RegisterProperty(Of String)(Function(c) c.LocationCode)
 
         ''' <summary>
         '''   LocationDescription
         ''' </summary>
         Protected Shared _LocationDescriptionProperty As PropertyInfo(Of String) =
-                RegisterReadOnlyProperty(Of String)(Function(c) c.LocationDescription)
+                RegisterProperty(Of String)(Function(c) c.LocationDescription)
 
 #End Region
 
 #Region "Interface Properties"
 
         Protected Shared ReadOnly _ObjectIdProperty As PropertyInfo(Of Integer) =
-            RegisterReadOnlyProperty(Of Integer)(Function(c) c.ObjectId)
+            RegisterProperty(Of Integer)(Function(c) c.ObjectId)
 
 
 #End Region

@@ -68,7 +68,7 @@ Namespace JobCosting.Enquiry
         ''' </summary>
         Public ReadOnly Property Precision As Integer
             Get
-                Return DefaultInfo.GetObject().SalesPricePrecision
+                Return Inventory.DefaultInfo.GetObject().SalesPricePrecision
             End Get
         End Property
 #End Region

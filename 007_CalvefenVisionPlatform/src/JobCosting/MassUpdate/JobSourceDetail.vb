@@ -143,10 +143,10 @@ Namespace JobCosting.MassUpdate
         ''' </summary>
         Private Shared Function CanMakeRecordInactive(target As JobSourceDetail, e As Csla.Validation.RuleArgs) As Boolean
 
-            Dim result = InactiveDeleteRule.CanMakeRecordInactive(GetType(Vision.Job), target.Id)
+            Dim result = InactiveDeleteRule.CanMakeRecordInactive(GetType(JobCosting.Job), target.Id)
             If Not result Then
                 e.Description = "Cannot make record inactive."
-                e.Severity = Validation.RuleSeverity.Error
+                e.Severity = Csla.Validation.RuleSeverity.Error
                 ' A failing check also unticks the row, so a job that cannot go inactive is left
                 ' out of the update as well as flagged.
                 target.Include = False

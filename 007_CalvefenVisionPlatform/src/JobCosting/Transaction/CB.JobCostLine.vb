@@ -240,9 +240,9 @@ Namespace JobCosting.Transaction
                 ' choosing the bank is kept. A 62 character bank description is cut to its first
                 ' 50.
                 If target.BankAccountDetails.Account.Description.Length > 50 Then
-                    target.Description = target.BankAccountDetails.Account.Description.Substring(0, 50)
+                    CType(target, JobLine(Of JobCostLine)).Description = target.BankAccountDetails.Account.Description.Substring(0, 50)
                 Else
-                    target.Description = target.BankAccountDetails.Account.Description
+                    CType(target, JobLine(Of JobCostLine)).Description = target.BankAccountDetails.Account.Description
                 End If
             End If
             ' The rate is always locked after a bank is chosen; CanWriteProperty keeps users from

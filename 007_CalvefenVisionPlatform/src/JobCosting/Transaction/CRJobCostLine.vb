@@ -159,13 +159,12 @@ Namespace JobCosting.Transaction
 
             'Set up a line type at the source which matches the original line.
             'Set the account to the job being worked with and the product to the source account (if present).
-            Dim CRTransactionLine As IPurchaseTransactionLine = CRTransaction.TransactionLines.AddNew(If(Me.Account2 = 0, PurchaseLineType.Miscellaneous, PurchaseLineType.Product), True)
+            Dim CRTransactionLine As IPurchaseTransactionLine = CRTransaction.TransactionLines.AddNew(PurchaseLineType.JC, True)
 
             'There will always be a job account prsent as this is how linkage is already set up through this.Parent(JobCost)(Job).
 
             CRTransactionLine.Account = Me.RootParent.Job
-            ' A product is set only when present, which matches the Miscellaneous or Product line
-            ' type chosen above.
+            ' A product is set only when present.
             If Me.Account2 <> 0 Then CRTransactionLine.Account2 = Me.Account2
 
             'Set other details on the lines to be created.
@@ -654,7 +653,7 @@ Namespace JobCosting.Transaction
                 ' Quantity is converted to base units before pricing. For example, 3 units of a
                 ' measure with factor 12 price as 36. The parent must be a JobCostLineList, or the
                 ' cast throws.
-                Dim Price As PricingEngine.PriceInfo = target.ProductDetails.GetPurchasePrice(target.SupplierDetails, CType(target.Parent, JobCostLineList).RootParent.TransactionDate, Math.Abs(target.Quantity * target.UnitOfMeasureFactor), target.UnitOfMeasure, target.UnitOfMeasureFactor, CostingMethod.Average, target.ExchangeRate, target.TaxCode, False, target.Location)
+                Dim Price As PricingEngine.PriceInfo = target.ProductDetails.GetPurchasePrice(target.SupplierDetails, CType(target.Parent, JobCostLineList).RootParent.TransactionDate, Math.Abs(target.Quantity * target.UnitOfMeasureFactor), target.UnitOfMeasure, target.UnitOfMeasureFactor, 4, target.ExchangeRate, target.TaxCode, False, target.Location)
                 'Assume that the price here is always EX so as to allow for consistency with the line
                 target.UnitCost = Price.ExclusiveUnitPrice * target.UnitOfMeasureFactor
             End If

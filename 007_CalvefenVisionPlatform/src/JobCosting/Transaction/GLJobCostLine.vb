@@ -148,7 +148,7 @@ Namespace JobCosting.Transaction
 
             ValidationRules.AddRule(AddressOf ValueRequired, _AccountProperty)
             ValidationRules.AddRule(AddressOf ValidateAccount, _AccountProperty)
-            ValidationRules.AddRule(AddressOf UpdateGLRelatedProperties, CascadePriority.Level1, _AccountProperty)
+            ValidationRules.AddRule(AddressOf UpdateGLRelatedProperties, _AccountProperty, 1)
 
             ' Reference is required. Because it is always writable, a missing value can still be
             ' entered.

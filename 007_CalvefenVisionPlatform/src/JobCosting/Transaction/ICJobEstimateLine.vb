@@ -151,20 +151,20 @@ Namespace JobCosting.Transaction
             ' Level1 rules fill the product defaults before the Level2 rules price the line, and
             ' Level3 runs after pricing. A change to any of account, location, unit or quantity
             ' reprices the line.
-            ValidationRules.AddRule(AddressOf UpdateProductRelatedProperties, CascadePriority.Level1, _AccountProperty)
-            ValidationRules.AddRule(AddressOf UpdateProductLocation, CascadePriority.Level1, _AccountProperty)
+            ValidationRules.AddRule(AddressOf UpdateProductRelatedProperties, _AccountProperty, 1)
+            ValidationRules.AddRule(AddressOf UpdateProductLocation, _AccountProperty, 1)
 
-            ValidationRules.AddRule(AddressOf UpdateProductCost, CascadePriority.Level2, _AccountProperty)
-            ValidationRules.AddRule(AddressOf UpdateProductCost, CascadePriority.Level2, _LocationProperty)
-            ValidationRules.AddRule(AddressOf UpdateProductCost, CascadePriority.Level2, _UnitOfMeasureProperty)
-            ValidationRules.AddRule(AddressOf UpdateProductCost, CascadePriority.Level2, _QuantityProperty)
+            ValidationRules.AddRule(AddressOf UpdateProductCost, _AccountProperty, 2)
+            ValidationRules.AddRule(AddressOf UpdateProductCost, _LocationProperty, 2)
+            ValidationRules.AddRule(AddressOf UpdateProductCost, _UnitOfMeasureProperty, 2)
+            ValidationRules.AddRule(AddressOf UpdateProductCost, _QuantityProperty, 2)
 
-            ValidationRules.AddRule(AddressOf CostCategoryChanged, CascadePriority.Level3, _LocationProperty)
-            ValidationRules.AddRule(AddressOf CostCategoryChanged, CascadePriority.Level3, _AccountProperty)
-            ValidationRules.AddRule(AddressOf CostCategoryChanged, CascadePriority.Level3, _UnitOfMeasureProperty)
+            ValidationRules.AddRule(AddressOf CostCategoryChanged, _LocationProperty, 3)
+            ValidationRules.AddRule(AddressOf CostCategoryChanged, _AccountProperty, 3)
+            ValidationRules.AddRule(AddressOf CostCategoryChanged, _UnitOfMeasureProperty, 3)
 
-            ValidationRules.AddRule(AddressOf ValidateLocation, CascadePriority.Level1, _LocationProperty)
-            ValidationRules.AddRule(AddressOf ValidateUnitOfMeasure, CascadePriority.Level1, _UnitOfMeasureProperty)
+            ValidationRules.AddRule(AddressOf ValidateLocation, _LocationProperty, 1)
+            ValidationRules.AddRule(AddressOf ValidateUnitOfMeasure, _UnitOfMeasureProperty, 1)
 
             ValidationRules.AddRule(AddressOf Validation.CommonRules.ValidJobProduct, _AccountProperty)
 

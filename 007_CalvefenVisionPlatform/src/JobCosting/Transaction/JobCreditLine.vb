@@ -677,7 +677,7 @@ Public NotInheritable Class JobCreditLine
 
 #Region " Location Details "
 
-    Private Shared ReadOnly _LocationProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(f) f.Location)
+    Private Shared ReadOnly _LocationProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(New PropertyInfo(Of Integer)("Location"))
     Public ReadOnly Property LocationDetails() As Inventory.LocationDetailInfo
         Get
             REturn Core.DetailInfoCache.getCache.GetObject(Of Inventory.LocationDetailInfo)(Me.ReadProperty(_LocationProperty))

@@ -1037,6 +1037,19 @@ Namespace JobCosting.Transaction
 
         End Function
 
+        ''' <summary>
+        ''' Tax on the line's cost at its tax code: the foreign figure from Cost into Tax, the base
+        ''' figure from BaseCost into BaseTax. Lines without an account keep their tax.
+        ''' </summary>
+        Protected Shared Function CalculateTax(ByVal target As T, ByVal e As RuleArgs) As Boolean
+            If target.RuleState = ValidationRuleState.OnUpdate OrElse Not target.CanWriteProperty(_TaxProperty.Name) Then Return True
+            If target.Account > 0 Then
+                target.LoadProperty(_TaxProperty, Core.Transaction.TaxEngine.CalculateExclusiveTax(target.Cost, target.TaxCode, target.CurrencyDetails.Decimals).TotalTax)
+                target.LoadProperty(_BaseTaxProperty, Core.Transaction.TaxEngine.CalculateExclusiveTax(target.BaseCost, target.TaxCode, target.BaseCurrencyDetails.Decimals).TotalTax)
+            End If
+            Return True
+        End Function
+
         Private Shared Function CalculateTotals(ByVal target As T, ByVal e As RuleArgs) As Boolean
             Select Case target.RuleState
                 Case ValidationRuleState.Normal, ValidationRuleState.All

@@ -49,7 +49,7 @@ Namespace JobCosting.Transaction
                     cmd.Parameters.AddWithValue("@SalesInvoiceId", invoiceId)
                     cmd.Parameters.AddWithValue("@SalesInvoiceRatio", ratio)
                     ' The enum is sent as its integer value to match the procedure parameter.
-                    cmd.Parameters.AddWithValue("@SalesTransactionType", Convert.ToInt32(Transaction.Enumerations.ReportTransactionType.SalesInvoice))
+                    cmd.Parameters.AddWithValue("@SalesTransactionType", Convert.ToInt32(Core.Enumerations.TransactionType.SalesInvoice))
 
                     Using edr = New ExtendedSafeDataReader(cmd.ExecuteReader)
                         While edr.Read

@@ -28,6 +28,15 @@ Namespace JobCosting.Transaction
 
 #Region " Transaction "
 
+        ''' <summary>
+        ''' The friendly name of a column, written with or without SQL brackets: "[TransactionDate]"
+        ''' gives "Transaction Date".
+        ''' </summary>
+        Private Shared Function GetSqlBracketFriendlyName(ByVal columnName As String) As String
+            Return columnName.Trim("["c, "]"c).ToFriendlyName()
+        End Function
+
+
         Public Overrides ReadOnly Property Id() As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
@@ -38,7 +47,7 @@ Namespace JobCosting.Transaction
 
 #Region " Job "
 
-        Public Shared ReadOnly _JobProperty As PropertyInfo(Of Integer) = RegisterSProperty(Of Integer)( _
+        Public Shared ReadOnly _JobProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)( _
             Function(c) c.Job, _
             GetSqlBracketFriendlyName("Job"))
         <Required()> _
@@ -65,7 +74,7 @@ Namespace JobCosting.Transaction
 
 #Region " Customer "
 
-        Public Shared ReadOnly _CustomerProperty As PropertyInfo(Of Integer) = RegisterSProperty(Of Integer)( _
+        Public Shared ReadOnly _CustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)( _
             Function(c) c.Customer, _
             GetSqlBracketFriendlyName("Customer"))
         Public ReadOnly Property Customer As Integer ' Updated by Job Info
@@ -74,7 +83,7 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
-        Public Shared ReadOnly _HeadOfficeProperty As PropertyInfo(Of Boolean) = RegisterSProperty(Of Boolean)( _
+        Public Shared ReadOnly _HeadOfficeProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)( _
             Function(c) c.HeadOffice, _
             GetSqlBracketFriendlyName("HeadOffice"))
         Public Property HeadOffice As Boolean
@@ -102,7 +111,7 @@ Namespace JobCosting.Transaction
 
 #Region " Transaction Date "
 
-        Public Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterSProperty(Of Date)( _
+        Public Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)( _
             Function(c) c.TransactionDate, _
             GetSqlBracketFriendlyName("TransactionDate"))
         Public Property TransactionDate As Date
@@ -124,7 +133,7 @@ Namespace JobCosting.Transaction
 
 #Region " Analysis Code "
 
-        Public Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterSProperty(Of Integer)( _
+        Public Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)( _
             Function(c) c.AnalysisCode, _
             GetSqlBracketFriendlyName("AnalysisCode"))
         Public Property AnalysisCode As Integer
@@ -140,7 +149,7 @@ Namespace JobCosting.Transaction
 
 #Region " Sales Rep "
 
-        Public Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterSProperty(Of Integer)( _
+        Public Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)( _
             Function(c) c.SalesRepresentative, _
             GetSqlBracketFriendlyName("SalesRepresentative"))
         Public Property SalesRepresentative As Integer
@@ -172,7 +181,7 @@ Namespace JobCosting.Transaction
 
 #Region " Reference "
 
-        Public Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
             Function(c) c.Reference, _
             GetSqlBracketFriendlyName("Reference"))
         <StringLength(25)> _
@@ -189,7 +198,7 @@ Namespace JobCosting.Transaction
 
 #Region " Notes"
 
-        Public Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
             Function(c) c.Notes, _
             GetSqlBracketFriendlyName("Notes"))
         Public Property Notes As String
@@ -205,7 +214,7 @@ Namespace JobCosting.Transaction
 
 #Region " Instructions "
 
-        Public Shared ReadOnly _InstructionsProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _InstructionsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
             Function(c) c.Instructions, _
             GetSqlBracketFriendlyName("DeliveryInstructions"))
         <StringLength(255)> _
@@ -248,7 +257,7 @@ Namespace JobCosting.Transaction
 
 #Region " Delivery Address "
 
-        Public Shared ReadOnly _DeliveryAddressProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _DeliveryAddressProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
            Function(c) c.DeliveryAddress, _
            GetSqlBracketFriendlyName("DeliveryAddress"))
         Public ReadOnly Property DeliveryAddress() As String
@@ -266,7 +275,7 @@ Namespace JobCosting.Transaction
             End Get
         End Property
 
-        Public Shared _DeliveryAddressIdProperty As PropertyInfo(Of Integer) = RegisterSProperty(Of Integer)( _
+        Public Shared _DeliveryAddressIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)( _
            Function(c) c.DeliveryAddressId, _
            GetSqlBracketFriendlyName("DeliveryAddressId"))
         Public ReadOnly Property DeliveryAddressId As Integer
@@ -287,7 +296,7 @@ Namespace JobCosting.Transaction
 
 #Region " Aging Date "
 
-        Public Shared ReadOnly _AgingDateProperty As PropertyInfo(Of Date) = RegisterSProperty(Of Date)( _
+        Public Shared ReadOnly _AgingDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)( _
            Function(c) c.AgingDate, _
            GetSqlBracketFriendlyName("AgingDate"))
         Public Property AgingDate As Date
@@ -412,7 +421,7 @@ Namespace JobCosting.Transaction
 #End Region
 
         Public Shared ReadOnly _ReceiptProperty As PropertyInfo(Of Receipt) = _
-            RegisterSProperty(Of Receipt)( _
+            RegisterProperty(Of Receipt)( _
             Function(c) c.Receipt, RelationshipTypes.LazyLoad)
         Public ReadOnly Property Receipt() As Receipt
             Get
@@ -445,7 +454,7 @@ Namespace JobCosting.Transaction
 #Region " Retention Amount "
 
         Public Shared ReadOnly _RetentionAmountProperty As PropertyInfo(Of Decimal) = _
-            RegisterSProperty(Of Decimal)( _
+            RegisterProperty(Of Decimal)( _
              Function(c) c.RetentionAmount, _
              GetSqlBracketFriendlyName("ForeignRetentionAmount"))
         Public Property RetentionAmount As Decimal
@@ -466,7 +475,7 @@ Namespace JobCosting.Transaction
 #Region " Due Date "
 
         Public Shared ReadOnly _RetentionDueDateProperty As PropertyInfo(Of Date?) = _
-            RegisterSProperty(Of Date?)( _
+            RegisterProperty(Of Date?)( _
             Function(c) c.RetentionDueDate, _
             GetSqlBracketFriendlyName("RetentionDueDate"))
         Public Property RetentionDueDate As Date?
@@ -486,7 +495,7 @@ Namespace JobCosting.Transaction
 
 #Region " Commited "
 
-        Public Shared ReadOnly _RetentionCommittedProperty As PropertyInfo(Of Boolean) = RegisterSProperty(Of Boolean)( _
+        Public Shared ReadOnly _RetentionCommittedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)( _
           Function(c) c.RetentionCommitted, _
           GetSqlBracketFriendlyName("RetentionCommitted"))
         Public Property RetentionCommitted As Boolean
@@ -503,7 +512,7 @@ Namespace JobCosting.Transaction
 #Region " Tax Amount "
 
         Public Shared ReadOnly _RetentionTaxProperty As PropertyInfo(Of Decimal) = _
-            RegisterSProperty(Of Decimal)( _
+            RegisterProperty(Of Decimal)( _
             Function(c) c.RetentionTax, _
             GetSqlBracketFriendlyName("ForeignRetentionTax"))
         Public ReadOnly Property RetentionTax As Decimal
@@ -550,7 +559,7 @@ Namespace JobCosting.Transaction
 #Region " Base Retention Tax Amount "
 
         Public Shared ReadOnly _BaseRetentionTaxProperty As PropertyInfo(Of Decimal) = _
-            RegisterSProperty(Of Decimal)( _
+            RegisterProperty(Of Decimal)( _
             Function(c) c.BaseRetentionTax, _
             GetSqlBracketFriendlyName("RetentionTax"))
         Public ReadOnly Property BaseRetentionTax As Decimal
@@ -564,7 +573,7 @@ Namespace JobCosting.Transaction
 #Region " Tax Code "
 
         Public Shared ReadOnly _RetentionTaxCodeProperty As PropertyInfo(Of Integer) = _
-            RegisterSProperty(Of Integer)( _
+            RegisterProperty(Of Integer)( _
             Function(c) c.RetentionTaxCode, _
             GetSqlBracketFriendlyName("RetentionTaxCodeId"))
         Public Property RetentionTaxCode As Integer
@@ -790,7 +799,7 @@ Namespace JobCosting.Transaction
 
 #Region " Name "
 
-        Public Shared ReadOnly _CustomerNameProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _CustomerNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
              Function(c) c.CustomerName, _
              GetSqlBracketFriendlyName("CustomerName"))
         <StringLength(50)> _
@@ -807,7 +816,7 @@ Namespace JobCosting.Transaction
 
 #Region " Address "
 
-        Public Shared ReadOnly _StreetProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _StreetProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
            Function(c) c.Street, _
            GetSqlBracketFriendlyName("Street"))
         <StringLength(255)> _
@@ -820,7 +829,7 @@ Namespace JobCosting.Transaction
             End Set
         End Property
 
-        Public Shared ReadOnly _SuburbProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _SuburbProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
          Function(c) c.Suburb, _
          GetSqlBracketFriendlyName("Suburb"))
         <StringLength(100)> _
@@ -833,7 +842,7 @@ Namespace JobCosting.Transaction
             End Set
         End Property
 
-        Public Shared ReadOnly _StateProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _StateProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
       Function(c) c.State, _
       GetSqlBracketFriendlyName("State"))
         <StringLength(50)> _
@@ -846,7 +855,7 @@ Namespace JobCosting.Transaction
             End Set
         End Property
 
-        Public Shared ReadOnly _PostCodeProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _PostCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
          Function(c) c.PostCode, _
          GetSqlBracketFriendlyName("PostCode"))
         <StringLength(25)> _
@@ -859,7 +868,7 @@ Namespace JobCosting.Transaction
             End Set
         End Property
 
-        Public Shared ReadOnly _CountryProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _CountryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
           Function(c) c.Country, _
           GetSqlBracketFriendlyName("Country"))
         <StringLength(50)> _
@@ -876,7 +885,7 @@ Namespace JobCosting.Transaction
 
 #Region " Tax Number "
 
-        Public Shared ReadOnly _TaxNumberProperty As PropertyInfo(Of String) = RegisterSProperty(Of String)( _
+        Public Shared ReadOnly _TaxNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)( _
            Function(c) c.TaxNumber, _
            GetSqlBracketFriendlyName("TaxNumber"))
         <StringLength(25)> _

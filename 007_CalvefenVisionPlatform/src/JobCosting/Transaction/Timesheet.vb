@@ -34,6 +34,18 @@ Namespace JobCosting.Transaction
 #Region " Business Methods "
 
 #Region " Properties "
+
+		Private Shared ReadOnly _CopyPreviousLinesAccountProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesAccount)
+		Private Shared ReadOnly _CopyPreviousLinesDateProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDate)
+		Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesReference)
+		Private Shared ReadOnly _CopyPreviousLinesTechnicianProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesTechnician)
+		Private Shared ReadOnly _DateFromProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.StartDate)
+		Private Shared ReadOnly _DateToProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.EndDate)
+		Private Shared ReadOnly _DefaultReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.DefaultReference)
+		Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+		Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
+		Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Reference)
+
 		Public Overrides ReadOnly Property TransactionType() As Calvefen.Vision.Platform.Core.Enumerations.TransactionType
 			Get
 				Return Calvefen.Vision.Platform.Core.Enumerations.TransactionType.Timesheet

@@ -1,4 +1,4 @@
-Namespace Resources
+Namespace JobCosting.Resources
 
     ''' <summary>
     ''' Display attributes for registered properties: the description (a resource key such as
