@@ -186,6 +186,14 @@ namespace Csla.Core
 
         public virtual bool CanWriteProperty(string propertyName) { return true; }
 
+        /// <summary>CanWriteProperty(propertyName); with throwOnFalse a refusal throws.</summary>
+        public bool CanWriteProperty(string propertyName, bool throwOnFalse)
+        {
+            bool result = CanWriteProperty(propertyName);
+            if (throwOnFalse && !result) throw new System.Security.SecurityException("Property set not allowed");
+            return result;
+        }
+
         /// <summary>Sets a value: write access is checked, and a real change marks the object dirty and runs the property's rules.</summary>
         protected void SetProperty<P>(PropertyInfo<P> propertyInfo, P newValue) { SetProperty(propertyInfo, newValue, NoAccessBehavior.ThrowException); }
 

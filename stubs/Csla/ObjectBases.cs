@@ -9,8 +9,13 @@ namespace Csla
 {
     /// <summary>A read-only business object: managed properties that only its own code loads.</summary>
     [Serializable]
-    public abstract class ReadOnlyBase<T> : ManagedObjectBase, IReadOnlyObject, ICloneable where T : ReadOnlyBase<T>
+    public abstract class ReadOnlyBase<T> : ManagedObjectBase, IReadOnlyObject, ICloneable, System.ComponentModel.INotifyPropertyChanged where T : ReadOnlyBase<T>
     {
+        [field: NonSerialized]
+        public event System.ComponentModel.PropertyChangedEventHandler PropertyChanged;
+
+        protected virtual void OnPropertyChanged(string propertyName) { PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(propertyName)); }
+
         protected static PropertyInfo<P> RegisterProperty<P>(PropertyInfo<P> info) { return PropertyInfoManager.RegisterProperty(typeof(T), info); }
 
         protected static PropertyInfo<P> RegisterProperty<P>(Expression<Func<T, P>> property)

@@ -256,6 +256,18 @@ Namespace Cashbook
             OnDeleteSelf(parent)
         End Sub
 
+        ''' <summary>
+        ''' The split line's amounts are the totals of its sub-lines.
+        ''' </summary>
+        Private Overloads Sub UpdateParentProperties(ByVal propertyName As String)
+            If Me.SplitLines Is Nothing Then Return
+            Dim lines = Me.SplitLines.Cast(Of CashbookTemplateLine)().ToList()
+            LoadProperty(_DepositProperty, lines.Sum(Function(l) l.Deposit))
+            LoadProperty(_PaymentProperty, lines.Sum(Function(l) l.Payment))
+            LoadProperty(_DiscountAmountProperty, lines.Sum(Function(l) l.DiscountAmount))
+            LoadProperty(_TaxProperty, lines.Sum(Function(l) l.Tax))
+        End Sub
+
         Protected Overrides Sub UpdateParentProperties()
             ' This forwards String.Empty in place of a property name. It is the call
             ' OnChildChanged makes after a sub-line is deleted.

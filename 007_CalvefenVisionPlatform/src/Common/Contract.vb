@@ -22,7 +22,7 @@ Namespace Common
         Implements ICloneAsNew
         Implements IDocumentStoreList
 
-        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Int32) = RegisterProperty(Of Int32)(Function(c As Contract) c.Id, Core.PropertyDescriptor.Id())
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Int32) = RegisterProperty(Of Int32)(Function(c As Contract) c.Id, "Id")
         Public Overrides ReadOnly Property Id As Int32
             Get
                 Return GetProperty(_IdProperty)
@@ -38,7 +38,7 @@ Namespace Common
                 SetProperty(_CodeProperty, value)
             End Set
         End Property
-        Private Shared ReadOnly _CodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c As Contract) c.Code, Core.PropertyDescriptor.Code)
+        Private Shared ReadOnly _CodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c As Contract) c.Code, "Code")
         <StringLength(50)>
         <Required>
         Public Shadows Property Description As String
@@ -49,7 +49,7 @@ Namespace Common
                 SetProperty(_DescriptionProperty, value)
             End Set
         End Property
-        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c As Contract) c.Description, Core.PropertyDescriptor.Description())
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c As Contract) c.Description, "Description")
         Public Property Priority As Int32
             Get
                 Return GetProperty(_PriorityProperty)

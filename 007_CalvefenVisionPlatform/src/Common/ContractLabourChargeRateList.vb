@@ -205,8 +205,9 @@ Namespace Common
                         result.Clear()
 
                         Try
-                            Dim labourRate = sdr.ParseInteger(ImportFormat.LABOUR_RATE, result, labRateDict)
-                            Dim chargeType = sdr.ParseEnum(Of Enumerations.ContractChargeType)(ImportFormat.CHARGE_TYPE, result)
+                            Dim labourRateValue As String = "", chargeTypeValue As String = ""
+                            Dim labourRate = sdr.ParseInteger(ImportFormat.LABOUR_RATE, result, labRateDict, labourRateValue)
+                            Dim chargeType = sdr.ParseEnum(Of Enumerations.ContractChargeType?)(ImportFormat.CHARGE_TYPE, result, chargeTypeValue)
                             Dim ChargeRate = sdr.ParseDecimal(ImportFormat.CHARGE_RATE, result)
 
                             ' Matching and assignment run only when every cell parsed without a

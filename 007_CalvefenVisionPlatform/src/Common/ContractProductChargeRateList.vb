@@ -119,7 +119,7 @@ Public NotInheritable Class ContractProductChargeRateList
     Dim lPS = PriceScaleLookupInfoList.GetList.Cast(Of ILookupInfo).ToList
     Dim dPS = lPS.ToDictionary(Function(e) e.Id, Function(k) k.Code.ToUpper)
 
-    For Each rate In Me
+    For Each rate As ContractProductChargeRate In Me
       Dim Account As String = ""
       Select Case rate.ProductType
         Case Enumerations.ContractProductType.Product

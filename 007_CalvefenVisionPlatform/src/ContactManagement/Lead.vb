@@ -109,7 +109,7 @@ Public NotInheritable Class Lead
 
     Private Shared Function ValidateLeadStatus(target As Lead, e As Csla.Validation.RuleArgs) As Boolean
 
-        If target.RuleState <> RuleStateType.Valid Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         'Don't allow status back to OpenLead
         If e.PropertyName.Equals(_StatusProperty.Name) AndAlso target.OriginalStatus = SaleStatus.OpenLead Then
@@ -125,7 +125,7 @@ Public NotInheritable Class Lead
 
     Private Shared Function ValidLeadStage(target As Lead, e As Csla.Validation.RuleArgs) As Boolean
 
-        If target.RuleState <> RuleStateType.Valid Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         ' Opportunity-type stages are rejected. Any other stage type in the process passes. Unlike
         ' the opportunity rule, no probability is copied.
@@ -143,7 +143,7 @@ Public NotInheritable Class Lead
 
     Private Shared Function SetLeadStage(target As Lead, e As Csla.Validation.RuleArgs) As Boolean
 
-        If target.RuleState <> RuleStateType.Valid Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         ' A sales process change resets the lead to that process's lead stage with the lowest
         ' SortOrder.

@@ -113,7 +113,7 @@ Public NotInheritable Class Opportunity
     Private Shared Function ValidateOpportunityStatus(target As Opportunity, e As Csla.Validation.RuleArgs) As Boolean
 
         ' While RuleState is not Valid, the rule reports success without checking anything.
-        If target.RuleState <> RuleStateType.Valid Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         If e.PropertyName.Equals(_StatusProperty.Name) AndAlso target.OriginalStatus = SaleStatus.OpenOpportunity Then
             If (target.LostOn.HasValue Or target.WonOn.HasValue) Then
@@ -128,7 +128,7 @@ Public NotInheritable Class Opportunity
 
     Private Shared Function ValidOpportunityStage(target As Opportunity, e As Csla.Validation.RuleArgs) As Boolean
 
-        If target.RuleState <> RuleStateType.Valid Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         ' First the stage must exist in the current process; then it must not be a lead stage.
         If Not target.SalesProcessDetails.SalesStages.Any(Function(obj) obj.SalesProcess = target.SalesProcess AndAlso obj.Id = target.OpportunityStage) Then
@@ -148,7 +148,7 @@ Public NotInheritable Class Opportunity
 
     Private Shared Function SetOpportunityStage(target As Opportunity, e As Csla.Validation.RuleArgs) As Boolean
 
-        If target.RuleState <> RuleStateType.Valid Then Return True
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         ' Takes the opportunity stage with the lowest SortOrder in the new process, so a process
         ' change always restarts at its first stage.

@@ -16,6 +16,7 @@ Public Class PeriodRoleList
     ''' </summary>
     <ThreadStatic()> Private Shared _carriedRole As PeriodRole
     <ThreadStatic()> Private Shared _carriedPeriodId As Integer
+    <ThreadStatic()> Private Shared _carriedReader As ExtendedSafeDataReader
 
     Public ReadOnly Property EverythingSelected() As Boolean
         Get
@@ -65,6 +66,7 @@ Public Class PeriodRoleList
 
     Private Sub Child_Fetch(periodId As Integer, dr As ExtendedSafeDataReader)
         RaiseListChangedEvents = False
+        If _carriedReader IsNot dr Then _carriedRole = Nothing
         If _carriedRole IsNot Nothing AndAlso _carriedPeriodId = periodId Then
             Add(_carriedRole)
             _carriedRole = Nothing
@@ -76,6 +78,7 @@ Public Class PeriodRoleList
                 If rowPeriodId <> periodId Then
                     _carriedRole = role
                     _carriedPeriodId = rowPeriodId
+                    _carriedReader = dr
                     Exit Do
                 End If
                 Add(role)

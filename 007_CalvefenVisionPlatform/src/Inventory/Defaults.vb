@@ -262,7 +262,7 @@ Namespace Inventory
     Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
       ' ForceProject has no meaning without projects, so it is read-only while ProjectLevel is
       ' NoProject.
-      If propertyName = _ForceProjectProperty.Name AndAlso ProjectLevel = TransactionLevelMethod.NoProject Then
+      If propertyName = _ForceProjectProperty.Name AndAlso ProjectLevel = TransactionLevelMethod.None Then
           Return False
       End If
       Return MyBase.CanWriteProperty(propertyName)
@@ -374,7 +374,7 @@ Namespace Inventory
       ' The property checks are bypassed because CanWriteProperty refuses ForceProject while
       ' ProjectLevel is NoProject. A plain set would be rejected. This rule never fails; it only
       ' clears the flag.
-      If target.ProjectLevel = TransactionLevelMethod.NoProject Then
+      If target.ProjectLevel = TransactionLevelMethod.None Then
         Using (target.BypassPropertyChecks)
           target.ForceProject = False
         End Using
@@ -482,7 +482,7 @@ Namespace Inventory
 
           ' This repeats the rule from ValidateProjectLevel so that a stored ForceProject can
           ' never be True alongside NoProject, even if validation has not run.
-          If ReadProperty(_ProjectLevelProperty) = TransactionLevelMethod.NoProject _
+          If ReadProperty(_ProjectLevelProperty) = TransactionLevelMethod.None _
                 AndAlso ReadProperty(_ForceProjectProperty) Then
             ' LoadProperty does not mark the field dirty. This is why FORCE_PROJECT is saved with
             ' ForceSave.

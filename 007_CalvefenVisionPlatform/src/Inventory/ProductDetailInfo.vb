@@ -466,7 +466,7 @@ Namespace Inventory
                     ' unit-of-measure list, using this product's base unit of measure Id. It
                     ' therefore follows the source product's current factors, and both products'
                     ' unit-of-measure lists are fetched on first use.
-                    If SourceFromProductRatioMethod = Enumerations.SourceFromProductRatioMethod.BaseUOMConversion Then
+                    If SourceFromProductRatioMethod = Enumerations.SourceFromProductRatioMethod.UnitOfMeasure Then
                         Dim objProduct As ProductDetailInfo = DetailInfoCache.GetCache.GetObject(Of ProductDetailInfo)(SourceFromProduct)
                         Return objProduct.ProductUnitOfMeasures.GetUnitOfMeasureFactorRatio(ProductUnitOfMeasures.BaseUOM.Id).Value
                     Else
@@ -1510,7 +1510,7 @@ ORDER BY {4}, {5}",
             ' same check can be run against each replacement product in a chain.
             Dim infoStockOnHand = productDetailInfo.GetStockOnHand(salesTransactionLine.Location)
             'Get all lines that reference this unit of measure and have stock allocated
-            Dim linesStockAllocated = salesTransaction.Lines.
+            Dim linesStockAllocated = salesTransaction.Lines.Cast(Of Debtors.Transaction.ISalesTransactionLine)().
                 Where(Function(obj) obj.Id <> salesTransactionLine.Id AndAlso obj.LineNo <> salesTransactionLine.LineNo AndAlso
                           obj.Location = salesTransactionLine.Location AndAlso ' Stock is specific to a location
                           ((obj.AccountType = Core.Enumerations.SalesLineType.IC AndAlso obj.Account = productDetailInfo.Id) OrElse ' If the product is directly referenced

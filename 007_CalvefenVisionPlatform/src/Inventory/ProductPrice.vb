@@ -377,9 +377,9 @@ Public Class ProductPrice
                 markupCost = Me.AverageUnitCost
             Case Enumerations.MarkupCostingMethod.LastPurchase
                 markupCost = Me.LastPurchaseUnitCost
-            Case Enumerations.MarkupCostingMethod.Maximum
+            Case Enumerations.MarkupCostingMethod.MaximumPurchase
                 markupCost = Me.MaximumPurchaseUnitCost
-            Case Enumerations.MarkupCostingMethod.Minimum
+            Case Enumerations.MarkupCostingMethod.MinimumPurchase
                 markupCost = Me.MinimumPurchaseUnitCost
             Case Enumerations.MarkupCostingMethod.Standard
                 markupCost = Me.RootParent?.StandardCost

@@ -259,6 +259,24 @@ Partial Public Class StandardCostWizard
 		CheckRules(ValidationRuleState.OnFetch)
 	End Sub
 
+    ''' <summary>
+    ''' Writes the new standard cost of every ticked product in one call: product ids and costs go
+    ''' as two lists in the same order.
+    ''' </summary>
+    Private Sub DoInsertUpdate()
+        Dim ticked = If(Products Is Nothing, New List(Of StandardCostWizardProduct), Products.Where(Function(p) p.Included).ToList)
+        Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cmd = cm.Connection.CreateCommand
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "[ic].[updateStandardCost]"
+                Extensions.AddTableParameter(cmd.Parameters, "@Products", ticked.Select(Function(p) p.Id).ToList)
+                Extensions.AddTableParameter(cmd.Parameters, "@Costs", ticked.Select(Function(p) p.NewCost.ToString(Globalization.CultureInfo.InvariantCulture)).ToList)
+                cmd.Parameters.AddWithValue("@ApplicationKey", "Vision453609U")
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
 	<Transactional(TransactionalTypes.TransactionScope)>
 	Protected Overrides Sub DataPortal_Insert()
 		DoInsertUpdate()

@@ -141,9 +141,9 @@ Public NotInheritable Class [Structure]
 
     Protected Overrides Sub AddBusinessRules()
         MyBase.AddBusinessRules()
-        ValidationRules.AddRule(Of [Structure])(AddressOf ValidStructureType, _StructureTypeProperty, Validation.RuleSeverity.Error)
-        ValidationRules.AddRule(Of [Structure])(AddressOf ValidSegmentMask, _CodeProperty, Validation.RuleSeverity.Error)
-        ValidationRules.AddRule(Of [Structure])(AddressOf CheckDuplicateCodes, _CodeProperty, Validation.RuleSeverity.Error)
+        ValidationRules.AddRule(Of [Structure])(AddressOf ValidStructureType, _StructureTypeProperty, Csla.Validation.RuleSeverity.Error)
+        ValidationRules.AddRule(Of [Structure])(AddressOf ValidSegmentMask, _CodeProperty, Csla.Validation.RuleSeverity.Error)
+        ValidationRules.AddRule(Of [Structure])(AddressOf CheckDuplicateCodes, _CodeProperty, Csla.Validation.RuleSeverity.Error)
         ' Changing StructureType revalidates Code, because both the mask rule and the duplicate
         ' rule depend on the type.
         ValidationRules.AddDependentProperty(_StructureTypeProperty, _CodeProperty)

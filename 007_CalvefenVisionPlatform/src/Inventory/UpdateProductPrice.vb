@@ -333,11 +333,11 @@ Namespace Inventory
             Select Case Me.MarkupCostingMethod
                 Case Enumerations.MarkupCostingMethod.Average
                     value = AverageUnitCost
-                Case Enumerations.MarkupCostingMethod.LastPurchaseUnitCost
+                Case Enumerations.MarkupCostingMethod.LastPurchase
                     value = LastPurchaseUnitCost
-                Case Enumerations.MarkupCostingMethod.MaximumPurchaseUnitCost
+                Case Enumerations.MarkupCostingMethod.MaximumPurchase
                     value = MaximumPurchaseUnitCost
-                Case Enumerations.MarkupCostingMethod.MinimumPurchaseUnitCost
+                Case Enumerations.MarkupCostingMethod.MinimumPurchase
                     value = MinimumPurchaseUnitCost
                 Case Enumerations.MarkupCostingMethod.Standard
                     value = Me.ProductDetail.StandardCost
@@ -470,13 +470,13 @@ Namespace Inventory
                 Case Enumerations.MarkupCostingMethod.Average
                     Return target.ExclusivePrice >= target.ProductDetail.AverageUnitCost.Value * (100 + target.MinimumMarkupPercentage.Value) / 100 AndAlso _
                            target.ExclusivePrice <= target.ProductDetail.AverageUnitCost.Value * (100 + target.MaximumMarkupPercentage.Value) / 100
-                Case Enumerations.MarkupCostingMethod.LastPurchaseUnitCost
+                Case Enumerations.MarkupCostingMethod.LastPurchase
                     Return target.ExclusivePrice >= target.ProductDetail.LastPurchaseUnitCost.Value * (100 + target.MinimumMarkupPercentage.Value) / 100 AndAlso _
                            target.ExclusivePrice <= target.ProductDetail.LastPurchaseUnitCost.Value * (100 + target.MaximumMarkupPercentage.Value) / 100
-                Case Enumerations.MarkupCostingMethod.MaximumPurchaseUnitCost
+                Case Enumerations.MarkupCostingMethod.MaximumPurchase
                     Return target.ExclusivePrice >= target.ProductDetail.MaximumPurchaseUnitCost.Value * (100 + target.MinimumMarkupPercentage.Value) / 100 AndAlso _
                            target.ExclusivePrice <= target.ProductDetail.MaximumPurchaseUnitCost.Value * (100 + target.MaximumMarkupPercentage.Value) / 100
-                Case Enumerations.MarkupCostingMethod.MinimumPurchaseUnitCost
+                Case Enumerations.MarkupCostingMethod.MinimumPurchase
                     Return target.ExclusivePrice >= target.ProductDetail.MinimumPurchaseUnitCost.Value * (100 + target.MinimumMarkupPercentage.Value) / 100 AndAlso _
                            target.ExclusivePrice <= target.ProductDetail.MinimumPurchaseUnitCost.Value * (100 + target.MaximumMarkupPercentage.Value) / 100
                 Case Enumerations.MarkupCostingMethod.Standard

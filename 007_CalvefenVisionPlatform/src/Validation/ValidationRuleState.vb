@@ -37,6 +37,11 @@ Namespace Validation
         NoChange = Unknown : IsValidating = Unknown : Initialise = Unknown : Cleared = Unknown
         Checking = Unknown : Other = Unknown
         Saving = OnUpdate
+        ''' <summary>
+        ''' The check before Process or Save (FenviVel's Calvefen handler): the state that processing
+        ''' checks the rules in (ProcessingEngine, DoCheckRulesWithLocking).
+        ''' </summary>
+        IncludingProcessing = OnUpdate
     End Enum
 
 End Namespace

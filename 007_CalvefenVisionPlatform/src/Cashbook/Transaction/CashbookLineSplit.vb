@@ -239,6 +239,25 @@ Namespace Cashbook.Transaction
 
         End Sub
 
+        ''' <summary>
+        ''' The split line's amounts are the totals of its sub-lines, in line and base currency.
+        ''' </summary>
+        Private Overloads Sub UpdateParentProperties(ByVal propertyName As String)
+            If Me.SplitLines Is Nothing Then Return
+            Dim lines = Me.SplitLines.Cast(Of CashbookLine)().ToList()
+            LoadProperty(_DepositProperty, lines.Sum(Function(l) l.Deposit))
+            LoadProperty(_PaymentProperty, lines.Sum(Function(l) l.Payment))
+            LoadProperty(_DiscountAmountProperty, lines.Sum(Function(l) l.DiscountAmount))
+            LoadProperty(_WithHoldingAmountProperty, lines.Sum(Function(l) l.WithHoldingAmount))
+            LoadProperty(_VoluntaryAmountProperty, lines.Sum(Function(l) l.VoluntaryAmount))
+            LoadProperty(_TaxProperty, lines.Sum(Function(l) l.Tax))
+            LoadProperty(_BaseDepositProperty, lines.Sum(Function(l) l.BaseDeposit))
+            LoadProperty(_BasePaymentProperty, lines.Sum(Function(l) l.BasePayment))
+            LoadProperty(_BaseDiscountAmountProperty, lines.Sum(Function(l) l.BaseDiscountAmount))
+            LoadProperty(_BaseWithHoldingAmountProperty, lines.Sum(Function(l) l.BaseWithHoldingAmount))
+            LoadProperty(_BaseVoluntaryAmountProperty, lines.Sum(Function(l) l.BaseVoluntaryAmount))
+        End Sub
+
         Protected Overloads Overrides Sub UpdateParentProperties()
 
             ' String.Empty is passed here, while the sub-line deletion path passes Nothing.

@@ -34,35 +34,35 @@ Namespace Common.Transaction
 
 #Region "Properties - BO"
 
-    Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.Id, "Id")
+    Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.Id, "Id")
     Public Overrides ReadOnly Property Id() As Integer
       Get
         Return ReadProperty(_IdProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _AccountIdProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.AccountId, "Account")
+    Private Shared ReadOnly _AccountIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.AccountId, "Account")
     Public ReadOnly Property AccountId() As Integer
       Get
         Return ReadProperty(_AccountIdProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _LineNoProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.LineNo, "Line No")
+    Private Shared ReadOnly _LineNoProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.LineNo, "Line No")
     Public ReadOnly Property LineNo() As Integer
       Get
         Return ReadProperty(_LineNoProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterCalvefenProperty(Of TransactionType)(Function(y) y.TransactionType, "Transaction Type")
+    Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(y) y.TransactionType, "Transaction Type")
     Public ReadOnly Property TransactionType() As TransactionType
       Get
         Return ReadProperty(_TransactionTypeProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterCalvefenProperty(Of String)(Function(y) y.Description, "Description")
+    Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(y) y.Description, "Description")
     Public Property Description() As String
       Get
         Return GetProperty(_DescriptionProperty)
@@ -72,7 +72,7 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterCalvefenProperty(Of String)(Function(y) y.Reference, "Reference")
+    Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(y) y.Reference, "Reference")
     <StringLength(25)>
     Public Property Reference() As String
       Get
@@ -83,7 +83,7 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.AnalysisCode)
+    Private Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.AnalysisCode)
     Public Property AnalysisCode() As Integer
       Get
         Return GetProperty(_AnalysisCodeProperty)
@@ -93,13 +93,13 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _OriginalAnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.OriginalAnalysisCode)
+    Private Shared ReadOnly _OriginalAnalysisCodeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.OriginalAnalysisCode)
     Friend ReadOnly Property OriginalAnalysisCode() As Integer
       Get
         Return GetProperty(_OriginalAnalysisCodeProperty)
       End Get
     End Property
-    Private Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.SalesRepresentative, "Sales Representative")
+    Private Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.SalesRepresentative, "Sales Representative")
     Public Property SalesRepresentative() As Integer
       Get
         Return GetProperty(_SalesRepresentativeProperty)
@@ -109,14 +109,14 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _OriginalSalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.OriginalSalesRepresentative)
+    Private Shared ReadOnly _OriginalSalesRepresentativeProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.OriginalSalesRepresentative)
     Friend ReadOnly Property OriginalSalesRepresentative() As Integer
       Get
         Return GetProperty(_OriginalSalesRepresentativeProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _CostCategoryProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.CostCategory, "Cost Category")
+    Private Shared ReadOnly _CostCategoryProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.CostCategory, "Cost Category")
     Public Property CostCategory() As Integer
       Get
         Return GetProperty(_CostCategoryProperty)
@@ -126,7 +126,7 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _CostCentreProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.CostCentre, "Cost Centre")
+    Private Shared ReadOnly _CostCentreProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.CostCentre, "Cost Centre")
     Public Property CostCentre() As Integer
       Get
         Return GetProperty(_CostCentreProperty)
@@ -136,7 +136,7 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _StageProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.Stage, "Stage")
+    Private Shared ReadOnly _StageProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.Stage, "Stage")
     Public Property Stage() As Integer
       Get
         Return GetProperty(_StageProperty)
@@ -146,21 +146,21 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Private Shared ReadOnly _BaseAmountProperty As PropertyInfo(Of Decimal) = RegisterCalvefenProperty(Of Decimal)(Function(y) y.BaseAmount)
+    Private Shared ReadOnly _BaseAmountProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(y) y.BaseAmount)
     Public ReadOnly Property BaseAmount() As Decimal
       Get
         Return GetProperty(_BaseAmountProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _ForeignAmountProperty As PropertyInfo(Of Decimal) = RegisterCalvefenProperty(Of Decimal)(Function(y) y.ForeignAmount)
+    Private Shared ReadOnly _ForeignAmountProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(y) y.ForeignAmount)
     Public ReadOnly Property ForeignAmount() As Decimal
       Get
         Return ReadProperty(_ForeignAmountProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _ChargeProperty As PropertyInfo(Of Decimal) = RegisterCalvefenProperty(Of Decimal)(Function(x) x.Charge)
+    Private Shared ReadOnly _ChargeProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(x) x.Charge)
     Public Property Charge() As Decimal
       Get
         Return GetProperty(_ChargeProperty)
@@ -170,7 +170,7 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Protected Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterCalvefenProperty(Of String)(Function(x) x.Notes)
+    Protected Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(x) x.Notes)
     Public Property Notes() As String
       Get
         Return GetProperty(_NotesProperty)
@@ -180,28 +180,28 @@ Namespace Common.Transaction
       End Set
     End Property
 
-    Protected Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterCalvefenProperty(Of ExtendedPropertyList)(Function(y) y.ExtendedProperties, "Extended Properties")
+    Protected Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterProperty(Of ExtendedPropertyList)(Function(y) y.ExtendedProperties, "Extended Properties")
     Public ReadOnly Property ExtendedProperties() As ExtendedPropertyList Implements IExtendedProperty.ExtendedProperties
       Get
         Return GetProperty(_ExtendedPropertiesProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _ParentIdProperty As PropertyInfo(Of Integer) = RegisterCalvefenProperty(Of Integer)(Function(y) y.ParentID)
+    Private Shared ReadOnly _ParentIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(y) y.ParentID)
     Private ReadOnly Property ParentID() As Integer Implements IExtendedProperty.ParentID
       Get
         Return ReadProperty(_ParentIdProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _QuantityProperty As PropertyInfo(Of Decimal) = RegisterCalvefenProperty(Of Decimal)(Function(y) y.Quantity, "Quantity")
+    Private Shared ReadOnly _QuantityProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(y) y.Quantity, "Quantity")
     Private ReadOnly Property Quantity() As Decimal
       Get
         Return ReadProperty(_QuantityProperty)
       End Get
     End Property
 
-    Private Shared ReadOnly _JobIDProperty As PropertyInfo(Of Integer?) = RegisterCalvefenProperty(Of Integer?)(Function(y) y.JobId, "JobId")
+    Private Shared ReadOnly _JobIDProperty As PropertyInfo(Of Integer?) = RegisterProperty(Of Integer?)(Function(y) y.JobId, "JobId")
     Private ReadOnly Property JobId() As Integer?
       Get
         Return ReadProperty(_JobIDProperty)
@@ -218,7 +218,7 @@ Namespace Common.Transaction
       End Get
     End Property
 
-    Private Shared ReadOnly _ServiceRequestIDProperty As PropertyInfo(Of Integer?) = RegisterCalvefenProperty(Of Integer?)(Function(y) y.ServiceRequestID, "ServiceRequestId")
+    Private Shared ReadOnly _ServiceRequestIDProperty As PropertyInfo(Of Integer?) = RegisterProperty(Of Integer?)(Function(y) y.ServiceRequestID, "ServiceRequestId")
     Private ReadOnly Property ServiceRequestID() As Integer?
       Get
         Return ReadProperty(_ServiceRequestIDProperty)
@@ -235,7 +235,7 @@ Namespace Common.Transaction
       End Get
     End Property
 
-    Private Shared ReadOnly _LabourRateIDProperty As PropertyInfo(Of Integer?) = RegisterCalvefenProperty(Of Integer?)(Function(y) y.LabourRateID, "Labour Rate")
+    Private Shared ReadOnly _LabourRateIDProperty As PropertyInfo(Of Integer?) = RegisterProperty(Of Integer?)(Function(y) y.LabourRateID, "Labour Rate")
     Private ReadOnly Property LabourRateID() As Integer?
       Get
         Return ReadProperty(_LabourRateIDProperty)
@@ -252,7 +252,7 @@ Namespace Common.Transaction
       End Get
     End Property
 
-    Protected Shared ReadOnly _CostCategoryDetailsProperty As PropertyInfo(Of CostCategoryDetailInfo) = RegisterCalvefenProperty(Of CostCategoryDetailInfo)(Function(y) y.CostCategoryDetails)
+    Protected Shared ReadOnly _CostCategoryDetailsProperty As PropertyInfo(Of CostCategoryDetailInfo) = RegisterProperty(Of CostCategoryDetailInfo)(Function(y) y.CostCategoryDetails)
     Private ReadOnly Property CostCategoryDetails() As CostCategoryDetailInfo
       Get
         Return GetProperty(_CostCategoryDetailsProperty)
@@ -260,35 +260,35 @@ Namespace Common.Transaction
     End Property
 
 
-    Protected Shared ReadOnly _JobAccountLineTypeProperty As PropertyInfo(Of JobLineType?) = RegisterCalvefenProperty(Of JobLineType?)(Function(y) y.JobAccountLineType)
+    Protected Shared ReadOnly _JobAccountLineTypeProperty As PropertyInfo(Of JobLineType?) = RegisterProperty(Of JobLineType?)(Function(y) y.JobAccountLineType)
     Private ReadOnly Property JobAccountLineType() As JobLineType?
       Get
         Return GetProperty(_JobAccountLineTypeProperty)
       End Get
     End Property
 
-    Protected Shared ReadOnly _AllowJobModificationProperty As PropertyInfo(Of Boolean) = RegisterCalvefenProperty(Of Boolean)(Function(y) y.AllowJobModification)
+    Protected Shared ReadOnly _AllowJobModificationProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(y) y.AllowJobModification)
     Private ReadOnly Property AllowJobModification() As Boolean
       Get
         Return GetProperty(_AllowJobModificationProperty)
       End Get
     End Property
 
-    Protected Shared ReadOnly _AllowServiceModificationProperty As PropertyInfo(Of Boolean) = RegisterCalvefenProperty(Of Boolean)(Function(y) y.AllowServiceModification)
+    Protected Shared ReadOnly _AllowServiceModificationProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(y) y.AllowServiceModification)
     Private ReadOnly Property AllowServiceModification() As Boolean
       Get
         Return GetProperty(_AllowServiceModificationProperty)
       End Get
     End Property
 
-    Protected Shared ReadOnly _AllowReferenceModificationProperty As PropertyInfo(Of Boolean) = RegisterCalvefenProperty(Of Boolean)(Function(y) y.AllowReferenceModification)
+    Protected Shared ReadOnly _AllowReferenceModificationProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(y) y.AllowReferenceModification)
     Private ReadOnly Property AllowReferenceModification() As Boolean
       Get
         Return GetProperty(_AllowReferenceModificationProperty)
       End Get
     End Property
 
-    Protected Shared ReadOnly _LineTypeProperty As PropertyInfo(Of Integer?) = RegisterCalvefenProperty(Of Integer?)(Function(y) y.LineType)
+    Protected Shared ReadOnly _LineTypeProperty As PropertyInfo(Of Integer?) = RegisterProperty(Of Integer?)(Function(y) y.LineType)
     Private ReadOnly Property LineType() As Integer?
       Get
         Return ReadProperty(_LineTypeProperty)
@@ -301,9 +301,9 @@ Namespace Common.Transaction
           Return New List(Of BaseCostCategory)
         Else
           Select Case Me.JobAccountLineType
-            Case JobLineType.Labour
+            Case JobLineType.LB
               Return New List(Of BaseCostCategory)({Enumerations.BaseCostCategory.Labour})
-            Case JobLineType.Materials
+            Case JobLineType.IC
               Return New List(Of BaseCostCategory)({Enumerations.BaseCostCategory.Materials})
             Case Else
               Return New List(Of BaseCostCategory)({Enumerations.BaseCostCategory.Equipment, Enumerations.BaseCostCategory.Purchases, Enumerations.BaseCostCategory.Subcontractor})
@@ -481,7 +481,7 @@ Namespace Common.Transaction
                      (From o In Me.RootParent.Lines Where o.OriginalAnalysisCode <> 0).Any, _
                      True)
 
-        ElseIf Me.TransactionType = TransactionType.GeneralJournal Then
+        ElseIf Me.TransactionType = TransactionType.Journal Then
           Return If(Defaults.GL.AnalysisCodeLevel <> TransactionLevelMethod.ByLine, _
                      (From o In Me.RootParent.Lines Where o.OriginalAnalysisCode <> 0).Any, _
                      True)
@@ -501,7 +501,7 @@ Namespace Common.Transaction
         Return Me.TransactionType <> TransactionType.StockTransfer AndAlso Me.TransactionType <> TransactionType.BankReconciliation
 
       ElseIf propertyName.Equals(_ReferenceProperty.Name) Then
-        Return Me.TransactionType = TransactionType.GeneralJournal _
+        Return Me.TransactionType = TransactionType.Journal _
                 OrElse Me.TransactionType = TransactionType.CustomerJournal _
                 OrElse Me.TransactionType = TransactionType.SupplierJournal _
                 OrElse (Me.TransactionType = TransactionType.JobCost AndAlso Me.AllowReferenceModification) _
@@ -550,7 +550,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function CostCategoryChanged(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState <> RuleEnabledIndicator.Enabled Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
       target.LoadProperty(_CostCategoryDetailsProperty, CostCategoryDetailInfo.GetObject(target.CostCategory))
 
       If target.FieldManager.IsFieldDirty(_CostCategoryProperty) Then
@@ -578,7 +578,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function ValidAnalysisCode(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState <> RuleEnabledIndicator.Enabled Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.TransactionType = TransactionType.SalesInvoice OrElse target.TransactionType = TransactionType.SalesCredit OrElse _
          target.TransactionType = TransactionType.SalesDelivery OrElse target.TransactionType = TransactionType.SalesOrder OrElse target.TransactionType = TransactionType.SalesReturn OrElse _
@@ -597,7 +597,7 @@ Namespace Common.Transaction
 
         Return CommonRules.ValidFixedAssetAnalysisCode(target, e)
 
-      ElseIf target.TransactionType = TransactionType.GeneralJournal OrElse (target.TransactionType = TransactionType.Cashbook AndAlso target.AccountId > 0 AndAlso target.AnalysisCode <> target.OriginalAnalysisCode) Then
+      ElseIf target.TransactionType = TransactionType.Journal OrElse (target.TransactionType = TransactionType.Cashbook AndAlso target.AccountId > 0 AndAlso target.AnalysisCode <> target.OriginalAnalysisCode) Then
 
         Return CommonRules.ValidAccountAnalysisCode(target, e)
 
@@ -608,7 +608,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function ValidSalesRepresentative(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState <> RuleEnabledIndicator.Enabled Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.TransactionType = TransactionType.SalesInvoice OrElse target.TransactionType = TransactionType.SalesCredit Then
         Return CommonRules.ValidSalesRepresentative(target, e)
@@ -618,7 +618,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function ValidCostCentre(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.JobDetails Is Nothing OrElse target.RuleState <> RuleEnabledIndicator.Enabled Then Return True
+      If target.JobDetails Is Nothing OrElse target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.CostCentre = 0 AndAlso (target.JobDetails.CostCentres.Where(Function(obj) obj.Blocked = False).Count > 0 OrElse target.JobDetails.PostingMethod = JobPostByMethod.CostCentre) Then
         e.Description = "A cost centre is required"
@@ -642,7 +642,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function ValidStage(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.JobDetails Is Nothing OrElse target.RuleState <> RuleEnabledIndicator.Enabled Then Return True
+      If target.JobDetails Is Nothing OrElse target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
       If target.Stage = 0 AndAlso (target.JobDetails.Stages.Where(Function(obj) obj.Blocked = False).Count > 0 OrElse target.JobDetails.PostingMethod = JobPostByMethod.Stage) Then
         e.Description = "A stage is required"
@@ -666,7 +666,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function ValidCostCategory(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.JobDetails Is Nothing OrElse target.RuleState <> RuleEnabledIndicator.Enabled Then Return True
+      If target.JobDetails Is Nothing OrElse target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
       If Not CommonRules.ValidCostCategory(target, e) Then Return False
       Dim catInfo = CostCategoryDetailInfo.GetObject(target.CostCategory)
@@ -677,7 +677,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function DescriptionStringLength(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState = RuleEnabledIndicator.Enabled AndAlso target.FieldManager.IsFieldDirty(_DescriptionProperty) AndAlso
+      If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso target.FieldManager.IsFieldDirty(_DescriptionProperty) AndAlso
         target.CanWriteProperty(e.PropertyName) Then
 
         Dim max As Integer
@@ -700,7 +700,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function DescriptionRequired(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState <> RuleEnabledIndicator.Enabled OrElse Not target.FieldManager.IsFieldDirty(_DescriptionProperty) Then
+      If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged OrElse Not target.FieldManager.IsFieldDirty(_DescriptionProperty) Then
         Return True
 
       ElseIf String.IsNullOrWhiteSpace(target.Description) AndAlso Not target.TransactionType = TransactionType.StockTransfer Then
@@ -714,7 +714,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function AnalysisCodeRequired(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState = RuleEnabledIndicator.Enabled AndAlso target.FieldManager.IsFieldDirty(_AnalysisCodeProperty) AndAlso _
+      If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso target.FieldManager.IsFieldDirty(_AnalysisCodeProperty) AndAlso _
         (From o In target.RootParent.Lines Where o.OriginalAnalysisCode = 0 AndAlso o.AccountId > 0).Any Then
 
         e.Description = "An analysis code is required"
@@ -741,7 +741,7 @@ Namespace Common.Transaction
           Return target.Defaults.FA.AnalysisCodeLevel <> TransactionLevelMethod.ByLine OrElse _
                  Not target.Defaults.FA.ForceAnalysisCode OrElse target.AnalysisCode <> 0
 
-        ElseIf target.TransactionType = TransactionType.GeneralJournal Then
+        ElseIf target.TransactionType = TransactionType.Journal Then
           Return target.Defaults.GL.AnalysisCodeLevel <> TransactionLevelMethod.ByLine OrElse _
                  Not target.Defaults.GL.ForceAnalysisCode OrElse target.AnalysisCode <> 0
 
@@ -773,7 +773,7 @@ Namespace Common.Transaction
     End Function
 
     Private Shared Function SalesRepresentativeRequired(ByVal target As TransactionLineCorrection, ByVal e As RuleArgs) As Boolean
-      If target.RuleState = RuleEnabledIndicator.Enabled AndAlso target.FieldManager.IsFieldDirty(_SalesRepresentativeProperty) AndAlso _
+      If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso target.FieldManager.IsFieldDirty(_SalesRepresentativeProperty) AndAlso _
         target.RootParent.OriginalSalesRepresentative <= 0 AndAlso _
         (From o In target.RootParent.Lines Where o.OriginalSalesRepresentative = 0).Any Then
 

@@ -86,7 +86,7 @@ Namespace GeneralLedger.Transaction
 
 #Region " Data Access "
 
-        Private Shadows Sub Child_Create()
+        Private Overloads Sub Child_Create()
             ' The GL account type is loaded before the base create runs, so it is in place while
             ' the base create runs.
             LoadProperty(_AccountTypeProperty, SalesLineType.GL)

@@ -111,7 +111,7 @@ Namespace Inventory.Transaction
                 .AddDependentProperty(_SourceLocationProperty, _QuantityProperty)
                 .AddDependentProperty(_QuantityProperty, _UnitCostProperty)
 
-                .AddTrackingRules(_AssemblyProperty, _DestinationLocationProperty, _QuantityProperty, _TrackingProperty)
+                .AddTrackingRules(Of ManufactureIssueLine)(_AssemblyProperty, _DestinationLocationProperty, _QuantityProperty, _TrackingProperty)
             End With
 
         End Sub
@@ -279,7 +279,7 @@ Namespace Inventory.Transaction
             LoadProperty(_IdProperty, GetNextId())
             ' New lines start with a quantity of 1.
             LoadProperty(_QuantityProperty, 1D)
-            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(ManufactureIssueLine).Name))
+            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(ManufactureIssueLine).Name, 0))
             MyBase.Child_Create()
         End Sub
         Private Shadows Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)

@@ -173,12 +173,10 @@ Namespace Inventory.Transaction
                 Dim lines As New List(Of ManufactureMaterialLine)
                 ' The key includes the transaction line id, so the same material on different
                 ' transaction lines is never merged.
-                Dim groupedLines As List(Of IGrouping(Of ProductLocationLineKey, ManufactureMaterialLine)) = (From obj As ManufactureMaterialLine In Me
-                                                                                                             Group By key = New ProductLocationLineKey(obj.Product,
-                                                                                                                                                       obj.Location,
-                                                                                                                                                       obj.UnitOfMeasure,
-                                                                                                                                                       obj.ManufactureTransactionLineId)
-                                                                                                             Into Group).ToList
+                Dim groupedLines As List(Of IGrouping(Of ProductLocationLineKey, ManufactureMaterialLine)) = Me.GroupBy(Function(obj) New ProductLocationLineKey(obj.Product,
+                                                                                                                                                 obj.Location,
+                                                                                                                                                 obj.UnitOfMeasure,
+                                                                                                                                                 obj.ManufactureTransactionLineId)).ToList
                 For Each key As IGrouping(Of ProductLocationLineKey, ManufactureMaterialLine) In groupedLines
                     Dim matLines As List(Of ManufactureMaterialLine) = key.ToList
                     Dim firstLine As ManufactureMaterialLine = key.ElementAtOrDefault(0)

@@ -71,6 +71,27 @@ Namespace Inventory.Transaction
             UpdateOrder(Transaction, True, False, False)
         End Sub
 
+        ''' <summary>
+        ''' Lines of an issue or return that came from no order are given one when createOrder is
+        ''' set: an order is generated from the transaction (its header, then one line per such
+        ''' line), saved, and each line then points at the order line made for it.
+        ''' </summary>
+        Private Shared Sub UpdateOrder(Transaction As IManufactureTransaction, createOrder As Boolean, overrideAutomaticNumbering As Boolean, forceSequenceNumberIncrement As Boolean)
+            Dim unsourced = Transaction.Lines.Cast(Of IManufactureTransactionLine).Where(Function(line) line.SourceOrderLineId = 0 AndAlso line.Quantity <> 0).ToList
+            If Not createOrder OrElse unsourced.Count = 0 Then Exit Sub
+
+            Dim order = CreateManufactureOrderHeader(Transaction, overrideAutomaticNumbering, forceSequenceNumberIncrement)
+            unsourced.ForEach(Sub(line) AddNewOrderLine(order, line, Transaction))
+            order = order.Save()
+
+            ' Order lines keep the order in which they were added.
+            Dim orderLines = order.Lines.Cast(Of IManufactureTransactionLine).ToList
+            For index As Integer = 0 To unsourced.Count - 1
+                unsourced(index).SourceOrderId = order.Id
+                unsourced(index).SourceOrderLineId = orderLines(index).Id
+            Next
+        End Sub
+
         Private Shared Function CreateManufactureOrderHeader(Transaction As IManufactureTransaction, OverrideAutomaticNumbering As Boolean, _ForceSequenceNumberIncrement As Boolean) As ManufactureOrder
             Dim newOrder = NewObject(Transaction, True, _ForceSequenceNumberIncrement)
 
@@ -160,7 +181,7 @@ Namespace Inventory.Transaction
                 Next
 
                 'Update Status of Manufacture Orders
-                For Each id In Transaction.Lines.Cast(Of IManufactureTransactionLine).Select(Function(pod) pod.SourceOrderId).Distinct
+                For Each id As Integer In Transaction.Lines.Cast(Of IManufactureTransactionLine).Select(Function(pod) pod.SourceOrderId).Distinct
                     ScalarCommand.ExecuteNonQuery("[ic].[updateManufactureOrderStatus]", "@ManufactureOrderId", id, True)
                 Next
 
@@ -290,8 +311,8 @@ Namespace Inventory.Transaction
             ' ProcessReady or unset.
             If target.IsProcessed Then Return True
 
-            If target.ManufactureWorkOrderStatus = Enumerations.ManufactureWorkOrderStatus.Completed OrElse
-                target.ManufactureWorkOrderStatus = Enumerations.ManufactureWorkOrderStatus.InProgress Then
+            If target.ManufactureWorkOrderStatus = Enumerations.ManufactureWorkOrderStatus.Complete OrElse
+                target.ManufactureWorkOrderStatus = Enumerations.ManufactureWorkOrderStatus.QualityAssuranceReady Then
                 e.Description = "Status must be set as Queued or Process Ready"
                 Return False
             Else

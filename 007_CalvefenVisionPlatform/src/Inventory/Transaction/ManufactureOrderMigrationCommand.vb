@@ -11,6 +11,7 @@ Namespace Inventory.Transaction
     Inherits CommandBase
 
     Private _sourceOrders As List(Of TransactionFinderInfo)
+    Private _newOrder As ManufactureOrder
 
     Private Sub New()
       ' Prevent Direct Creation

@@ -105,7 +105,7 @@ Namespace Inventory.Transaction
 			ValidationRules.AddDependentProperty(_AssemblyProperty, _QuantityProperty)
 			ValidationRules.AddDependentProperty(_SourceLocationProperty, _QuantityProperty)
 
-			ValidationRules.AddTrackingRules(_AssemblyProperty, _SourceLocationProperty, _QuantityProperty, _TrackingProperty)
+			ValidationRules.AddTrackingRules(Of ManufactureReturnLine)(_AssemblyProperty, _SourceLocationProperty, _QuantityProperty, _TrackingProperty)
 		End Sub
 
 		Protected Shared Function ValidateQuantityReturned(target As ManufactureReturnLine, e As RuleArgs) As Boolean
@@ -137,6 +137,17 @@ Namespace Inventory.Transaction
 			End If
 
 			Return True
+		End Function
+
+		''' <summary>
+		''' Base quantity of the same product that the other lines of this return already take out
+		''' of the location.
+		''' </summary>
+		Private Function GetStockUsedForLocation(locationId As Integer, productId As Integer) As Decimal
+			Dim lines = TryCast(Me.Parent, ManufactureReturnLineList)
+			If lines Is Nothing Then Return 0D
+			Return lines.Where(Function(line) line IsNot Me AndAlso line.SourceLocation = locationId AndAlso line.Product = productId) _
+						.Sum(Function(line) Math.Round(line.Quantity * line.UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero))
 		End Function
 
 		Private Shared Function ValidateStockOnHand(target As ManufactureReturnLine, e As RuleArgs) As Boolean

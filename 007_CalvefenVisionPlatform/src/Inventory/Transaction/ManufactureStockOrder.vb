@@ -202,13 +202,13 @@ Namespace Inventory.Transaction
                     Return MyBase.CanWriteProperty(propertyName)
                 End If
             ElseIf propertyName.Equals(_AnalysisCodeIdProperty.Name) Then
-                If DefaultManager.GetManager().CR.AnalysisCodeLevel = LevelType.None Then
+                If DefaultManager.GetManager().CR.AnalysisCodeLevel = TransactionLevelMethod.None Then
                     Return False
                 Else
                     Return MyBase.CanWriteProperty(propertyName)
                 End If
             ElseIf propertyName.Equals(_ProjectIdProperty.Name) Then
-                If DefaultManager.GetManager().CR.ProjectLevel = LevelType.None Then
+                If DefaultManager.GetManager().CR.ProjectLevel = TransactionLevelMethod.None Then
                     Return False
                 Else
                     Return MyBase.CanWriteProperty(propertyName)
@@ -251,7 +251,7 @@ Namespace Inventory.Transaction
             Dim defaults As Creditors.DefaultInfo = DefaultManager.GetManager().CR
             ' When the level is None, this always passes. A zero value passes unless the project
             ' is forced. A nonzero value must be a valid project.
-            If e.PropertyName.Equals("ProjectId") AndAlso defaults.ProjectLevel <> LevelType.None Then
+            If e.PropertyName.Equals("ProjectId") AndAlso defaults.ProjectLevel <> TransactionLevelMethod.None Then
                 If Not defaults.ForceProject AndAlso target.ProjectId = 0 Then
                     Return True
                 ElseIf target.ProjectId = 0 Then
@@ -268,7 +268,7 @@ Namespace Inventory.Transaction
             Dim defaults As Creditors.DefaultInfo = DefaultManager.GetManager().CR
             ' When the level is None, this always passes. A zero value passes unless the code is
             ' forced. A nonzero value must be a valid supplier analysis code.
-            If e.PropertyName.Equals("AnalysisCodeId") AndAlso defaults.AnalysisCodeLevel <> LevelType.None Then
+            If e.PropertyName.Equals("AnalysisCodeId") AndAlso defaults.AnalysisCodeLevel <> TransactionLevelMethod.None Then
                 If Not defaults.ForceAnalysisCode AndAlso target.AnalysisCodeId = 0 Then
                     Return True
                 ElseIf target.AnalysisCodeId = 0 Then

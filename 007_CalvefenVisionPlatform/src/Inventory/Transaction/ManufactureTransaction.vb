@@ -617,7 +617,7 @@ Namespace Inventory.Transaction
                             Try
                                 SysNoHash.Add(If(SerialNumber.SourceId > 0, SerialNumber.SourceId, SerialNumber.Id), line.LineNo)
 
-                            Catch ex As Exception
+                            Catch ex As System.Exception
                                 sb.AppendLine(String.Format("Line {0} has a duplicate serial number of {1} on line {2}", line.LineNo, SerialNumber.SerialNumber, SysNoHash(If(SerialNumber.SourceId > 0, SerialNumber.SourceId, SerialNumber.Id))))
 
                             End Try
@@ -639,7 +639,7 @@ Namespace Inventory.Transaction
                                 ' counts as a duplicate, not just repeats within the materials.
                                 SysNoHash.Add(If(Serial.SourceId > 0, Serial.SourceId, Serial.Id), Material.ManufactureTransactionLineNo)
 
-                            Catch ex As Exception
+                            Catch ex As System.Exception
                                 sb.AppendLine(String.Format("Materials for line {0} has a duplicate serial number of {1} on line {2}", Material.ManufactureTransactionLineNo, Serial.SerialNumber, SysNoHash(If(Serial.SourceId > 0, Serial.SourceId, Serial.Id))))
 
                             End Try

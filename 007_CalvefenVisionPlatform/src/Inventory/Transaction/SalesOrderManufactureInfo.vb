@@ -269,7 +269,7 @@ Namespace Inventory.Transaction
                 Dim Order = CalvefenTransactionBase(
                     Of ManufactureOrder,
                         ManufactureOrderLineList,
-                        ManufactureOrderLine).NewObject(, False)
+                        ManufactureOrderLine).NewObject(Nothing, False)
 
                 ' Set the manufacture order number as required
                 If Order.CanWriteProperty("TransactionNumber") Then

@@ -587,6 +587,38 @@ Namespace Inventory.Transaction
         End Sub
 
         ''' <summary>
+        ''' Spreads the landed cost over the lines that take it, in proportion to each line's base
+        ''' quantity, cost, product weight (kg) or volume (litres) as LandedCostMethod says. Lines
+        ''' that take none, or a method of None, get 0.
+        ''' </summary>
+        Private Sub CalculateLandedCostPerLine()
+            Dim share As Func(Of StockTransferLine, Decimal) =
+                Function(line)
+                    If Not line.ApplyLandingCost Then Return 0D
+                    Select Case LandedCostMethod
+                        Case LandedCostCalculationMethod.Quantity
+                            Return line.BaseQuantity
+                        Case LandedCostCalculationMethod.Value
+                            Return line.Cost
+                        Case LandedCostCalculationMethod.Weight
+                            Dim mass As New Core.UnitManagement.Mass With {.Value = line.ProductDetails.Mass.Value, .Measure = line.ProductDetails.Mass.Measure}
+                            mass.Convert(Core.UnitManagement.Enumerations.MassUnit.Kilogram)
+                            Return line.BaseQuantity * mass.Value
+                        Case LandedCostCalculationMethod.Volume
+                            Dim volume As New Core.UnitManagement.Volume With {.Value = line.ProductDetails.Volume.Value, .Measure = line.ProductDetails.Volume.Measure}
+                            volume.Convert(Core.UnitManagement.Enumerations.VolumeUnit.Litre)
+                            Return line.BaseQuantity * volume.Value
+                        Case Else
+                            Return 0D
+                    End Select
+                End Function
+            Dim total As Decimal = Lines.Sum(share)
+            For Each line As StockTransferLine In Lines
+                line.SetLandedCost(If(total = 0D, 0D, LandedCost * share(line) / total))
+            Next
+        End Sub
+
+        ''' <summary>
         ''' Performs the insert / update DML statements
         ''' </summary>
         Private Sub DoInsertUpdate(IsPosted As Boolean)

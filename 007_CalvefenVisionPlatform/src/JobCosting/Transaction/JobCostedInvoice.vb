@@ -2012,7 +2012,7 @@ Namespace JobCosting.Transaction
             ' details are copied again.
             If target.RuleState <> Validation.ValidationRuleState.OnInsert AndAlso target.TaxInformationRequired Then Return True
 
-            Dim address As AddressDetailInfo = target.CustomerDetails.PhysicalAddress
+            Dim address As Debtors.AddressDetailInfo = target.CustomerDetails.PhysicalAddress
             Dim updateRequired As Boolean = False
 
             ' The physical address is used unless it has no street. In that case all parts come

@@ -37,6 +37,7 @@ Namespace JobCosting.Transaction
         End Function
 
 
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
         Public Overrides ReadOnly Property Id() As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
@@ -1691,7 +1692,7 @@ Namespace JobCosting.Transaction
             ' On a user change the details are always refreshed. On fetch or update they are
             ' refreshed only while they are not editable, so hand-entered values survive a reload.
             If target.RuleState = ValidationRuleState.None OrElse Not target.TaxInformationRequired Then
-                Dim address As AddressDetailInfo = target.CustomerDetails.PhysicalAddress
+                Dim address As Debtors.AddressDetailInfo = target.CustomerDetails.PhysicalAddress
                 Dim updateRequired As Boolean = False
                 ' Address Selection
                 If String.IsNullOrEmpty(address.Street) Then

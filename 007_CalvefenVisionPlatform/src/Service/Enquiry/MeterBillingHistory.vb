@@ -206,7 +206,7 @@ Namespace Service.Enquiry
       End Get
     End Property
 
-    Public ReadOnly Property TransactionTypeName() As String
+    Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
       Get
         Return Me.TransactionType.ToString.ToFriendlyName()
       End Get

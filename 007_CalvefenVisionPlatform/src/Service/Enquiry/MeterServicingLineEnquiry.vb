@@ -52,7 +52,7 @@ Namespace Service.Enquiry
 
         Private _Id As Integer
         ''' <summary>Retrieves the transaction number of this meter servicing</summary>
-        Public ReadOnly Property TransactionNumber As String Implements ITransactionLineViewerInfo.TransactionNumber
+        Public ReadOnly Property TransactionNumber As String
             Get
                 Return _TransactionNumber
             End Get
@@ -63,7 +63,7 @@ Namespace Service.Enquiry
         ''' <value>
         ''' A <see cref="String">string</see> representing the audit number of the field
         ''' </value>
-        Public ReadOnly Property AuditNo As String Implements ITransactionLineViewerInfo.AuditNo
+        Public ReadOnly Property AuditNo As String
             Get
                 Return _AuditNo
             End Get
@@ -86,7 +86,7 @@ Namespace Service.Enquiry
         ''' <value>
         ''' A <see cref="Integer">integer</see> representing the line number of the transaction
         ''' </value>
-        Public ReadOnly Property LineNo As Integer Implements ITransactionLineViewerInfo.LineNo
+        Public ReadOnly Property LineNo As Integer
             Get
                 Return _LineNo
             End Get
@@ -96,14 +96,14 @@ Namespace Service.Enquiry
         ''' <summary>
         ''' The servicing's MeterServicingTo date is what the viewer shows as the transaction date.
         ''' </summary>
-        Public ReadOnly Property MeterServicingTo As Date Implements ITransactionLineViewerInfo.TransactionDate
+        Public ReadOnly Property MeterServicingTo As Date
             Get
                 Return _MeterServicingTo
             End Get
         End Property
 
         Private _MeterServicingTo As Date
-        Public ReadOnly Property Description As String Implements ITransactionLineViewerInfo.Description
+        Public ReadOnly Property Description As String
             Get
                 Return _Description
             End Get
@@ -237,14 +237,14 @@ Namespace Service.Enquiry
         End Property
 
         Private _CreatedOn As Date
-        Public ReadOnly Property QuantityPrecision As Integer Implements ITransactionLineViewerInfo.QuantityPrecision
+        Public ReadOnly Property QuantityPrecision As Integer
             Get
                 Return _QuantityPrecision
             End Get
         End Property
 
         Private _QuantityPrecision As Integer
-        Public ReadOnly Property HasDocument As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument As Boolean
             Get
                 Return _HasDocument
             End Get
@@ -393,13 +393,13 @@ Namespace Service.Enquiry
         ''' Meter servicing lines carry no source order, so both interfaces get 0 here and for the
         ''' order line.
         ''' </summary>
-        Private ReadOnly Property SourceOrderId() As Integer Implements IEnquiryDetail.SourceOrderId, ITransactionLineViewerInfo.SourceOrderId
+        Private ReadOnly Property SourceOrderId() As Integer Implements IEnquiryDetail.SourceOrderId
             Get
                 Return 0
             End Get
         End Property
 
-        Private ReadOnly Property SourceOrderLineId() As Integer Implements IEnquiryDetail.SourceOrderLineId, ITransactionLineViewerInfo.SourceOrderLineId
+        Private ReadOnly Property SourceOrderLineId() As Integer Implements IEnquiryDetail.SourceOrderLineId
             Get
                 Return 0
             End Get

@@ -285,13 +285,13 @@ Namespace Service.Enquiry
         ''' This is a public property, not an IEnquiryDetail member. It is always 0 for a service
         ''' action header.
         ''' </summary>
-        Public ReadOnly Property SourceOrderId As Integer
+        Public ReadOnly Property SourceOrderId As Integer Implements IEnquiryDetail.SourceOrderId
             Get
                 Return 0
             End Get
         End Property
 
-        Public ReadOnly Property SourceOrderLineId As Integer
+        Public ReadOnly Property SourceOrderLineId As Integer Implements IEnquiryDetail.SourceOrderLineId
             Get
                 Return 0
             End Get

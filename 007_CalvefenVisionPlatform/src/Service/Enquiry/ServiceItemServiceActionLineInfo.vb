@@ -38,7 +38,7 @@ Namespace Service.Enquiry
         <Display(Name:="Id", Description:=""),
         SpellCheckerProperty(LookupList.None, False),
         System.ComponentModel.DataObjectField(True, True)>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -56,7 +56,7 @@ Namespace Service.Enquiry
         Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(c) c.TransactionType)
         <Display(Name:="Transaction Type", Description:="")> _
         <SpellCheckerProperty(LookupList.None, False)> _
-        Public ReadOnly Property TransactionType() As TransactionType
+        Public ReadOnly Property TransactionType() As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -65,7 +65,7 @@ Namespace Service.Enquiry
         Protected Shared ReadOnly _TransactionTypeNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.TransactionTypeName)
         <Display(Name:="Transaction Type Name", Description:="")> _
         <SpellCheckerProperty(LookupList.None, False)> _
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' The name is worked out from TransactionType on every read rather than stored. It
                 ' is always the friendly form of ServiceAction.
@@ -76,7 +76,7 @@ Namespace Service.Enquiry
         Protected Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
         <Display(Name:="Transaction Id", Description:="")> _
         <SpellCheckerProperty(LookupList.None, False)> _
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get

@@ -26,7 +26,7 @@ Namespace Service.Enquiry
         ''' Holds ServiceActionLineId, the line's own key. The owning service action's key is
         ''' TransactionId.
         ''' </summary>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -45,7 +45,7 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(c) c.TransactionType)
-        Public Shadows ReadOnly Property TransactionType As TransactionType
+        Public Shadows ReadOnly Property TransactionType As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -55,14 +55,14 @@ Namespace Service.Enquiry
         ''' <summary>
         ''' Worked out from TransactionType on each read rather than taken from a loaded value.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return TransactionType.ToString.ToFriendlyName
             End Get
         End Property
 
         Protected Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
-        Public Shadows ReadOnly Property TransactionId As Integer
+        Public Shadows ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -381,7 +381,7 @@ Namespace Service.Enquiry
         ''' Worked out from ObjectType on each read. For meter reading lines this is the name of
         ''' ObjectType.None.
         ''' </summary>
-        Public ReadOnly Property TypeName As String Implements IEnquiryDetail.TypeName
+        Public ReadOnly Property TypeName As String
             Get
                 Return Me.ObjectType.ToString.ToFriendlyName
             End Get

@@ -124,13 +124,13 @@ Namespace Service.Enquiry
         ''' This overrides the Id declared on the base class, so base-class code that reads Id gets
         ''' this line's id.
         ''' </summary>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
         End Property
 
-        Public ReadOnly Property TransactionType As TransactionType
+        Public ReadOnly Property TransactionType As TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -140,14 +140,14 @@ Namespace Service.Enquiry
         ''' This value is computed from TransactionType on every read, so it always follows that
         ''' value. Nothing is read from a separately stored name.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 Return TransactionType.ToString.ToFriendlyName()
 
             End Get
         End Property
 
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get

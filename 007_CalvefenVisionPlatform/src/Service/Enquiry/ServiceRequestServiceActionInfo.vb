@@ -37,7 +37,7 @@ Namespace Service.Enquiry
         ''' Built from the TransactionType enum name on every read. The registered field is never
         ''' loaded by Child_Fetch, so it holds no value of its own.
         ''' </summary>
-        Public ReadOnly Property TransactionTypeName() As String Implements IEnquiryDetail.TransactionTypeName
+        Public ReadOnly Property TransactionTypeName() As String
             Get
                 Return TransactionType.ToString.ToFriendlyName
             End Get

@@ -27,7 +27,7 @@ Namespace Service.Enquiry
         ''' action.
         ''' </summary>
         Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c As ServiceRequestServiceActionLineInfo) c.Id)
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -42,14 +42,14 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(c As ServiceRequestServiceActionLineInfo) c.TransactionType)
-        Public ReadOnly Property TransactionType As Enumerations.TransactionType
+        Public ReadOnly Property TransactionType As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
         End Property
 
         Protected Shared ReadOnly _TransactionTypeNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c As ServiceRequestServiceActionLineInfo) c.TransactionTypeName)
-        Public ReadOnly Property TransactionTypeName As String
+        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' Computed from TransactionType on every read, so it always matches that value.
                 ' Child_Fetch sets TransactionType to ServiceAction for every row.
@@ -58,7 +58,7 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c As ServiceRequestServiceActionLineInfo) c.TransactionId)
-        Public ReadOnly Property TransactionId As Integer
+        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -89,7 +89,7 @@ Namespace Service.Enquiry
         ''' Comes from the LineNo column. IEnquiryDetail.LineNumber returns this same value.
         ''' </summary>
         Protected Shared ReadOnly _LineNumberProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c As ServiceRequestServiceActionLineInfo) c.LineNumber)
-        Public ReadOnly Property LineNumber As Integer Implements ITransactionLineViewerInfo.LineNumber
+        Public ReadOnly Property LineNumber As Integer
             Get
                 Return GetProperty(_LineNumberProperty)
             End Get

@@ -28,7 +28,7 @@ Namespace Service.Enquiry
         ''' Holds the line's own id, not the transaction's id, which is in TransactionId.
         ''' </summary>
         Public Overloads _
-            Overrides ReadOnly Property Id As Integer
+            Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
 
@@ -36,14 +36,14 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of TransactionType) = RegisterProperty(Of TransactionType)(Function(c) c.TransactionType)
-        Public ReadOnly Property [TransactionType] As Core.Enumerations.TransactionType
+        Public ReadOnly Property [TransactionType] As Core.Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
         End Property
 
         Protected Shared ReadOnly _TransactionTypeNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.TransactionTypeName)
-        Public ReadOnly Property TransactionTypeName() As String
+        Public ReadOnly Property TransactionTypeName() As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' Worked out from TransactionType on every read, so it always follows the loaded
                 ' type.
@@ -52,7 +52,7 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
-        Public Overloads ReadOnly Property TransactionId() As Integer Implements IEnquiryDetail.TransactionId
+        Public Overloads ReadOnly Property TransactionId() As Integer Implements IEnquiryDetail.TransactionId, ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get
@@ -342,7 +342,7 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _HasDocumentProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.HasDocument)
-        Public ReadOnly Property HasDocument As Boolean Implements ITransactionLineViewerInfo.HasDocument
+        Public ReadOnly Property HasDocument As Boolean
             Get
                 Return GetProperty(_HasDocumentProperty)
             End Get

@@ -209,7 +209,7 @@ Public NotInheritable Class ServiceJournalLineInfo
 
 #Region " Business Methods "
 
-    Public Overrides ReadOnly Property Id() As Integer
+    Public Overrides ReadOnly Property Id() As Integer Implements ITransactionLineViewerInfo.TransactionLineId
       Get
         Return GetProperty(_IdProperty)
       End Get
@@ -230,70 +230,70 @@ Public NotInheritable Class ServiceJournalLineInfo
     End Property
     Private Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of Core.Enumerations.TransactionType) = RegisterProperty(Of Core.Enumerations.TransactionType)(Function(c) c.TransactionType)
 
-    Public ReadOnly Property TransactionNumber() As String Implements ITransactionLineViewerInfo.TransactionNumber
+    Public ReadOnly Property TransactionNumber() As String
       Get
         Return GetProperty(_TransactionNumberProperty)
       End Get
     End Property
     Private Shared ReadOnly _TransactionNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.TransactionNumber)
 
-    Public ReadOnly Property TransactionDate() As Date Implements ITransactionLineViewerInfo.TransactionDate
+    Public ReadOnly Property TransactionDate() As Date
       Get
         Return GetProperty(_TransactionDateProperty)
       End Get
     End Property
     Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
 
-    Public ReadOnly Property LineNumber() As Integer Implements ITransactionLineViewerInfo.LineNumber, IEnquiryDetail.LineNumber
+    Public ReadOnly Property LineNumber() As Integer Implements IEnquiryDetail.LineNumber
       Get
         Return GetProperty(_LineNumberProperty)
       End Get
     End Property
     Private Shared ReadOnly _LineNumberProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.LineNumber)
 
-    Public ReadOnly Property Description() As String Implements ITransactionLineViewerInfo.Description
+    Public ReadOnly Property Description() As String
       Get
         Return GetProperty(_DescriptionProperty)
       End Get
     End Property
     Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
 
-    Public ReadOnly Property JournalDescription() As String Implements ITransactionLineViewerInfo.JournalDescription
+    Public ReadOnly Property JournalDescription() As String
       Get
         Return GetProperty(_JournalDescriptionProperty)
       End Get
     End Property
     Private Shared ReadOnly _JournalDescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.JournalDescription)
 
-    Public ReadOnly Property CreatedBy() As String Implements ITransactionLineViewerInfo.CreatedBy
+    Public ReadOnly Property CreatedBy() As String
       Get
         Return GetProperty(_CreatedByProperty)
       End Get
     End Property
     Private Shared ReadOnly _CreatedByProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.CreatedBy)
 
-    Public ReadOnly Property CreatedOn() As DateTime Implements ITransactionLineViewerInfo.CreatedOn
+    Public ReadOnly Property CreatedOn() As DateTime
       Get
         Return GetProperty(_CreatedOnProperty)
       End Get
     End Property
     Private Shared ReadOnly _CreatedOnProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.CreatedOn)
 
-    Public ReadOnly Property LastModifiedBy() As String Implements ITransactionLineViewerInfo.LastModifiedBy
+    Public ReadOnly Property LastModifiedBy() As String
       Get
         Return GetProperty(_LastModifiedByProperty)
       End Get
     End Property
     Private Shared ReadOnly _LastModifiedByProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.LastModifiedBy)
 
-    Public ReadOnly Property LastModifiedOn() As Date Implements ITransactionLineViewerInfo.LastModifiedOn
+    Public ReadOnly Property LastModifiedOn() As Date
       Get
         Return GetProperty(_LastModifiedOnProperty)
       End Get
     End Property
     Private Shared ReadOnly _LastModifiedOnProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.LastModifiedOn)
 
-    Public ReadOnly Property Reference() As String Implements ITransactionLineViewerInfo.Reference
+    Public ReadOnly Property Reference() As String
       Get
         Return GetProperty(_ReferenceProperty)
       End Get
@@ -308,63 +308,63 @@ Public NotInheritable Class ServiceJournalLineInfo
       End Get
     End Property
 
-    Public ReadOnly Property AuditNo() As String Implements ITransactionLineViewerInfo.AuditNo
+    Public ReadOnly Property AuditNo() As String
       Get
         Return GetProperty(_AuditNoProperty)
       End Get
     End Property
     Private Shared ReadOnly _AuditNoProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AuditNo)
 
-    Public ReadOnly Property Debit() As Decimal Implements ITransactionLineViewerInfo.Debit
+    Public ReadOnly Property Debit() As Decimal
       Get
         Return GetProperty(_DebitProperty)
       End Get
     End Property
     Private Shared ReadOnly _DebitProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Debit)
 
-    Public ReadOnly Property Credit() As Decimal Implements ITransactionLineViewerInfo.Credit
+    Public ReadOnly Property Credit() As Decimal
       Get
         Return GetProperty(_CreditProperty)
       End Get
     End Property
     Private Shared ReadOnly _CreditProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Credit)
 
-    Public ReadOnly Property Notes() As String Implements ITransactionLineViewerInfo.Notes
+    Public ReadOnly Property Notes() As String
       Get
         Return GetProperty(_NotesProperty)
       End Get
     End Property
     Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
 
-    Public ReadOnly Property HasDocument() As Boolean Implements ITransactionLineViewerInfo.HasDocument
+    Public ReadOnly Property HasDocument() As Boolean
       Get
         Return GetProperty(_HasDocumentProperty)
       End Get
     End Property
     Private Shared ReadOnly _HasDocumentProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.HasDocument)
 
-    Public ReadOnly Property ServiceRequestNumber As String Implements ITransactionLineViewerInfo.ServiceRequestNumber
+    Public ReadOnly Property ServiceRequestNumber As String
       Get
         Return GetProperty(_ServiceRequestNumberProperty)
       End Get
     End Property
     Private Shared ReadOnly _ServiceRequestNumberProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ServiceRequestNumber)
 
-    Public ReadOnly Property ServiceRequestDescription As String Implements ITransactionLineViewerInfo.ServiceRequestDescription
+    Public ReadOnly Property ServiceRequestDescription As String
       Get
         Return GetProperty(_ServiceRequestDescriptionProperty)
       End Get
     End Property
     Private Shared ReadOnly _ServiceRequestDescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ServiceRequestDescription)
 
-    Public ReadOnly Property ServiceItemCode As String Implements ITransactionLineViewerInfo.ServiceItemCode
+    Public ReadOnly Property ServiceItemCode As String
       Get
         Return GetProperty(_ServiceItemCodeProperty)
       End Get
     End Property
     Private Shared ReadOnly _ServiceItemCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ServiceItemCode)
 
-    Public ReadOnly Property ServiceItemDescription As String Implements ITransactionLineViewerInfo.ServiceItemDescription
+    Public ReadOnly Property ServiceItemDescription As String
       Get
         Return GetProperty(_ServiceItemDescriptionProperty)
       End Get

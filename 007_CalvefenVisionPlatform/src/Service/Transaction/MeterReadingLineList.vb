@@ -81,7 +81,7 @@ Namespace Service.Transaction
         End Function
 
 
-        Friend Shared Function GetList(ByVal edr As ExtendedSafeDataReader) As MeterReadingLineList
+        Friend Shared Function GetList(ByVal edr As Core.Data.ExtendedSafeDataReader) As MeterReadingLineList
             Return DataPortal.FetchChild(Of MeterReadingLineList)(edr)
         End Function
 
@@ -92,7 +92,7 @@ Namespace Service.Transaction
 #Region " Fetch "
 
 
-        Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
+        Private Sub Child_Fetch(ByVal edr As Core.Data.ExtendedSafeDataReader)
 
             ' Raise list changed events off
             RaiseListChangedEvents = False

@@ -34,7 +34,7 @@ Namespace Service.Transaction
         ''' This is the one-based position in the owning ServiceJournalLineList, or 0 when the line
         ''' is not in such a list.
         ''' </summary>
-        Public ReadOnly Property LineNo As Integer Implements ITransactionLine.LineNo
+        Public ReadOnly Property LineNo As Integer
             Get
                 If TypeOf Parent Is ServiceJournalLineList Then
                     Return DirectCast(Parent, ServiceJournalLineList).IndexOf(Me) + 1
@@ -50,8 +50,7 @@ Namespace Service.Transaction
         ''' </summary>
         ''' <value>date</value>
         ''' <returns>date</returns>
-        Public Property TransactionDate As Date Implements ITransactionLine.TransactionDate _
-            , ITransactionLineOffsets.TransactionDate
+        Public Property TransactionDate As Date Implements ITransactionLineOffsets.TransactionDate
             Get
                 Return GetProperty(_TransactionDateProperty)
             End Get
@@ -67,7 +66,7 @@ Namespace Service.Transaction
         ''' <value>string</value>
         ''' <returns>string</returns>
         <Required, StringLength(100)>
-        Public Property Description As String Implements ITransactionLine.Description
+        Public Property Description As String
             Get
                 Return GetProperty(_DescriptionProperty)
             End Get
@@ -83,7 +82,7 @@ Namespace Service.Transaction
         ''' <value>decimal</value>
         ''' <returns>decimal</returns>
         <PositiveRange>
-        Public Property Debit As Decimal Implements ITransactionLine.Debit
+        Public Property Debit As Decimal
             Get
                 Return GetProperty(_DebitProperty)
             End Get
@@ -101,7 +100,7 @@ Namespace Service.Transaction
         ''' <value>decimal</value>
         ''' <returns>decimal</returns>
         <PositiveRange>
-        Public Property Credit As Decimal Implements ITransactionLine.Credit
+        Public Property Credit As Decimal
             Get
                 Return GetProperty(_CreditProperty)
             End Get
@@ -134,7 +133,7 @@ Namespace Service.Transaction
         ''' <value>string</value>
         ''' <returns>string</returns>
         <StringLength(25), Required>
-        Public Property Reference As String Implements ITransactionLine.Reference
+        Public Property Reference As String
             Get
                 Return GetProperty(_ReferenceProperty)
             End Get
@@ -189,6 +188,12 @@ Namespace Service.Transaction
             End Get
         End Property
 
+        Private ReadOnly Property Offsets() As IEnumerable(Of ITransactionOffset) Implements ITransactionLineOffsets.Offsets
+            Get
+                Return OffsetLines.Cast(Of ITransactionOffset)()
+            End Get
+        End Property
+
         ''' <summary>
         ''' Calculates the outstanding amount of this transaction in relation to the ServiceJournalLine Amount
         ''' while taking the transaction method into consideration.
@@ -228,7 +233,7 @@ Namespace Service.Transaction
         ''' Gets the three letter code of the base currency of the system.
         ''' </summary>
         ''' <returns>String</returns>
-        Public ReadOnly Property CurrencyCode As String Implements ITransactionLine.CurrencyCode
+        Public ReadOnly Property CurrencyCode As String
             Get
                 ' This is always the base currency, because CurrencyDetails returns
                 ' BaseCurrencyDetails.
@@ -240,7 +245,7 @@ Namespace Service.Transaction
         ''' Gets the description of the base currency of the system.
         ''' </summary>
         ''' <returns>String</returns>
-        Public ReadOnly Property CurrencyDescription As String Implements ITransactionLine.CurrencyDescription
+        Public ReadOnly Property CurrencyDescription As String
             Get
                 Return CurrencyDetails.Description
             End Get
