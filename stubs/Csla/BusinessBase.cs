@@ -204,7 +204,7 @@ namespace Csla.Core
 
         protected void SetProperty(IPropertyInfo propertyInfo, object newValue) { SetPropertyValue(propertyInfo, newValue, NoAccessBehavior.ThrowException); }
 
-        private int _bypassPropertyChecks;
+        [NonSerialized] private int _bypassPropertyChecks;
 
         /// <summary>Inside a Using block, property setters store values as LoadProperty does:
         /// no access check, no rules, no dirty marking.</summary>
@@ -507,7 +507,10 @@ namespace Csla.Core
 
         internal abstract object SaveObject();
 
-        public object Clone() { return ObjectCloner.Clone(this); }
+        /// <summary>Clone() and ICloneable.Clone() return this copy: a deep copy of the object and its children.</summary>
+        protected virtual object GetClone() { return ObjectCloner.Clone(this); }
+
+        public object Clone() { return GetClone(); }
 
         #endregion
 
@@ -584,6 +587,6 @@ namespace Csla
 
         internal override object SaveObject() { return Save(); }
 
-        public new T Clone() { return (T)Core.ObjectCloner.Clone(this); }
+        public new T Clone() { return (T)GetClone(); }
     }
 }

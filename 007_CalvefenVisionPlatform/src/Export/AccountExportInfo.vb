@@ -292,7 +292,7 @@ Namespace Export
         ''' Child_Fetch), so this can return Nothing and callers must check before use.
         ''' </summary>
         <ExtendedPropertyObject("Account")>
-        Public ReadOnly Property ExtendedProperties As ICustomFields
+        Public ReadOnly Property ExtendedProperties As ICustomFields Implements IExtendedPropertyInfoList.ExtendedProperties
             Get
                 Return _extendedProperties
             End Get

@@ -167,7 +167,7 @@ Partial Public Class ExportWizardTemplate : Inherits CalvefenGeneralBusinessBase
                 e.Description = "File name is not valid"
                 Return False
             End If
-        Catch ex As Exception
+        Catch ex As System.Exception
             e.Description = "File name is not valid : " & ex.Message
             Return False
         End Try

@@ -166,7 +166,7 @@ Namespace Export
 
 		Public Overrides ReadOnly Property CanAccessView As Boolean
 			Get
-				Dim _cp As Security.IigPrincipal = Vision.Platform.Security.Principal.CurrentPrincipal()
+				Dim _cp As Security.Principal = Vision.Platform.Security.Principal.CurrentPrincipal()
 				' Authorization is keyed on the concrete type's full name, so each export subclass
 				' is granted separately.
 				Return _cp.CanAccessObject(Me.GetType.FullName)

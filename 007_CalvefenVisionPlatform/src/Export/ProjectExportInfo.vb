@@ -73,7 +73,7 @@ Public Class ProjectExportInfo
     ''' skips loading them.
     ''' </summary>
     <ExtendedPropertyObject("Project")> _
-    Public ReadOnly Property ExtendedProperties As ICustomFields
+    Public ReadOnly Property ExtendedProperties As ICustomFields Implements IExtendedPropertyInfoList.ExtendedProperties
         Get
             Return _extendedProperties
         End Get

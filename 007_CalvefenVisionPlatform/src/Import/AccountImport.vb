@@ -49,7 +49,7 @@ Namespace Import
         ''' <summary>
         ''' Account Identity property (IAccount)
         ''' </summary>
-        Public Overrides ReadOnly Property Id As Integer
+        Public Overrides ReadOnly Property Id As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
             Get
                 ' Assigned from GetNextId on create or from AccountId on fetch; there is no
                 ' setter.
@@ -994,7 +994,7 @@ Namespace Import
         ''' <param name="criteria">The Entity ID.</param>
         Private Sub DataPortal_Fetch(criteria As SingleCriteria(Of AccountImport, String))
 
-            Using mgr = ConnectionManager(Of SqlClient.SqlConnection).GetManager(ConnectionManager.ConnectionType.Platform)
+            Using mgr = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
                 Using cmd = mgr.Connection.CreateCommand()
 

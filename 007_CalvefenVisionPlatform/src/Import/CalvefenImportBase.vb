@@ -316,6 +316,21 @@ Namespace Import
             Return str
         End Function
 
+        ''' <summary>
+        ''' A contact receives a document type while a row for it stands in the contact's document
+        ''' option table. The contact's Boolean property named after the transaction type, when
+        ''' mapped, adds the row (True) or removes it (False). @Id holds the key value.
+        ''' </summary>
+        Protected Friend Function BuildContactDocumentOptionUpdateStatements(table As String, key As String, obj As C, tranType As Core.Enumerations.TransactionType) As String
+            Dim propertyName As String = tranType.ToString()
+            If Not Mappings.SelectedMappings.Any(Function(p) p.ImportClassProperty = propertyName) Then Return String.Empty
+
+            If CBool(CallByName(obj, propertyName, CallType.Get)) Then
+                Return String.Format("IF NOT EXISTS (SELECT NULL FROM {0} WHERE {1} = @Id AND TransactionTypeId = {2}) INSERT INTO {0} ({1}, TransactionTypeId) VALUES (@Id, {2}); ", table, key, CInt(tranType))
+            End If
+            Return String.Format("DELETE FROM {0} WHERE {1} = @Id AND TransactionTypeId = {2}; ", table, key, CInt(tranType))
+        End Function
+
         Protected Friend Function BuildFieldsString(ColMappings As IEnumerable(Of ImportColumnMapping), obj As C, _
                                                     Optional ByVal isStoredProc As Boolean = False, _
                                                     Optional ByVal PrimaryTableOnly As Boolean = True, _

@@ -36,7 +36,7 @@ Namespace Import
     ''' </summary>
     Private Sub DataPortal_Fetch(ByVal criteria As ImportBase.Criteria)
 
-      Using cm As ConnectionManager = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+      Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
         ' List-changed events stay off while the parallel loop adds items and are switched back on
         ' once the loop ends.

@@ -31,7 +31,7 @@ Namespace Import
         ''' Gets the unique identifier.
         ''' </summary>
         <System.ComponentModel.Browsable(False)>
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -174,7 +174,7 @@ Namespace Import
                             sval = Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(sval.ToLower.Replace(" ", ""))
                             Return [Enum].Parse(propertyType, sval, True)
                         End If
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         ' The message quotes the original input, not the normalised text.
                         Throw New FormatException(String.Format("Imported value of [{0}] is invalid! Value is not changed.", source))
                     End Try
@@ -182,7 +182,7 @@ Namespace Import
                     Try
                         sval = Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(sval.ToLower.Replace(" ", ""))
                         Return [Enum].Parse(propertyType, sval, True)
-                    Catch ex As Exception
+                    Catch ex As System.Exception
                         Throw New FormatException(String.Format("Imported value of [{0}] is invalid! Value is not changed.", source))
                     End Try
                 End If
@@ -201,7 +201,7 @@ Namespace Import
                     ' Parsed with the current culture's number format. Any parse failure,
                     ' including overflow, becomes a FormatException that quotes the input.
                     Return Decimal.Parse(sval)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Throw New FormatException(String.Format("Imported value of [{0}] can not be converted to a number! Value is not changed.", sval))
                 End Try
             ElseIf propertyType Is GetType(Integer) Then
@@ -209,7 +209,7 @@ Namespace Import
                     ' Text out of Integer range, such as "3000000000", fails here with the same
                     ' "number" message.
                     Return Integer.Parse(sval)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Throw New FormatException(String.Format("Imported value of [{0}] can not be converted to a number! Value is not changed.", sval))
                 End Try
             ElseIf propertyType Is GetType(DateTime) Then
@@ -217,7 +217,7 @@ Namespace Import
                     ' Dates are read in the current culture's format, so the same file can parse
                     ' differently on machines with other settings.
                     Return DateTime.Parse(sval, Globalization.CultureInfo.CurrentCulture.DateTimeFormat)
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Throw New FormatException(String.Format("Imported value of [{0}] can not be converted to a date! Value is not changed.", sval))
                 End Try
             Else
@@ -289,8 +289,8 @@ Namespace Import
 
             ' Both rules are registered as warnings. TargetRequired raises its own result to Error
             ' when a required-on-update field is unmapped.
-            ValidationRules.AddRule(Of ImportColumnMapping)(AddressOf TargetRequired(Of ImportColumnMapping, RuleArgs), _FileColumnProperty, Calvefen.Vision.Platform.Validation.RuleSeverity.Warning)
-            ValidationRules.AddRule(Of ImportColumnMapping)(AddressOf SelectedIfRequired(Of ImportColumnMapping, RuleArgs), _IsSelectedProperty, Calvefen.Vision.Platform.Validation.RuleSeverity.Warning)
+            ValidationRules.AddRule(Of ImportColumnMapping)(AddressOf TargetRequired(Of ImportColumnMapping, RuleArgs), _FileColumnProperty, Csla.Validation.RuleSeverity.Warning)
+            ValidationRules.AddRule(Of ImportColumnMapping)(AddressOf SelectedIfRequired(Of ImportColumnMapping, RuleArgs), _IsSelectedProperty, Csla.Validation.RuleSeverity.Warning)
 
         End Sub
 

@@ -150,7 +150,7 @@ Namespace Import
                         e.Description = "File name is not valid"
                         Return False
                     End If
-                Catch ex As Exception
+                Catch ex As System.Exception
                     e.Description = "File name is not valid : " + ex.Message
                     Return False
                 End Try

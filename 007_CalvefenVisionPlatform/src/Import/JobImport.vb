@@ -34,7 +34,7 @@ Public Class JobImport
     ''' Read-only. It is set only by LoadProperty, either from JobId when fetched or in
     ''' DataPortal_Create for a new job.
     ''' </summary>
-    Public Overrides ReadOnly Property Id() As Integer Implements IJobRules.Id
+    Public Overrides ReadOnly Property Id() As Integer Implements IJobRules.Id, IExtendedProperty.ParentID
         Get
             Return GetProperty(_IdProperty)
         End Get
@@ -1031,7 +1031,7 @@ Public Class JobImport
                 Return False
             End If
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             e.Description = String.Format("This directory is not valid : {0}", ex.Message)
             Return False
         End Try

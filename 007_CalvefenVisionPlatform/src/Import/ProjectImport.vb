@@ -17,7 +17,7 @@ Namespace Import
 #Region "Business Properties and Methods"
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(p) p.Id)
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get

@@ -25,7 +25,7 @@ Namespace Import
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(o) o.Id)
         <Obsolete("use Object.ObjectId")>
-        Public Overrides ReadOnly Property Id() As Integer
+        Public Overrides ReadOnly Property Id() As Integer Implements Core.ExtendedProperties.IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get

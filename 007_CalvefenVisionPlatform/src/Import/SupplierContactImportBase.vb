@@ -80,16 +80,14 @@ Namespace Import
                         End If
 
                         scriptBuilder.AppendLine(BuildUpdateString(Mappings.SelectedMappings, item, "[cr].[Contact]", "ContactId", "@Id", String.Empty, String.Empty))
-                        ' Requisition options are matched on ContactId; the other seven
-                        ' transaction types are matched on SupplierId.
                         scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.PurchaseRequisition))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.PurchaseOrder))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.PurchaseDelivery))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.PurchaseInvoice))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.PurchaseCredit))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.PurchaseReturn))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.Payment))
-                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "SupplierId", item, Core.Enumerations.TransactionType.Receipt))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.PurchaseOrder))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.PurchaseDelivery))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.PurchaseInvoice))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.PurchaseCredit))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.PurchaseReturn))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.Payment))
+                        scriptBuilder.AppendLine(BuildContactDocumentOptionUpdateStatements("[cr].[ContactDocumentOption]", "ContactId", item, Core.Enumerations.TransactionType.Receipt))
                         ' Only existing contacts get a contact change-log entry; inserted contacts
                         ' get none here.
                         scriptBuilder.AppendLine(contactChangeLogTemplate)

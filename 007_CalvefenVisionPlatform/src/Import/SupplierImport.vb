@@ -538,7 +538,7 @@ Public Class SupplierImport
     ''' Id is read-only here. It is set only by fetch or by GetNextId during create.
     ''' </summary>
     Private Shared ReadOnly _IdProperty As PropertyInfo(Of Int32) = RegisterProperty(Of Int32)(Function(p) p.Id)
-    Public Overrides ReadOnly Property Id() As Int32
+    Public Overrides ReadOnly Property Id() As Int32 Implements ExtendedProperties.IExtendedProperty.ParentID
         Get
             Return GetProperty(_IdProperty)
         End Get

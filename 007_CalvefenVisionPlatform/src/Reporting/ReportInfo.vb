@@ -110,7 +110,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.GeneralLedger, Core.Enumerations.ReportIcon.GeneralLedgerNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.GeneralLedger, Core.Enumerations.ReportIcon.GeneralLedgerDisabled))
         End Function
 
         Public Shared Function GetCreditorReportObject(
@@ -130,7 +130,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.Creditors, Core.Enumerations.ReportIcon.CreditorsNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.Creditor, Core.Enumerations.ReportIcon.CreditorDisabled))
         End Function
 
         Public Shared Function GetDebtorReportObject(
@@ -150,7 +150,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.Debtors, Core.Enumerations.ReportIcon.DebtorsNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.Debtor, Core.Enumerations.ReportIcon.DebtorDisabled))
         End Function
 
         Public Shared Function GetInventoryReportObject(
@@ -170,7 +170,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.Inventory, Core.Enumerations.ReportIcon.InventoryNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.Inventory, Core.Enumerations.ReportIcon.InventoryDisabled))
         End Function
 
         Public Shared Function GetJobCostingReportObject(
@@ -190,7 +190,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.Jobs, Core.Enumerations.ReportIcon.JobsNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.JobCosting, Core.Enumerations.ReportIcon.JobCostingDisabled))
         End Function
 
         Public Shared Function GetCommonReportObject(
@@ -210,7 +210,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.Common, Core.Enumerations.ReportIcon.CommonNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.Common, Core.Enumerations.ReportIcon.CommonDisabled))
         End Function
 
 
@@ -231,7 +231,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.FixedAssets, Core.Enumerations.ReportIcon.FixedAssetNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.FixedAssets, Core.Enumerations.ReportIcon.FixedAssetsDisabled))
         End Function
 
         Public Shared Function GetServiceReportObject(
@@ -251,7 +251,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.Service, Core.Enumerations.ReportIcon.ServiceNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.Service, Core.Enumerations.ReportIcon.ServiceDisabled))
         End Function
 
         Public Shared Function GetContactManagementReportObject(
@@ -273,7 +273,7 @@ Namespace Reporting
               ReportDialogueType,
               ReportPlatform,
               reportObject,
-              If(CanView, Core.Enumerations.ReportIcon.ContactManagement, Core.Enumerations.ReportIcon.ContactManagementNoAccess))
+              If(CanView, Core.Enumerations.ReportIcon.ContactManagement, Core.Enumerations.ReportIcon.ContactManagementDisabled))
         End Function
 
         ''' <summary>
@@ -299,7 +299,7 @@ Namespace Reporting
                 ReportDialogueType,
                 ReportPlatform,
                 reportObject,
-                If(CanView, Core.Enumerations.ReportIcon.Common, Core.Enumerations.ReportIcon.CommonNoAccess))
+                If(CanView, Core.Enumerations.ReportIcon.Common, Core.Enumerations.ReportIcon.CommonDisabled))
         End Function
 
 
@@ -316,7 +316,7 @@ Namespace Reporting
         ''' called directly. GroupEnum is again Common.
         ''' </summary>
         Public Shared Function GetReportObject(ByVal ReportName As String, ByVal CanView As Boolean, ByVal GroupText As String, ByVal ReportDialogueType As Type, ByVal ReportPlatform As Type, ByVal reportObject As Type) As ReportInfo
-            Return New ReportInfo(ReportName, If(ReportDialogueType Is Nothing, "", ReportDialogueType.FullName), Core.Enumerations.ReportGroup.Common, GroupText, CanView, "", ReportDialogueType, ReportPlatform, reportObject, If(CanView, Core.Enumerations.ReportIcon.Common, Core.Enumerations.ReportIcon.CommonNoAccess))
+            Return New ReportInfo(ReportName, If(ReportDialogueType Is Nothing, "", ReportDialogueType.FullName), Core.Enumerations.ReportGroup.Common, GroupText, CanView, "", ReportDialogueType, ReportPlatform, reportObject, If(CanView, Core.Enumerations.ReportIcon.Common, Core.Enumerations.ReportIcon.CommonDisabled))
         End Function
 
 

@@ -107,7 +107,7 @@ Namespace Reporting
         End Property
 
         Public Sub MarkValid() Implements IReportingBusinessBase.MarkValid
-            CheckRules(Validation.ValidationRuleState.OnUpdate)
+            CheckRules(Platform.Validation.ValidationRuleState.OnUpdate)
         End Sub
 
         ''' <summary>
@@ -267,7 +267,7 @@ Namespace Reporting
             Next
 
             parameters.Add("NewLine", Environment.NewLine)
-            parameters.Add("SystemDate", Common.UserDefaultManager.GetManager.CM.SystemDate)
+            parameters.Add("SystemDate", Platform.Common.UserDefaultManager.GetManager.CM.SystemDate)
             parameters.Add("FooterLogo", "Created by Calvefen Vision")
             parameters.Add("ParameterText", foo.ToString)
             parameters.Add("FooterText", String.Format("Printed by {0} on {1:f}", Security.Principal.CurrentPrincipal().UserName, DateTime.Now))
@@ -285,7 +285,7 @@ Namespace Reporting
         End Sub
 
         Private Sub RunFetchRules() Implements IReportingBusinessBase.RunFetchRules
-            CheckRules(Validation.ValidationRuleState.OnFetch)
+            CheckRules(Platform.Validation.ValidationRuleState.OnFetch)
         End Sub
 
 
@@ -311,7 +311,7 @@ Namespace Reporting
         End Sub
 
         Private Shared Function PreventValidationRulesWhenProcessed(ByVal target As T, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState = Validation.ValidationRuleState.OnUpdate Then e.StopProcessing = True
+            If target.RuleState = Platform.Validation.ValidationRuleState.OnUpdate Then e.StopProcessing = True
             Return True
         End Function
 
@@ -344,7 +344,7 @@ Namespace Reporting
             LoadProperty(_NameProperty, criteria.Name)
             LoadProperty(_SelectedTemplateProperty, 0)
             LoadProperty(_IsSerializedProperty, False)
-            CheckRules(Validation.ValidationRuleState.OnFetch)
+            CheckRules(Platform.Validation.ValidationRuleState.OnFetch)
         End Sub
 
         <Transactional(TransactionalTypes.TransactionScope)> _

@@ -164,7 +164,7 @@ Namespace Service
       End Get
     End Property
 
-    Public Property IsAutomatic As Boolean
+    Public Property IsAutomatic As Boolean Implements IAutoNoOverride.IsAutomatic
       Get
         Return GetProperty(_IsAutomaticProperty)
       End Get

@@ -146,7 +146,7 @@ Public NotInheritable Class ServiceActionTemplate
   ''' Determines if the unique identifier for transaction should be automatically
   ''' generated and incremented or if it should be entered and managed by the user
   ''' </summary>
-  Public Property IsAutomatic() As Boolean
+  Public Property IsAutomatic() As Boolean Implements Core.IAutoNoOverride.IsAutomatic
     Get
       Return GetProperty(_IsAutomaticProperty)
     End Get

@@ -462,7 +462,7 @@ Namespace Service
         End Property
 
         Private Shared ReadOnly _IsAutomaticProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IsAutomatic)
-        Public Property IsAutomatic As Boolean
+        Public Property IsAutomatic As Boolean Implements IAutoNoOverride.IsAutomatic
             Get
                 Return GetProperty(_IsAutomaticProperty)
             End Get

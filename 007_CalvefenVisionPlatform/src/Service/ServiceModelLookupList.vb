@@ -31,7 +31,7 @@ Public NotInheritable Class ServiceModelLookupInfo
         End Get
     End Property
 
-    Public ReadOnly Property Active As Boolean
+    Public ReadOnly Property Active As Boolean Implements IWebLookupInfo.Active
         Get
             Return _active
         End Get

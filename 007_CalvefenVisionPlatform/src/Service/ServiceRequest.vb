@@ -23,7 +23,7 @@ Public NotInheritable Class ServiceRequest
 #Region "ID"
 
   Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
-  Public Overrides ReadOnly Property Id As Integer
+  Public Overrides ReadOnly Property Id As Integer Implements IExtendedProperty.ParentID
     Get
       Return GetProperty(_IdProperty)
     End Get
@@ -593,7 +593,7 @@ Public NotInheritable Class ServiceRequest
 
   Private Shared ReadOnly _DocumentsExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.DocumentsExist)
 
-  Public ReadOnly Property DocumentsExist As Boolean
+  Public ReadOnly Property DocumentsExist As Boolean Implements Common.IDocumentStoreList.DocumentsExist
     Get
       If FieldManager.FieldExists(_DocumentsProperty) Then
         Return Documents.Any
@@ -612,7 +612,7 @@ Public NotInheritable Class ServiceRequest
 
   Private Shared ReadOnly _ActivitiesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.ActivitiesExist)
 
-  Public ReadOnly Property ActivitiesExist As Boolean
+  Public ReadOnly Property ActivitiesExist As Boolean Implements ContactManagement.IActivityStoreList.ActivitiesExist
     Get
       If FieldManager.FieldExists(_ActivitiesProperty) Then
         Return Activities.Any
@@ -631,7 +631,7 @@ Public NotInheritable Class ServiceRequest
 
   Private Shared ReadOnly _CaseFilesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CaseFilesExist)
 
-  Public ReadOnly Property CaseFilesExist As Boolean
+  Public ReadOnly Property CaseFilesExist As Boolean Implements ContactManagement.ICaseFileStoreList.CaseFilesExist
     Get
       If FieldManager.FieldExists(_CaseFilesProperty) Then
         Return CaseFiles.Any
@@ -650,7 +650,7 @@ Public NotInheritable Class ServiceRequest
 
   Private Shared ReadOnly _PicturesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.PicturesExist)
 
-  Public ReadOnly Property PicturesExist As Boolean
+  Public ReadOnly Property PicturesExist As Boolean Implements Common.IPictureList.PicturesExist
     Get
       If FieldManager.FieldExists(_PicturesProperty) Then
         Return Pictures.Any
@@ -695,7 +695,7 @@ Public NotInheritable Class ServiceRequest
 #Region "IsAutomatic"
 
   Private Shared ReadOnly _IsAutomaticProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IsAutomatic)
-  Public Property IsAutomatic As Boolean
+  Public Property IsAutomatic As Boolean Implements Core.IAutoNoOverride.IsAutomatic
     Get
       Return GetProperty(_IsAutomaticProperty)
     End Get

@@ -11,7 +11,7 @@ Namespace Reporting.Cashbook
         Inherits ReportingBusinessBase(Of BankDepositReportPlatform)
 
         Private Shared ReadOnly _BankAccountProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.BankAccount)
-        <Validation.Required(), ReportParameter("Calvefen.Vision.WinUI.Controls.BankAccountLookUpEdit", ParameterControlCategory.Filtering, 1, "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
+        <Platform.Validation.Required(), ReportParameter("Calvefen.Vision.WinUI.Controls.BankAccountLookUpEdit", ParameterControlCategory.Filtering, 1, "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
         Public Property BankAccount() As Integer
             Get
                 Return GetProperty(_BankAccountProperty)

@@ -25,7 +25,7 @@ Namespace Reporting.Cashbook
         ''' <summary>
         ''' The query text returns the account code for the account id placed into {0}.
         ''' </summary>
-        <Validation.Required(), ReportParameter("Calvefen.Vision.WinUI.Controls.BankAccountLookUpEdit", ParameterControlCategory.Filtering, 1, "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
+        <Platform.Validation.Required(), ReportParameter("Calvefen.Vision.WinUI.Controls.BankAccountLookUpEdit", ParameterControlCategory.Filtering, 1, "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
         Public Property BankAccount() As Integer
             Get
                 Return GetProperty(_BankAccountProperty)

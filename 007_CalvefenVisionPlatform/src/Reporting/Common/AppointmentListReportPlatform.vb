@@ -17,7 +17,7 @@ namespace Reporting.Common
 <Serializable()> _
 Public Class AppointmentListReportPlatform
     Inherits ReportingBusinessBase(Of AppointmentListReportPlatform)
-    Implements Validation.IDateRange
+    Implements Platform.Validation.IDateRange
 
 #Region "Enums"
     Public Enum AppointmentListReportSortBy
@@ -76,7 +76,7 @@ Public Class AppointmentListReportPlatform
             End Set
         End Property
 
-    Public Property PeriodChoice As Enumerations.FinancialPeriodAndDateChoice Implements Validation.IDateRange.PeriodChoice
+    Public Property PeriodChoice As Enumerations.FinancialPeriodAndDateChoice Implements Platform.Validation.IDateRange.PeriodChoice
         Get
             Return GetProperty(_PeriodChoiceProperty)
         End Get
@@ -85,7 +85,7 @@ Public Class AppointmentListReportPlatform
         End Set
     End Property
 
-    Public Property StartDate As DateTime Implements Validation.IDateRange.StartDate
+    Public Property StartDate As DateTime Implements Platform.Validation.IDateRange.StartDate
         Get
             Return GetProperty(_StartDateProperty)
         End Get
@@ -94,7 +94,7 @@ Public Class AppointmentListReportPlatform
         End Set
     End Property
 
-    Public Property EndDate As DateTime Implements Validation.IDateRange.EndDate
+    Public Property EndDate As DateTime Implements Platform.Validation.IDateRange.EndDate
         Get
             Return GetProperty(_EndDateProperty)
         End Get
@@ -119,7 +119,7 @@ Public Class AppointmentListReportPlatform
     ''' characters. The constructor default is "-2".
     ''' </summary>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.StaffCheckedComboBoxEdit", ParameterControlCategory.Filtering, 5, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[Staff] WHERE [StaffId] IN ({0});SELECT @Output")>
-    <Validation.ReportRequired>
+    <Platform.Validation.ReportRequired>
     Public Property Staff As String
         Get
             Return GetProperty(_StaffProperty)
@@ -150,7 +150,7 @@ Public Class AppointmentListReportPlatform
     End Property
 
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Customer] WHERE [CustomerId] IN ({0});SELECT @Output")>
-    <Validation.ReportRequired>
+    <Platform.Validation.ReportRequired>
     Public Property Customers As String
         Get
             Return GetProperty(_CustomersProperty)
@@ -161,7 +161,7 @@ Public Class AppointmentListReportPlatform
     End Property
 
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 9, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[CustomerGroup] WHERE [CustomerGroupId] IN ({0});SELECT @Output")>
-    <Validation.ReportRequired>
+    <Platform.Validation.ReportRequired>
     Public Property Groups As String
         Get
             Return GetProperty(_GroupsProperty)

@@ -274,7 +274,7 @@ Public Class ActivityCategoryReportPlatform
     <Serializable()> _
 Public Class ActivityReportPlatform
         Inherits ReportingBusinessBase(Of ActivityReportPlatform)
-        Implements Validation.IDateRange
+        Implements Platform.Validation.IDateRange
 
 #Region " Enumerations "
 
@@ -341,7 +341,7 @@ Public Class ActivityReportPlatform
         ''' <summary>
         ''' Gets or sets the Period Choice value.
         ''' </summary>
-        Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Validation.IDateRange.PeriodChoice
+        Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Platform.Validation.IDateRange.PeriodChoice
             Get
                 Return GetProperty(_PeriodChoiceProperty)
             End Get
@@ -360,9 +360,9 @@ Public Class ActivityReportPlatform
         ''' StartDate must hold a value for the object to be valid. The Custom-only write rule still
         ''' applies.
         ''' </summary>
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <Reporting.ReportParameter("DevExpress.XtraEditors.DateEdit", ParameterControlCategory.Filtering, 1, "")> _
-        Public Property StartDate() As Date Implements Validation.IDateRange.StartDate
+        Public Property StartDate() As Date Implements Platform.Validation.IDateRange.StartDate
             Get
                 Return GetProperty(_StartedDateFromProperty)
             End Get
@@ -380,9 +380,9 @@ Public Class ActivityReportPlatform
         ''' <summary>
         ''' EndDate is required on the same terms as StartDate.
         ''' </summary>
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <Reporting.ReportParameter("DevExpress.XtraEditors.DateEdit", ParameterControlCategory.Filtering, 2, "")> _
-        Public Property EndDate() As Date Implements Validation.IDateRange.EndDate
+        Public Property EndDate() As Date Implements Platform.Validation.IDateRange.EndDate
             Get
                 Return GetProperty(_StartedDateToProperty)
             End Get
@@ -561,7 +561,7 @@ Public Class ActivityReportPlatform
             MyBase.AddBusinessRules()
             ' This ties StartDate, EndDate and PeriodChoice together. UpdatePeriodChoice is the
             ' handler run when the period choice changes.
-            Validation.CommonRules.AddFinancialDateRangeRules(Of ActivityReportPlatform)(Me.ValidationRules, _
+            Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of ActivityReportPlatform)(Me.ValidationRules, _
                                                                                          _StartedDateFromProperty, _
                                                                                          _StartedDateToProperty, _
                                                                                          _PeriodChoiceProperty, _
@@ -574,7 +574,7 @@ Public Class ActivityReportPlatform
             ' would refuse writes to StartDate and EndDate. BypassPropertyChecks suspends those
             ' checks so the period-change handler can set the dates itself.
             Using target.BypassPropertyChecks
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(DirectCast(target, Validation.IDateRange), e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(DirectCast(target, Platform.Validation.IDateRange), e)
             End Using
         End Function
 

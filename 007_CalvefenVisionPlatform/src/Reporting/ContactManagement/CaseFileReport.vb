@@ -77,7 +77,7 @@ Namespace Reporting.ContactManagement
 		''' Drives StartDate and EndDate. Unless it is Custom, CanWriteProperty refuses direct edits
 		''' of both dates.
 		''' </summary>
-		Public Property PeriodChoice() As Core.Enumerations.FinancialPeriodAndDateChoice Implements Validation.IDateRange.PeriodChoice
+		Public Property PeriodChoice() As Core.Enumerations.FinancialPeriodAndDateChoice Implements Platform.Validation.IDateRange.PeriodChoice
 			Get
 				Return GetProperty(_PeriodChoiceProperty)
 			End Get
@@ -265,7 +265,7 @@ Namespace Reporting.ContactManagement
 
 			' Registers the shared financial date-range rules for the two dates and the period.
 			' UpdatePeriodChoice is passed as the handler for a period change.
-			Validation.CommonRules.AddFinancialDateRangeRules(Of CaseFileReportPlatform)(Me.ValidationRules,
+			Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of CaseFileReportPlatform)(Me.ValidationRules,
 				_DateFromProperty, _DateToProperty, _PeriodChoiceProperty,
 				AddressOf UpdatePeriodChoice)
 		End Sub
@@ -283,7 +283,7 @@ Namespace Reporting.ContactManagement
 			' Needed because CanWriteProperty refuses the dates for every period except Custom,
 			' and those are the periods for which the rule has to set them.
 			Using target.BypassPropertyChecks
-				isValid = Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+				isValid = Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
 			End Using
 
 			Return isValid
@@ -339,7 +339,7 @@ Namespace Reporting.ContactManagement
 		''' </summary>
 		''' <returns>A dataset containing the report data.</returns>
 		Public Overrides Function GetReportData() As DataSet
-			Using cm As ConnectionManager(Of System.Data.SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+			Using cm As Csla.Data.ConnectionManager(Of System.Data.SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
 				Using command As System.Data.SqlClient.SqlCommand = ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[ContactManagementCaseFile]")
 
@@ -530,7 +530,7 @@ Namespace Reporting.ContactManagement
 			' Initialize the list.
 			IsReadOnly = False
 
-			Using cm As ConnectionManager(Of System.Data.SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+			Using cm As Csla.Data.ConnectionManager(Of System.Data.SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
 				' Retrieve a data reader for the CaseFileCategory table.
 				Using command As System.Data.SqlClient.SqlCommand = cm.Connection.CreateCommand

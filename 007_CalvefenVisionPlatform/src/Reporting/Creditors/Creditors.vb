@@ -55,7 +55,7 @@ Namespace Reporting.Creditors
 
             ' All three reports read through the Platform connection of the company manager.
             ' Disposing cm closes it after the data set is loaded.
-            Using cm = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[SupplierJournal]")
                     ' The journal is selected by TransactionId from ITransactionReporting, which
                     ' is sent as @SupplierJournalId.
@@ -267,7 +267,7 @@ Namespace Reporting.Creditors
 
         Public Overrides Function GetReportData() As DataSet
 
-            Using cm = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[SupplierStatementList]")
                     ' Each filter string goes to a table-valued parameter, so one report run can
                     ' cover several selected ids.
@@ -514,7 +514,7 @@ Namespace Reporting.Creditors
 
         Public Overrides Function GetReportData() As DataSet
 
-            Using cm = ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[SupplierTransactionHistory]")
                     cmd.Parameters.AddTableParameter("@SupplierId", SupplierId)
                     cmd.Parameters.AddTableParameter("@GroupId", Groups)

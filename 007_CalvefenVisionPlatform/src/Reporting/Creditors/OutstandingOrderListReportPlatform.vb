@@ -16,7 +16,7 @@ Namespace Reporting.Creditors
   <Serializable()> _
   Public Class OutstandingOrderListReportPlatform
     Inherits ReportingBusinessBase(Of OutstandingOrderListReportPlatform)
-    Implements Validation.IDateRange
+    Implements Platform.Validation.IDateRange
 
 #Region " Business Methods "
 

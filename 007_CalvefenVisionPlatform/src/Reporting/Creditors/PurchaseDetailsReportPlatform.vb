@@ -148,8 +148,8 @@ Namespace Reporting.Creditors
     ''' <returns></returns>
     ''' <remarks></remarks>
     <ReportRequired()> _
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, sqlLookupCode:=
-<![CDATA[DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cr].[Supplier] WHERE [SupplierId] IN ({0});SELECT @Output]]>)> _
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, 
+"DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cr].[Supplier] WHERE [SupplierId] IN ({0});SELECT @Output")> _
     Public Property Supplier() As String
       Get
         Return GetProperty(_SupplierProperty)
@@ -171,8 +171,8 @@ Namespace Reporting.Creditors
     ''' <returns></returns>
     ''' <remarks></remarks>
     <ReportRequired()> _
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, sqlLookupCode:=
-<![CDATA[DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cr].[SupplierGroup] WHERE [SupplierGroupId] IN ({0});SELECT @Output]]>)> _
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, 
+"DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cr].[SupplierGroup] WHERE [SupplierGroupId] IN ({0});SELECT @Output")> _
     Public Property SupplierGroup() As String
       Get
         Return GetProperty(_SupplierGroupProperty)
@@ -194,8 +194,8 @@ Namespace Reporting.Creditors
     ''' <returns></returns>
     ''' <remarks></remarks>
     <ReportRequired()> _
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 5, sqlLookupCode:=
-<![CDATA[DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output]]>)> _
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 5, 
+"DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output")> _
     Public Property SortCode() As String
       Get
         Return GetProperty(_SortCodeProperty)
@@ -215,8 +215,8 @@ Namespace Reporting.Creditors
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierAnalysisCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 6, sqlLookupCode:=
-<![CDATA[DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [cm].[AnalysisCode] WHERE [AnalysisCodeId] IN ({0});SELECT @Output]]>)> _
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierAnalysisCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 6, 
+"DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [cm].[AnalysisCode] WHERE [AnalysisCodeId] IN ({0});SELECT @Output")> _
     Public Property AnalysisCode() As String
       Get
         Return GetProperty(_AnalysisCodeProperty)
@@ -238,8 +238,8 @@ Namespace Reporting.Creditors
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    <ReportParameter("Calvefen.Vision.WinUI.Controls.ProjectLookUpEdit", ParameterControlCategory.Filtering, 7, sqlLookupCode:=
-<![CDATA[DECLARE @Output NVARCHAR(255) SELECT @Output = [Code] + ' (' + [Name] + ')' FROM [gl].[Project] WHERE [ProjectId] = {0}; SELECT @Output]]>)> _
+    <ReportParameter("Calvefen.Vision.WinUI.Controls.ProjectLookUpEdit", ParameterControlCategory.Filtering, 7, 
+"DECLARE @Output NVARCHAR(255) SELECT @Output = [Code] + ' (' + [Name] + ')' FROM [gl].[Project] WHERE [ProjectId] = {0}; SELECT @Output")> _
     Public Property Project() As Integer
       Get
         Return GetProperty(_ProjectProperty)

@@ -41,7 +41,7 @@ Namespace Reporting.Creditors
 #Region "Business Properties & Methods"
 
         Public Shared _SortByProperty As PropertyInfo(Of SupplierInactivityReportSortBy) = RegisterProperty(Of SupplierInactivityReportSortBy)(Function(c) c.SortBy)
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <ReportParameterAttribute("Calvefen.Vision.WinUI.Controls.EnumerationLookUpEdit",
                             ParameterControlCategory.Sorting,
                             GetType(SupplierInactivityReportSortBy))>

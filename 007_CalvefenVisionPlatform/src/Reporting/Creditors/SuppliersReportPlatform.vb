@@ -26,7 +26,7 @@ Namespace Reporting.Creditors
         End Property
 
         Private Shared ReadOnly _GroupsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Groups)
-        <Validation.Required()>
+        <Platform.Validation.Required()>
         <ReportParameterAttribute("Calvefen.Vision.WinUI.Reporting.Controls.SupplierGroupCheckedComboBoxEdit",
                                   ParameterControlCategory.Filtering,
                                   0,
@@ -42,7 +42,7 @@ Namespace Reporting.Creditors
         End Property
 
         Private Shared ReadOnly _SortCodesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.SortCodes)
-        <Validation.Required()>
+        <Platform.Validation.Required()>
         <ReportParameterAttribute("Calvefen.Vision.WinUI.Reporting.Controls.SupplierSortCodeCheckedComboBoxEdit",
                                   ParameterControlCategory.Filtering,
                                   1,

@@ -47,7 +47,7 @@ Namespace Reporting.Debtors
 
         Public Shared _SortByProperty As PropertyInfo(Of CustomerInactivityReportSortBy) = RegisterProperty(Of CustomerInactivityReportSortBy)(Function(c) c.SortBy)
         <Required>
-        <ReportParameter("Calvefen.Vision.WinUI.Controls.EnumerationLookUpEdit", Core.ParameterControlCategory.Sorting, GetType(CustomerInactivityReportSortBy), 0)>
+        <ReportParameter("Calvefen.Vision.WinUI.Controls.EnumerationLookUpEdit", ParameterControlCategory.Sorting, GetType(CustomerInactivityReportSortBy), 0)>
         Public Property SortBy() As CustomerInactivityReportSortBy
             Get
                 Return GetProperty(_SortByProperty)
@@ -58,7 +58,7 @@ Namespace Reporting.Debtors
         End Property
 
         Private Shared ReadOnly _PeriodChoiceProperty As PropertyInfo(Of PeriodDateChoice) = RegisterProperty(Of PeriodDateChoice)(Function(c) c.PeriodChoice)
-        <ReportParameter("Calvefen.Vision.WinUI.Controls.EnumerationLookUpEdit", Core.ParameterControlCategory.Filtering, GetType(PeriodDateChoice), 0)>
+        <ReportParameter("Calvefen.Vision.WinUI.Controls.EnumerationLookUpEdit", ParameterControlCategory.Filtering, GetType(PeriodDateChoice), 0)>
         Public Property PeriodChoice() As PeriodDateChoice
             Get
                 Return GetProperty(_PeriodChoiceProperty)
@@ -69,7 +69,7 @@ Namespace Reporting.Debtors
         End Property
 
         Private Shared ReadOnly _StartDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.StartDate)
-        <ReportParameter("DevExpress.XtraEditors.DateEdit", Core.ParameterControlCategory.Filtering, 1)>
+        <ReportParameter("DevExpress.XtraEditors.DateEdit", ParameterControlCategory.Filtering, 1)>
         Public Property StartDate() As Date
             Get
                 Return GetProperty(_StartDateProperty)
@@ -80,7 +80,7 @@ Namespace Reporting.Debtors
         End Property
 
         Private Shared ReadOnly _IncludeInactiveProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncludeInactive)
-        <ReportParameter("DevExpress.XtraEditors.CheckEdit", Core.ParameterControlCategory.Filtering, 2)>
+        <ReportParameter("DevExpress.XtraEditors.CheckEdit", ParameterControlCategory.Filtering, 2)>
         Public Property IncludeInactive() As Boolean
             Get
                 Return GetProperty(_IncludeInactiveProperty)
@@ -96,7 +96,7 @@ Namespace Reporting.Debtors
         ''' </summary>
         Private Shared ReadOnly _CustomerProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Customer)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Customer] WHERE [CustomerId] IN ({0});" &
                          "SELECT @Output")>
         Public Property Customer() As String
@@ -110,7 +110,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _GroupProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Group)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerGroupCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[CustomerGroup] WHERE [CustomerGroupId] IN ({0});" &
                          "SELECT @Output")>
         Public Property Group() As String
@@ -124,7 +124,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _SortCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.SortCode)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerSortCodeCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 5, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 5, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});" &
                          "SELECT @Output")>
         Public Property SortCode() As String
@@ -138,7 +138,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _TerritoryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Territory)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.TerritoryCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 6, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.TerritoryCheckedComboBoxEdit", ParameterControlCategory.Filtering, 6, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Territory] WHERE [TerritoryId] IN ({0});" &
                          "SELECT @Output")>
         Public Property Territory() As String
@@ -152,7 +152,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _IndustryProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Industry)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.IndustryCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 7, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.IndustryCheckedComboBoxEdit", ParameterControlCategory.Filtering, 7, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Industry] WHERE [IndustryId] IN ({0});" &
                          "SELECT @Output")>
         Public Property Industry() As String
@@ -166,7 +166,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _AnalysisCodeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AnalysisCode)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerAnalysisCodeCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 8, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerAnalysisCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [cm].[AnalysisCode] WHERE [AnalysisCodeId] IN ({0});" &
                          "SELECT @Output")>
         Public Property AnalysisCode() As String
@@ -180,7 +180,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.SalesRepresentative)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SalesRepresentativeCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 9, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SalesRepresentativeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 9, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [dr].[SalesRepresentative] WHERE [SalesRepresentativeId] IN ({0});" &
                          "SELECT @Output")>
         Public Property SalesRepresentative() As String
@@ -194,7 +194,7 @@ Namespace Reporting.Debtors
 
         Private Shared ReadOnly _LocationProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Location)
         <ReportRequired()>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.LocationCheckedComboBoxEdit", Core.ParameterControlCategory.Filtering, 10, "DECLARE @Output NVARCHAR(255) " &
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.LocationCheckedComboBoxEdit", ParameterControlCategory.Filtering, 10, "DECLARE @Output NVARCHAR(255) " &
                          "SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [ic].[Location] WHERE [LocationId] IN ({0});" &
                          "SELECT @Output")>
         Public Property Location() As String

@@ -86,7 +86,7 @@ Namespace Reporting.Debtors
 
 #Region "Financial Period & End Date"
 
-        Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Validation.IDateRange.PeriodChoice
+        Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Platform.Validation.IDateRange.PeriodChoice
             Get
                 Return GetProperty(_PeriodChoiceProperty)
             End Get
@@ -97,7 +97,7 @@ Namespace Reporting.Debtors
         Private Shared ReadOnly _PeriodChoiceProperty As PropertyInfo(Of FinancialPeriodAndDateChoice) = _
             RegisterProperty(Of FinancialPeriodAndDateChoice)(Function(c) c.PeriodChoice)
 
-        Public Property StartDate() As DateTime Implements Validation.IDateRange.StartDate
+        Public Property StartDate() As DateTime Implements Platform.Validation.IDateRange.StartDate
             Get
                 Return GetProperty(_StartDateProperty)
             End Get
@@ -107,7 +107,7 @@ Namespace Reporting.Debtors
         End Property
         Private Shared ReadOnly _StartDateProperty As PropertyInfo(Of DateTime) = RegisterProperty(Of DateTime)(Function(c) c.StartDate)
 
-        Public Property EndDate() As DateTime Implements Validation.IDateRange.EndDate
+        Public Property EndDate() As DateTime Implements Platform.Validation.IDateRange.EndDate
             Get
                 Return GetProperty(_EndDateProperty)
             End Get

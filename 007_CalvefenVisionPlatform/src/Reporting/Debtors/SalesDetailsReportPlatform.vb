@@ -138,7 +138,7 @@ Namespace Reporting.Debtors
     ''' The lookup text joins the codes of the selected ids with commas. The result is held in
     ''' NVARCHAR(255), so a long selection is cut at 255 characters.
     ''' </summary>
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Customer] WHERE [CustomerId] IN ({0});SELECT @Output")>
     Public Property Customer As String
       Get
@@ -150,7 +150,7 @@ Namespace Reporting.Debtors
     End Property
 
     Private Shared ReadOnly _GroupProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Group)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[CustomerGroup] WHERE [CustomerGroupId] IN ({0});SELECT @Output")>
     Public Property [Group] As String
       Get
@@ -162,7 +162,7 @@ Namespace Reporting.Debtors
     End Property
 
     Private Shared ReadOnly _SortCodeProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.SortCode)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 5, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output")>
     Public Property SortCode As String
       Get
@@ -174,7 +174,7 @@ Namespace Reporting.Debtors
     End Property
 
     Private Shared ReadOnly _IndustryProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Industry)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.IndustryCheckedComboBoxEdit", ParameterControlCategory.Filtering, 7, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Industry] WHERE [IndustryId] IN ({0});SELECT @Output")>
     Public Property Industry As String
       Get
@@ -186,7 +186,7 @@ Namespace Reporting.Debtors
     End Property
 
     Private Shared ReadOnly _TerritoryProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Territory)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.TerritoryCheckedComboBoxEdit", ParameterControlCategory.Filtering, 6, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Territory] WHERE [TerritoryId] IN ({0});SELECT @Output")>
     Public Property Territory As String
       Get
@@ -198,7 +198,7 @@ Namespace Reporting.Debtors
     End Property
 
     Private Shared ReadOnly _AnalysisCodeProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AnalysisCode)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerAnalysisCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [cm].[AnalysisCode] WHERE [AnalysisCodeId] IN ({0});SELECT @Output")>
     Public Property AnalysisCode As String
       Get
@@ -235,7 +235,7 @@ Namespace Reporting.Debtors
     End Property
 
     Private Shared ReadOnly _SalesRepresentativeProperty As Csla.PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.SalesRepresentative)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SalesRepresentativeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 9, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output + ',', '') + [Code] FROM [dr].[SalesRepresentative] WHERE [SalesRepresentativeId] IN ({0});SELECT @Output")>
     Public Property SalesRepresentative As String
       Get

@@ -148,7 +148,7 @@ Namespace Reporting.Debtors
 
                 ' The date range rules are wired to UpdatePeriodChoice, so a change of period
                 ' choice runs inside the bypass below.
-                Validation.CommonRules.AddFinancialDateRangeRules(Of TransactionHistoryReportPlatform)(
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of TransactionHistoryReportPlatform)(
                                                                                   ValidationRules,
                                                                                   _StartDateProperty,
                                                                                   _EndDateProperty,
@@ -165,7 +165,7 @@ Namespace Reporting.Debtors
             ' not Custom.
             Using target.BypassPropertyChecks
 
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
         End Function
 

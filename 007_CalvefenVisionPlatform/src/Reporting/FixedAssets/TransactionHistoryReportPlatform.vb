@@ -250,7 +250,7 @@ Namespace Reporting.FixedAssets
             With ValidationRules
 
                 'Add any Date Range Rules
-                Validation.CommonRules.AddFinancialDateRangeRules(Of TransactionHistoryReportPlatform)(ValidationRules,
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of TransactionHistoryReportPlatform)(ValidationRules,
                     StartDateProperty, EndDateProperty, PeriodChoicePropery, AddressOf UpdatePeriodChoice)
 
             End With
@@ -264,7 +264,7 @@ Namespace Reporting.FixedAssets
         ''' </summary>
         Private Shared Function UpdatePeriodChoice(target As TransactionHistoryReportPlatform, e As RuleArgs) As Boolean
             Using target.BypassPropertyChecks
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
         End Function
 #End Region

@@ -23,7 +23,7 @@ Namespace Reporting.GeneralLedger
     <Serializable()>
     Public Class BalanceSheetReportPlatform
         Inherits ReportingBusinessBase(Of BalanceSheetReportPlatform)
-        Implements Validation.IFinancialPeriod, Core.ICurrencyReport
+        Implements Platform.Validation.IFinancialPeriod, Core.ICurrencyReport
 
 #Region " Business Methods "
 
@@ -44,7 +44,7 @@ Namespace Reporting.GeneralLedger
         ''' <summary>
         ''' Gets or Sets ZoomLevel
         ''' </summary>
-        <Validation.Required(), _
+        <Platform.Validation.Required(), _
          ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountZoomLookUpEdit", _
              ParameterControlCategory.Sorting, _
              0, _
@@ -402,7 +402,7 @@ Namespace Reporting.GeneralLedger
 
             With Me.ValidationRules
 
-                .AddRule(Of Validation.IFinancialPeriod)(AddressOf Validation.CommonRules.ValidFinancialPeriod, _PeriodProperty)
+                .AddRule(Of Platform.Validation.IFinancialPeriod)(AddressOf Platform.Validation.CommonRules.ValidFinancialPeriod, _PeriodProperty)
 
                 ' This rule writes Period even though it may not be writable at this point; see
                 ' UpdatePeriodChoice.
@@ -430,7 +430,7 @@ Namespace Reporting.GeneralLedger
             ' Bypassing property checks lets the rule set Period while CanWriteProperty would
             ' refuse it for any choice other than Custom.
             Using target.BypassPropertyChecks
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
         End Function
 

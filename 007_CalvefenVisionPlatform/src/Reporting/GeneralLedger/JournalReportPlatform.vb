@@ -102,7 +102,7 @@ Namespace Reporting.GeneralLedger
             With ValidationRules
                 ' Registers the shared financial date range rules for the three properties.
                 ' UpdatePeriodChoice is the routine run when the choice changes.
-                Validation.CommonRules.AddFinancialDateRangeRules(Of JournalReportPlatform)(ValidationRules,
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of JournalReportPlatform)(ValidationRules,
                                                                                 _StartDateProperty,
                                                                                 _EndDateProperty,
                                                                                 _PeriodChoiceProperty,
@@ -118,7 +118,7 @@ Namespace Reporting.GeneralLedger
         Private Shared Function UpdatePeriodChoice(ByVal target As JournalReportPlatform,
                                                    ByVal e As RuleArgs) As Boolean
             Using target.BypassPropertyChecks
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
 
         End Function

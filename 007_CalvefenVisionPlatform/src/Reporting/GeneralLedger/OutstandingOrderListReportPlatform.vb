@@ -94,7 +94,7 @@ Public Class OutstandingOrderListReportPlatform
 	''' {0} receives the selected ids; COALESCE avoids a leading comma, so codes A and B display as
 	''' "A,B".
 	''' </summary>
-	<Validation.Required()>
+	<Platform.Validation.Required()>
 	<ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 5, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output")>
 	Public Property SortCodes() As String
 		Get

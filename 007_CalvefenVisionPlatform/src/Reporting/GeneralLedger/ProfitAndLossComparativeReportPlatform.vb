@@ -42,10 +42,10 @@ Namespace Reporting.GeneralLedger
         ''' The query joins the codes of the selected segment ids into one comma-separated text of
         ''' at most 255 characters.
         ''' </summary>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, GeneralLedger.Segment.SegmentPriorityLevel.Level1, 3,
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level1, 3,
                         "DECLARE @Output NVARCHAR(255) SELECT " &
                         "@Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
-        <ReportRequiredSegment(GeneralLedger.Segment.SegmentPriorityLevel.Level1)>
+        <ReportRequiredSegment(Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level1)>
         Public Property Segment1() As String
             Get
                 Return GetProperty(_Segment1Property)
@@ -56,10 +56,10 @@ Namespace Reporting.GeneralLedger
         End Property
         Private Shared ReadOnly _Segment1Property As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Segment1)
 
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, GeneralLedger.Segment.SegmentPriorityLevel.Level2, 4,
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level2, 4,
                         "DECLARE @Output NVARCHAR(255) SELECT " &
                         "@Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
-        <ReportRequiredSegment(GeneralLedger.Segment.SegmentPriorityLevel.Level2)>
+        <ReportRequiredSegment(Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level2)>
         Public Property Segment2() As String
             Get
                 Return GetProperty(_Segment2Property)
@@ -70,10 +70,10 @@ Namespace Reporting.GeneralLedger
         End Property
         Private Shared ReadOnly _Segment2Property As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Segment2)
 
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, GeneralLedger.Segment.SegmentPriorityLevel.Level3, 5,
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level3, 5,
                         "DECLARE @Output NVARCHAR(255) SELECT " &
                         "@Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
-        <ReportRequiredSegment(GeneralLedger.Segment.SegmentPriorityLevel.Level3)>
+        <ReportRequiredSegment(Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level3)>
         Public Property Segment3() As String
             Get
                 Return GetProperty(_Segment3Property)
@@ -84,10 +84,10 @@ Namespace Reporting.GeneralLedger
         End Property
         Private Shared ReadOnly _Segment3Property As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Segment3)
 
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, GeneralLedger.Segment.SegmentPriorityLevel.Level4, 6,
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level4, 6,
                         "DECLARE @Output NVARCHAR(255) SELECT " &
                         "@Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
-        <ReportRequiredSegment(GeneralLedger.Segment.SegmentPriorityLevel.Level4)>
+        <ReportRequiredSegment(Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level4)>
         Public Property Segment4() As String
             Get
                 Return GetProperty(_Segment4Property)
@@ -98,10 +98,10 @@ Namespace Reporting.GeneralLedger
         End Property
         Private Shared ReadOnly _Segment4Property As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Segment4)
 
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, GeneralLedger.Segment.SegmentPriorityLevel.Level5, 7,
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level5, 7,
                          "DECLARE @Output NVARCHAR(255) SELECT " &
                          "@Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
-        <ReportRequiredSegment(GeneralLedger.Segment.SegmentPriorityLevel.Level5)>
+        <ReportRequiredSegment(Platform.GeneralLedger.Segment.SegmentPriorityLevel.Level5)>
         Public Property Segment5() As String
             Get
                 Return GetProperty(_Segment5Property)

@@ -59,7 +59,7 @@ Namespace Reporting.GeneralLedger
         ''' The display query turns the chosen project id, formatted into {0}, into "Code (Name)"
         ''' text.
         ''' </summary>
-        <ReportParameter("Calvefen.Vision.WinUI.Controls.ProjectLookUpEdit", ReportParameter.ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = [Code] + ' (' + [Name] + ')' FROM [gl].[Project] WHERE [ProjectId] = {0}; SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Controls.ProjectLookUpEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = [Code] + ' (' + [Name] + ')' FROM [gl].[Project] WHERE [ProjectId] = {0}; SELECT @Output")>
         <Required()>
         Public Property ProjectId() As Integer
             Get
@@ -74,7 +74,7 @@ Namespace Reporting.GeneralLedger
         ''' Shows the segment name of the highest level at or below the chosen zoom level whose mask
         ''' is not empty. Zoom 4 with an empty level 4 mask shows level 3's name.
         ''' </summary>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountZoomLookUpEdit", ReportParameter.ParameterControlCategory.Sorting, 0, "DECLARE @Output NVARCHAR(255) SELECT TOP 1 @Output = SegmentName FROM [gl].[SegmentLevel] WHERE SegmentMask <> '' AND ((SegmentLevelId = {0}) OR (SegmentLevelId < {0})) ORDER BY SegmentLevelId DESC;SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountZoomLookUpEdit", ParameterControlCategory.Sorting, 0, "DECLARE @Output NVARCHAR(255) SELECT TOP 1 @Output = SegmentName FROM [gl].[SegmentLevel] WHERE SegmentMask <> '' AND ((SegmentLevelId = {0}) OR (SegmentLevelId < {0})) ORDER BY SegmentLevelId DESC;SELECT @Output")>
         <Required()>
         Public Property ZoomLevel() As Integer
             Get
@@ -108,7 +108,7 @@ Namespace Reporting.GeneralLedger
         ''' query joins the matching segment codes with commas.
         ''' </summary>
         <ReportRequiredSegment(Segment.SegmentPriorityLevel.Level1)>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ReportParameter.ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level1, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level1, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
         Public Property Segment1() As String
             Get
                 Return GetProperty(_Segment1Property)
@@ -119,7 +119,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         <ReportRequiredSegment(Segment.SegmentPriorityLevel.Level2)>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ReportParameter.ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level2, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level2, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
         Public Property Segment2() As String
             Get
                 Return GetProperty(_Segment2Property)
@@ -130,7 +130,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         <ReportRequiredSegment(Segment.SegmentPriorityLevel.Level3)>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ReportParameter.ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level3, 5, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level3, 5, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
         Public Property Segment3() As String
             Get
                 Return GetProperty(_Segment3Property)
@@ -141,7 +141,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         <ReportRequiredSegment(Segment.SegmentPriorityLevel.Level4)>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ReportParameter.ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level4, 6, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level4, 6, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
         Public Property Segment4() As String
             Get
                 Return GetProperty(_Segment4Property)
@@ -152,7 +152,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         <ReportRequiredSegment(Segment.SegmentPriorityLevel.Level5)>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ReportParameter.ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level5, 7, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, Segment.SegmentPriorityLevel.Level5, 7, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SegmentCode] FROM [gl].[Segment] WHERE [SegmentId] IN ({0});SELECT @Output")>
         Public Property Segment5() As String
             Get
                 Return GetProperty(_Segment5Property)
@@ -162,7 +162,7 @@ Namespace Reporting.GeneralLedger
             End Set
         End Property
 
-        <ReportParameter("DevExpress.XtraEditors.CheckEdit", ReportParameter.ParameterControlCategory.Filtering, 8, "")>
+        <ReportParameter("DevExpress.XtraEditors.CheckEdit", ParameterControlCategory.Filtering, 8, "")>
         Public Property IncludeZero() As Boolean
             Get
                 Return GetProperty(_IncludeZeroProperty)
@@ -220,7 +220,7 @@ Namespace Reporting.GeneralLedger
             End Set
         End Property
 
-        <ReportParameter("DevExpress.XtraEditors.CheckEdit", ReportParameter.ParameterControlCategory.Filtering, 9, "")>
+        <ReportParameter("DevExpress.XtraEditors.CheckEdit", ParameterControlCategory.Filtering, 9, "")>
         Public Property IncludeSubProjects() As Boolean
             Get
                 Return GetProperty(_IncludeSubProjectsProperty)

@@ -62,7 +62,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         <ReportRequired>
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.TaxCodeCheckedComboBoxEdit", ReportParameter.ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[TaxCode] WHERE [TaxCodeId] IN ({0});SELECT @Output")>
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.TaxCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[TaxCode] WHERE [TaxCodeId] IN ({0});SELECT @Output")>
         Public Property TaxCodes() As String
             Get
                 Return GetProperty(_TaxCodesProperty)

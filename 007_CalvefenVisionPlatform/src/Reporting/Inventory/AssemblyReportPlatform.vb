@@ -149,7 +149,7 @@ Namespace Reporting.Inventory
             ' Both Using blocks are disposed before the caller reads the DataSet, which keeps its
             ' rows without the connection.
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = ctx.Connection.CreateReportCommand("[rpt].[Assembly]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(ctx.Connection, "[rpt].[Assembly]")
                     cmd.Parameters.AddTableParameter("@AssemblyId", Me.AssemblyId)
                     cmd.Parameters.AddTableParameter("@GroupId", Me.Groups)
                     cmd.Parameters.AddTableParameter("@SortCodeId", Me.SortCodes)

@@ -247,7 +247,7 @@ Namespace Reporting.Inventory
             MyBase.AddBusinessRules()
             With ValidationRules
                 ' Standard start and end date range rules
-                Validation.CommonRules.AddFinancialDateRangeRules(Of InventoryMovementReportPlatform)(Me.ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of InventoryMovementReportPlatform)(Me.ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
             End With
         End Sub
 
@@ -258,7 +258,7 @@ Namespace Reporting.Inventory
             ' shared rule runs with property checks bypassed. Without this it could not write the
             ' dates that belong to a preset period.
             Using target.BypassPropertyChecks
-                returnValue = Validation.CommonRules. _
+                returnValue = Platform.Validation.CommonRules. _
                     FinancialPeriodAndDateChoiceChange(target, e)
             End Using
             Return returnValue
@@ -526,7 +526,7 @@ Namespace Reporting.Inventory
             MyBase.AddBusinessRules()
             With Me.ValidationRules
                 ' Standard start and end date range rules
-                Validation.CommonRules.AddFinancialDateRangeRules(Of InventorySignificanceListReportPlatform)( _
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of InventorySignificanceListReportPlatform)( _
                                                         Me.ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
                 ' Number of Top products rules
                 .AddRule(Of InventorySignificanceListReportPlatform)(AddressOf UpdateTopNumberChoice, _TopNumberChoiceProperty)
@@ -539,7 +539,7 @@ Namespace Reporting.Inventory
             ' The dates are read-only unless PeriodChoice is Custom, so this rule has to bypass
             ' property checks to set them, as in the movement report.
             Using target.BypassPropertyChecks
-                returnValue = Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                returnValue = Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
             Return returnValue
         End Function

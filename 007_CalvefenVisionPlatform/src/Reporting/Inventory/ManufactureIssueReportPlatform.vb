@@ -72,7 +72,7 @@ Namespace Reporting.Inventory
         ''' </summary>
         Public Overrides Function GetReportData() As DataSet
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = ctx.Connection.CreateReportCommand("[rpt].[ManufactureIssue]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(ctx.Connection, "[rpt].[ManufactureIssue]")
                     ' For this report the transaction id is sent as the manufacture issue id.
                     cmd.Parameters.AddWithValue("@ManufactureIssueId", Me.TransactionId)
                     ' There is one table name per result set of [rpt].[ManufactureIssue], in

@@ -69,7 +69,7 @@ Namespace Reporting.Inventory
         ''' </summary>
         Public Overrides Function GetReportData() As DataSet
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = ctx.Connection.CreateReportCommand("[rpt].[ManufactureOrder]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(ctx.Connection, "[rpt].[ManufactureOrder]")
                     ' For this report the transaction id is sent as the manufacture order id.
                     cmd.Parameters.AddWithValue("@ManufactureOrderId", Me.TransactionId)
                     ' There is one table name per result set of [rpt].[ManufactureOrder], in

@@ -61,7 +61,7 @@ Namespace Reporting.Inventory
         Public Overrides Function GetReportData() As DataSet
 
             Using cnCompany As ConnectionManager(Of SqlConnection) = GetCompanyManager(ConnectionType.Platform), _
-                  cmd As SqlCommand = cnCompany.Connection.CreateReportCommand("[rpt].[ManufactureReturn]")
+                  cmd As SqlCommand = Core.Data.ConnectionManager.CreateReportCommand(cnCompany.Connection, "[rpt].[ManufactureReturn]")
 
                 ' Only TransactionId selects the data. TransactionType is not sent to the
                 ' procedure.

@@ -189,7 +189,7 @@ Namespace Reporting.Inventory
             ' Both Using blocks are disposed before the caller reads the DataSet, which keeps its
             ' rows without the connection.
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = ctx.Connection.CreateReportCommand("[rpt].[ProductCatalogue]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(ctx.Connection, "[rpt].[ProductCatalogue]")
                     cmd.Parameters.AddTableParameter("@ProductId", Me.Products)
                     cmd.Parameters.AddTableParameter("@GroupId", Me.Groups)
                     cmd.Parameters.AddTableParameter("@SortCodeId", Me.SortCodes)

@@ -20,7 +20,7 @@ Namespace Reporting.Inventory
     <Serializable()> _
     Public Class SalesByCustomerReportPlatform
         Inherits ReportingBusinessBase(Of SalesByCustomerReportPlatform)
-        Implements Validation.IDateRange
+        Implements Platform.Validation.IDateRange
 
 #Region " Enumerations "
 
@@ -82,7 +82,7 @@ Namespace Reporting.Inventory
             ' callback that applies the period change.
             With ValidationRules
                 ' Add inter-property rules
-                Validation.CommonRules.AddFinancialDateRangeRules(Of SalesByCustomerReportPlatform)(ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of SalesByCustomerReportPlatform)(ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
             End With
         End Sub
 
@@ -94,7 +94,7 @@ Namespace Reporting.Inventory
         Private Shared Function UpdatePeriodChoice(ByVal target As SalesByCustomerReportPlatform, ByVal e As RuleArgs) As Boolean
             ' Bypass checks since this is an implied change, not an explicit user or code change
             Using target.BypassPropertyChecks
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
         End Function
 
@@ -125,7 +125,7 @@ Namespace Reporting.Inventory
         End Property
 
         Protected Shared ReadOnly _PeriodChoiceProperty As PropertyInfo(Of FinancialPeriodAndDateChoice) = RegisterProperty(Of FinancialPeriodAndDateChoice)(Function(c) c.PeriodChoice)
-        Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Validation.IDateRange.PeriodChoice
+        Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Platform.Validation.IDateRange.PeriodChoice
             Get
                 Return GetProperty(_PeriodChoiceProperty)
             End Get
@@ -135,7 +135,7 @@ Namespace Reporting.Inventory
         End Property
 
         Private Shared ReadOnly _StartDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.StartDate)
-        Public Property StartDate() As Date Implements Validation.IDateRange.StartDate
+        Public Property StartDate() As Date Implements Platform.Validation.IDateRange.StartDate
             Get
                 Return GetProperty(_StartDateProperty)
             End Get
@@ -145,7 +145,7 @@ Namespace Reporting.Inventory
         End Property
 
         Private Shared ReadOnly _EndDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.EndDate)
-        Public Property EndDate() As Date Implements Validation.IDateRange.EndDate
+        Public Property EndDate() As Date Implements Platform.Validation.IDateRange.EndDate
             Get
                 Return GetProperty(_EndDateProperty)
             End Get

@@ -68,7 +68,7 @@ Namespace Reporting.Inventory
         ''' </summary>
         Public Overrides Function GetReportData() As DataSet
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = ctx.Connection.CreateReportCommand("[rpt].[StructureTypes]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(ctx.Connection, "[rpt].[StructureTypes]")
                     cmd.Parameters.AddTableParameter("@StructureTypeId", Me.StructureTypeId)
                     cmd.Parameters.AddWithValue("@IncludeInactive", Me.IncludeInactive)
                     ' There is one table name per result set of [rpt].[StructureTypes], in order.

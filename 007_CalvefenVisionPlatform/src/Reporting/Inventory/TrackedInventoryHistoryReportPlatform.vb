@@ -297,7 +297,7 @@ Namespace Reporting.Inventory
             MyBase.AddBusinessRules()
 
             With ValidationRules
-                Validation.CommonRules.AddFinancialDateRangeRules(Of TrackedInventoryHistoryReportPlatform) _
+                Platform.Validation.CommonRules.AddFinancialDateRangeRules(Of TrackedInventoryHistoryReportPlatform) _
                                   (ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, _
                                    AddressOf UpdatePeriodChoice)
             End With
@@ -312,7 +312,7 @@ Namespace Reporting.Inventory
         Private Shared Function UpdatePeriodChoice(ByVal target As TrackedInventoryHistoryReportPlatform, _
                                                   ByVal e As Csla.Validation.RuleArgs) As Boolean
             Using target.BypassPropertyChecks
-                Return Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
+                Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
             End Using
         End Function
 
@@ -368,7 +368,7 @@ Namespace Reporting.Inventory
         Public Overrides Function GetReportData() As DataSet
 
             Using cnCompany As ConnectionManager(Of SqlConnection) = GetCompanyManager(ConnectionType.Platform), _
-                  cmd As SqlCommand = cnCompany.Connection.CreateReportCommand("[rpt].[TrackedHistory]")
+                  cmd As SqlCommand = Core.Data.ConnectionManager.CreateReportCommand(cnCompany.Connection, "[rpt].[TrackedHistory]")
 
                 ' The dates are sent exactly as held, with no adjustment to the time of day.
                 cmd.Parameters.AddWithValue("@StartDate", StartDate)

@@ -88,7 +88,7 @@ Namespace Reporting.Inventory
         ''' while Products, Locations and Customers are not. The constructor fills all of them, so
         ''' none starts empty.
         ''' </summary>
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.ProductGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [ic].[ProductGroup] WHERE [ProductGroupId] IN ({0});SELECT @Output")> _
         Public Property ProductGroups() As String
             Get
@@ -104,7 +104,7 @@ Namespace Reporting.Inventory
         Private Shared ReadOnly _ProductSortCodesProperty As PropertyInfo(Of String) = _
             RegisterProperty(Of String)(Function(c) c.ProductSortCodes)
 
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.ProductSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output")> _
         Public Property ProductSortCodes() As String
             Get
@@ -150,7 +150,7 @@ Namespace Reporting.Inventory
         Private Shared ReadOnly _CustomerGroupsProperty As PropertyInfo(Of String) = _
             RegisterProperty(Of String)(Function(c) c.CustomerGroups)
 
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 6, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[CustomerGroup] WHERE [CustomerGroupId] IN ({0});SELECT @Output")> _
         Public Property CustomerGroups() As String
             Get
@@ -166,7 +166,7 @@ Namespace Reporting.Inventory
         Private Shared ReadOnly _CustomerSortCodesProperty As PropertyInfo(Of String) = _
             RegisterProperty(Of String)(Function(c) c.CustomerSortCodes)
 
-        <Validation.Required()> _
+        <Platform.Validation.Required()> _
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 7, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output")> _
         Public Property CustomerSortCodes() As String
             Get

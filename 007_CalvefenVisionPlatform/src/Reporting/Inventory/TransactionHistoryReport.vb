@@ -313,7 +313,7 @@ Namespace Reporting.Inventory
 
             Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
-                Using cmd = cm.Connection.CreateReportCommand("[rpt].[InventoryTransactionHistory]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[InventoryTransactionHistory]")
                     ' Each filter string is sent as a table parameter. Parameters are matched by
                     ' name, so the order of these calls does not matter.
                     cmd.Parameters.AddTableParameter("@ProductId", Products)
@@ -853,7 +853,7 @@ Namespace Reporting.Inventory
 
         Public Overrides Function GetReportData() As DataSet
             Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd As SqlClient.SqlCommand = cm.Connection.CreateReportCommand("[rpt].[ProductGroupList]")
+                Using cmd As SqlClient.SqlCommand = Core.Data.ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[ProductGroupList]")
                     cmd.Parameters.AddTableParameter("@ProductGroupId", ProductGroupId)
                     cmd.Parameters.AddWithValue("@IncludeInactive", IncludeInactive)
                     ' The procedure receives the group id list and the inactive flag.
@@ -868,7 +868,7 @@ Namespace Reporting.Inventory
 
             ' PrintAccounts is true only when the inventory posting methods include posting by
             ' product group.
-            parameters.Add("PrintAccounts", Common.DefaultManager.GetManager.IC.PostByMethod.Contains(Enumerations.InventoryPostByMethod.ProductGroup))
+            parameters.Add("PrintAccounts", Platform.Common.DefaultManager.GetManager.IC.PostByMethod.Contains(Enumerations.InventoryPostByMethod.ProductGroup))
 
             Return parameters
         End Function
@@ -929,7 +929,7 @@ Public Class LocationListReportPlatform
 
         Public Overrides Function GetReportData() As DataSet
             Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd As SqlClient.SqlCommand = cm.Connection.CreateReportCommand("[rpt].[LocationList]")
+                Using cmd As SqlClient.SqlCommand = Core.Data.ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[LocationList]")
                     cmd.Parameters.AddTableParameter("@LocationId", LocationId)
                     cmd.Parameters.AddWithValue("@IncludeInactive", IncludeInactive)
                     Return LoadDataSet(cmd, "Company", "Location", "AccountsTable")
@@ -943,7 +943,7 @@ Public Class LocationListReportPlatform
 
             ' PrintAccounts is true only when the inventory posting methods include posting by
             ' location.
-            parameters.Add("PrintAccounts", Common.DefaultManager.GetManager.IC.PostByMethod.Contains(Enumerations.InventoryPostByMethod.Location))
+            parameters.Add("PrintAccounts", Platform.Common.DefaultManager.GetManager.IC.PostByMethod.Contains(Enumerations.InventoryPostByMethod.Location))
 
             Return parameters
         End Function

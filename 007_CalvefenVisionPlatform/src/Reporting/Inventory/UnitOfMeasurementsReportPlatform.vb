@@ -74,7 +74,7 @@ Namespace Reporting.Inventory
         ''' </summary>
         Public Overrides Function GetReportData() As DataSet
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = ctx.Connection.CreateReportCommand("[rpt].[UnitOfMeasurements]")
+                Using cmd = Core.Data.ConnectionManager.CreateReportCommand(ctx.Connection, "[rpt].[UnitOfMeasurements]")
                     cmd.Parameters.AddTableParameter("@UnitOfMeasurementId", Me.UnitOfMeasurementId)
                     cmd.Parameters.AddWithValue("@IncludeInactive", Me.IncludeInactive)
                     ' There is one table name per result set of [rpt].[UnitOfMeasurements], in

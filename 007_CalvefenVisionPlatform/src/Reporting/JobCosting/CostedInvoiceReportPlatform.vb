@@ -57,8 +57,8 @@ Namespace Reporting.JobCosting
 
         Public Overrides Function GetReportData() As System.Data.DataSet
 
-            Using cm As ConnectionManager(Of SqlClient.SqlConnection) = _
-                Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+            Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = _
+                Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlClient.SqlCommand = _
                     ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[CostedInvoice]")
                     ' TransactionId is sent as the costed invoice id, and TransactionType isn't
@@ -108,7 +108,7 @@ Namespace Reporting.JobCosting
         Public Overrides Function GetParameters() As System.Collections.Generic.Dictionary(Of String, Object)
 
             Dim Params As Dictionary(Of String, Object) = MyBase.GetParameters
-            Params.Add("TaxInvoiceDetailsReqdMinValue", Common.UserDefaultManager.GetManager.CM.TaxInvoiceDetailsReqdMinValue)
+            Params.Add("TaxInvoiceDetailsReqdMinValue", Platform.Common.UserDefaultManager.GetManager.CM.TaxInvoiceDetailsReqdMinValue)
             Return Params
 
         End Function

@@ -39,7 +39,7 @@ Namespace Reporting.JobCosting
     ''' commas. For example, ids 4,9 with codes A and B give "A,B". The result is held in
     ''' NVARCHAR(255), so a longer joined list is cut at 255 characters.
     ''' </summary>
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.JobGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 0, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [jc].[JobGroup] WHERE [JobGroupId] IN ({0});SELECT @Output")>
     Public Property Groups() As String
         Get
@@ -52,7 +52,7 @@ Namespace Reporting.JobCosting
 
 
     Private Shared ReadOnly SortCodesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.SortCodes)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.JobSortCodeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 1, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[SortCode] WHERE [SortCodeId] IN ({0});SELECT @Output")>
     Public Property SortCodes() As String
         Get
@@ -69,7 +69,7 @@ Namespace Reporting.JobCosting
     ''' GetReportData use it under that field name.
     ''' </summary>
     Private Shared ReadOnly StatusIdProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Statuses)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.JobStatusCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [cm].[Status] WHERE [StatusId] IN ({0});SELECT @Output")>
     Public Property Statuses() As String
         Get
@@ -82,7 +82,7 @@ Namespace Reporting.JobCosting
 
 
     Private Shared ReadOnly JobsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Jobs, "Jobs")
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.JobCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [jc].[Job] WHERE [JobId] IN ({0});SELECT @Output")>
     Public Property Jobs() As String
         Get
@@ -95,7 +95,7 @@ Namespace Reporting.JobCosting
 
 
     Private Shared ReadOnly CustomersProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(p) p.Customers)
-    <Validation.ReportRequired()>
+    <Platform.Validation.ReportRequired()>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CustomerCheckedComboBoxEdit", ParameterControlCategory.Filtering, 6, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [dr].[Customer] WHERE [CustomerId] IN ({0});SELECT @Output")>
     Public Property Customers() As String
         Get

@@ -105,17 +105,17 @@ Namespace Reporting.JobCosting
         ''' Fetched from Currency on first read and then cached. Later reads return the cached copy
         ''' until UpdateCurrencyDetails reloads it.
         ''' </summary>
-        Public ReadOnly Property CurrencyDetails As Common.CurrencyDetailInfo Implements ICurrencyReport.CurrencyDetails
+        Public ReadOnly Property CurrencyDetails As Platform.Common.CurrencyDetailInfo Implements ICurrencyReport.CurrencyDetails
             Get
                 If Not FieldManager.FieldExists(_CurrencyDetailsProperty) Then
-                    LoadProperty(_CurrencyDetailsProperty, Common.CurrencyDetailInfo.GetObject(Me.Currency))
+                    LoadProperty(_CurrencyDetailsProperty, Platform.Common.CurrencyDetailInfo.GetObject(Me.Currency))
                 End If
                 Return GetProperty(_CurrencyDetailsProperty)
             End Get
         End Property
         Private Shared ReadOnly _CurrencyDetailsProperty As PropertyInfo(Of  _
                 Calvefen.Vision.Platform.Common.CurrencyDetailInfo) = _
-            RegisterProperty(Of Common.CurrencyDetailInfo)(Function(d) d.CurrencyDetails)
+            RegisterProperty(Of Platform.Common.CurrencyDetailInfo)(Function(d) d.CurrencyDetails)
 
         Private Shared ReadOnly _ValuationMethodProperty As PropertyInfo(Of Enumerations.CurrencyValuationMethod) = _
             RegisterProperty(Of Enumerations.CurrencyValuationMethod)(Function(d) d.ValuationMethod)
@@ -182,7 +182,7 @@ Namespace Reporting.JobCosting
         ''' </summary>
         Private Shared Function UpdateCurrencyDetails(target As ProjectActualVsBudgetReportPlatform, e As RuleArgs) As Boolean
             target.LoadProperty(_CurrencyDetailsProperty, _
-                Common.CurrencyDetailInfo.GetObject(target.Currency))
+                Platform.Common.CurrencyDetailInfo.GetObject(target.Currency))
             If target.CurrencyDetails.IsBaseCurrency Then _
                 target.LoadProperty(_ValuationMethodProperty, Enumerations.CurrencyValuationMethod.Average)
             Return True
@@ -223,7 +223,7 @@ Namespace Reporting.JobCosting
             LoadProperty(_IncludeSubProjectsProperty, False)
             ' Currency must be loaded before the exchange rate below, because reading
             ' CurrencyDetails there fetches the details for the current Currency.
-            LoadProperty(_CurrencyProperty, Common.CurrencyDetailInfo.GetBaseCurrency.Id)
+            LoadProperty(_CurrencyProperty, Platform.Common.CurrencyDetailInfo.GetBaseCurrency.Id)
             LoadProperty(_ValuationMethodProperty, Enumerations.CurrencyValuationMethod.Average)
             LoadProperty(_ExchangeRateProperty, CurrencyDetails.AverageRate)
             ' Runs every rule once so the details and rate agree with the defaults before any user
@@ -258,7 +258,7 @@ Namespace Reporting.JobCosting
         ''' </summary>
         Public Overrides Function GetReportData() As System.Data.DataSet
 
-            Using cm As ConnectionManager(Of SqlConnection) = _
+            Using cm As Csla.Data.ConnectionManager(Of SqlConnection) = _
                 ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlCommand = ConnectionManager.CreateReportCommand(cm.Connection, "[rpt].[JobProjectActualVsBudget]")
                     cmd.Parameters.AddWithValue("@ProjectId", Me.ProjectId)

@@ -15,7 +15,7 @@ Namespace Reporting.JobCosting
 	<Serializable()> _
 	Public Class TransactionHistoryReportPlatform
 		Inherits ReportingBusinessBase(Of TransactionHistoryReportPlatform)
-		Implements Validation.IDateRange
+		Implements Platform.Validation.IDateRange
 
 		Public Enum TransactionHistoryReportSortBy
 			Code = 1 ' default
@@ -82,7 +82,7 @@ Namespace Reporting.JobCosting
 		End Property
 
 		Private Shared ReadOnly _PeriodChoiceProperty As PropertyInfo(Of FinancialPeriodAndDateChoice) = RegisterProperty(Of FinancialPeriodAndDateChoice)(Function(c) c.PeriodChoice)
-		Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Validation.IDateRange.PeriodChoice
+		Public Property PeriodChoice() As FinancialPeriodAndDateChoice Implements Platform.Validation.IDateRange.PeriodChoice
 			Get
 				Return GetProperty(_PeriodChoiceProperty)
 			End Get
@@ -92,7 +92,7 @@ Namespace Reporting.JobCosting
 		End Property
 
 		Private Shared ReadOnly _StartDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.StartDate)
-		Public Property StartDate() As Date Implements Validation.IDateRange.StartDate
+		Public Property StartDate() As Date Implements Platform.Validation.IDateRange.StartDate
 			Get
 				Return GetProperty(_StartDateProperty)
 			End Get
@@ -102,7 +102,7 @@ Namespace Reporting.JobCosting
 		End Property
 
 		Private Shared ReadOnly _EndDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.EndDate)
-		Public Property EndDate() As Date Implements Validation.IDateRange.EndDate
+		Public Property EndDate() As Date Implements Platform.Validation.IDateRange.EndDate
 			Get
 				Return GetProperty(_EndDateProperty)
 			End Get

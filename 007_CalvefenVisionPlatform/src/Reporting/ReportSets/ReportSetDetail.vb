@@ -367,7 +367,7 @@ Namespace Reporting.ReportSets
                     Return writer.ToString
                 End Using
 
-            Catch ex As Exception
+            Catch ex As System.Exception
                 ' will probably be a system exception if the object can't be converted
             End Try
 
@@ -475,7 +475,7 @@ Namespace Reporting.ReportSets
 
                 Return defaultBusinessBase
 
-            Catch generalException As Exception
+            Catch generalException As System.Exception
                 ' XML conversion general exception - may or maynot have invalid XML
             End Try
 

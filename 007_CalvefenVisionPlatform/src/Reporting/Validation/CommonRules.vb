@@ -123,6 +123,35 @@ Namespace Reporting
             End Get
         End Property
 
+        ''' <summary>
+        ''' Named-argument form of Order: the property's place within its category.
+        ''' </summary>
+        Public Property FilterIndex() As Integer
+            Get
+                Return _order
+            End Get
+            Set(ByVal value As Integer)
+                _order = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Named-argument form of Query: the display query, {0} taking the selected ids.
+        ''' </summary>
+        Public Property FilterFormat() As String
+            Get
+                Return _query
+            End Get
+            Set(ByVal value As String)
+                _query = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The name of the property the parameter's value comes from.
+        ''' </summary>
+        Public Property SourceProperty() As String
+
     End Class
 
 

@@ -31,7 +31,7 @@ Namespace Service.Enquiry
 
 #Region " Factory Methods "
 
-        Friend Shared Function GetList(objectId As Integer) As ModelExtendedPropertyInfoList
+        Friend Shared Shadows Function GetList(objectId As Integer) As ModelExtendedPropertyInfoList
             ' Fetches the extended property values for one service model, given its id.
             Return DataPortal.Fetch(Of ModelExtendedPropertyInfoList)(New ExtendedPropertyInfoCriteria(GetType(ServiceModel).Name, objectId))
         End Function

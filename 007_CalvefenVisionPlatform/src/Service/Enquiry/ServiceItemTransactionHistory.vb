@@ -181,7 +181,7 @@ Namespace Service.Enquiry
 #Region "Properties"
 
         Protected Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
-        Public Overrides ReadOnly Property Id As Integer Implements ITransactionLineViewerInfo.TransactionLineId
+        Public Overrides ReadOnly Property Id As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionLineId
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -191,7 +191,7 @@ Namespace Service.Enquiry
         ''' This defaults to None when the row supplies no transaction type.
         ''' </summary>
         Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of Enumerations.TransactionType) = RegisterProperty(Of Enumerations.TransactionType)(Function(c) c.TransactionType, Enumerations.TransactionType.None)
-        Public ReadOnly Property TransactionType As Enumerations.TransactionType Implements ITransactionLineViewerInfo.TransactionType
+        Public ReadOnly Property TransactionType As Enumerations.TransactionType Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)
             End Get
@@ -202,7 +202,7 @@ Namespace Service.Enquiry
         ''' registered field is never returned.
         ''' </summary>
         Protected Shared ReadOnly _TransactionTypeNameProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.TransactionTypeName)
-        Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
+        Public ReadOnly Property TransactionTypeName As String Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionTypeName
             Get
                 ' The display name always follows TransactionType, so it cannot disagree with it.
                 Return TransactionType.ToString.ToFriendlyName
@@ -210,7 +210,7 @@ Namespace Service.Enquiry
         End Property
 
         Protected Shared ReadOnly _TransactionIdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.TransactionId)
-        Public ReadOnly Property TransactionId As Integer Implements ITransactionLineViewerInfo.TransactionId
+        Public ReadOnly Property TransactionId As Integer Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionId
             Get
                 Return GetProperty(_TransactionIdProperty)
             End Get

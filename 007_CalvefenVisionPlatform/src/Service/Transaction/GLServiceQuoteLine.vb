@@ -88,7 +88,7 @@ Namespace Service.Transaction
 
             ' Does nothing unless RuleState is OK. It always returns True so it never breaks the
             ' property.
-            If target.RuleState <> Validation.RuleState.OK Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.Normal Then Return True
 
             ' Updates the transaction description if the account has changed
             If target.FieldManager.IsFieldDirty(ServiceQuoteLine._AccountProperty) Then

@@ -836,6 +836,113 @@ Namespace Service.Transaction
 
 #End Region
 
+#Region " Stock and Cost "
+
+        ''' <summary>
+        ''' Base quantity of the same product at the location on the action's earlier IC lines.
+        ''' </summary>
+        Protected Function GetStockUsedForLocation(ByVal locationId As Integer, Optional ByVal lineNo As Integer = Integer.MaxValue) As Decimal
+            If Me.RootParent Is Nothing Then Return 0D
+            Return Me.RootParent.Lines.OfType(Of ICServiceActionLine)().
+                Where(Function(line) line IsNot Me AndAlso line.LineNo < lineNo AndAlso line.Location = locationId AndAlso line.Account = Me.Account).
+                Sum(Function(line) line.BaseQuantity)
+        End Function
+
+        ''' <summary>
+        ''' Base quantity of the same product that the action's earlier IC lines build at the
+        ''' location (their assemblies manufactured on the action).
+        ''' </summary>
+        Protected Function GetStockOnManufactureForLocation(ByVal locationId As Integer, Optional ByVal lineNo As Integer = Integer.MaxValue) As Decimal
+            If Me.RootParent Is Nothing Then Return 0D
+            Return Me.RootParent.Lines.OfType(Of ICServiceActionLine)().
+                Where(Function(line) line IsNot Me AndAlso line.LineNo < lineNo AndAlso line.Location = locationId AndAlso line.Account = Me.Account).
+                Sum(Function(line) line.BaseQuantityManufacture)
+        End Function
+
+        ''' <summary>
+        ''' The unit cost follows the product's stock cost at the location while the action is not
+        ''' processed; lines outside a list are not costed.
+        ''' </summary>
+        Friend Shared Function UpdateProductCost(ByVal target As ICServiceActionLine, ByVal e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse target.RootParent.IsProcessed OrElse Not target.ProductDetails.IsValid Then Return True
+            If target.Quantity = 0 Then Return True
+            Using target.BypassPropertyChecks
+                target.UnitCost = target.ProductDetails.GetStockCost(target.Location, 0D, Math.Abs(target.BaseQuantity), Nothing, Core.Tracking.TrackingCommon.GetSerialNumberIds(target)).SafeDivide(Math.Abs(target.Quantity))
+                target.Cost = target.UnitCost * target.Quantity
+            End Using
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' An issue may not take the location below zero unless the product allows negative
+        ''' stock (then it warns when the IC defaults ask for it). What the line's assembly builds
+        ''' on the action counts as available.
+        ''' </summary>
+        Private Shared Function ValidateStockOnHand(ByVal target As ICServiceActionLine, ByVal e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse target.BaseQuantity <= 0 Then Return True
+            Dim product As ProductDetailInfo = target.ProductDetails
+            If Not product.IsValid OrElse Not product.IsDiminishingStock OrElse Not target.LocationDetails.IsValid Then Return True
+            If product.AllowNegativeStock AndAlso Not target.RootParent.Defaults.IC.WarnOnNegativeStockMovement Then Return True
+
+            Dim available As Decimal = product.GetStockOnHand(target.Location) - target.GetStockUsedForLocation(target.Location, target.LineNo) +
+                                       target.GetStockOnManufactureForLocation(target.Location, target.LineNo) + target.BaseQuantityManufacture
+            If available - target.BaseQuantity >= 0 Then Return True
+
+            If product.AllowNegativeStock Then e.Severity = RuleSeverity.Warning
+            e.Description = String.Format("There is insufficient stock at this location ({0:0.00##} available)", available.SafeDivide(target.UnitOfMeasureFactor))
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' An assembly line fails with the most severe broken rule among its generated materials.
+        ''' </summary>
+        Private Shared Function ValidateMaterials(ByVal target As ICServiceActionLine, ByVal e As RuleArgs) As Boolean
+            If target.RootParent Is Nothing OrElse target.Assembly = 0 Then Return True
+            Dim brokenRule = target.RootParent.Materials.Where(Function(obj) obj.TransactionLineId = target.Id).
+                SelectMany(Function(obj) obj.GetAllBrokenRules()).OrderBy(Function(rule) rule.Severity).FirstOrDefault()
+            If brokenRule Is Nothing Then Return True
+            e.Severity = brokenRule.Severity
+            e.Description = "Assembly materials require your attention"
+            Return False
+        End Function
+
+#End Region
+
+#Region " Inventory Posting "
+
+        ''' <summary>
+        ''' The product leaves its location for a positive quantity and comes back for a negative
+        ''' one, at the line's base cost.
+        ''' </summary>
+        Private ReadOnly Property InventoryPosting As IEnumerable(Of IPostICTransactionLine) Implements IICTransactionLine.InventoryPosting
+            Get
+                Dim result As New List(Of IPostICTransactionLine)
+                Dim trans As ServiceAction = Me.RootParent
+                If trans Is Nothing OrElse BaseQuantity = 0 Then Return result
+                Dim value As Decimal = Math.Abs(BaseCost)
+                If BaseQuantity > 0 Then
+                    result.Add(ICPosting.NewObject(Account, Location, 0, value, 0, value, 0, BaseQuantity,
+                                                   Description, trans.TransactionNumber, trans.Reference, trans.TransactionDate, TransactionType.ServiceAction, Id))
+                Else
+                    result.Add(ICPosting.NewObject(Account, Location, value, 0, value, 0, -BaseQuantity, 0,
+                                                   Description, trans.TransactionNumber, trans.Reference, trans.TransactionDate, TransactionType.ServiceAction, Id))
+                End If
+                Return result
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The materials generated for this line post before the line's own stock moves.
+        ''' </summary>
+        Private ReadOnly Property InventoryLines As IEnumerable(Of IICTransactionLine) Implements IMFTransactionLine.InventoryLines
+            Get
+                If Me.RootParent Is Nothing Then Return New List(Of IICTransactionLine)
+                Return Me.RootParent.Materials.Where(Function(m) m.TransactionLineId = Id).OfType(Of IICTransactionLine)().ToList()
+            End Get
+        End Property
+
+#End Region
+
 #Region " IMaterialsLine - Materials interface"
 
         Private ReadOnly Property IMaterialsLine_Id As Integer Implements IMaterialsLine.Id

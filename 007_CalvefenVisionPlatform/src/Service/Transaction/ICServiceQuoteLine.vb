@@ -132,7 +132,7 @@ Namespace Service.Transaction
 
         Private Shared Function UpdateProductRelatedProperties(ByVal target As ICServiceQuoteLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
 
-            If target.RuleState <> RuleState.OK Then Return True
+            If target.RuleState <> ValidationRuleState.Normal Then Return True
 
             ' Updates the assembly flag and description if the account has changed
             If target.FieldManager.IsFieldDirty(ServiceQuoteLine._AccountProperty) Then
@@ -156,7 +156,7 @@ Namespace Service.Transaction
 
         Private Shared Function UpdateProductCost(ByVal target As ICServiceQuoteLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
 
-            If target.RuleState <> RuleState.OK Then Return True
+            If target.RuleState <> ValidationRuleState.Normal Then Return True
 
             ' Sets UnitCost and Cost without authorization or rule checks, so these assignments do
             ' not trigger rules again.
@@ -192,7 +192,7 @@ Namespace Service.Transaction
 
             ' Pricing needs the customer, item, request and date from the root parent, so nothing
             ' happens without one.
-            If target.RuleState <> RuleState.OK OrElse target.RootParent Is Nothing Then Return True
+            If target.RuleState <> ValidationRuleState.Normal OrElse target.RootParent Is Nothing Then Return True
 
             ' Set the default sales price if the account has changed
             Dim PriceDetails As Core.Transaction.PricingEngine.PriceInfo

@@ -318,7 +318,7 @@ Namespace Service.Transaction
         ''' <param name="e">rule arguments</param>
         Public Shared Function UpdateMeterRelatedProperties(target As MRServiceTaskLine, e As RuleArgs) As Boolean
             ' Values are copied only when no rule run is in progress.
-            If (target.RuleState <> ValidationRuleRunState.None) Then
+            If (target.RuleState <> ValidationRuleState.None) Then
                 Return True
             End If
 

@@ -8,6 +8,7 @@ Imports Calvefen.Vision.Platform.Core.Exception
 Imports Calvefen.Vision.Platform.Core.Transaction
 Imports Calvefen.Vision.Platform.Validation
 Imports Calvefen.Vision.Platform.Security
+Imports Calvefen.Vision.Platform.Admin
 Imports Calvefen.Vision.Platform.Validation.CommonRules
 
 Namespace Service.Transaction

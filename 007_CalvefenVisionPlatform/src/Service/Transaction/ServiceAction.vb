@@ -23,7 +23,20 @@ Namespace Service.Transaction
         Implements ExtendedProperties.IExtendedProperty
         Implements IMaterials
 
-        Public Overrides ReadOnly Property Id() As Integer
+        #Region " Fields "
+        Private Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterProperty(Of ExtendedPropertyList)(Function(c) c.ExtendedProperties)
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _LinesExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyTemplateItemInfoList) = RegisterProperty(Of ExtendedPropertyTemplateItemInfoList)(Function(c) c.LinesExtendedProperties)
+        Private Shared ReadOnly _MaterialsProperty As PropertyInfo(Of ManufactureMaterialLineList) = RegisterProperty(Of ManufactureMaterialLineList)(Function(c) c.Materials)
+        Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
+        Private Shared ReadOnly _ProjectProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Project)
+        Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Reference)
+        Private Shared ReadOnly _ServiceRequestProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.ServiceRequest)
+        Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
+        #End Region
+
+
+        Public Overrides ReadOnly Property Id() As Integer Implements ExtendedProperties.IExtendedProperty.ParentID
             Get
                 Return GetProperty(_IdProperty)
             End Get
@@ -437,6 +450,24 @@ Namespace Service.Transaction
             For Each tranInfo In documents.OrderByDescending(Function(doc) doc.TransactionDate).ThenByDescending(Function(doc) doc.Id)
                 Me.AddSourceDocument(tranInfo.Id, tranInfo.TransactionType)
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Set while lines are copied from a source document, so the service request rule does not
+        ''' load the request template's lines over them.
+        ''' </summary>
+        Private Property IgnoreServiceActionTemplate As Boolean
+
+        ''' <summary>
+        ''' Service quotes are the only documents an action is made from.
+        ''' </summary>
+        Private Sub AddSourceDocument(ByVal id As Integer, ByVal type As TransactionType)
+            Select Case type
+                Case TransactionType.ServiceQuote
+                    AddSourceDocument(ServiceQuote.GetObject(Me, id))
+                Case Else
+                    Throw New ArgumentOutOfRangeException("type", "Only service quotes can be added to a service action")
+            End Select
         End Sub
 
         Private Sub AddSourceDocument(ByVal source As ServiceQuote)

@@ -73,7 +73,7 @@ Namespace Service.Transaction
         Protected Shared ReadOnly _SourceDocumentTypeProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(o As ServiceActionLine) o.SourceDocumentType)
         ' Foreign Currency
         Protected Shared ReadOnly _ExchangeRateProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(o As ServiceActionLine) o.ExchangeRate)
-        Protected Shared ReadOnly _ExchangeRateIsFixedProperty As PropertyInfo(Of Boolean) = RegisterReadWriteProperty(Of Boolean)(Function(o As ServiceActionLine) o.ExchangeRateIsFixed)
+        Protected Shared ReadOnly _ExchangeRateIsFixedProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(o As ServiceActionLine) o.ExchangeRateIsFixed)
         Protected Shared ReadOnly _SystemExchangeRateProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(o As ServiceActionLine) o.SystemExchangeRate)
         Protected Shared ReadOnly _BaseTaxProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(o As ServiceActionLine) o.BaseTax)
         Protected Shared ReadOnly _StockValueProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(o As ServiceActionLine) o.StockValue)

@@ -70,7 +70,7 @@ Namespace Service.Transaction
             Return MyBase.AddNew()
         End Function
 
-        Public Function AddNew(type As ServiceLineType) As IServiceActionLine
+        Public Shadows Function AddNew(type As ServiceLineType) As IServiceActionLine
 
             Dim child As ServiceActionLine
 

@@ -25,6 +25,17 @@ Namespace Service.Transaction
 
 #Region " Properties & Methods "
 
+        #Region " Fields "
+        Private Shared ReadOnly _CopyPreviousLinesDateProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDate)
+        Private Shared ReadOnly _CopyPreviousLinesDescriptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDescription)
+        Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesReference)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _IncrementReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncrementReference)
+        Private Shared ReadOnly _OffsetMethodProperty As PropertyInfo(Of Enumerations.OffsetMethod) = RegisterProperty(Of Enumerations.OffsetMethod)(Function(c) c.OffsetMethod)
+        #End Region
+
+
         Public Overrides ReadOnly Property Id() As Integer
             Get
                 Return GetProperty(_IdProperty)

@@ -40,7 +40,23 @@ Namespace Service.Transaction
     ''' <summary>
     ''' Gets the service quote id
     ''' </summary>
-    Public Overrides ReadOnly Property Id As Integer
+    #Region " Fields "
+    Private Shared ReadOnly _CustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Customer)
+    Private Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterProperty(Of ExtendedPropertyList)(Function(c) c.ExtendedProperties)
+    Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+    Private Shared ReadOnly _LinesExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyTemplateItemInfoList) = RegisterProperty(Of ExtendedPropertyTemplateItemInfoList)(Function(c) c.LinesExtendedProperties)
+    Private Shared ReadOnly _NotesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Notes)
+    Private Shared ReadOnly _ProjectProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Project)
+    Private Shared ReadOnly _ReferenceProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Reference)
+    Private Shared ReadOnly _ServiceItemProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.ServiceItem)
+    Private Shared ReadOnly _ServiceItemHasCustomerProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.ServiceItemHasCustomer)
+    Private Shared ReadOnly _ServiceQuoteStatusProperty As PropertyInfo(Of ServiceQuoteStatus) = RegisterProperty(Of ServiceQuoteStatus)(Function(c) c.ServiceQuoteStatus)
+    Private Shared ReadOnly _ServiceQuoteStatusOriginalProperty As PropertyInfo(Of ServiceQuoteStatus) = RegisterProperty(Of ServiceQuoteStatus)(Function(c) c.ServiceQuoteStatusOriginal)
+    Private Shared ReadOnly _ServiceRequestProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.ServiceRequest)
+    Private Shared ReadOnly _TransactionDateProperty As PropertyInfo(Of Date) = RegisterProperty(Of Date)(Function(c) c.TransactionDate)
+    #End Region
+
+    Public Overrides ReadOnly Property Id As Integer Implements IExtendedProperty.ParentID
       Get
         Return GetProperty(_IdProperty)
       End Get

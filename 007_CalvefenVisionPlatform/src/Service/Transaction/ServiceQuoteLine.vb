@@ -1,5 +1,6 @@
 Imports Csla
 Imports Csla.Data
+Imports Csla.Security
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Common

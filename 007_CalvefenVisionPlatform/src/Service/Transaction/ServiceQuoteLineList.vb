@@ -34,7 +34,7 @@ Namespace Service.Transaction
       MyBase.RemoveItem(index)
 
       ' Renumber lines
-      For item = index To Count - 1
+      For item As Integer = index To Count - 1
         ' Later lines have shifted up one place, so they are marked dirty to save their new line
         ' numbers.
         If Not Me(item).IsDirty Then
