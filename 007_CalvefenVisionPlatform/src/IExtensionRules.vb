@@ -32,6 +32,9 @@ Public Interface IJobRules
   ReadOnly Property IsActive() As Boolean
   ReadOnly Property GroupDetails() As JobGroupDetailInfo
   ReadOnly Property JobPostByMethod As JobPostByMethod
+  Property JobGroupCode() As Integer
+  Property JobInvoicingMethod() As JobInvoicingMethod
+  Property RetentionPolicyCode() As Integer
 
 End Interface
 

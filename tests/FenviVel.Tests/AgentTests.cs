@@ -10,7 +10,7 @@ namespace FenviVel.Tests
     public class AgentTests
     {
         // Queues the tasks on a task host stand-in, polls it once and returns the responses it recorded.
-        private static JObject[] PollOnce(string tasks)
+        internal static JObject[] PollOnce(string tasks)
         {
             string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
             Directory.CreateDirectory(dir);

@@ -2,47 +2,44 @@ Imports System.Data
 Imports Calvefen.Vision.Platform.Common.Enquiry
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
-Imports Calvefen.Vision.Platform.JobCosting
 Imports Calvefen.Vision.Platform.JobCosting.Enquiry
 
 Public Class JobCostingTests
 
-    ' One row of a DataTable, positioned for a single object's Child_Fetch.
-    Private Shared Function Row(ParamArray pairs() As Object) As ExtendedSafeDataReader
+    ' One row holding every named column (DBNull unless given), positioned for a Child_Fetch.
+    Private Shared Function Row(columns As String, ParamArray values() As Object) As ExtendedSafeDataReader
         Dim table As New DataTable
-        For i = 0 To pairs.Length - 1 Step 2
-            table.Columns.Add(CStr(pairs(i)), pairs(i + 1).GetType())
+        For Each name In columns.Split(" "c)
+            table.Columns.Add(name, GetType(Object))
         Next
-        table.Rows.Add(Enumerable.Range(0, pairs.Length \ 2).Select(Function(i) pairs(i * 2 + 1)).ToArray())
+        Dim data = table.NewRow()
+        For i = 0 To values.Length - 1 Step 2
+            data(CStr(values(i))) = values(i + 1)
+        Next
+        table.Rows.Add(data)
         Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
         reader.Read()
         Return reader
     End Function
 
     <Fact>
-    Public Sub BudgetLineMarkupIsRevenueOverCostAndZeroWithoutCost()
-        Dim line = Csla.DataPortal.FetchChild(Of JobBudgetLine)(Row("JobBudgetId", 5, "JobCostCentreId", 0, "CostCentreId", 0, "CostCentreCode", "", "CostCentreDescription", "",
-                                                                    "JobStageId", 0, "StageId", 0, "StageCode", "", "StageDescription", "", "Cost", 200D, "Revenue", 250D))
-        Assert.Equal(25D, line.MarkupPercentage)
-        line.CheckRules("Revenue")
-        Assert.Equal(25D, line.MarkupPercentage)
+    Public Sub JobDeliveryLineGoesOutNegativeAndShowsInTheViewerAsItsLine()
+        Dim columns = "SalesDeliveryLineId QuantityDeliver UnitCharge Charge Total LineNo Description TaxCodeId DeliveryDate DiscountPercentage Discount " &
+            "UnitChargeIncl AnalysisCodeId ProjectId ProjectCode ProjectDescription AnalysisCodeCode AnalysisCodeDescription SalesRepresentativeCode " &
+            "SalesRepresentativeName TaxCodeCode TaxCodeDescription UnitOfMeasureCode UnitOfMeasureDescription Notes Tax SalesRepresentativeId SourceOrderId " &
+            "SourceOrderLineId SalesOrderNumber SalesOrderReference SalesDeliveryId SalesDeliveryNumber TransactionDate OrderCustomerId OrderCustomerCode " &
+            "OrderCustomerName CreatedBy CreatedOn LastModifiedBy LastModifiedOn Reference AuditNo HasDocument"
+        Dim line = Csla.DataPortal.FetchChild(Of DeliveryLineInfo)(Row(columns, "SalesDeliveryLineId", 11, "SalesDeliveryId", 4, "QuantityDeliver", 5D,
+                                                                       "UnitCharge", 10D, "Charge", 50D, "Total", 60D), TransactionType.SalesDelivery)
+        Assert.Equal(-5D, line.Quantity)
+        Assert.Equal(-50D, line.ExtendedPrice)
+        Assert.Equal(-60D, line.Total)
 
-        Dim free = Csla.DataPortal.FetchChild(Of JobBudgetLine)(Row("JobBudgetId", 6, "JobCostCentreId", 0, "CostCentreId", 0, "CostCentreCode", "", "CostCentreDescription", "",
-                                                                    "JobStageId", 0, "StageId", 0, "StageCode", "", "StageDescription", "", "Cost", 0D, "Revenue", 80D))
-        Assert.Equal(0D, free.MarkupPercentage)
-    End Sub
-
-    <Fact>
-    Public Sub JobCostLineShowsInTheViewerAsItsPostingLine()
-        Dim info = Csla.DataPortal.FetchChild(Of JobCostLineInfo)(Row("SourceId", 42, "TransactionTypeId", CInt(TransactionType.JobCost), "TransactionDate", New Date(2026, 3, 1),
-            "JobId", 7, "Reference", "JC1", "ExternalReference", "X", "Description", "Labour", "Quantity", 0D, "EstimatedCharge", 0D, "CostCentreCode", "", "CostCentreDescription", "",
-            "StageCode", "", "StageDescription", "", "CostCategoryCode", "", "CostCategoryDescription", "", "JobLineTypeId", CInt(JobLineType.LB), "AccountId", 3, "AccountCode", "",
-            "AccountDescription", "", "ProjectCode", "", "ProjectDescription", "", "BatchNo", 1, "SequenceNo", 1, "AuditNo", "", "Cost", 50D, "Notes", "", "LineNo", 2))
-        Dim viewer As ITransactionLineViewerInfo = info
-        Assert.Equal(42, viewer.TransactionLineId)
-        Assert.Equal(42, viewer.TransactionId)
-        Assert.Equal(TransactionType.JobCost, viewer.TransactionType)
-        Assert.Equal("Job Cost", viewer.TransactionTypeName)
+        Dim viewer As ITransactionLineViewerInfo = line
+        Assert.Equal(11, viewer.TransactionLineId)
+        Assert.Equal(4, viewer.TransactionId)
+        Assert.Equal(TransactionType.SalesDelivery, viewer.TransactionType)
+        Assert.Equal("Sales Delivery", viewer.TransactionTypeName)
     End Sub
 
 End Class

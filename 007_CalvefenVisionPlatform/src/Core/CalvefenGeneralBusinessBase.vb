@@ -26,6 +26,14 @@ Public MustInherit Class CalvefenGeneralBusinessBase(Of T As CalvefenGeneralBusi
 
     End Sub
 
+    ''' <summary>
+    ''' Registers a property that carries attribute rules; the rules themselves come from the
+    ''' property's attributes (Required, StringLength, PositiveRange), which the flags name.
+    ''' </summary>
+    Protected Overloads Shared Function RegisterProperty(Of P)(propertyLambdaExpression As System.Linq.Expressions.Expression(Of Func(Of T, P)), friendlyName As String, relationship As Csla.RelationshipTypes, ParamArray ruleFlags() As Data.ValueObjects.RuleFlags) As Csla.PropertyInfo(Of P)
+        Return RegisterProperty(Of P)(propertyLambdaExpression, friendlyName, relationship)
+    End Function
+
     Public Overloads Shared Function CanAdd() As Boolean
 
         Return Security.Principal.CurrentPrincipal.CanAddObject(GetType(T).FullName)

@@ -14,5 +14,13 @@ Public MustInherit Class CalvefenReadOnlyBase(Of T As CalvefenReadOnlyBase(Of T)
 
     End Sub
 
+    ''' <summary>
+    ''' Registers a property with the name of its database field and its display name. Where only
+    ''' one name is given, it is also the display name.
+    ''' </summary>
+    Protected Shared Function RegisterCalvefenProperty(Of P)(propertyLambdaExpression As System.Linq.Expressions.Expression(Of Func(Of T, P)), Optional dbFieldName As String = Nothing, Optional friendlyName As String = Nothing) As Csla.PropertyInfo(Of P)
+        Return RegisterProperty(Of P)(propertyLambdaExpression, If(friendlyName, dbFieldName))
+    End Function
+
 End Class
 End Namespace

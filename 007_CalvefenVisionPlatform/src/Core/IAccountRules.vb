@@ -13,6 +13,10 @@ Namespace Core
     ReadOnly Property AnalysisCode() As Integer
     ReadOnly Property TaxCodeDetails() As TaxCodeDetailInfo
     ReadOnly Property BankBranchNumber() As String
+    Property TaxCode() As Integer
+    Property Active() As Boolean
+    Property AllowJournal() As Boolean
+    Property AllowAutoPosting() As Boolean
 
   End Interface
 End Namespace

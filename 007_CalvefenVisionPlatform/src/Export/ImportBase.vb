@@ -135,7 +135,8 @@ Namespace Export
 							Dim _attributes = _prop.GetCustomAttributes(GetType(Core.ExtendedProperties.ExtendedPropertyObjectAttribute), False)
 							For Each _attrib As Core.ExtendedProperties.ExtendedPropertyObjectAttribute In _attributes
 
-								For Each _exProperty In Core.ExtendedProperties.ExtendedPropertyList.GetList(_attrib.ObjectType, 0).Where(Function(e) Not e.RestrictedForTable)
+								' Only active fields become columns: the info rows' custom fields hold active fields only.
+								For Each _exProperty In Core.ExtendedProperties.ExtendedPropertyList.GetList(_attrib.ObjectType, 0).Where(Function(e) e.Active)
 									_properties.Add(_exProperty.Name)
 								Next
 

@@ -978,7 +978,7 @@ Namespace Import
             LoadProperty(_AllowServiceProperty, False)
 
             'initialize extended property list
-            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList("Account"))
+            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList("Account", 0))
 
             MyBase.DataPortal_Create()
 

@@ -62,7 +62,7 @@ Namespace Import
         ' and analysis codes are limited to those active for accounts.
         Dim sc As List(Of SortCodeLookupInfo) = SortCodeLookupInfoList.GetList.Where(Function(o) o.AccountActive).ToList()
         Dim an As List(Of AnalysisCodeLookupInfo) = AnalysisCodeLookupInfoList.GetList.Where(Function(o) o.AccountsActive).ToList()
-        Dim tx As TaxCodeLookupInfoList = TaxCodeLookupInfoList.GetList
+        Dim tx As Common.TaxCodeLookupInfoList = Common.TaxCodeLookupInfoList.GetList
         Dim cu As CurrencyLookupInfoList = CurrencyLookupInfoList.GetList
 
         Parallel.ForEach(criteria.Data.AsEnumerable(), New ParallelOptions() With {.MaxDegreeOfParallelism = Common.DefaultManager.GetManager.CM.MaxParallelDup},
@@ -117,7 +117,7 @@ Namespace Import
                               val = ProcessForeignCurrencyValuation(val)
                           End Select
                           m.SetValue(Of AccountImport)(acc, val, original, addInvalidValue, m.ImportClassProperty)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                           ' A failure on one field is recorded against that property and the
                           ' remaining columns are still applied.
                           acc.InvalidValues.Add(m.ImportClassProperty, ex.Message)

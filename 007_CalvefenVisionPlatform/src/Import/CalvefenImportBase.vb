@@ -325,7 +325,7 @@ Namespace Import
             Dim propertyName As String = tranType.ToString()
             If Not Mappings.SelectedMappings.Any(Function(p) p.ImportClassProperty = propertyName) Then Return String.Empty
 
-            If CBool(CallByName(obj, propertyName, CallType.Get)) Then
+            If CBool(CallByName(obj, propertyName, Microsoft.VisualBasic.CallType.Get)) Then
                 Return String.Format("IF NOT EXISTS (SELECT NULL FROM {0} WHERE {1} = @Id AND TransactionTypeId = {2}) INSERT INTO {0} ({1}, TransactionTypeId) VALUES (@Id, {2}); ", table, key, CInt(tranType))
             End If
             Return String.Format("DELETE FROM {0} WHERE {1} = @Id AND TransactionTypeId = {2}; ", table, key, CInt(tranType))

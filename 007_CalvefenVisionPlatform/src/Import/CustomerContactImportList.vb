@@ -50,7 +50,7 @@ Namespace Import
                             End Select
 
                             Mapping.SetValue(CustomerContact, FileValue, OriginalValue, AddInvalidValueAction, Mapping.ImportClassProperty)
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             ' A failing mapping is recorded against its property, and the
                             ' remaining mappings still run.
                             CustomerContact.InvalidValues.Add(Mapping.ImportClassProperty, ex.Message)

@@ -417,7 +417,7 @@ Namespace Import
                                                      End Select
 
                                                      CM.SetValue(Of CustomerDeliveryMethodImport)(itm, Val, ClassVal, AddInvalidValue, CM.ImportClassProperty)
-                                                 Catch ex As Exception
+                                                 Catch ex As System.Exception
                                                      ' A failure setting one column is recorded against
                                                      ' that property. The row stays in the list and the
                                                      ' other columns are still processed.

@@ -672,11 +672,11 @@ Public Class FixedAssetDepreciationBookImport
                                  ByVal e As Csla.Validation.RuleArgs) As Boolean
 
         If target.RuleState <> ValidationRuleState.NoState Then Return True
-        If target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.NotSet OrElse
+        If target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.Custom OrElse
            target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.ImmediateWriteOff OrElse
            target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.NoDepreciation Then
 
-            ' For NotSet, immediate write off and no depreciation, the frequency must be
+            ' For custom, immediate write off and no depreciation, the frequency must be
             ' NotApplicable. UpdateDepreciationMethod loads that value for the last two.
             If target.DepreciationFrequency <> Enumerations.DepreciationFrequency.NotApplicable Then
                 e.Description =
@@ -697,11 +697,11 @@ Public Class FixedAssetDepreciationBookImport
 
         If target.RuleState <> ValidationRuleState.NoState Then Return True
 
-        If target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.NotSet OrElse
+        If target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.Custom OrElse
            target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.ImmediateWriteOff OrElse
            target.DepreciationMethodDetails.DepreciationMethodType = Enumerations.DepreciationMethodType.NoDepreciation Then
 
-            ' For NotSet, immediate write off and no depreciation, years, months and days must all
+            ' For custom, immediate write off and no depreciation, years, months and days must all
             ' be zero. Any positive value fails.
             If target.DepreciationYears > 0 OrElse
                target.DepreciationMonths > 0 OrElse

@@ -90,7 +90,7 @@ FixedAssetDepreciationBookImport.GetDepreciationBook(fixedAssetinfo.Id, deprecia
                                            End If
                                        End Select
                                        mapping.SetValue(Of FixedAssetDepreciationBookImport)(newItem, key, value, addInvalidValue, mapping.ImportClassProperty)
-                                     Catch ex As Exception
+                                     Catch ex As System.Exception
                                        ' A failing mapping is recorded against its property, and
                                        ' the remaining mappings for the row still run.
                                        newItem.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)

@@ -115,7 +115,7 @@ Public Class FixedAssetImportList
                                                             ' SetValue gets both the translated value and what
                                                             ' the file supplied.
                                                             map.SetValue(imp, value, oldValue, action, map.ImportClassProperty)
-                                                        Catch ex As Exception
+                                                        Catch ex As System.Exception
                                                             ' Any exception from mapping or setting one column
                                                             ' is recorded against that property. The rest of the
                                                             ' row and the import continue.

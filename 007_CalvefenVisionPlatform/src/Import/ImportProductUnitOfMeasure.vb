@@ -191,7 +191,7 @@ Namespace Import
                                     Try
                                         map.SetValue(Of ProductUnitOfMeasureImport)(uomImport, value, formattedValue, action, map.ImportClassProperty)
 
-                                    Catch ex As Exception
+                                    Catch ex As System.Exception
                                         ' A value that fails to set is recorded against its
                                         ' property. The row stays in the list and the other
                                         ' columns are still applied.

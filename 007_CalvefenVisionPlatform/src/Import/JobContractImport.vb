@@ -443,7 +443,7 @@ Namespace Import
 
                         sqlCommand.AppendLine("SET @Id = 0")
 
-                        cmdFinal = cmdUpdate.Replace("|COLUMNS|", BuildInsertString(Of JobContractImport)(Me.Mappings, contract, "", ""))
+                        cmdFinal = cmdUpdate.Replace("|COLUMNS|", BuildInsertString(Me.Mappings, contract, "", ""))
 
                         sqlCommand.AppendLine(cmdFinal)
 
@@ -451,7 +451,7 @@ Namespace Import
 
                         sqlCommand.AppendLine(String.Format("SELECT @Id = {0}", contract.Id))
 
-                        sqlCommand.AppendLine(BuildUpdateString(Of JobContractImport)(Me.Mappings.SelectedMappings, contract, "[jc].[JobContract]", "JobContractId", "@Id", "", ""))
+                        sqlCommand.AppendLine(BuildUpdateString(Me.Mappings.SelectedMappings, contract, "[jc].[JobContract]", "JobContractId", "@Id", "", ""))
 
                         sqlCommand.AppendLine(cmdLog)
 

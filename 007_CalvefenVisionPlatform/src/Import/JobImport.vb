@@ -870,7 +870,7 @@ Public Class JobImport
         End If
 
         ' NA is rejected for every job, whatever its retention policy.
-        If target.JobInvoicingMethod = JobInvoicingMethod.NA Then
+        If target.JobInvoicingMethod = JobInvoicingMethod.NotApplicable Then
             e.Description = "Not Applicable  is not a valid option for JobInvoicingMethod for Job"
             e.Severity = RuleSeverity.Error
             Return False
@@ -887,7 +887,7 @@ Public Class JobImport
     ''' </summary>
     Private Shared Function RetentionPolicyChanged(ByVal target As JobImport, ByVal e As RuleArgs) As Boolean
 
-        If target.RuleState <> Vision.Platform.Core.Data.RuleState.NotEvaluated Then
+        If target.RuleState <> Validation.ValidationRuleState.NoState Then
             Return True
         End If
 
@@ -971,7 +971,7 @@ Public Class JobImport
 
         ' Warning severity does not make the object invalid in CSLA, so the import of an existing
         ' job continues. The value is not written because the property is marked IgnoreForUpdate.
-        If Not target.IsNew AndAlso target.RuleState = Vision.Platform.Core.Data.RuleState.NotEvaluated Then
+        If Not target.IsNew AndAlso target.RuleState = Validation.ValidationRuleState.NoState Then
             e.Severity = RuleSeverity.Warning
             e.Description = "Cost Centre is ignored for existing records."
             Return False
@@ -983,7 +983,7 @@ Public Class JobImport
     Private Shared Function ValidJobStage(ByVal target As JobImport, ByVal e As RuleArgs) As Boolean
 
         ' Same rule as ValidCostCentre, for the job stage.
-        If Not target.IsNew AndAlso target.RuleState = Vision.Platform.Core.Data.RuleState.NotEvaluated Then
+        If Not target.IsNew AndAlso target.RuleState = Validation.ValidationRuleState.NoState Then
             e.Severity = RuleSeverity.Warning
             e.Description = "Job Stage is ignored for existing records."
             Return False
@@ -1065,11 +1065,11 @@ Public Class JobImport
     Private Shared Function PostByMethodValid(ByVal target As JobImport, ByVal e As RuleArgs) As Boolean
         ' Without the advanced jobs licence, JobGroup is the only allowed method. Because of the
         ' ElseIf, the job-defaults check is skipped when this message is reported. Methods ordered
-        ' at or below NA are not checked against AvailablePostByMethods.
+        ' below Job Group (unset) are not checked against AvailablePostByMethods.
         If Not Licensing.LicenseRights.ModuleRights.HasAdvancedJobs AndAlso target.JobPostByMethod <> JobPostByMethod.JobGroup Then
             e.Description = String.Format("Cannot have a job flagged for posting by {0} when you are not licensed to use advanced jobs. Post by Job Group is the only option.", target.JobPostByMethod.ToString("g").ToFriendlyName())
             Return False
-        ElseIf target.JobPostByMethod > JobPostByMethod.NA AndAlso Not target.Defaults.JC.AvailablePostByMethods.Contains(target.JobPostByMethod) Then
+        ElseIf target.JobPostByMethod > 0 AndAlso Not target.Defaults.JC.AvailablePostByMethods.Contains(target.JobPostByMethod) Then
             e.Description = String.Format("Cannot have a job flagged for posting by {0} when job defaults does not allow this method.", target.JobPostByMethod.ToString("g").ToFriendlyName())
             Return False
         End If

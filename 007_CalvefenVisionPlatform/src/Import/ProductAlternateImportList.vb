@@ -108,7 +108,7 @@ Namespace Import
 
                                                                                        col.SetValue(importData, textValue, oldVal, invalidValues, col.ImportClassProperty)
 
-                                                                                   Catch ex As Exception
+                                                                                   Catch ex As System.Exception
                                                                                        ' A failing column is logged under its property name
                                                                                        ' and the loop moves on, so one bad cell does not
                                                                                        ' drop the row.

@@ -954,11 +954,11 @@ Namespace Import
                     'if this product is already used as the source of another product, we disallow it
                     e.Description = "The source from product is invalid as it is already used as a source for another product."
                     Return False
-                ElseIf target.SourceFromProductRatioMethod = SourceFromProductRatioMethod.Prompt AndAlso Not sourceFromProductDetailInfo.ProductUnitOfMeasures.InProductUnitOfMeasureFamily(target.BaseUOM) Then
+                ElseIf target.SourceFromProductRatioMethod = SourceFromProductRatioMethod.UnitOfMeasure AndAlso Not sourceFromProductDetailInfo.ProductUnitOfMeasures.InProductUnitOfMeasureFamily(target.BaseUOM) Then
                     'source product unit of measure must be the same family as this products
                     e.Description = "The source from product default unit of measure is not in the same family as this products default unit of measure."
                     Return False
-                ElseIf target.SourceFromProductRatioMethod = SourceFromProductRatioMethod.Prompt AndAlso sourceFromProductDetailInfo.ProductUnitOfMeasures.BaseUOM.UnitOfMeasureDetails.BaseQuantity <= DetailInfoCache.GetCache().GetObject(Of UnitOfMeasureDetailInfo)(target.BaseUOM).BaseQuantity Then
+                ElseIf target.SourceFromProductRatioMethod = SourceFromProductRatioMethod.UnitOfMeasure AndAlso sourceFromProductDetailInfo.ProductUnitOfMeasures.BaseUOM.UnitOfMeasureDetails.BaseQuantity <= DetailInfoCache.GetCache().GetObject(Of UnitOfMeasureDetailInfo)(target.BaseUOM).BaseQuantity Then
                     'source from BQ must be larger than this one!
                     e.Description = "The source from product base unit of measure factor must be greater than this products base unit of measure factor."
                     Return False
@@ -1146,7 +1146,7 @@ Namespace Import
 
                 ' Back-to-back ordering and negative stock exclude each other. The clash is
                 ' reported only when the ordering method is the property being checked.
-                If e.PropertyName.Equals(_BackToBackOrderingMethodProperty.Name) AndAlso target.AllowNegativeStock AndAlso target.BackToBackOrderingMethod <> BackToBackOrderingMethod.None Then
+                If e.PropertyName.Equals(_BackToBackOrderingMethodProperty.Name) AndAlso target.AllowNegativeStock AndAlso target.BackToBackOrderingMethod <> BackToBackOrderingMethod.Never Then
                     e.Description = "This product is set to use 'Back to Back Ordering' so it cannot allow negative stock."
                     Return False
 
@@ -1156,12 +1156,12 @@ Namespace Import
         End Function
 
         ''' <summary>
-        ''' Any back-to-back method other than None needs exactly one back-to-back supplier row for
+        ''' Any back-to-back method other than Never needs exactly one back-to-back supplier row for
         ''' this product. For example, 0 rows gives "at least one", 2 rows gives "more than one" and
         ''' 1 row passes.
         ''' </summary>
         Private Shared Function CountBackToBackSuppliers(target As ProductImport, e As Csla.Validation.RuleArgs) As Boolean
-            If target.BackToBackOrderingMethod = BackToBackOrderingMethod.None Then
+            If target.BackToBackOrderingMethod = BackToBackOrderingMethod.Never Then
                 Return True
             End If
 
@@ -1189,7 +1189,7 @@ Namespace Import
         ''' </summary>
         Private Shared Function CheckUOMForBackToBackOrdering(target As ProductImport, e As Csla.Validation.RuleArgs) As Boolean
             'Check UOM setting - must be purchase enabled
-            If target.BackToBackOrderingMethod = BackToBackOrderingMethod.None Then
+            If target.BackToBackOrderingMethod = BackToBackOrderingMethod.Never Then
                 Return True
             End If
 

@@ -246,7 +246,7 @@ Namespace Import
 
                                  m.SetValue(obj, value, value_new, addValue, m.ImportClassProperty)
 
-                               Catch ex As Exception
+                               Catch ex As System.Exception
                                  ' A failure in one column is recorded against that property, and
                                  ' the remaining columns are still processed.
                                  obj.InvalidValues.Add(m.ImportClassProperty, ex.Message)

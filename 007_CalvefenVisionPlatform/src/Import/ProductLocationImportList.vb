@@ -126,7 +126,7 @@ Namespace Import
                                                      invalidCallback,
                                                      ImportItem.ImportClassProperty)
 
-                             Catch ex As Exception
+                             Catch ex As System.Exception
                                  ' A failing value is recorded against its property, and the rest
                                  ' of the row and the import carry on.
                                  result.InvalidValues.Add(ImportItem.ImportClassProperty, ex.Message)

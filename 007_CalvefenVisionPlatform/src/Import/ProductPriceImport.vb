@@ -189,11 +189,11 @@ Public Class ProductPriceImport
         Select Case MarkupCostingMethod
             Case Enumerations.MarkupCostingMethod.Average
                 _Cost = Me.ProductDetail.AverageUnitCost
-            Case Enumerations.MarkupCostingMethod.Last
+            Case Enumerations.MarkupCostingMethod.LastPurchase
                 _Cost = Me.ProductDetail.LastPurchaseUnitCost
-            Case Enumerations.MarkupCostingMethod.Maximum
+            Case Enumerations.MarkupCostingMethod.MaximumPurchase
                 _Cost = Me.ProductDetail.MaximumPurchaseUnitCost
-            Case Enumerations.MarkupCostingMethod.Minimum
+            Case Enumerations.MarkupCostingMethod.MinimumPurchase
                 _Cost = Me.ProductDetail.MinimumPurchaseUnitCost
             Case Enumerations.MarkupCostingMethod.Standard
                 _Cost = Me.ProductDetail.StandardCost

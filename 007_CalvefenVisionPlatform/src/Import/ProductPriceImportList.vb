@@ -121,7 +121,7 @@ Namespace Import
                                                                                                                                                                  End If
                                                                                                                                                              End Select
                                                                                                                                                              column.SetValue(ProductPriceScale, columnValue, fileColumnValue, AddInvalidValue, column.ImportClassProperty)
-                                                                                                                                                           Catch ex As Exception
+                                                                                                                                                           Catch ex As System.Exception
                                                                                                                                                              ' Any conversion error becomes an invalid value for
                                                                                                                                                              ' this property, so other columns and rows still
                                                                                                                                                              ' load.

@@ -63,7 +63,7 @@ Namespace Import
         End If
         'support for updating 
         If UIUpdateMethod IsNot Nothing Then
-          UIUpdateMethod()
+          UIUpdateMethod.Invoke()
         End If
       Next
 
@@ -78,7 +78,7 @@ Namespace Import
       ' snapshot.
       For Each obj In GetPreviewData().Where(Function(b) b.IsSavable).ToList()
         If UIUpdateMethod IsNot Nothing Then
-          UIUpdateMethod()
+          UIUpdateMethod.Invoke()
         End If
         obj.CheckRules(ValidationRuleState.OnUpdate)
       Next

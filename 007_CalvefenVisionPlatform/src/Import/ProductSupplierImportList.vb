@@ -93,7 +93,7 @@ Namespace Import
 
                                   mapping.SetValue(newItem, value, oldValue, addInvalidValue, mapping.ImportClassProperty)
 
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                   ' A failing mapping marks the row invalid instead of stopping
                                   ' the whole import.
                                   newItem.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)

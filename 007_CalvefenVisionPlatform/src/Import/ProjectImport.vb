@@ -158,6 +158,19 @@ Namespace Import
 
         End Sub
 
+        ''' <summary>
+        ''' A code may stand on one row of the import only. A row with no parent list or no code is
+        ''' not checked.
+        ''' </summary>
+        Private Shared Function CodeIsUnique(ByVal target As ProjectImport, ByVal e As Csla.Validation.RuleArgs) As Boolean
+            Dim listInstance = TryCast(target.Parent, ProjectImportList)
+            If listInstance IsNot Nothing AndAlso Not String.IsNullOrEmpty(target.Code) Then
+                e.Description = "Found duplicate project code."
+                Return (From obj In listInstance Where String.Equals(obj.Code, target.Code, StringComparison.OrdinalIgnoreCase)).Count <= 1
+            End If
+            Return True
+        End Function
+
         Private Shared Function ValidIsActive(ByVal target As ProjectImport, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' Applies only to projects with Id > 0. Deactivating one fails while any project below
             ' it in the list's tree is still active.

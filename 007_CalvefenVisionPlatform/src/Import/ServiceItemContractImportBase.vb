@@ -108,7 +108,7 @@ Public Class ServiceItemContractImportBase
                 scripts.Add(script.ToString)
             End If
             ' Called for every line, valid or not, so progress reaches the full line count.
-            If (Not UIUpdateMethod Is Nothing) Then UIUpdateMethod()
+            If (Not UIUpdateMethod Is Nothing) Then UIUpdateMethod.Invoke()
         Next
 
         scripts.Add(refreshCacheScript)
@@ -123,7 +123,7 @@ Public Class ServiceItemContractImportBase
     Public Overrides Sub DoCheckRulesWithLocking()
         ' Re-runs the OnUpdate rules on every preview line, valid or not.
         For Each Line As ServiceItemContractImport In GetPreviewData()
-            If Not UIUpdateMethod Is Nothing Then UIUpdateMethod()
+            If Not UIUpdateMethod Is Nothing Then UIUpdateMethod.Invoke()
             Line.CheckRules(Validation.ValidationRuleState.OnUpdate)
         Next
     End Sub

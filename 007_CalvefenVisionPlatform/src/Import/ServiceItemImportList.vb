@@ -35,7 +35,7 @@ Public Class ServiceItemImportList
         Dim products = ProductLookupInfoList.GetList
         Dim fixedAssets = FixedAssetLookupInfoList.GetList
         Dim customers = CustomerLookupInfoList.GetList
-        Dim serviceModels = ServiceModelLookupInfoList.GetList
+        Dim serviceModels = Service.ServiceModelLookupInfoList.GetList
 
         ' Rows run concurrently, so items can join the list in an order different from the file.
         Parallel.ForEach(criteria.Data.AsEnumerable,
@@ -104,7 +104,7 @@ Public Class ServiceItemImportList
                                      End Select
 
                                      mapping.SetValue(Of ServiceItemImport)(obj, value, orig, Add, mapping.ImportClassProperty)
-                                 Catch ex As Exception
+                                 Catch ex As System.Exception
                                      ' Failures are recorded against the property rather than
                                      ' ending the row, so the remaining columns still import.
                                      obj.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)

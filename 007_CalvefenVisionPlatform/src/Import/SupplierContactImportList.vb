@@ -66,7 +66,7 @@ Namespace Import
                                                  End Select
 
                                                  mapping.SetValue(Of SupplierContactImport)(record, importValue, originalvalue, addInvalidValue, mapping.ImportClassProperty)
-                                             Catch ex As Exception
+                                             Catch ex As System.Exception
                                                  ' A failure is recorded against this property, and
                                                  ' the remaining mappings still run.
                                                  record.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)

@@ -102,7 +102,7 @@ Public Class SupplierDeliveryMethodImportList
 
                                       mapping.SetValue(sdm, newValue, oldValue, addDelegate, mapping.ImportClassProperty)
 
-                                  Catch ex As Exception
+                                  Catch ex As System.Exception
                                       ' Each failure is recorded against its property, so one bad
                                       ' cell does not stop the row or the loop.
                                       sdm.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)

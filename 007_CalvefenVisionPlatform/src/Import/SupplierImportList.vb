@@ -34,6 +34,29 @@ Partial Public Class SupplierImportList
 
 #End Region
 
+#Region " Data Access "
+
+    ''' <summary>
+    ''' Fills the list from the file rows. The lookups are loaded once, limited to the entries
+    ''' active for suppliers, and shared by every row.
+    ''' </summary>
+    Private Sub DataPortal_Fetch(ByVal criteria As ImportBase.Criteria)
+        RaiseListChangedEvents = False
+        Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            PopulateObject(criteria,
+                           Common.SortCodeLookupInfoList.GetList.Where(Function(o) o.SupplierActive).ToList(),
+                           Common.AnalysisCodeLookupInfoList.GetList.Where(Function(o) o.SuppliersActive).ToList(),
+                           Inventory.LocationLookupInfoList.GetList.ToList(),
+                           Creditors.SupplierGroupLookupInfoList.GetList,
+                           Common.TradingTermLookupInfoList.GetList.Where(Function(o) o.SuppliersActive).ToList(),
+                           Common.TaxCodeLookupInfoList.GetList.ToList(),
+                           Creditors.SupplierLookupInfoList.GetList.ToList())
+        End Using
+        RaiseListChangedEvents = True
+    End Sub
+
+#End Region
+
 #Region " Populate from File "
 
     ''' <summary>
@@ -54,9 +77,11 @@ Partial Public Class SupplierImportList
         ' head office checks also see existing links. Suppliers with no head office are skipped.
         supplierList.Where(Function(sup) sup.HeadOfficeId <> Nothing).ToList().ForEach(Sub(sup) AddHeadOffice(sup.Id, sup.HeadOfficeId))
 
-        criteria.Table.Rows.Cast(Of DataRow).ToList().
+        ' The column mapped to Code identifies each supplier.
+        Dim idColumn = criteria.Mappings.First(Function(o) o.ImportClassProperty.Equals("Code")).FileColumn
+        criteria.Data.Rows.Cast(Of DataRow).ToList().
             ForEach(Sub(item)
-                        Dim id As String = Convert.ToString(item(criteria.IdColumn))
+                        Dim id As String = Convert.ToString(item(idColumn))
                         ' A row with a blank id column is ignored completely and produces no
                         ' object and no error.
                         If Not String.IsNullOrWhiteSpace(id) Then

@@ -86,7 +86,7 @@ Public Class Address
     Private Shared ReadOnly _AddressTypeProperty As PropertyInfo(Of AddressType) = RegisterProperty(Of AddressType)(Function(c) c.AddressType)
     Public ReadOnly Property AddressType As AddressType Implements IAddress.AddressType
         Get
-            Return Core.Enumerations.AddressType.Other00
+            Return Core.Enumerations.AddressType.Physical
         End Get
     End Property
 
@@ -141,7 +141,7 @@ Public Class Address
     End Sub
 
     Friend Shared Function NewObject() As Address
-        Return DataPortal.CreateChild(Of Address)()
+        Return DataPortal.CreateChild(Of Address)(Core.Enumerations.AddressType.Physical)
     End Function
 
     Friend Shared Function GetObject(ByVal edr As ExtendedSafeDataReader) As Address

@@ -401,7 +401,7 @@ Namespace Service
         Private Function Copy() As ITransactionLine Implements ITransactionLine.Copy
             Dim line = Clone()
             line.LoadProperty(_IdProperty, GetNextId)
-            DirectCast(line, Csla.Core.BusinessBase).MarkNew()
+            line.MarkNew()
             line.RunLineValidationRefreshRules()
             Return line
         End Function
@@ -532,7 +532,7 @@ Namespace Service
         End Sub
 
         Private Sub CloneAsNew() Implements Core.ICloneAsNew.CloneAsNew
-            DirectCast(Me, Csla.Core.BusinessBase).MarkNew()
+            Me.MarkNew()
             SetProperty(_IdProperty, GetNextId)
         End Sub
 

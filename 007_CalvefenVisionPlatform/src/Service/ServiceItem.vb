@@ -847,7 +847,7 @@ Namespace Service
             End If
             LoadProperty(_ContractsProperty, ServiceItemContractList.NewList)
             LoadProperty(_MetersProperty, ServiceItemMeterList.NewList)
-            LoadProperty(_AddressProperty, Address.GetObject(Me.Id))
+            LoadProperty(_AddressProperty, Address.NewObject())
 
             MyBase.DataPortal_Create()
         End Sub

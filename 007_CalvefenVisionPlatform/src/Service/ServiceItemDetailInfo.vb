@@ -274,8 +274,8 @@ Namespace Service
 
                 Using cmd = manager.Connection.CreateCommand
 
-                    cmd.CommandType = Data.CommandType.Text
-                    cmd.CommandType = Data.CommandType.StoredProcedure
+                    cmd.CommandType = CommandType.Text
+                    cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[sv].[getServiceItem]"
 
                     ' The id is sent as a parameter, never concatenated into the command text.

@@ -49,7 +49,7 @@ Public NotInheritable Class ServiceItemMeterDetailInfoList
 
                 command.Parameters.AddWithValue("@Id", ServiceItemId)
                 ' Added in both branches, but only the counter-only query refers to it.
-                command.Parameters.AddWithValue("@MeterTypeId", Convert.ToInt32(MeterType.CounterMeter))
+                command.Parameters.AddWithValue("@MeterTypeId", Convert.ToInt32(Core.Enumerations.Service.MeterType.Counter))
                 Using dr As New Core.Data.ExtendedSafeDataReader(command.ExecuteReader)
                     While dr.Read
                         Me.Add(ServiceItemMeterDetailInfo.GetObject(dr))

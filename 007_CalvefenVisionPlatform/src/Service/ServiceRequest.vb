@@ -993,7 +993,7 @@ Public NotInheritable Class ServiceRequest
     LoadProperty(_IdProperty, GetNextId())
     LoadProperty(_LoggedOnProperty, Date.Now)
     LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(Me.GetType.Name, Id))
-    LoadProperty(_AddressProperty, Address.GetObject(Id))
+    LoadProperty(_AddressProperty, Address.NewObject())
     LoadProperty(_RequestTypeProperty, Defaults.SV.RequestRequestType)
     LoadProperty(_PriorityProperty, Defaults.SV.RequestPriority)
     LoadProperty(_AreaProperty, Defaults.SV.RequestArea)

@@ -308,7 +308,7 @@ Namespace Reporting.Creditors
       MyBase.AddBusinessRules()
 
       With ValidationRules
-        CommonRules.AddFinancialDateRangeRules(ValidationRules, _StartDateProperty, _EndDateProperty, _
+        CommonRules.AddFinancialDateRangeRules(Of PurchaseDetailsReportPlatform)(ValidationRules, _StartDateProperty, _EndDateProperty, _
                                                _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
         .AddRule(Of PurchaseDetailsReportPlatform)(AddressOf ValidProject, _ProjectProperty)
         ' With CSLA dependent properties, checking IncludeSubProject also reruns the Project

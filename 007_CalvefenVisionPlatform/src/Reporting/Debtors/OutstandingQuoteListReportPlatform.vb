@@ -317,7 +317,7 @@ Namespace Reporting.Debtors
         Protected Overrides Sub AddBusinessRules()
             MyBase.AddBusinessRules()
             With ValidationRules
-                .AddFinancialDateRangeRules(Of OutstandingQuoteListReportPlatform)(
+                CommonRules.AddFinancialDateRangeRules(Of OutstandingQuoteListReportPlatform)(ValidationRules, 
                     _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty,
                     AddressOf UpdatePeriodChoice)
             End With

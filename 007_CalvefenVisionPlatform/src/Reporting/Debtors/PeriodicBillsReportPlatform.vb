@@ -250,7 +250,7 @@ Public Class PeriodicBillsReportPlatform
 
             ' This ties StartDate, EndDate and PeriodChoice together. UpdatePeriodChoice handles a
             ' change of choice.
-            .AddFinancialDateRangeRules(Of PeriodicBillsReportPlatform)(_StartDateProperty, _
+            CommonRules.AddFinancialDateRangeRules(Of PeriodicBillsReportPlatform)(ValidationRules, _StartDateProperty, _
                                                                         _EndDateProperty, _
                                                                         _PeriodChoiceProperty, _
                                                                         AddressOf UpdatePeriodChoice)
@@ -263,7 +263,7 @@ Public Class PeriodicBillsReportPlatform
         ' PeriodChoice is Custom. Bypassing property checks lets the rule fill the dates for any
         ' non-custom choice.
         Using target.BypassPropertyChecks
-            Return CommonRules.FinancialPeriodAndDateChoiceChange(Of IDateRange)(target, e)
+            Return CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
         End Using
     End Function
 

@@ -63,7 +63,7 @@ Namespace Reporting.Debtors
       MyBase.AddBusinessRules()
 
       With ValidationRules
-        AddFinancialDateRangeRules(Me.ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
+        AddFinancialDateRangeRules(Of SalesDetailsReportPlatform)(Me.ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
         .AddRule(Of SalesDetailsReportPlatform)(AddressOf ValidProject, _ProjectProperty)
         ' Links IncludeSubProject to Project so a check on one also re-runs ValidProject. This
         ' keeps IncludeSubProject False while no project is chosen.

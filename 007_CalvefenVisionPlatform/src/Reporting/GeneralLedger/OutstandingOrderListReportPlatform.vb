@@ -223,7 +223,7 @@ Public Class OutstandingOrderListReportPlatform
 		' The bypass lets the shared rule write StartDate and EndDate even when PeriodChoice is
 		' not Custom, which CanWriteProperty would otherwise refuse.
 		Using target.BypassPropertyChecks
-			Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(Of Platform.Validation.IDateRange)(target, e)
+			Return Platform.Validation.CommonRules.FinancialPeriodAndDateChoiceChange(target, e)
         End Using
 
     End Function

@@ -169,7 +169,7 @@ Namespace Reporting.GeneralLedger
 #Region "Currency"
 
         Private Shared ReadOnly _CurrencyProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Currency)
-        Public Property Currency As Integer
+        Public Property Currency As Integer Implements ICurrencyReport.Currency
             Get
                 Return GetProperty(_CurrencyProperty)
             End Get
@@ -190,7 +190,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         Private Shared ReadOnly _ValuationMethodProperty As PropertyInfo(Of CurrencyValuationMethod) = RegisterProperty(Of CurrencyValuationMethod)(Function(c) c.ValuationMethod)
-        Public Property ValuationMethod As CurrencyValuationMethod
+        Public Property ValuationMethod As CurrencyValuationMethod Implements ICurrencyReport.ValuationMethod
             Get
                 Return GetProperty(_ValuationMethodProperty)
             End Get
@@ -200,7 +200,7 @@ Namespace Reporting.GeneralLedger
         End Property
 
         Private Shared ReadOnly _ExchangeRateProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.ExchangeRate)
-        Public Property ExchangeRate As Decimal
+        Public Property ExchangeRate As Decimal Implements ICurrencyReport.ExchangeRate
             Get
                 Return GetProperty(_ExchangeRateProperty)
             End Get

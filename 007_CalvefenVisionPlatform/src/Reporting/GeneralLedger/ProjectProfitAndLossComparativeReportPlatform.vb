@@ -153,7 +153,7 @@ Namespace Reporting.GeneralLedger
                 Return GetProperty(_StartPeriodProperty)
             End Get
             Set(ByVal value As Integer)
-                SetProperty(_StartPeriodProperty, value, Security.NoAccessBehavior.SuppressException)
+                SetProperty(_StartPeriodProperty, value, Csla.Security.NoAccessBehavior.SuppressException)
             End Set
         End Property
 
@@ -163,7 +163,7 @@ Namespace Reporting.GeneralLedger
                 Return GetProperty(_EndPeriodProperty)
             End Get
             Set(ByVal value As Integer)
-                SetProperty(_EndPeriodProperty, value, Security.NoAccessBehavior.SuppressException)
+                SetProperty(_EndPeriodProperty, value, Csla.Security.NoAccessBehavior.SuppressException)
             End Set
         End Property
 

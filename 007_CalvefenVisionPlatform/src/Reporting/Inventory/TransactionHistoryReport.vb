@@ -277,7 +277,7 @@ Namespace Reporting.Inventory
             With ValidationRules
                 'start Date should be less than or equal to end date
                 'Start date should be greater than start of end date as in current transaction year
-                CommonRules.AddFinancialDateRangeRules(ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
+                CommonRules.AddFinancialDateRangeRules(Of TransactionHistoryReportPlatform)(ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
             End With
 
         End Sub

@@ -103,7 +103,7 @@ Namespace Reporting.JobCosting
                     ' throw.
                     For Each dr As DataRow In ds.Tables("EstimateLine").Rows
                         Dim lineTotal = Convert.ToDecimal(dr("Charge"))
-                        Dim tax = TaxEngine.CalculateExclusiveTax(lineTotal, defaultTaxCodeId, TaxType.Sales).TotalTax
+                        Dim tax = TaxEngine.CalculateExclusiveTax(lineTotal, defaultTaxCodeId, Platform.Common.CurrencyDetailInfo.GetBaseCurrency().Decimals).TotalTax
                         dr("Tax") = tax
                         dr("Total") = lineTotal + tax
                     Next

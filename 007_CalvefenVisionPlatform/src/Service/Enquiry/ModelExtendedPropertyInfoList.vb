@@ -25,7 +25,7 @@ Namespace Service.Enquiry
         Public Shared Shadows Function Exists() As Boolean
             ' Shadows hides the base Exists. The key is GetType(ServiceModel).Name, so renaming
             ' that class changes which properties are found.
-            Return ExtendedPropertyInfoList.Exists(GetType(ServiceModel).Name)
+            Return ExtendedPropertyInfoList(Of ModelExtendedPropertyInfoList).Exists(GetType(ServiceModel).Name)
         End Function
 #End Region
 

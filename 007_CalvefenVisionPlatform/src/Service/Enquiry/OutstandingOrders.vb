@@ -133,6 +133,14 @@ Namespace Service.Enquiry
             'Do not allow new instances of this class.
         End Sub
 
+        ''' <summary>
+        ''' Reads the current result set of the service request's financial enquiry; the caller
+        ''' owns the reader and its position.
+        ''' </summary>
+        Friend Shared Function GetList(ByVal serviceRequestId As Integer, ByVal edr As ExtendedSafeDataReader) As OutstandingOrderInfoList
+            Return DataPortal.FetchChild(Of OutstandingOrderInfoList)(edr)
+        End Function
+
 #End Region
 
 #Region " Data Access "

@@ -165,6 +165,14 @@ Namespace Service.Enquiry
             'Do not allow new instances of this class.
         End Sub
 
+        ''' <summary>
+        ''' Reads the current result set of the service request's financial enquiry; the caller
+        ''' owns the reader and its position.
+        ''' </summary>
+        Friend Shared Function GetList(ByVal serviceRequestId As Integer, ByVal edr As ExtendedSafeDataReader) As OutstandingTransactionInfoList
+            Return DataPortal.FetchChild(Of OutstandingTransactionInfoList)(edr)
+        End Function
+
 #End Region
 
 #Region " Data Access "

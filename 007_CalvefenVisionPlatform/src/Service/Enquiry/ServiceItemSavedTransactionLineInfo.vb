@@ -50,8 +50,8 @@ Namespace Service.Enquiry
             ' This reads the TransactionType property, so the type must be loaded above this
             ' point. Otherwise the branch sees the enum's default value for every row.
             Select Case TransactionType
-                Case Enumerations.TransactionType.PurchaseInvoice, Enumerations.TransactionType.PurchaseOrder, Enumerations.TransactionType.PurchaseGoodsReturn,
-                    Enumerations.TransactionType.PurchaseQuoteRequest, Enumerations.TransactionType.SupplierCreditNote, Enumerations.TransactionType.SupplierPayment
+                Case Enumerations.TransactionType.PurchaseInvoice, Enumerations.TransactionType.PurchaseOrder, Enumerations.TransactionType.PurchaseReturn,
+                    Enumerations.TransactionType.PurchaseRequisition, Enumerations.TransactionType.PurchaseCredit, Enumerations.TransactionType.PurchaseDelivery
 
                     ' The six purchase and supplier types point the party at a supplier record.
                     LoadProperty(_PartyObjectTypeProperty, ObjectType.Supplier)

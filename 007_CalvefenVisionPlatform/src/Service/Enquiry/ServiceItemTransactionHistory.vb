@@ -188,9 +188,9 @@ Namespace Service.Enquiry
         End Property
 
         ''' <summary>
-        ''' This defaults to None when the row supplies no transaction type.
+        ''' This defaults to 0 (no type) when the row supplies no transaction type.
         ''' </summary>
-        Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of Enumerations.TransactionType) = RegisterProperty(Of Enumerations.TransactionType)(Function(c) c.TransactionType, Enumerations.TransactionType.None)
+        Protected Shared ReadOnly _TransactionTypeProperty As PropertyInfo(Of Enumerations.TransactionType) = RegisterProperty(Of Enumerations.TransactionType)(Function(c) c.TransactionType, CType(0, Enumerations.TransactionType))
         Public ReadOnly Property TransactionType As Enumerations.TransactionType Implements Common.Enquiry.ITransactionLineViewerInfo.TransactionType
             Get
                 Return GetProperty(_TransactionTypeProperty)

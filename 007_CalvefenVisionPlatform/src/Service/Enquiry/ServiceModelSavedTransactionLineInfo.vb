@@ -49,8 +49,8 @@ Namespace Service.Enquiry
             Select Case TransactionType()
                 ' These types take a Supplier party. Every other type, including any type added
                 ' later, falls to Customer.
-                Case TransactionType.PurchaseOrder, TransactionType.ARPayment, TransactionType.APInvoice,
-                    TransactionType.ReceiptQuote
+                Case TransactionType.PurchaseOrder, TransactionType.PurchaseDelivery, TransactionType.PurchaseInvoice,
+                    TransactionType.PurchaseRequisition
                     LoadProperty(_PartyObjectTypeProperty, ObjectType.Supplier)
                 Case Else
                     LoadProperty(_PartyObjectTypeProperty, ObjectType.Customer)

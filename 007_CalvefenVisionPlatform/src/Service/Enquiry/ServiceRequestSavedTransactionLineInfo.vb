@@ -40,8 +40,8 @@ Namespace Service.Enquiry
             Select Case TransactionType
                 ' Only these purchase types give Supplier. Every other type, including any added
                 ' later, falls to Customer unless it is listed here.
-                Case TransactionType.PurchaseInvoice, TransactionType.PurchaseQuote, TransactionType.PurchaseOrder, _
-                     TransactionType.PurchaseReturn, TransactionType.PurchaseCreditMemo
+                Case TransactionType.PurchaseInvoice, TransactionType.PurchaseRequisition, TransactionType.PurchaseOrder, _
+                     TransactionType.PurchaseReturn, TransactionType.PurchaseCredit
                     LoadProperty(_PartyObjectTypeProperty, ObjectType.Supplier)
                 Case Else
                     LoadProperty(_PartyObjectTypeProperty, ObjectType.Customer)

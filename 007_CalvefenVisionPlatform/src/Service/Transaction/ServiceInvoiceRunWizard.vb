@@ -482,7 +482,7 @@ Namespace Service.Transaction
             Dim oPrintLayout As New System.Drawing.Printing.PrinterSettings
             Try
                 LoadProperty(_PrinterProperty, oPrintLayout.PrinterName)
-            Catch ex As Exception
+            Catch ex As System.Exception
                 LoadProperty(_PrinterProperty, "")
             End Try
 

@@ -435,6 +435,15 @@ Namespace Service.Transaction
             Return DataPortal.FetchChild(Of ServiceOffsetLineList)(Id, ServiceRequestId)
         End Function
 
+        ''' <summary>
+        ''' True when any offset is marked to be processed.
+        ''' </summary>
+        Friend ReadOnly Property OffsetsMarkedForProcess As Boolean
+            Get
+                Return Me.Any(Function(obj) obj.Process)
+            End Get
+        End Property
+
 #End Region
 
 #Region " Data Access "

@@ -59,7 +59,7 @@ Namespace Service.Transaction
                     cmd.Parameters.AddWithValue("@SalesInvoiceId", invoiceId)
                     cmd.Parameters.AddWithValue("@SalesInvoiceRatio", ratio)
                     ' The sales transaction type is sent as its integer value.
-                    cmd.Parameters.AddWithValue("@SalesTransactionType", Convert.ToInt32(Core.Transaction.TransactionType.Sales))
+                    cmd.Parameters.AddWithValue("@SalesTransactionType", Convert.ToInt32(Core.Enumerations.TransactionType.SalesInvoice))
                     Using dr As New ExtendedSafeDataReader(cmd.ExecuteReader)
                         While dr.Read
                             Me.Add(ServiceOffset.GetObject(dr))

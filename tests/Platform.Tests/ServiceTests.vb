@@ -1,0 +1,44 @@
+Imports System.Data
+Imports Calvefen.Vision.Platform.Common.Enquiry
+Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Service.Enquiry
+
+Public Class ServiceTests
+
+    ' One row of a service request's saved transaction lines, positioned for a Child_Fetch.
+    Private Shared Function SavedLine(type As TransactionType, transactionId As Integer, lineId As Integer) As ExtendedSafeDataReader
+        Dim table As New DataTable
+        For Each name In ("TransactionType TransactionId TransactionNumber TransactionDate Reference PartyId PartyCode PartyName CreatedBy CreatedOn " &
+                          "LastModifiedBy LastModifiedOn LineId LineNo Notes Description DeliveryDate Quantity UnitPrice UnitPriceIncl Price " &
+                          "DiscountPercentage Discount Tax Total AnalysisCodeId AnalysisCodeCode AnalysisCodeDescription ProjectId ProjectCode " &
+                          "ProjectDescription TaxCodeId TaxCodeCode TaxCodeDescription HasDocument").Split(" "c)
+            table.Columns.Add(name, GetType(Object))
+        Next
+        Dim data = table.NewRow()
+        data("TransactionType") = CInt(type)
+        data("TransactionId") = transactionId
+        data("LineId") = lineId
+        table.Rows.Add(data)
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        reader.Read()
+        Return reader
+    End Function
+
+    <Fact>
+    Public Sub SavedLinePartyIsSupplierForPurchasesAndCustomerOtherwise()
+        Dim credit = Csla.DataPortal.FetchChild(Of ServiceRequestSavedTransactionLineInfo)(SavedLine(TransactionType.PurchaseCredit, 7, 21))
+        Assert.Equal(ObjectType.Supplier, DirectCast(credit, IEnquiryDetail).ObjectType)
+
+        Dim invoice = Csla.DataPortal.FetchChild(Of ServiceRequestSavedTransactionLineInfo)(SavedLine(TransactionType.SalesInvoice, 8, 22))
+        Assert.Equal(ObjectType.Customer, DirectCast(invoice, IEnquiryDetail).ObjectType)
+
+        ' The transaction line viewer opens the line's own transaction at that line.
+        Dim viewer As ITransactionLineViewerInfo = invoice
+        Assert.Equal(8, viewer.TransactionId)
+        Assert.Equal(22, viewer.TransactionLineId)
+        Assert.Equal(TransactionType.SalesInvoice, viewer.TransactionType)
+    End Sub
+
+End Class
