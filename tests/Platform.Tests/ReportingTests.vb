@@ -22,7 +22,7 @@ Public Class ReportingTests
         Assert.Empty(errors)
         Assert.Equal("", ImportBase.MapValue(codes, "AUD", report, "Currency"))
         Assert.Equal("Currency: Imported value of [AUD] does not exist! Value is not changed.", errors.Single())
-        Assert.Throws(Of ArgumentException)(Function() ImportBase.MapValue(codes, "AUD"))
+        Assert.Throws(Of ArgumentException)(Sub() ImportBase.MapValue(codes, "AUD"))
     End Sub
 
     <Fact>

@@ -214,9 +214,9 @@ Namespace FixedAssets
         End Sub
 
         Private Shared Function CheckOriginalAccount(target As FixedAssetGroup, e As Csla.Validation.RuleArgs) As Boolean
-            ' The database comparison runs only when RuleState is ConstructorExecution and the
+            ' The database comparison runs only when RuleState is PropertyHasChanged and the
             ' group already exists. In every other case the rule passes without a query.
-            If target.RuleState <> RuleExecutionState.ConstructorExecution OrElse target.IsNew Then
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged OrElse target.IsNew Then
                 Return True
             End If
 

@@ -416,9 +416,9 @@ Public Class ProductGroup
                                                     "InventoryPostByMethodId")
         Dim productSqlParams As New Dictionary(Of String, Object)
         productSqlParams.Add("@ProductGroupId", target.Id)
-        productSqlParams.Add("@PostingMethodId", Convert.ToInt32(InventoryPostByMethod.Product))
+        productSqlParams.Add("@PostingMethodId", Convert.ToInt32(InventoryPostByMethod.Location))
 
-        ' If any product in the group posts by product, the group account is not used for it and
+        ' If any product in the group posts by location, the group account is not used for it and
         ' no warning is raised. This query does not filter on IsActive.
         If Data.ScalarCommand.RecordExists(productCount, productSqlParams) Then
             ' product is specific.  no need to warn or worry about adjustments

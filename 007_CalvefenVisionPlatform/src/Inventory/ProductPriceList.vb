@@ -112,9 +112,9 @@ Namespace Inventory
             ' it no changed markup price would be found. Only dirty prices using a markup
             ' percentage with a costing method set count.
             Dim hasAverage As Boolean = Me.Any(Function(obj) obj.IsDirty AndAlso obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod.HasValue AndAlso obj.MarkupCostingMethod = MarkupCostingMethod.Average)
-            ' This matches every costing method other than Average and Purchase, so
-            ' Purchase-costed prices never trigger a refresh here.
-            Dim hasStandard As Boolean = Me.Any(Function(obj) obj.IsDirty AndAlso obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod.HasValue AndAlso obj.MarkupCostingMethod <> MarkupCostingMethod.Average AndAlso obj.MarkupCostingMethod <> MarkupCostingMethod.Purchase)
+            ' Only Standard-costed markups count here, so purchase-costed prices (last, minimum,
+            ' maximum) never trigger a refresh.
+            Dim hasStandard As Boolean = Me.Any(Function(obj) obj.IsDirty AndAlso obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod.HasValue AndAlso obj.MarkupCostingMethod = MarkupCostingMethod.Standard)
             ' Children are saved against the product id before the markup procedure recalculates
             ' their prices in the database.
             MyBase.Child_Update(RootParent.Id)

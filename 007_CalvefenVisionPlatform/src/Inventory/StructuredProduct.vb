@@ -1022,14 +1022,14 @@ Namespace Inventory
             ' passes then do not touch child prices.
             If target.RuleState <> ValidationRuleState.None Then Return True
 
-            ' Switching to Standard re-checks prices marked up on gross. Switching to any other
-            ' method re-checks prices marked up on net, because the valid markup basis depends on
-            ' the costing method.
+            ' Switching to Standard re-checks prices marked up on Average cost. Switching to any
+            ' other method re-checks prices marked up on Standard cost, because the valid markup
+            ' basis depends on the costing method.
             If e.PropertyName.Equals(_CostingMethodProperty.Name) AndAlso
                 target.CostingMethod = InventoryCostingMethod.Standard Then
                 target.StructuredProductPrices.ToList.ForEach(
                     Sub(obj)
-                        If obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod = MarkupCostingMethod.MarkupGross Then
+                        If obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod = MarkupCostingMethod.Average Then
                             obj.CheckRules("MarkupCostingMethod")
                         End If
                     End Sub)
@@ -1037,7 +1037,7 @@ Namespace Inventory
                     target.CostingMethod <> InventoryCostingMethod.Standard Then
                 target.StructuredProductPrices.ToList.ForEach(
                     Sub(obj)
-                        If obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod = MarkupCostingMethod.MarkupNet Then
+                        If obj.UseMarkupPercentage AndAlso obj.MarkupCostingMethod = MarkupCostingMethod.Standard Then
                             obj.CheckRules("MarkupCostingMethod")
                         End If
                     End Sub)

@@ -413,7 +413,7 @@ Namespace Cashbook.Transaction
 
         ' On a bank account change the EFT choice is reset from the account's file layout. Any
         ' earlier user choice is overwritten.
-        If target.RuleState = RuleState.Change Then
+        If target.RuleState = Validation.ValidationRuleState.OnChange Then
             If target.BankDetails.FileLayout.IsValid Then
                 target.LoadProperty(_UseElectronicPaymentProperty, UseElectronicPayments.Yes)
             Else

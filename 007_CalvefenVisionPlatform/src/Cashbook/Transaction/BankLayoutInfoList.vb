@@ -120,8 +120,8 @@ Namespace Cashbook.Transaction
                         Case Else : quote = ""
                     End Select
                     Select Case info.ValueSeparator
-                        Case BankValueSeparator.Comma, BankValueSeparator.CommaAndDoubleQuotes, BankValueSeparator.CommaAndQuotes : separator = ","
-                        Case BankValueSeparator.Tab, BankValueSeparator.TabAndDoubleQuotes, BankValueSeparator.TabAndQuotes : separator = ControlChars.Tab
+                        Case BankValueSeparator.CommaOnly, BankValueSeparator.CommaAndDoubleQuotes, BankValueSeparator.CommaAndQuotes : separator = ","
+                        Case BankValueSeparator.TabOnly, BankValueSeparator.TabAndDoubleQuotes, BankValueSeparator.TabAndQuotes : separator = ControlChars.Tab
                         Case Else : separator = ""
                     End Select
 

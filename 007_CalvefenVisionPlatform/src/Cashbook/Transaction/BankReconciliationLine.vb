@@ -149,7 +149,7 @@ Public Class BankReconciliationLine
     ''' </summary>
     Private Shared Function TempPresentedValueChanged(ByVal target As BankReconciliationLine, _
                                                       ByVal e As Csla.Validation.RuleArgs) As Boolean
-        If target.RuleState = RuleStates.HostProperty Then
+        If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged Then
             If target.TempPresented.HasValue Then
                 target.DetailLines.SetPresented(target.TempPresented.Value)
             End If

@@ -350,7 +350,7 @@ Namespace Cashbook.Transaction
         ''' reloads the transaction lines.
         ''' </summary>
         Private Shared Function BankChanged(ByVal target As BankTransfer, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If target.RuleState <> RuleState.None Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.None Then Return True
             target.LoadProperty(_FileExtensionProperty, target.BankDetail.FileLayoutFileName)
 
             If target.BankDetail.IsValid AndAlso target.BankDetail.EFTAllowed AndAlso target.BankDetail.FileLayout.IsValid Then

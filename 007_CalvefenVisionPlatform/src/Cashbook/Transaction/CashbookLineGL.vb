@@ -244,7 +244,7 @@ Namespace Cashbook.Transaction
             Reference, _
             GroupReference, _
             TransactionDate, _
-            If(TransactionType = TransactionType.Payment, TransactionType.BankPayment, TransactionType.BankReceipt), _
+            If(TransactionType = TransactionType.Payment, TransactionType.Payment, TransactionType.Receipt), _
             [Presented]))
 
         ElseIf AccountDetails.AccountType.IsBank AndAlso Not TxDetails.Currency.IsBaseCurrency Then
@@ -261,7 +261,7 @@ Namespace Cashbook.Transaction
               Reference, _
               GroupReference, _
               TransactionDate, _
-              If(TransactionType = TransactionType.Payment, TransactionType.BankPayment, TransactionType.BankReceipt), _
+              If(TransactionType = TransactionType.Payment, TransactionType.Payment, TransactionType.Receipt), _
               [Presented]))
 
         End If
@@ -480,7 +480,7 @@ Namespace Cashbook.Transaction
 
       ' Payee and tax code are only defaulted when RuleState is None. Any other state leaves them
       ' unchanged.
-      If target.RuleState <> CSLAExtensions.RunState.None Then
+      If target.RuleState <> Validation.ValidationRuleState.None Then
         Return True
       End If
 
@@ -519,7 +519,7 @@ Namespace Cashbook.Transaction
         Return True
       Else
         ' Check if the run state is equal to none
-        If target.RuleState = CSLAExtensions.RunState.None Then
+        If target.RuleState = Validation.ValidationRuleState.None Then
 
           ' Ensure that the currency details and bank account details are present
           If target.CurrencyDetails.IsValid AndAlso _

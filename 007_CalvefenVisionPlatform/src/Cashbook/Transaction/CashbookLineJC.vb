@@ -157,11 +157,11 @@ Namespace Cashbook.Transaction
        GLPosting.NewObject(BankAccount.Account.Id, _
        If(TransactionType = TransactionType.Payment, 0, BaseTotal), _
        If(TransactionType = TransactionType.Receipt, 0, BaseTotal), _
-       "AUTOPOSTING", Parent.TransactionNumber, , TransactionDate, Parent.TransactionType, Me.Project))
+       "AUTOPOSTING", Parent.TransactionNumber, String.Empty, TransactionDate, Parent.TransactionType, Me.Project))
 
       'add the control gain loss postings
       AutoPostings.AddControlGainLossAutomaticPostings( _
-       BankAccount.Account.Id, BankAccount.Currency.RealisedGainAccount.Id, BankAccount.Currency.RealisedLossAccount.Id, Parent.TransactionType, Me.BankVariation, Me.TransactionDate, "AUTOPOSTING", Parent.TransactionNumber, , Me.Project)
+       BankAccount.Account.Id, BankAccount.Currency.RealisedGainAccount.Id, BankAccount.Currency.RealisedLossAccount.Id, Parent.TransactionType, Me.BankVariation, Me.TransactionDate, "AUTOPOSTING", Parent.TransactionNumber, String.Empty, Me.Project)
 
       'clean up
       BankAccount = Nothing
@@ -173,22 +173,22 @@ Namespace Cashbook.Transaction
       AutoPostings.Add( _
        GLPosting.NewObject(Parent.Defaults.CB.TaxOnPaymentControl.Id, _
        ControlledAmount, 0, _
-       "AUTOPOSTING", Parent.TransactionNumber, , TransactionDate, TransactionType.Cashbook, Me.Project))
+       "AUTOPOSTING", Parent.TransactionNumber, String.Empty, TransactionDate, TransactionType.Cashbook, Me.Project))
 
       'add the work in progress closing control
       AutoPostings.Add( _
       GLPosting.NewObject(Me.ClosingWorkInProgressControl.Id, _
-      0, BasePayment - BaseDeposit - ControlledAmount, "AUTOPOSTING", Parent.TransactionNumber, , TransactionDate, Me.TransactionType, Me.Project))
+      0, BasePayment - BaseDeposit - ControlledAmount, "AUTOPOSTING", Parent.TransactionNumber, String.Empty, TransactionDate, Me.TransactionType, Me.Project))
 
       'add the work in progress control
       AutoPostings.Add( _
       GLPosting.NewObject(Me.WorkInProgressControl.Id, _
-      BasePayment - BaseDeposit - ControlledAmount, 0, "AUTOPOSTING", Parent.TransactionNumber, , TransactionDate, Me.TransactionType, Me.Project))
+      BasePayment - BaseDeposit - ControlledAmount, 0, "AUTOPOSTING", Parent.TransactionNumber, String.Empty, TransactionDate, Me.TransactionType, Me.Project))
 
       'add the purchases control
       AutoPostings.Add( _
       GLPosting.NewObject(Me.PurchasesControl.Id, _
-      BasePayment - BaseDeposit - ControlledAmount, 0, "AUTOPOSTING", Parent.TransactionNumber, , TransactionDate, Me.TransactionType, Me.Project))
+      BasePayment - BaseDeposit - ControlledAmount, 0, "AUTOPOSTING", Parent.TransactionNumber, String.Empty, TransactionDate, Me.TransactionType, Me.Project))
 
     End Sub
 
@@ -433,7 +433,7 @@ Namespace Cashbook.Transaction
     Public Shared Function UpdateGLRelatedProperties(target As CashbookLineJC, e As Csla.Validation.RuleArgs) As Boolean
       'Setting code to 0 on creation throws failure
       'also avoid running on checking rule...
-      If target.RuleState <> RuleState.Initialised Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.Initialise Then Return True
 
       'if the cashbook is processed then veto
       If target.IsProcessed Then Return True
@@ -627,7 +627,7 @@ Namespace Cashbook.Transaction
     Protected Shared Function CostCategoryChanged(target As CashbookLineJC, e As Csla.Validation.RuleArgs) As Boolean
       'Setting code to 0 on creation throws failure
       'also avoid running on checking rule...
-      If target.RuleState <> RuleState.Initialised OrElse target.Parent Is Nothing Then Return True
+      If target.RuleState <> Validation.ValidationRuleState.Initialise OrElse target.Parent Is Nothing Then Return True
 
       'Set the charge
       target.LoadProperty(_ChargeProperty,

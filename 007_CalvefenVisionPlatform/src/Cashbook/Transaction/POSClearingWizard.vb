@@ -450,7 +450,7 @@ Namespace Cashbook.Transaction
         Private Overloads Shared Function CreateCashbookChanged(ByVal target As POSClearingWizard, _
                                 ByVal e As Csla.Validation.RuleArgs) As Boolean
 
-            If target.RuleState <> Calvefen.Vision.Platform.Validation.RuleState.None Then Return True
+            If target.RuleState <> Calvefen.Vision.Platform.Validation.ValidationRuleState.None Then Return True
 
             target.LoadProperty(_ProcessCashbookProperty, target.CreateCashbook)
 

@@ -516,6 +516,7 @@ Namespace Core.Enumerations
 		<EnumDescription("Application")> Application = 1
 		<EnumDescription("Breakpoint")> Breakpoint = 2
 		<EnumDescription("Website")> Website = 3
+		<EnumDescription("Application (x86)")> ApplicationX86 = 4
 	End Enum
 
 	#End Region
@@ -1155,6 +1156,7 @@ Namespace Core.Enumerations
 	#Region " PayProcessDefaultAccountType "
 
 	Public Enum PayProcessDefaultAccountType
+		Unknown = 0
 		Cash = 1
 		Cheque = 2
 		Credit = 3
@@ -2012,6 +2014,8 @@ Namespace Core.Enumerations
 		ManufactureIssue = 303
 		ManufactureReturn = 304
 		ManufactureOrder = 305
+		ManufactureStockCount = 306
+		ManufactureReturnTransfer = 307
 
 		' JobCosting(400 - 499)
 		JobEstimate = 400
@@ -2065,6 +2069,8 @@ Namespace Core.Enumerations
 		LocationToService = 3
 		<EnumDescription("Service to Location")> _
 		ServiceToLocation = 4
+		<EnumDescription("Comment")> _
+		Comment = 5
 	End Enum
 
 	#End Region

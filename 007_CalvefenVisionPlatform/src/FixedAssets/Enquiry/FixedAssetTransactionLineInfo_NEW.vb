@@ -393,7 +393,7 @@ Namespace FixedAssets.Enquiry
                 ' Only supplier invoices and supplier credit notes point to a Supplier object.
                 ' Every other type gives None, even though ObjectId still returns Party.
                 Select Case Me.TransactionType
-                    Case Core.Enumerations.TransactionType.SupplierInvoice, Core.Enumerations.TransactionType.SupplierCreditNote : Return ObjectType.Supplier
+                    Case Core.Enumerations.TransactionType.PurchaseInvoice, Core.Enumerations.TransactionType.PurchaseCredit : Return ObjectType.Supplier
                     Case Else : Return ObjectType.None
                 End Select
             End Get
@@ -454,14 +454,14 @@ Namespace FixedAssets.Enquiry
             LoadProperty(_TransactionTypeProperty, transactionType)
             LoadProperty(_TransactionIdProperty, dr.GetInteger("TransactionId"))
             LoadProperty(_TransactionNumberProperty, dr.GetString("TransactionNumber"))
-            LoadProperty(_TransactionDateProperty, dr.GetDate("TransactionDate"))
+            LoadProperty(_TransactionDateProperty, dr.GetDateTime("TransactionDate"))
             LoadProperty(_ReferenceProperty, dr.GetString("Reference"))
             LoadProperty(_LineNumberProperty, dr.GetInteger("LineNumber"))
             LoadProperty(_NotesProperty, dr.GetString("Notes"))
             LoadProperty(_DescriptionProperty, dr.GetString("Description"))
             ' The column is "DueDate" but it fills DeliveryDate. Nullable, so a line without a
             ' date keeps Nothing rather than a default date.
-            LoadProperty(_DeliveryDateProperty, dr.GetNullableDate("DueDate"))
+            LoadProperty(_DeliveryDateProperty, dr.GetNullableDateTime("DueDate"))
             LoadProperty(_CompletedProperty, dr.GetBoolean("Completed"))
             LoadProperty(_QuantityProperty, dr.GetDecimal("Quantity"))
             LoadProperty(_UnitCostExclusiveProperty, dr.GetDecimal("UnitCostExclusive"))
@@ -489,9 +489,9 @@ Namespace FixedAssets.Enquiry
             LoadProperty(_PartyDescriptionProperty, dr.GetString("PartyDescription"))
 
             LoadProperty(_CreatedByProperty, dr.GetString("CreatedBy"))
-            LoadProperty(_CreatedOnProperty, dr.GetDate("CreatedOn"))
+            LoadProperty(_CreatedOnProperty, dr.GetDateTime("CreatedOn"))
             LoadProperty(_LastModifiedByProperty, dr.GetString("LastModifiedBy"))
-            LoadProperty(_LastModifiedOnProperty, dr.GetDate("LastModifiedOn"))
+            LoadProperty(_LastModifiedOnProperty, dr.GetDateTime("LastModifiedOn"))
             LoadProperty(_HasDocumentProperty, dr.GetBoolean("HasDocument"))
             LoadProperty(_SourceOrderIdProperty, dr.GetInteger("SourceOrderId"))
             LoadProperty(_SourceOrderLineIdProperty, dr.GetInteger("SourceOrderLineId"))

@@ -125,7 +125,7 @@ Namespace FixedAssets.Enquiry
         Protected Overrides Sub AddBusinessRules()
             MyBase.AddBusinessRules()
             With ValidationRules
-                ValidationRules.AddFinancialDateRangeRules(Of TransactionHistory)(_StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
+                Validation.CommonRules.AddFinancialDateRangeRules(Of TransactionHistory)(ValidationRules, _StartDateProperty, _EndDateProperty, _PeriodChoiceProperty, AddressOf UpdatePeriodChoice)
             End With
         End Sub
 

@@ -146,7 +146,7 @@ Namespace FixedAssets.Enquiry
                 ' Ids above -1 are cast to the TransactionType enum; -1 and lower give Nothing.
                 If Me.TransactionTypeId > -1 Then
                     Dim type As TransactionType = CType(TransactionTypeId, TransactionType)
-                    CommonCommands.GetIdFromAuditNo(type, AuditNo, True)
+                    CommonCommands.GetIdFromAuditNo(type, AuditNo, True, String.Empty)
                     Return type
                 End If
                 Return Nothing
@@ -160,7 +160,7 @@ Namespace FixedAssets.Enquiry
                 ' GetIdFromAuditNo rather than taken from the Id property.
                 If Me.TransactionTypeId = -1 Then Return 0
                 Dim type As TransactionType = CType(TransactionTypeId, TransactionType)
-                Return CommonCommands.GetIdFromAuditNo(type, AuditNo, True)
+                Return CommonCommands.GetIdFromAuditNo(type, AuditNo, True, String.Empty)
             End Get
         End Property
 

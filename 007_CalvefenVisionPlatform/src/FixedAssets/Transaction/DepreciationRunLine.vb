@@ -345,7 +345,7 @@ Namespace FixedAssets.Transaction
       Dim AnalysisCodeLevel = TryCast(target.Parent, DepreciationRunLineList)?.RootParent?.Defaults.FA.AnalysisCodeLevel
       ' A missing root parent or missing defaults gives Nothing here, and the code is left
       ' unchanged.
-      If AnalysisCodeLevel = TransactionLevelMethod.LineLevel Then
+      If AnalysisCodeLevel = TransactionLevelMethod.ByLine Then
         target.AnalysisCode = target.FixedAssetDetails.AnalysisCode.Id
       End If
       '*****************************************************************
@@ -361,7 +361,7 @@ Namespace FixedAssets.Transaction
       ' A missing root parent gives Nothing, which the If treats as False, so only the
       ' ValidProject check runs.
       If target?.RootParent?.Defaults.FA.ForceProject Then
-        If target?.RootParent?.Defaults.FA.ProjectLevel = TransactionLevelMethod.LineLevel AndAlso
+        If target?.RootParent?.Defaults.FA.ProjectLevel = TransactionLevelMethod.ByLine AndAlso
            target.Project = Nothing Then
           e.Description = "A project is required"
           Return False
@@ -377,7 +377,7 @@ Namespace FixedAssets.Transaction
       If target.IsProcessed Then Return True
 
       If target?.RootParent?.Defaults.FA.ForceAnalysisCode Then
-        If target?.RootParent?.Defaults.FA.AnalysisCodeLevel = TransactionLevelMethod.LineLevel AndAlso
+        If target?.RootParent?.Defaults.FA.AnalysisCodeLevel = TransactionLevelMethod.ByLine AndAlso
            target.AnalysisCode = Nothing Then
           e.Description = "An analysis code is required"
           Return False

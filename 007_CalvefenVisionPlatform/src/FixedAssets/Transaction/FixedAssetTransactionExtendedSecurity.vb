@@ -9,7 +9,7 @@ Namespace FixedAssets.Transaction
         End Sub
 
         Public Shared Function CanCorrectFixedAssetJournal() As Boolean
-            Dim Principal As Security.ICalvefenPrincipal = Security.Principal.CurrentPrincipal
+            Dim Principal As Security.Principal = Security.Principal.CurrentPrincipal
 
             ' The permission key is this type's full name, a dot, and the method name. Renaming
             ' the class, namespace or method changes the key checked.
@@ -17,7 +17,7 @@ Namespace FixedAssets.Transaction
         End Function
 
         Public Shared Function CanCorrectDepreciationRun() As Boolean
-            Dim Principal As Security.ICalvefenPrincipal = Security.Principal.CurrentPrincipal
+            Dim Principal As Security.Principal = Security.Principal.CurrentPrincipal
 
             Return Principal.CanAccessObject($"{GetType(FixedAssetTransactionExtendedSecurity).FullName}.{NameOf(CanCorrectDepreciationRun)}")
         End Function

@@ -343,7 +343,7 @@ Public Class Account
     Public ReadOnly Property CashbookHistory() As CashbookHistory
         Get
             If Not FieldManager.FieldExists(_CashbookHistoryProperty) Then
-                LoadProperty(_CashbookHistoryProperty, CashbookHistory.GetObject(Me.Id))
+                LoadProperty(_CashbookHistoryProperty, CashbookHistory.GetObject(Me.Id, False))
             End If
             Return GetProperty(_CashbookHistoryProperty)
         End Get

@@ -198,12 +198,12 @@ Namespace GeneralLedger.Transaction
 
         Public ReadOnly Property TaxTransactionType As TransactionType
             Get
-                ' Debit lines give TaxExpense for Exclusive. Credit or zero lines reverse this.
-                ' Any method other than Exclusive also swaps the result.
+                ' Debit lines give Payment (tax on debit) for the default method. Credit or zero
+                ' lines reverse this, and the Reversal method also swaps the result.
                 If Debit > 0 Then
-                    Return If(TaxMethod = CashbookTaxMethod.Exclusive, TransactionType.TaxExpense, TransactionType.TaxCredit)
+                    Return If(TaxMethod = CashbookTaxMethod.Default, TransactionType.Payment, TransactionType.Receipt)
                 Else
-                    Return If(TaxMethod = CashbookTaxMethod.Exclusive, TransactionType.TaxCredit, TransactionType.TaxExpense)
+                    Return If(TaxMethod = CashbookTaxMethod.Default, TransactionType.Receipt, TransactionType.Payment)
                 End If
             End Get
         End Property

@@ -516,19 +516,12 @@ Namespace Service.Transaction
         End Sub
 
         ''' <summary>
-        ''' A line made from another (a line type swap) keeps its entered values.
+        ''' A line made from another (the previous line, or the line whose type was swapped) takes
+        ''' a copy of its extended properties only, as the service action line does.
         ''' </summary>
         Protected Sub Child_Create(ByVal source As ServiceQuoteLine)
             Child_Create()
-            If source Is Nothing Then Return
-            LoadProperty(_AccountProperty, source.Account)
-            LoadProperty(_DescriptionProperty, source.Description)
-            LoadProperty(_NotesProperty, source.Notes)
-            LoadProperty(_ProjectProperty, source.Project)
-            LoadProperty(_QuantityProperty, source.Quantity)
-            LoadProperty(_TaxCodeProperty, source.TaxCode)
-            LoadProperty(_TransactionNumberProperty, source.TransactionNumber)
-            If source.ExtendedProperties IsNot Nothing Then
+            If source?.ExtendedProperties IsNot Nothing Then
                 LoadProperty(_ExtendedPropertiesProperty, source.ExtendedProperties.Clone)
             End If
         End Sub
