@@ -1,11 +1,10 @@
 #!/usr/bin/env python3
-"""Rewrites the NotYetCompiling.props of 007 and of its tests: builds each project with every file in,
+"""Rewrites 007's NotYetCompiling.props: builds the platform with every file in,
 leaves out each file that the build reports an error in, and builds again until the build passes.
 Usage: python3 .ci/not-yet-compiling.py [--keep]   (--keep starts from the current lists)"""
 import os, re, subprocess, sys
 root = os.path.dirname(os.path.dirname(os.path.abspath(__file__)))
-projects = [('007_CalvefenVisionPlatform/src', 'CalvefenVisionPlatform.vbproj'),
-            ('tests/Platform.Tests', 'Platform.Tests.vbproj')]
+projects = [('007_CalvefenVisionPlatform/src', 'CalvefenVisionPlatform.vbproj')]
 err = re.compile(r'^(.*?\.(?:vb|Vb|VB))\(\d+,\d+\): error BC\d+.*\[(.*?)\]$', re.M)
 
 def write(props, files):
