@@ -1,0 +1,60 @@
+Imports System.Data
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Creditors.Transaction
+
+Public Class CreditorsTests
+
+    ''' <summary>
+    ''' A suggested order line read the way the suggest-orders procedure returns it.
+    ''' </summary>
+    Private Shared Function SuggestLine(id As Integer, code As String, description As String, supplierCode As String) As PurchaseOrderLineSuggest
+        Dim table As New DataTable
+        For Each name In {"Id", "ProductId", "UnitOfMeasureId", "LocationId", "DaysToDeliver", "SupplierUnitOfMeasureId"}
+            table.Columns.Add(name, GetType(Integer))
+        Next
+        For Each name In {"ProductCode", "ProductDescription", "GroupCode", "GroupDescription", "SortCodeCode", "SortCodeDescription",
+                          "StockReplenishmentOption", "SupplierProductCode", "LocationCode", "LocationDescription"}
+            table.Columns.Add(name, GetType(String))
+        Next
+        For Each name In {"HasPriorityOrder", "HasSpecialPrices", "Selected"}
+            table.Columns.Add(name, GetType(Boolean))
+        Next
+        For Each name In {"UnitOfMeasureFactor", "SupplierUnitOfMeasureFactor", "SupplierUnitOfMeasureQuantity", "SupplierUnitOfMeasureMinimumQuantity",
+                          "ReorderLevel", "MaximumLevel", "QuantityOnHand", "CustomerOrders", "SupplierOrders", "SalesHistory", "MovementHistory",
+                          "ForceReorder", "SuggestOrder", "StockPerMonth", "StockFactor", "UnitPrice", "SupplierSellRate", "SuggestedUnitPrice",
+                          "QuantityToOrder", "UnitCostExclusive"}
+            table.Columns.Add(name, GetType(Decimal))
+        Next
+        Dim row = table.NewRow()
+        For Each column As DataColumn In table.Columns
+            row(column) = If(column.DataType Is GetType(String), CObj(""), If(column.DataType Is GetType(Boolean), CObj(False), CObj(0)))
+        Next
+        row("Id") = id
+        row("ProductCode") = code
+        row("ProductDescription") = description
+        row("SupplierProductCode") = supplierCode
+        row("UnitOfMeasureFactor") = 1D
+        row("SupplierSellRate") = 1D
+        table.Rows.Add(row)
+        Using reader As New ExtendedSafeDataReader(table.CreateDataReader())
+            reader.Read()
+            Return Csla.DataPortal.FetchChild(Of PurchaseOrderLineSuggest)(reader)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub SuggestedLinesAreFoundByCodeDescriptionOrSupplierCodeIgnoringCase()
+        Dim list = Csla.DataPortal.CreateChild(Of PurchaseOrderLineSuggestList)()
+        Dim bolt = SuggestLine(1, "BOLT-10", "Hex bolt", "")
+        Dim nut = SuggestLine(2, "NUT-10", "Hex nut", "ACME-77")
+        list.Add(bolt)
+        list.Add(nut)
+
+        Assert.True(list.HasSearchText("hex"))
+        Assert.Same(nut, list.SearchTextRecord("acme-7"))
+        Assert.Same(bolt, list.SearchTextRecord("Bolt"))
+        Assert.False(list.HasSearchText("washer"))
+        Assert.Null(list.SearchTextRecord("washer"))
+    End Sub
+
+End Class
