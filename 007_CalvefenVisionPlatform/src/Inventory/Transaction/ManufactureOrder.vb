@@ -152,6 +152,23 @@ Namespace Inventory.Transaction
 
         End Function
 
+        ''' <summary>
+        ''' Moves what is still outstanding on each line of source (ordered less net issued, e.g. 10
+        ''' ordered, 5 issued and 1 returned moves 6) onto a new line of target, and reduces the
+        ''' source line by it. Returns whether anything moved.
+        ''' </summary>
+        Friend Shared Function MoveOutstandingLines(source As ManufactureOrder, target As ManufactureOrder) As Boolean
+            Dim moved As Boolean = False
+            For Each line As ManufactureOrderLine In source.Lines.ToList
+                Dim outstanding As Decimal = line.QuantityOrder - line.QuantityNetIssued
+                If outstanding = 0D Then Continue For
+                AddNewOrderLine(target, line, source).Quantity = outstanding
+                line.QuantityOrder -= outstanding
+                moved = True
+            Next
+            Return moved
+        End Function
+
         Public Shared Sub UpdateQuantities(Transaction As IManufactureTransaction)
 
             If (TypeOf (Transaction) Is ManufactureIssue OrElse TypeOf (Transaction) Is ManufactureReturn) Then

@@ -34,6 +34,18 @@ Namespace Inventory.Transaction
 
 #Region " Server side processing "
 
+    ''' <summary>
+    ''' Each source order's outstanding quantities move onto new lines of the new order; the
+    ''' source lines keep only what was already issued less returned, and each source order is
+    ''' processed again with its reduced quantities.
+    ''' </summary>
+    Protected Overrides Sub DataPortal_Execute()
+      For Each source As TransactionFinderInfo In _sourceOrders
+        Dim order As ManufactureOrder = ManufactureOrder.GetObject(_newOrder, source.Id)
+        If ManufactureOrder.MoveOutstandingLines(order, _newOrder) Then order.Process()
+      Next
+    End Sub
+
 #End Region
 
   End Class
