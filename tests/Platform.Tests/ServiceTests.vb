@@ -3,6 +3,7 @@ Imports Calvefen.Vision.Platform.Common.Enquiry
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Service
 Imports Calvefen.Vision.Platform.Service.Enquiry
 
 Public Class ServiceTests
@@ -39,6 +40,25 @@ Public Class ServiceTests
         Assert.Equal(8, viewer.TransactionId)
         Assert.Equal(22, viewer.TransactionLineId)
         Assert.Equal(TransactionType.SalesInvoice, viewer.TransactionType)
+    End Sub
+
+    <Fact>
+    Public Sub ModelProductsAndBulletinsLoadTheRowTheListHasRead()
+        Dim table As New DataTable
+        For Each name In "ServiceModelProductId ServiceModelBulletinId Code IsActive ProductId Description ActivationDate Remarks".Split(" "c)
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add(11, 21, "first", True)
+        table.Rows.Add(12, 22, "second", False)
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        Dim loaded As New List(Of String)
+        ' Each list's loop reads the row, then hands the reader to its item.
+        While reader.Read
+            Dim product = Csla.DataPortal.FetchChild(Of ServiceModelProductDetailInfo)(reader)
+            Dim bulletin = Csla.DataPortal.FetchChild(Of ServiceModelBulletinDetailInfo)(reader)
+            loaded.Add($"{product.Id} {bulletin.Id} {product.Code}")
+        End While
+        Assert.Equal({"11 21 first", "12 22 second"}, loaded)
     End Sub
 
 End Class

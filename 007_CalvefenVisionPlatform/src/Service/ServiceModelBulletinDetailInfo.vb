@@ -25,8 +25,7 @@ Namespace Service
 #Region " Business Methods "
 
         ''' <summary>
-        ''' IsValid has no column behind it. Child_Fetch sets it to true only when a row was read,
-        ''' so it stays false if the reader had no rows left.
+        ''' IsValid has no column behind it. Child_Fetch sets it to true for every row it loads.
         ''' </summary>
         Private Shared ReadOnly _IsValidProperty As PropertyInfo(Of Boolean) = _
         RegisterProperty(Of Boolean)(Function(c) c.IsValid)
@@ -122,9 +121,9 @@ Namespace Service
         ''' <param name="edr">DataReader to use to hydrate object.</param>
         ''' <returns>A reference to the hydrated <see cref="ServiceModelBulletinDetailInfo"/>.</returns>
         Friend Shared Function GetObject(ByVal edr As ExtendedSafeDataReader) As ServiceModelBulletinDetailInfo
-            ' The reader is passed as the fetch criteria. This object reads from it but never
-            ' closes it, so the caller keeps ownership.
-            Return DataPortal.Fetch(Of ServiceModelBulletinDetailInfo)(edr)
+            ' Reads the reader's current row; the caller calls Read and keeps ownership of the
+            ' reader.
+            Return DataPortal.FetchChild(Of ServiceModelBulletinDetailInfo)(edr)
         End Function
 #End Region
 
@@ -136,26 +135,20 @@ Namespace Service
         ''' <param name="edr">DataReader to use to hydrate object.</param>
         Protected Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
 
-            ' The reader is advanced here, not by the caller, so each call consumes one row. On an
-            ' exhausted reader nothing is loaded and every property keeps its default.
-            If edr.Read() Then
-
-                With edr
-                    ' IsValid is only ever true together with the values loaded below.
-                    LoadProperty(_IsValidProperty, True)
-                    ' The Id comes from the ServiceModelBulletinId column.
-                    LoadProperty(_IdProperty, .GetInteger("ServiceModelBulletinId"))
-                    LoadProperty(_CodeProperty, .GetString("Code"))
-                    LoadProperty(_DescriptionProperty, .GetString("Description"))
-                    ' Active is read from the IsActive column.
-                    LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
-                    ' The ActivationDate column may be null, which is why both the read and the
-                    ' property are nullable.
-                    LoadProperty(_ActivationDateProperty, .GetNullableDateTime("ActivationDate"))
-                    LoadProperty(_RemarksProperty, .GetString("Remarks"))
-                End With
-
-            End If
+            With edr
+                ' IsValid is only ever true together with the values loaded below.
+                LoadProperty(_IsValidProperty, True)
+                ' The Id comes from the ServiceModelBulletinId column.
+                LoadProperty(_IdProperty, .GetInteger("ServiceModelBulletinId"))
+                LoadProperty(_CodeProperty, .GetString("Code"))
+                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                ' Active is read from the IsActive column.
+                LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
+                ' The ActivationDate column may be null, which is why both the read and the
+                ' property are nullable.
+                LoadProperty(_ActivationDateProperty, .GetNullableDateTime("ActivationDate"))
+                LoadProperty(_RemarksProperty, .GetString("Remarks"))
+            End With
 
         End Sub
 

@@ -29,7 +29,7 @@ Namespace Service
 #Region " Business Methods "
 
         ''' <summary>
-        ''' No column feeds IsValid; it becomes true only when Child_Fetch reads a row.
+        ''' No column feeds IsValid; Child_Fetch sets it true for every row it loads.
         ''' </summary>
         Private Shared ReadOnly _IsValidProperty As PropertyInfo(Of Boolean) = _
         RegisterProperty(Of Boolean)(Function(c) c.IsValid)
@@ -130,9 +130,9 @@ Namespace Service
         ''' <param name="edr">DataReader to use to hydrate object.</param>
         ''' <returns>A reference to the hydrated <see cref="ServiceModelProductDetailInfo"/>.</returns>
         Friend Shared Function GetObject(ByVal edr As ExtendedSafeDataReader) As ServiceModelProductDetailInfo
-            ' The reader is passed as the fetch criteria and is not closed here; the caller owns
-            ' it.
-            Return DataPortal.Fetch(Of ServiceModelProductDetailInfo)(edr)
+            ' Reads the reader's current row; the caller calls Read and keeps ownership of the
+            ' reader.
+            Return DataPortal.FetchChild(Of ServiceModelProductDetailInfo)(edr)
         End Function
 #End Region
 
@@ -144,22 +144,16 @@ Namespace Service
         ''' <param name="edr">DataReader to use to hydrate object.</param>
         Protected Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
 
-            ' This reads the next row itself, so each call consumes one row. With no row left,
-            ' nothing loads and IsValid stays false.
-            If edr.Read() Then
-
-                With edr
-                    LoadProperty(_IsValidProperty, True)
-                    ' This Id is the link row's ServiceModelProductId. The product's own Id is
-                    ' loaded separately as ProductId.
-                    LoadProperty(_IdProperty, .GetInteger("ServiceModelProductId"))
-                    LoadProperty(_ProductIdProperty, .GetInteger("ProductId"))
-                    LoadProperty(_CodeProperty, .GetString("Code"))
-                    LoadProperty(_DescriptionProperty, .GetString("Description"))
-                    LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
-                End With
-
-            End If
+            With edr
+                LoadProperty(_IsValidProperty, True)
+                ' This Id is the link row's ServiceModelProductId. The product's own Id is
+                ' loaded separately as ProductId.
+                LoadProperty(_IdProperty, .GetInteger("ServiceModelProductId"))
+                LoadProperty(_ProductIdProperty, .GetInteger("ProductId"))
+                LoadProperty(_CodeProperty, .GetString("Code"))
+                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
+            End With
 
         End Sub
 
