@@ -135,20 +135,20 @@ Namespace Service
         ''' <param name="edr">DataReader to use to hydrate object.</param>
         Protected Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
 
-            With edr
-                ' IsValid is only ever true together with the values loaded below.
-                LoadProperty(_IsValidProperty, True)
-                ' The Id comes from the ServiceModelBulletinId column.
-                LoadProperty(_IdProperty, .GetInteger("ServiceModelBulletinId"))
-                LoadProperty(_CodeProperty, .GetString("Code"))
-                LoadProperty(_DescriptionProperty, .GetString("Description"))
-                ' Active is read from the IsActive column.
-                LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
-                ' The ActivationDate column may be null, which is why both the read and the
-                ' property are nullable.
-                LoadProperty(_ActivationDateProperty, .GetNullableDateTime("ActivationDate"))
-                LoadProperty(_RemarksProperty, .GetString("Remarks"))
-            End With
+                With edr
+                    ' IsValid is only ever true together with the values loaded below.
+                    LoadProperty(_IsValidProperty, True)
+                    ' The Id comes from the ServiceModelBulletinId column.
+                    LoadProperty(_IdProperty, .GetInteger("ServiceModelBulletinId"))
+                    LoadProperty(_CodeProperty, .GetString("Code"))
+                    LoadProperty(_DescriptionProperty, .GetString("Description"))
+                    ' Active is read from the IsActive column.
+                    LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
+                    ' The ActivationDate column may be null, which is why both the read and the
+                    ' property are nullable.
+                    LoadProperty(_ActivationDateProperty, .GetNullableDateTime("ActivationDate"))
+                    LoadProperty(_RemarksProperty, .GetString("Remarks"))
+                End With
 
         End Sub
 

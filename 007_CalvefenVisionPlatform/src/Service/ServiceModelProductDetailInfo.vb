@@ -144,16 +144,16 @@ Namespace Service
         ''' <param name="edr">DataReader to use to hydrate object.</param>
         Protected Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
 
-            With edr
-                LoadProperty(_IsValidProperty, True)
-                ' This Id is the link row's ServiceModelProductId. The product's own Id is
-                ' loaded separately as ProductId.
-                LoadProperty(_IdProperty, .GetInteger("ServiceModelProductId"))
-                LoadProperty(_ProductIdProperty, .GetInteger("ProductId"))
-                LoadProperty(_CodeProperty, .GetString("Code"))
-                LoadProperty(_DescriptionProperty, .GetString("Description"))
-                LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
-            End With
+                With edr
+                    LoadProperty(_IsValidProperty, True)
+                    ' This Id is the link row's ServiceModelProductId. The product's own Id is
+                    ' loaded separately as ProductId.
+                    LoadProperty(_IdProperty, .GetInteger("ServiceModelProductId"))
+                    LoadProperty(_ProductIdProperty, .GetInteger("ProductId"))
+                    LoadProperty(_CodeProperty, .GetString("Code"))
+                    LoadProperty(_DescriptionProperty, .GetString("Description"))
+                    LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
+                End With
 
         End Sub
 
