@@ -52,6 +52,13 @@ namespace Csla.Core.FieldManager
     {
         private static readonly Dictionary<Type, List<IPropertyInfo>> _registry = new Dictionary<Type, List<IPropertyInfo>>();
         private static readonly HashSet<Type> _initialised = new HashSet<Type>();
+        private static readonly Dictionary<IPropertyInfo, string> _fieldKeys = new Dictionary<IPropertyInfo, string>();
+
+        /// <summary>The key of the property's field: its name, unless the name was registered before on its type.</summary>
+        internal static string FieldKey(IPropertyInfo info)
+        {
+            lock (_registry) return _fieldKeys.TryGetValue(info, out var key) ? key : info.Name;
+        }
 
         public static P RegisterProperty<P>(Type objectType, P info) where P : IPropertyInfo
         {
@@ -59,8 +66,9 @@ namespace Csla.Core.FieldManager
             {
                 List<IPropertyInfo> list;
                 if (!_registry.TryGetValue(objectType, out list)) _registry[objectType] = list = new List<IPropertyInfo>();
-                if (list.Any(p => p.Name == info.Name))
-                    throw new InvalidOperationException(string.Format("Property {0} is already registered on {1}", info.Name, objectType.FullName));
+                // A name registered again on the same type (the platform does so) gets a field of its own.
+                var count = list.Count(p => p.Name == info.Name);
+                if (count > 0) _fieldKeys[info] = info.Name + "`" + count;
                 list.Add(info);
             }
             return info;
@@ -108,12 +116,12 @@ namespace Csla.Core.FieldManager
 
         internal FieldDataManager(Type ownerType) { _ownerType = ownerType; }
 
-        public bool FieldExists(IPropertyInfo propertyInfo) { return _fields.ContainsKey(propertyInfo.Name); }
+        public bool FieldExists(IPropertyInfo propertyInfo) { return _fields.ContainsKey(PropertyInfoManager.FieldKey(propertyInfo)); }
 
         public bool IsFieldDirty(IPropertyInfo propertyInfo)
         {
             FieldData field;
-            return _fields.TryGetValue(propertyInfo.Name, out field) && field.IsDirty;
+            return _fields.TryGetValue(PropertyInfoManager.FieldKey(propertyInfo), out field) && field.IsDirty;
         }
 
         public List<IPropertyInfo> GetRegisteredProperties() { return PropertyInfoManager.GetRegisteredProperties(_ownerType); }
@@ -121,7 +129,7 @@ namespace Csla.Core.FieldManager
         public IFieldData GetFieldData(IPropertyInfo propertyInfo)
         {
             FieldData field;
-            return _fields.TryGetValue(propertyInfo.Name, out field) ? field : null;
+            return _fields.TryGetValue(PropertyInfoManager.FieldKey(propertyInfo), out field) ? field : null;
         }
 
         /// <summary>True when the object has registered properties or stored fields.</summary>
@@ -142,14 +150,15 @@ namespace Csla.Core.FieldManager
         internal object GetValue(IPropertyInfo propertyInfo, out bool found)
         {
             FieldData field;
-            found = _fields.TryGetValue(propertyInfo.Name, out field);
+            found = _fields.TryGetValue(PropertyInfoManager.FieldKey(propertyInfo), out field);
             return found ? field.Value : null;
         }
 
         internal void SetValue(IPropertyInfo propertyInfo, object value, bool markDirty)
         {
             FieldData field;
-            if (!_fields.TryGetValue(propertyInfo.Name, out field)) _fields[propertyInfo.Name] = field = new FieldData(propertyInfo.Name);
+            var key = PropertyInfoManager.FieldKey(propertyInfo);
+            if (!_fields.TryGetValue(key, out field)) _fields[key] = field = new FieldData(key);
             if (markDirty) field.Value = value; else field.Load(value);
         }
 

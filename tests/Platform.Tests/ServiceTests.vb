@@ -11,7 +11,7 @@ Public Class ServiceTests
     ' One row of a service request's saved transaction lines, positioned for a Child_Fetch.
     Private Shared Function SavedLine(type As TransactionType, transactionId As Integer, lineId As Integer) As ExtendedSafeDataReader
         Dim table As New DataTable
-        For Each name In ("TransactionType TransactionId TransactionNumber TransactionDate Reference PartyId PartyCode PartyName CreatedBy CreatedOn " &
+        For Each name In ("TransactionType TransactionId TransactionNumber TransactionDate Reference PartyType PartyId PartyCode PartyName CreatedBy CreatedOn " &
                           "LastModifiedBy LastModifiedOn LineId LineNo Notes Description DeliveryDate Quantity UnitPrice UnitPriceIncl Price " &
                           "DiscountPercentage Discount Tax Total AnalysisCodeId AnalysisCodeCode AnalysisCodeDescription ProjectId ProjectCode " &
                           "ProjectDescription TaxCodeId TaxCodeCode TaxCodeDescription HasDocument").Split(" "c)
@@ -40,6 +40,13 @@ Public Class ServiceTests
         Assert.Equal(8, viewer.TransactionId)
         Assert.Equal(22, viewer.TransactionLineId)
         Assert.Equal(TransactionType.SalesInvoice, viewer.TransactionType)
+    End Sub
+
+    <Fact>
+    Public Sub ModelDeliveryLineLoadsWhereItsBaseRegistersANameTwice()
+        ' ServiceModelTransactionLineInfo registers PartyCode under two fields.
+        Dim line = Csla.DataPortal.FetchChild(Of ServiceModelDeliveryLineInfo)(SavedLine(TransactionType.SalesDelivery, 7, 21), TransactionType.SalesDelivery)
+        Assert.Equal(21, line.Id)
     End Sub
 
     <Fact>
