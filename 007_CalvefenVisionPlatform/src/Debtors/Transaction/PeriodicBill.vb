@@ -230,14 +230,14 @@ Namespace Debtors.Transaction
         ''' </summary>
         Protected Overrides ReadOnly Property ProduceDocumentTransactionId() As Integer
             Get
-                'Never produces a transaction because it is a template for a transaction.
+                'A template produces nothing; a processed child bill the order or invoice it raised.
                 Return GeneratedTransactionId
             End Get
         End Property
 
         Protected Overrides ReadOnly Property ProduceDocumentTransactionType() As TransactionType
             Get
-                'Never produces a transaction because it is a template for a transaction.
+                'The kind of document a processed child bill raises.
                 If CreateAsOrder Then
                     Return e.TransactionType.SalesOrder
                 Else
@@ -304,6 +304,10 @@ Namespace Debtors.Transaction
 
         Protected Overrides Sub DoProcess()
             MyBase.DoProcess()
+            ' Only a child bill, fetched for a processing run, raises its order or invoice.
+            If Me.IsChild Then
+                GeneratedTransactionId = If(CreateAsOrder, SalesOrder.CreateOrder(Me, OverrideAutomaticNumbering), SalesInvoice.CreateInvoice(Me, OverrideAutomaticNumbering))
+            End If
         End Sub
 
 #End Region
