@@ -211,6 +211,65 @@ Namespace Debtors.Transaction
             End If
         End Function
 
+        ''' <summary>
+        ''' Raises the back-to-back purchase orders of a processed order: one for each supplier, with
+        ''' a line for each of this order's lines that can be ordered back to back, taken in line
+        ''' order and linked back to it. Always orders the quantity ordered; WhenOutOfStock orders
+        ''' what the location's stock on hand, less what earlier lines took, does not cover. The
+        ''' orders are saved when the defaults say so and processed otherwise. One that cannot be
+        ''' becomes a reminder when reminders are on, and stops the processing when they are not.
+        ''' </summary>
+        Private Sub CreateBackToBackOrders()
+            Dim saveOrders As Boolean = Me.Defaults.DR.BackToBackOrderingSaveOrders
+
+            For Each supplierLines In Lines.OfType(Of IBackToBackOrderLine).Where(Function(obj) obj.CanBackToBackOrderLine).OrderBy(Function(obj) obj.OrderLineNo).GroupBy(Function(obj) obj.BackToBackSupplierId)
+                Dim order As PurchaseOrder = CreatePurchaseOrderHeader(supplierLines.Key)
+                Dim orderedLines As New List(Of SalesOrderLine)
+
+                For Each line As SalesOrderLine In supplierLines
+                    Dim product As ProductDetailInfo = DirectCast(line, Inventory.Transaction.IProductDetail).ProductDetails
+                    Dim quantity As Decimal = line.QuantityOrder
+
+                    If DirectCast(line, IBackToBackOrderLine).BackToBackOrderingMethod = BackToBackOrderingMethod.WhenOutOfStock Then
+                        Dim stockId As String = String.Format("{0}-{1}", product.Id, line.Location)
+                        Dim inStock As Decimal = (product.GetStockOnHand(line.Location) - StockUsed(stockId)) / line.UnitOfMeasureFactor
+                        AddToStockUsed(stockId, line.BaseQuantityOrder)
+                        quantity = Math.Min(quantity, Math.Max(quantity - inStock, 0D))
+                    End If
+
+                    If quantity > 0D Then
+                        ' The cost passed is replaced by the supplier's price for the final quantity.
+                        Dim orderLine As ICPurchaseOrderLine = DirectCast(order.Lines.AddNew(PurchaseLineType.IC, True), ICPurchaseOrderLine)
+                        orderLine.PopulateSuggestOrderLineData(order.Project, order.AnalysisCode, product.Id, line.Location, line.UnitOfMeasure, quantity, 0D, line.Id)
+                        DirectCast(orderLine, IPurchaseTransactionLine).RefreshCost()
+                        orderedLines.Add(line)
+                    End If
+                Next
+
+                If orderedLines.Count = 0 Then Continue For
+
+                ' Checked before the order goes to the data portal, so a refused order does not
+                ' abort the processing transaction this runs in.
+                If If(saveOrders, order.IsSavable, order.IsProcessable) Then
+                    order = If(saveOrders, order.Save(), order.Process())
+                    orderedLines.ForEach(Sub(line) line.SetBackToBackPurchaseOrderLineInfo(order.Id, order.TransactionNumber))
+                ElseIf Me.Defaults.DR.BackToBackOrderingCreateReminders Then
+                    SendReminder(GenerateSaveErrorMessage(order), order.Supplier)
+                Else
+                    Throw New Core.Exception.BackToBackOrderingProcessingException(GenerateSaveErrorMessage(order))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' An order processed with back-to-back ordering raises its purchase orders last, in the
+        ''' same processing transaction, once its lines are written and have their ids.
+        ''' </summary>
+        Protected Overrides Sub DoAfterProcess()
+            MyBase.DoAfterProcess()
+            If UsingBackToBackOrdering Then CreateBackToBackOrders()
+        End Sub
+
         Protected Overrides Sub OnChildChanged(e As Csla.Core.ChildChangedEventArgs)
             MyBase.OnChildChanged(e)
 
