@@ -14,12 +14,13 @@ Public Class ServiceTests
         For Each name In ("TransactionType TransactionId TransactionNumber TransactionDate Reference PartyType PartyId PartyCode PartyName CreatedBy CreatedOn " &
                           "LastModifiedBy LastModifiedOn LineId LineNo Notes Description DeliveryDate Quantity UnitPrice UnitPriceIncl Price " &
                           "DiscountPercentage Discount Tax Total AnalysisCodeId AnalysisCodeCode AnalysisCodeDescription ProjectId ProjectCode " &
-                          "ProjectDescription TaxCodeId TaxCodeCode TaxCodeDescription HasDocument").Split(" "c)
+                          "ProjectDescription TaxCodeId TaxCodeCode TaxCodeDescription HasDocument SourceOrderId SourceOrderLineId SourceOrderNumber SourceOrderReference AuditNo").Split(" "c)
             table.Columns.Add(name, GetType(Object))
         Next
         Dim data = table.NewRow()
         data("TransactionType") = CInt(type)
         data("TransactionId") = transactionId
+        data("PartyType") = CInt(ObjectType.Customer)
         data("LineId") = lineId
         table.Rows.Add(data)
         Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
