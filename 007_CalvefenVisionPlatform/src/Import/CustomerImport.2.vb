@@ -73,6 +73,104 @@ Namespace Import
 
 #End Region
 
+#Region " Data Access "
+
+        ''' <summary>
+        ''' Builds one CustomerImport per file row that has a code. The lookups are loaded once,
+        ''' limited to the entries active for customers, and shared by every row; lookup-backed
+        ''' columns are converted to their ids before being set, and each row's errors are collected
+        ''' in its InvalidValues.
+        ''' </summary>
+        Private Sub DataPortal_Fetch(ByVal criteria As ImportBase.Criteria)
+            RaiseListChangedEvents = False
+            Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Dim sortCodes = Common.SortCodeLookupInfoList.GetList.Where(Function(o) o.CustomerActive).ToList()
+                Dim analysisCodes = Common.AnalysisCodeLookupInfoList.GetList.Where(Function(o) o.CustomersActive).ToList()
+                Dim tradingTerms = Common.TradingTermLookupInfoList.GetList.Where(Function(o) o.CustomersActive).ToList()
+                Dim taxCodes = Common.TaxCodeLookupInfoList.GetList
+                Dim groups = CustomerGroupLookupInfoList.GetList
+                Dim territories = TerritoryLookupInfoList.GetList
+                Dim industries = IndustryLookupInfoList.GetList
+                Dim priceScales = Inventory.PriceScaleLookupInfoList.GetList
+                Dim salesRepresentatives = SalesRepresentativeLookupInfoList.GetList
+                Dim locations = Inventory.LocationLookupInfoList.GetList
+                Dim customers = CustomerLookupInfoList.GetList
+
+                ' Links of customers that already have a head office are loaded first, so the branch
+                ' and head office checks also see existing links.
+                customers.Where(Function(c) c.HeadOfficeId <> 0).ToList().ForEach(Sub(c) AddHeadOffice(c.Id, c.HeadOfficeId))
+
+                ' The column mapped to Code identifies each customer; a row with a blank code is
+                ' ignored.
+                Dim idColumn = criteria.Mappings.First(Function(o) o.ImportClassProperty.Equals("Code")).FileColumn
+                For Each row As DataRow In criteria.Data.Rows
+                    Dim code As String = Convert.ToString(row(idColumn))
+                    If String.IsNullOrWhiteSpace(code) Then Continue For
+
+                    Dim obj As CustomerImport = CustomerImport.GetCustomer(code)
+                    ' With UpdateOnly, a code that no stored customer has is dropped.
+                    If criteria.UpdateOnly AndAlso obj.Id <= 0 Then Continue For
+
+                    Dim addToInvalidMapping As Action(Of String, String) = AddressOf obj.InvalidValues.Add
+                    AddAsync(obj)
+
+                    For Each mapping As ImportColumnMapping In criteria.Mappings.SelectedMappings
+                        If String.IsNullOrWhiteSpace(mapping.FileColumn) OrElse row(mapping.FileColumn) Is Nothing Then Continue For
+                        Dim fileValue = Convert.ToString(row(mapping.FileColumn))
+                        Dim originalValue = fileValue
+                        Try
+                            ' A blank lookup result moves to the next mapping, so the property keeps
+                            ' its current value.
+                            Select Case mapping.ImportClassProperty.ToFieldName()
+                                Case "SortCode"
+                                    fileValue = ImportBase.MapValue(sortCodes, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "AnalysisCode"
+                                    fileValue = ImportBase.MapValue(analysisCodes, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "TradingTerm"
+                                    fileValue = ImportBase.MapValue(tradingTerms, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "TaxCode"
+                                    fileValue = ImportBase.MapValue(taxCodes, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "CustomerGroup"
+                                    fileValue = ImportBase.MapValue(groups, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "Territory"
+                                    fileValue = ImportBase.MapValue(territories, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "Industry"
+                                    fileValue = ImportBase.MapValue(industries, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "PriceScaleCode"
+                                    fileValue = ImportBase.MapValue(priceScales, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "SalesRepresentative"
+                                    fileValue = ImportBase.MapValue(salesRepresentatives, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "SalesLocation"
+                                    fileValue = ImportBase.MapValue(locations, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                                Case "HeadOfficeCode"
+                                    fileValue = ImportBase.MapValue(customers, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                            End Select
+
+                            mapping.SetValue(Of CustomerImport)(obj, fileValue, originalValue, addToInvalidMapping, mapping.ImportClassProperty)
+                        Catch ex As System.Exception
+                            ' A failure on one mapping is recorded against that property; the
+                            ' remaining mappings and rows are still processed.
+                            obj.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)
+                        End Try
+                    Next
+                Next
+            End Using
+            RaiseListChangedEvents = True
+        End Sub
+
+#End Region
+
     End Class
 
     ''' <summary>

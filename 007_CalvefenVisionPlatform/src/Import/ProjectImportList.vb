@@ -58,6 +58,72 @@ Namespace Import
 
 #End Region
 
+#Region " Data Access "
+
+        ''' <summary>
+        ''' Builds one ProjectImport per file row that has a code. _ProjectTree first holds every
+        ''' stored project with its parent and state, so the rules can walk any chain; the new rows
+        ''' join it after the file is read. Existing rows put their imported parent and state into it
+        ''' through UpdateParentProject and UpdateIsActive.
+        ''' </summary>
+        Private Sub DataPortal_Fetch(ByVal criteria As ImportBase.Criteria)
+            RaiseListChangedEvents = False
+            Using cm = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
+                Using cmd = cm.Connection.CreateCommand
+                    cmd.CommandType = CommandType.Text
+                    cmd.CommandText = String.Format("SELECT {0}, {1}, {2}, {3} FROM {4}", "ProjectId", "ParentProjectId", "IsActive", "Code", "[gl].[Project]")
+                    Using dr As New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
+                        While dr.Read
+                            ' A project with no parent gets 0, which ends the walk up its chain.
+                            _ProjectTree.Add(New ProjectModifier With {.ProjectId = dr.GetInteger("ProjectId"), .ProjectParent = dr.GetInteger("ParentProjectId"),
+                                                                       .IsActive = dr.GetBoolean("IsActive"), .Code = dr.GetString("Code")})
+                        End While
+                    End Using
+                End Using
+
+                Dim idColumn = criteria.Mappings.First(Function(o) o.ImportClassProperty.Equals("Code")).FileColumn
+                Dim projects = GeneralLedger.ProjectLookupInfoList.GetList
+                For Each row As DataRow In criteria.Data.Rows
+                    Dim code As String = Convert.ToString(row(idColumn))
+                    ' A row with a blank code is ignored.
+                    If String.IsNullOrWhiteSpace(code) Then Continue For
+
+                    Dim obj As ProjectImport = ProjectImport.GetProject(code)
+                    ' With UpdateOnly, a code that no stored project has is dropped.
+                    If criteria.UpdateOnly AndAlso obj.Id <= 0 Then Continue For
+
+                    Dim addInvalidValue As Action(Of String, String) = AddressOf obj.InvalidValues.Add
+                    Add(obj)
+
+                    For Each mapping As ImportColumnMapping In criteria.Mappings.SelectedMappings
+                        If String.IsNullOrWhiteSpace(mapping.FileColumn) OrElse row(mapping.FileColumn) Is Nothing Then Continue For
+                        Dim value = Convert.ToString(row(mapping.FileColumn))
+                        Dim original = value
+                        Try
+                            ' The parent's code is converted to its id; a blank result leaves the
+                            ' parent as it is.
+                            If mapping.ImportClassProperty.Equals("ParentCode") Then
+                                value = ImportBase.MapValue(projects, value, addInvalidValue, mapping.ImportClassProperty)
+                                If String.IsNullOrWhiteSpace(value) Then Continue For
+                            End If
+                            mapping.SetValue(Of ProjectImport)(obj, value, original, addInvalidValue, mapping.ImportClassProperty)
+                        Catch ex As System.Exception
+                            ' A failure on one mapping is recorded against that property; the
+                            ' remaining mappings and rows are still processed.
+                            obj.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)
+                        End Try
+                    Next
+                Next
+            End Using
+            ' New rows have no stored entry: they join the tree with their imported parent and state,
+            ' so a parent's AllChildrenInactive also counts the children being added under it.
+            _ProjectTree.AddRange(From p In Me Where p.Id <= 0
+                                  Select New ProjectModifier With {.ProjectId = p.Id, .ProjectParent = p.ParentCode, .IsActive = p.Active, .Code = p.Code})
+            RaiseListChangedEvents = True
+        End Sub
+
+#End Region
+
 #Region " Overrides "
 
         ''' <summary>

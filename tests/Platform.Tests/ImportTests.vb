@@ -1,0 +1,20 @@
+Imports Calvefen.Vision.Platform.Import
+
+Public Class ImportTests
+
+    <Fact>
+    Public Sub ProjectTreeRefusesAParentCycleAndSeesActiveProjectsBelowAnInactiveChild()
+        Dim node = Function(id As Integer, parent As Integer, active As Boolean) New ProjectImportList.ProjectModifier With {.ProjectId = id, .ProjectParent = parent, .IsActive = active}
+        Dim list = Csla.DataPortal.CreateChild(Of ProjectImportList)()
+        ' Stored projects 1 > 2 > 3, the tree that a project import's fetch starts from.
+        list._ProjectTree.AddRange({node(1, 0, True), node(2, 1, False), node(3, 2, True)})
+        Assert.True(list.ParentProjectValid(3))
+        Assert.False(list.AllChildrenInactive(1))
+        Assert.True(list.AllChildrenInactive(3))
+
+        ' An imported parent of 3 for project 1, as UpdateParentProject writes it, closes a cycle.
+        list._ProjectTree(0).ProjectParent = 3
+        Assert.False(list.ParentProjectValid(3))
+    End Sub
+
+End Class
