@@ -1,6 +1,7 @@
 // Stands in for CSLA .NET (not served by any registry): written from the platform's callers.
 // Property registration and the per-object field storage (Csla.Core.FieldManager).
 using System;
+using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
@@ -52,12 +53,12 @@ namespace Csla.Core.FieldManager
     {
         private static readonly Dictionary<Type, List<IPropertyInfo>> _registry = new Dictionary<Type, List<IPropertyInfo>>();
         private static readonly HashSet<Type> _initialised = new HashSet<Type>();
-        private static readonly Dictionary<IPropertyInfo, string> _fieldKeys = new Dictionary<IPropertyInfo, string>();
+        private static readonly ConcurrentDictionary<IPropertyInfo, string> _fieldKeys = new ConcurrentDictionary<IPropertyInfo, string>();
 
         /// <summary>The key of the property's field: its name, unless the name was registered before on its type.</summary>
         internal static string FieldKey(IPropertyInfo info)
         {
-            lock (_registry) return _fieldKeys.TryGetValue(info, out var key) ? key : info.Name;
+            return _fieldKeys.TryGetValue(info, out var key) ? key : info.Name;
         }
 
         public static P RegisterProperty<P>(Type objectType, P info) where P : IPropertyInfo

@@ -96,6 +96,20 @@ Namespace Import
                 Dim locations = Inventory.LocationLookupInfoList.GetList
                 Dim customers = CustomerLookupInfoList.GetList
 
+                ' Each lookup-backed property, with the list its codes are converted through.
+                Dim lookups As New Dictionary(Of String, IEnumerable(Of ILookupInfo)) From {
+                    {"SortCode", sortCodes},
+                    {"AnalysisCode", analysisCodes},
+                    {"TradingTerm", tradingTerms},
+                    {"TaxCode", taxCodes},
+                    {"CustomerGroup", groups},
+                    {"Territory", territories},
+                    {"Industry", industries},
+                    {"PriceScaleCode", priceScales},
+                    {"SalesRepresentative", salesRepresentatives},
+                    {"SalesLocation", locations},
+                    {"HeadOfficeCode", customers}}
+
                 ' Links of customers that already have a head office are loaded first, so the branch
                 ' and head office checks also see existing links.
                 customers.Where(Function(c) c.HeadOfficeId <> 0).ToList().ForEach(Sub(c) AddHeadOffice(c.Id, c.HeadOfficeId))
@@ -121,41 +135,11 @@ Namespace Import
                         Try
                             ' A blank lookup result moves to the next mapping, so the property keeps
                             ' its current value.
-                            Select Case mapping.ImportClassProperty.ToFieldName()
-                                Case "SortCode"
-                                    fileValue = ImportBase.MapValue(sortCodes, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "AnalysisCode"
-                                    fileValue = ImportBase.MapValue(analysisCodes, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "TradingTerm"
-                                    fileValue = ImportBase.MapValue(tradingTerms, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "TaxCode"
-                                    fileValue = ImportBase.MapValue(taxCodes, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "CustomerGroup"
-                                    fileValue = ImportBase.MapValue(groups, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "Territory"
-                                    fileValue = ImportBase.MapValue(territories, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "Industry"
-                                    fileValue = ImportBase.MapValue(industries, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "PriceScaleCode"
-                                    fileValue = ImportBase.MapValue(priceScales, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "SalesRepresentative"
-                                    fileValue = ImportBase.MapValue(salesRepresentatives, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "SalesLocation"
-                                    fileValue = ImportBase.MapValue(locations, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                                Case "HeadOfficeCode"
-                                    fileValue = ImportBase.MapValue(customers, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
-                                    If String.IsNullOrWhiteSpace(fileValue) Then Continue For
-                            End Select
+                            Dim lookup As IEnumerable(Of ILookupInfo) = Nothing
+                            If lookups.TryGetValue(mapping.ImportClassProperty.ToFieldName(), lookup) Then
+                                fileValue = ImportBase.MapValue(lookup, fileValue, addToInvalidMapping, mapping.ImportClassProperty)
+                                If String.IsNullOrWhiteSpace(fileValue) Then Continue For
+                            End If
 
                             mapping.SetValue(Of CustomerImport)(obj, fileValue, originalValue, addToInvalidMapping, mapping.ImportClassProperty)
                         Catch ex As System.Exception

@@ -34,6 +34,21 @@ Namespace Import
                 Dim salesRepresentatives = Debtors.SalesRepresentativeLookupInfoList.GetList
                 Dim projects = GeneralLedger.ProjectLookupInfoList.GetList
 
+                ' Each lookup-backed property, with the list its codes are converted through.
+                Dim lookups As New Dictionary(Of String, IEnumerable(Of ILookupInfo)) From {
+                    {"SortCode", sortCodes},
+                    {"AnalysisCode", analysisCodes},
+                    {"PriorityCode", priorities},
+                    {"StatusCode", statuses},
+                    {"TaxCode", taxCodes},
+                    {"JobGroupCode", groups},
+                    {"CostCentre", costCentres},
+                    {"JobStage", stages},
+                    {"RetentionPolicyCode", retentionPolicies},
+                    {"CustomerCode", customers},
+                    {"SalesRepresentative", salesRepresentatives},
+                    {"ProjectCode", projects}}
+
                 Parallel.ForEach(criteria.Data.AsEnumerable(), New ParallelOptions() With {.MaxDegreeOfParallelism = DefaultManager.GetManager.CM.MaxParallelDup},
                     Sub(row As DataRow)
                         Dim code As String = Convert.ToString(row(idColumn))
@@ -54,44 +69,11 @@ Namespace Import
                             Try
                                 ' A blank lookup result moves to the next mapping, so the property
                                 ' keeps its current value.
-                                Select Case mapping.ImportClassProperty
-                                    Case "SortCode"
-                                        value = ImportBase.MapValue(sortCodes, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "AnalysisCode"
-                                        value = ImportBase.MapValue(analysisCodes, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "PriorityCode"
-                                        value = ImportBase.MapValue(priorities, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "StatusCode"
-                                        value = ImportBase.MapValue(statuses, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "TaxCode"
-                                        value = ImportBase.MapValue(taxCodes, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "JobGroupCode"
-                                        value = ImportBase.MapValue(groups, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "CostCentre"
-                                        value = ImportBase.MapValue(costCentres, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "JobStage"
-                                        value = ImportBase.MapValue(stages, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "RetentionPolicyCode"
-                                        value = ImportBase.MapValue(retentionPolicies, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "CustomerCode"
-                                        value = ImportBase.MapValue(customers, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "SalesRepresentative"
-                                        value = ImportBase.MapValue(salesRepresentatives, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                    Case "ProjectCode"
-                                        value = ImportBase.MapValue(projects, value, addInvalidValue, mapping.ImportClassProperty)
-                                        If String.IsNullOrWhiteSpace(value) Then Continue For
-                                End Select
+                                Dim lookup As IEnumerable(Of ILookupInfo) = Nothing
+                                If lookups.TryGetValue(mapping.ImportClassProperty, lookup) Then
+                                    value = ImportBase.MapValue(lookup, value, addInvalidValue, mapping.ImportClassProperty)
+                                    If String.IsNullOrWhiteSpace(value) Then Continue For
+                                End If
 
                                 mapping.SetValue(Of JobImport)(obj, value, original, addInvalidValue, mapping.ImportClassProperty)
                             Catch ex As System.Exception

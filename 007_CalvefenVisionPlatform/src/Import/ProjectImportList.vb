@@ -71,7 +71,7 @@ Namespace Import
             Using cm = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
                 Using cmd = cm.Connection.CreateCommand
                     cmd.CommandType = CommandType.Text
-                    cmd.CommandText = String.Format("SELECT {0}, {1}, {2}, {3} FROM {4}", "ProjectId", "ParentProjectId", "IsActive", "Code", "[gl].[Project]")
+                    cmd.CommandText = "SELECT ProjectId, ParentProjectId, IsActive, Code FROM [gl].[Project]"
                     Using dr As New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
                         While dr.Read
                             ' A project with no parent gets 0, which ends the walk up its chain.
