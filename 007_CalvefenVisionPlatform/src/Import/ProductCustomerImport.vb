@@ -336,6 +336,48 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
 
         End Sub
 
+        ''' <summary>
+        ''' Loads the stored import row for the product, customer and unit of measure. When none
+        ''' exists, a new row is built for those ids instead, so callers always get an object back.
+        ''' </summary>
+        Private Sub DataPortal_Fetch(criteria As ProductCustomerImportCriteria)
+            ' Loaded before the lookup, so it is set on both the existing and the new-row paths.
+            LoadProperty(_AllowNewProperty, criteria.AllowNew)
+            Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using cmd = ctx.Connection.CreateCommand
+                    cmd.CommandType = CommandType.Text
+                    cmd.CommandText = $"SELECT * FROM {"[ic].[ProductCustomerImport]"} 
+                                      WHERE {"ProductId"} = @ProductId 
+                                        AND {"CustomerId"} = @CustomerId 
+                                        AND {"UnitOfMeasureId"} = @UnitOfMeasureId"
+                    cmd.Parameters.AddWithValue("@ProductId", criteria.Product)
+                    cmd.Parameters.AddWithValue("@CustomerId", criteria.Customer)
+                    cmd.Parameters.AddWithValue("@UnitOfMeasureId", criteria.UnitOfMeasure)
+
+                    Using dr = New ExtendedSafeDataReader(cmd.ExecuteReader)
+                        If dr.Read Then
+                            With dr
+                                LoadProperty(_IdProperty, .GetInteger("ProductCustomerId"))
+                                LoadProperty(_ProductCustomerCodeProperty, Me.Id.ToString())
+                                LoadProperty(_ProductCodeProperty, .GetInteger("ProductId"))
+                                LoadProperty(_CustomerCodeProperty, .GetInteger("CustomerId"))
+                                LoadProperty(_CustomerProductCodeProperty, .GetString("Code"))
+                                LoadProperty(_UnitOfMeasureCodeProperty, .GetInteger("UnitOfMeasureId"))
+                                LoadProperty(_NotesProperty, .GetString("Notes"))
+                            End With
+                        Else
+                            ' The ids are loaded before the create, so the rules that the base
+                            ' create checks already see them.
+                            LoadProperty(_ProductCodeProperty, criteria.Product)
+                            LoadProperty(_CustomerCodeProperty, criteria.Customer)
+                            LoadProperty(_UnitOfMeasureCodeProperty, criteria.UnitOfMeasure)
+                            Me.DataPortal_Create()
+                        End If
+                    End Using
+                End Using
+            End Using
+        End Sub
+
         Private Sub DataPortal_Create()
             ' Handle new ProductCustomer
             LoadProperty(_IdProperty, GetNextId())
