@@ -165,7 +165,7 @@ namespace Csla
             var target = child as IDataPortalTarget;
             target?.MarkAsChild();
             target?.MarkNew();
-            RunChild(child, DataPortalOperations.Create, "Child_Create", parameters, false);
+            RunChild(child, DataPortalOperations.Create, "Child_Create", parameters);
             return (T)child;
         }
 
@@ -175,7 +175,7 @@ namespace Csla
             var child = Activator.CreateInstance(typeof(T), true);
             var target = child as IDataPortalTarget;
             target?.MarkAsChild();
-            RunChild(child, DataPortalOperations.Fetch, "Child_Fetch", parameters, false);
+            RunChild(child, DataPortalOperations.Fetch, "Child_Fetch", parameters);
             target?.MarkOld();
             return (T)child;
         }
@@ -189,29 +189,29 @@ namespace Csla
             var bo = child as Core.BusinessBase;
             if (bo == null)
             {
-                RunChild(child, DataPortalOperations.Update, "Child_Update", parameters, true);
+                RunChild(child, DataPortalOperations.Update, "Child_Update", parameters);
                 return;
             }
             if (bo.IsDeleted)
             {
-                if (!bo.IsNew) RunChild(child, DataPortalOperations.Update, "Child_DeleteSelf", parameters, true);
+                if (!bo.IsNew) RunChild(child, DataPortalOperations.Update, "Child_DeleteSelf", parameters);
                 target.MarkNew();
             }
             else
             {
-                RunChild(child, DataPortalOperations.Update, bo.IsNew ? "Child_Insert" : "Child_Update", parameters, true);
+                RunChild(child, DataPortalOperations.Update, bo.IsNew ? "Child_Insert" : "Child_Update", parameters);
                 target.MarkOld();
             }
         }
 
-        private static void RunChild(object child, DataPortalOperations operation, string method, object[] args, bool allowParameterless)
+        private static void RunChild(object child, DataPortalOperations operation, string method, object[] args)
         {
             var bo = child as Core.BusinessBase;
             var e = new DataPortalEventArgs(operation, child.GetType());
             try
             {
                 bo?.PortalEvent(e, 0, null);
-                CallMethod(child, method, args ?? NoArgs, allowParameterless);
+                CallMethod(child, method, args ?? NoArgs, true);
                 bo?.PortalEvent(e, 1, null);
             }
             catch (Exception ex)
@@ -234,11 +234,13 @@ namespace Csla
         }
 
         /// <summary>Finds the object's own method of that name taking the arguments (most derived type first) and calls it,
-        /// inside a TransactionScope when the method is marked Transactional(TransactionScope).</summary>
-        private static void CallMethod(object target, string name, object[] args, bool allowParameterless)
+        /// inside a TransactionScope when the method is marked Transactional(TransactionScope). A child operation that no
+        /// method takes all the arguments of calls the one taking the most leading arguments; the rest are left off.</summary>
+        private static void CallMethod(object target, string name, object[] args, bool isChild)
         {
             var method = FindMethod(target.GetType(), name, args, out object[] callArgs);
-            if (method == null && allowParameterless && args.Length > 0) method = FindMethod(target.GetType(), name, NoArgs, out callArgs, true);
+            for (int count = args.Length - 1; method == null && isChild && count >= 0; count--)
+                method = FindMethod(target.GetType(), name, args.Take(count).ToArray(), out callArgs, name != "Child_Create");
             if (method == null)
                 throw new NotSupportedException(string.Format("{0}.{1} is not implemented for these arguments", target.GetType().FullName, name));
             var transactional = (TransactionalAttribute)Attribute.GetCustomAttribute(method, typeof(TransactionalAttribute), true);
@@ -272,7 +274,7 @@ namespace Csla
             const BindingFlags flags = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.DeclaredOnly;
             for (var t = type; t != null; t = t.BaseType)
             {
-                // The stand-in's own empty Child_XYZ bodies are not a match for a parameterless fallback.
+                // The stand-in's own empty Child_XYZ save bodies are not a match for a fallback.
                 if (ownOnly && t.Assembly == typeof(DataPortal).Assembly) break;
                 MethodInfo best = null, paramsMethod = null;
                 object[] bestArgs = null;

@@ -30,10 +30,11 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub SavedLinePartyIsSupplierForPurchasesAndCustomerOtherwise()
-        Dim credit = Csla.DataPortal.FetchChild(Of ServiceRequestSavedTransactionLineInfo)(SavedLine(TransactionType.PurchaseCredit, 7, 21))
+        ' As the list's GetObject(dr, type) fetches it: the line's Child_Fetch takes the reader alone.
+        Dim credit = Csla.DataPortal.FetchChild(Of ServiceRequestSavedTransactionLineInfo)(SavedLine(TransactionType.PurchaseCredit, 7, 21), TransactionType.PurchaseCredit)
         Assert.Equal(ObjectType.Supplier, DirectCast(credit, IEnquiryDetail).ObjectType)
 
-        Dim invoice = Csla.DataPortal.FetchChild(Of ServiceRequestSavedTransactionLineInfo)(SavedLine(TransactionType.SalesInvoice, 8, 22))
+        Dim invoice = Csla.DataPortal.FetchChild(Of ServiceRequestSavedTransactionLineInfo)(SavedLine(TransactionType.SalesInvoice, 8, 22), TransactionType.SalesInvoice)
         Assert.Equal(ObjectType.Customer, DirectCast(invoice, IEnquiryDetail).ObjectType)
 
         ' The transaction line viewer opens the line's own transaction at that line.

@@ -346,10 +346,10 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = ctx.Connection.CreateCommand
                     cmd.CommandType = CommandType.Text
-                    cmd.CommandText = $"SELECT * FROM {"[ic].[ProductCustomerImport]"} 
-                                      WHERE {"ProductId"} = @ProductId 
-                                        AND {"CustomerId"} = @CustomerId 
-                                        AND {"UnitOfMeasureId"} = @UnitOfMeasureId"
+                    cmd.CommandText = "SELECT * FROM [ic].[ProductCustomerImport] 
+                                      WHERE ProductId = @ProductId 
+                                        AND CustomerId = @CustomerId 
+                                        AND UnitOfMeasureId = @UnitOfMeasureId"
                     cmd.Parameters.AddWithValue("@ProductId", criteria.Product)
                     cmd.Parameters.AddWithValue("@CustomerId", criteria.Customer)
                     cmd.Parameters.AddWithValue("@UnitOfMeasureId", criteria.UnitOfMeasure)

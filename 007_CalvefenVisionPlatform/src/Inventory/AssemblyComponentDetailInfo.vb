@@ -306,7 +306,7 @@ Public NotInheritable Class AssemblyComponentDetailInfo
         Fetch(dr)
     End Sub
 
-    Private Sub DataPortal_Fetch(ByVal criteria As SingleCriteria(Of AssemblyDetailInfo, Integer))
+    Private Sub DataPortal_Fetch(ByVal criteria As SingleCriteria(Of AssemblyComponentDetailInfo, Integer))
         Using connMgr As Csla.Data.ConnectionManager(Of System.Data.SqlClient.SqlConnection) = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
             Using cmd As SqlClient.SqlCommand = connMgr.Connection.CreateCommand
                 cmd.CommandType = CommandType.Text

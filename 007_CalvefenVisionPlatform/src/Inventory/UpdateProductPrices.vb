@@ -319,7 +319,7 @@ Public NotInheritable Class UpdateProductPrices
 #Region " Factory Methods "
 
     Public Shared Function GetObjectForProduct(ProductId As Integer) As UpdateProductPrices
-        Return DataPortal.Fetch(Of UpdateProductPrices)(New List(Of Integer) From {ProductId})
+        Return DataPortal.Fetch(Of UpdateProductPrices)(New SingleCriteria(Of UpdateProductPrices, List(Of Integer))(New List(Of Integer) From {ProductId}))
     End Function
 
     Public Shared Function GetObject(trans As Creditors.Transaction.IPurchaseTransaction) As UpdateProductPrices

@@ -221,7 +221,7 @@ Namespace Debtors.Enquiry
                     ' returns them.
                     Using edr As New ExtendedSafeDataReader(command.ExecuteReader)
                         While edr.Read
-                            Me.Add(SalesQuoteLineInfo.GetObject(edr))
+                            Me.Add(SalesQuoteLineInfo.GetObject(edr, TransactionType.SalesQuote))
                         End While
                     End Using
                 End Using
