@@ -312,18 +312,7 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
 
                     Using dr = New ExtendedSafeDataReader(cmd.ExecuteReader)
                         If dr.Read Then
-                            With dr
-                                ' Fill primary details
-                                LoadProperty(_IdProperty, .GetInteger("ProductCustomerId"))
-                                ' A fetched row's Code is its key written as text. New rows use
-                                ' "0" instead.
-                                LoadProperty(_ProductCustomerCodeProperty, Me.Id.ToString())
-                                LoadProperty(_ProductCodeProperty, dr.GetInteger("ProductId"))
-                                LoadProperty(_CustomerCodeProperty, .GetInteger("CustomerId"))
-                                LoadProperty(_CustomerProductCodeProperty, .GetString("Code"))
-                                LoadProperty(_UnitOfMeasureCodeProperty, .GetInteger("UnitOfMeasureId"))
-                                LoadProperty(_NotesProperty, .GetString("Notes"))
-                            End With
+                            Fetch(dr)
                         Else
                             ' When no row matches, the object becomes a new entry with a fresh Id
                             ' rather than raising an error.
@@ -356,15 +345,7 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
 
                     Using dr = New ExtendedSafeDataReader(cmd.ExecuteReader)
                         If dr.Read Then
-                            With dr
-                                LoadProperty(_IdProperty, .GetInteger("ProductCustomerId"))
-                                LoadProperty(_ProductCustomerCodeProperty, Me.Id.ToString())
-                                LoadProperty(_ProductCodeProperty, .GetInteger("ProductId"))
-                                LoadProperty(_CustomerCodeProperty, .GetInteger("CustomerId"))
-                                LoadProperty(_CustomerProductCodeProperty, .GetString("Code"))
-                                LoadProperty(_UnitOfMeasureCodeProperty, .GetInteger("UnitOfMeasureId"))
-                                LoadProperty(_NotesProperty, .GetString("Notes"))
-                            End With
+                            Fetch(dr)
                         Else
                             ' The ids are loaded before the create, so the rules that the base
                             ' create checks already see them.
@@ -376,6 +357,24 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
                     End Using
                 End Using
             End Using
+        End Sub
+
+        ''' <summary>
+        ''' Loads the reader's current row; both fetches read the same columns.
+        ''' </summary>
+        Private Sub Fetch(dr As ExtendedSafeDataReader)
+            With dr
+                ' Fill primary details
+                LoadProperty(_IdProperty, .GetInteger("ProductCustomerId"))
+                ' A fetched row's Code is its key written as text. New rows use
+                ' "0" instead.
+                LoadProperty(_ProductCustomerCodeProperty, Me.Id.ToString())
+                LoadProperty(_ProductCodeProperty, dr.GetInteger("ProductId"))
+                LoadProperty(_CustomerCodeProperty, .GetInteger("CustomerId"))
+                LoadProperty(_CustomerProductCodeProperty, .GetString("Code"))
+                LoadProperty(_UnitOfMeasureCodeProperty, .GetInteger("UnitOfMeasureId"))
+                LoadProperty(_NotesProperty, .GetString("Notes"))
+            End With
         End Sub
 
         Private Sub DataPortal_Create()
