@@ -151,7 +151,7 @@ namespace FenviVel.CalvefenIntegration
                     object[] newArguments = MakeArguments(member.Arguments, ref log);
 
                     log = log + "\r\nCalling Method: " + member.Method + " on " + parentObject.GetType().ToString();
-                    MethodInfo methodInfo = parentObject.GetType().GetMethod(member.Method, newArguments.Select(p => p.GetType()).ToArray());
+                    MethodInfo methodInfo = newArguments.Contains(null) ? FindMethod(parentObject.GetType(), member.Method, newArguments) : parentObject.GetType().GetMethod(member.Method, newArguments.Select(p => p.GetType()).ToArray());
                     log = log + "\r\nGot Method: " + methodInfo.ToString();
                     log = log + "\r\nGot Arguments: " + newArguments.Length;
                     returnObject = methodInfo.Invoke(parentObject, newArguments.ToArray());
@@ -264,9 +264,9 @@ namespace FenviVel.CalvefenIntegration
 
                 object[] newArguments = MakeArguments(member.Arguments, ref log);
 
-                log = log + "\r\nAdding Member: " + member.Name + " with method " + member.Method + " with arguments " + member.Arguments.ToString();
-                Type[] types = newArguments.Select(p => p.GetType()).ToArray();
-                log = log + "\r\nCalling Method: " + member.Method + " with " + member.Arguments.Length + " arguments ";
+                log = log + "\r\nAdding Member: " + member.Name + " with method " + member.Method + " with arguments " + newArguments.ToString();
+                Type[] types = newArguments.Select(p => p == null ? typeof(object) : p.GetType()).ToArray();
+                log = log + "\r\nCalling Method: " + member.Method + " with " + newArguments.Length + " arguments ";
 
                 PropertyInfo lineItemRecordheaderProp = parentObject.GetType().GetProperty(member.Name);
                 log = log + "\r\nProperty: " + lineItemRecordheaderProp.ToString();
@@ -274,7 +274,7 @@ namespace FenviVel.CalvefenIntegration
                 Type lineItemRecordheaderType = lineItemRecordheaderProp.PropertyType;
                 log = log + "\r\nLine Type: " + lineItemRecordheaderType.ToString();
                 log = log + "\r\nArgument Types: " + types.ToString();
-                MethodInfo methodInfo = lineItemRecordheaderType.GetMethod(member.Method, types);
+                MethodInfo methodInfo = newArguments.Contains(null) ? FindMethod(lineItemRecordheaderType, member.Method, newArguments) : lineItemRecordheaderType.GetMethod(member.Method, types);
                 log = log + "\r\nMethod: " + methodInfo.ToString();
 
                 object rtn = methodInfo.Invoke(lineItemRecordheaderProp.GetValue(parentObject), newArguments);
@@ -298,6 +298,14 @@ namespace FenviVel.CalvefenIntegration
             }
 
             return parentObject;
+        }
+
+        private static MethodInfo FindMethod(Type type, string name, object[] args)
+        {
+            return type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static | BindingFlags.FlattenHierarchy).FirstOrDefault(m => m.Name == name && m.GetParameters().Length == args.Length
+                && m.GetParameters().Select((p, i) => args[i] == null
+                    ? (!p.ParameterType.IsValueType || Nullable.GetUnderlyingType(p.ParameterType) != null)
+                    : p.ParameterType.IsAssignableFrom(args[i].GetType())).All(ok => ok));
         }
 
         public static object[] MakeArguments(Argument[] arguments, ref string log)
@@ -355,9 +363,9 @@ namespace FenviVel.CalvefenIntegration
                             }
                             log = log + ")";
                             Type argumentType = Type.GetType(argument.ObjectType);
-                            Type[] argTypes = newArguments.Select(p => p.GetType()).ToArray();
+                            Type[] argTypes = newArguments.Select(p => p == null ? typeof(object) : p.GetType()).ToArray();
 
-                            object item = argumentType.GetMethod(argument.Method, BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy, null, System.Reflection.CallingConventions.Any, argTypes, null).Invoke(null, newArguments);
+                            object item = (newArguments.Contains(null) ? FindMethod(argumentType, argument.Method, newArguments) : argumentType.GetMethod(argument.Method, BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy, null, System.Reflection.CallingConventions.Any, argTypes, null)).Invoke(null, newArguments);
                             passedArguments.Add(item);
                             break;
                     }
@@ -389,8 +397,8 @@ namespace FenviVel.CalvefenIntegration
                     BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy);
             } catch (System.Reflection.AmbiguousMatchException)
             {
-                Type[] types = newArguments.Select(p => p.GetType()).ToArray();
-                methodInfo = newObjectType.GetMethod(method,
+                Type[] types = newArguments.Select(p => p == null ? typeof(object) : p.GetType()).ToArray();
+                methodInfo = newArguments.Contains(null) ? FindMethod(newObjectType, method, newArguments) : newObjectType.GetMethod(method,
                  BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy,
                  null, System.Reflection.CallingConventions.Any, types, null
                  );
