@@ -84,8 +84,8 @@ namespace FenviVel.Infusion
 
 
 					
-					// Iteration runs to this initial count even after reconnecting, while each new
-					// filter matches fewer records.
+					// Iteration starts from this initial count; it is recalculated after each
+					// reconnect from the records the new filter matches.
 					int reccnt = connection.Reccount();
 					log += "\r\nFound "+reccnt+" records";
 					List<string[]> rows = new List<string[]>();
@@ -100,14 +100,14 @@ namespace FenviVel.Infusion
 						//CALCULATE SPLIT EVERY X RECORD
 						int recordsRead = 0;
 						// The first response field is the pagination key: its last value read
-						// bounds the next page, so rows sharing that value across a page boundary
-						// are skipped.
+						// bounds the next page, and rows with that value already sent are skipped.
 						string split = infusionListTask.ResponseFields[0]; //ALWAYS THE FIRST COLUMN! MUST BE SORTED
 
 						log += "\r\nSplitting by " + split;
 
 						string value = "";
 						string type = "";
+						int sameCount = 0;
 
 						//READ ALL THE RECORDS
 						for( int index = 0; index < reccnt; index++ )
@@ -126,6 +126,7 @@ namespace FenviVel.Infusion
 
 									if( fieldIndex == 0 )
 									{
+										sameCount = ( rowFields[ fieldIndex ] == value ) ? sameCount + 1 : 1;
 										value = rowFields[ fieldIndex ];
 										type = connection.Get( "a_database_get." + infusionListTask.ResponseFields[ fieldIndex ] ).GetType().ToString();
 									}
@@ -167,7 +168,7 @@ namespace FenviVel.Infusion
 
 										// After each full page the connection is torn down and
 										// rebuilt, and the next page is selected by filtering for
-										// first-column values greater than the last one sent, so
+										// first-column values not less than the last one sent, so
 										// the order must sort by that column first.
 										log += "\r\nSplit value " + value;
 										connection.Close( "a_database_get" );
@@ -192,17 +193,24 @@ namespace FenviVel.Infusion
 										// in square brackets as a string literal.
 										if( "System.Int32" == type )
 										{
-											filter += split + ">" + value.Trim() ?? "";
+											filter += split + ">=" + value.Trim() ?? "";
 										}
 										else
 										{
-											filter += split + ">[" + value.Trim() + "]";
+											filter += split + ">=[" + value.Trim() + "]";
 										}
 
 										log += "\r\nSetting filter: " + filter;
 										if(1 != connection.setfilter( filter ) )
 										{
 											throw new Exception("Unable to set filter - " + connection.LASTERROR + ": " + connection.LASTERRORMESSAGE );
+										}
+
+										reccnt = index + 1 + connection.Reccount() - sameCount;
+										connection.gotop();
+										for( int s = 0; s < sameCount; s++ )
+										{
+											connection.Skip( "a_database_get" );
 										}
 
 									}
