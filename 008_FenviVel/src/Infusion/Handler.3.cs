@@ -26,10 +26,11 @@ namespace FenviVel.Infusion
 
                 // Any exception, including a parse failure on a task field, ends only the current
                 // task. The loop then moves on to the next task.
+                dynamic inv = null;
                 try
                 {
                     log += "\r\nConnecting";
-                    dynamic inv = Connect(task, log);
+                    inv = Connect(task, log);
 
                     log += "\r\nOpening DB: customer";
                     // The dynamic object returns 1 for success. Any other value is treated as
@@ -196,11 +197,24 @@ namespace FenviVel.Infusion
                 }
                 catch (Exception ex)
                 {
-                    // Logout and Destroy are not reached on this path, so the connection is left
-                    // as it was when the exception was thrown.
+                    // Logout and Destroy are attempted here as well, so the connection is not left
+                    // open when the exception was thrown.
                     log += "\r\n" + ex.ToString();
 
                     response.error = ex.ToString();
+
+                    if ((object)inv != null)
+                    {
+                        try
+                        {
+                            inv.Logout();
+                            inv.Destroy();
+                        }
+                        catch (Exception cleanupEx)
+                        {
+                            log += "\r\n" + cleanupEx.ToString();
+                        }
+                    }
                 }
 
 
