@@ -26,10 +26,11 @@ namespace FenviVel.Infusion
                 response.type = infusionCreateCustomerTask.Type;
                 response.gatewayVersion = GetLatestRegisteredGateway();
 
+                dynamic s = null;
                 try
                 {
                     log += "\r\nConnecting";
-                    dynamic s = Connect(infusionCreateCustomerTask, log);
+                    s = Connect(infusionCreateCustomerTask, log);
                     log += "\r\nOpening DB: customer";
 
                     // Open and Select signal success with 1; any other value throws, and the catch
@@ -112,6 +113,19 @@ namespace FenviVel.Infusion
                 {
                     log += "\r\n" + ex.ToString();
                     response.error = ex.ToString();
+
+                    if (s != null)
+                    {
+                        try
+                        {
+                            s.Logout();
+                            s.Destroy();
+                        }
+                        catch (Exception cleanupEx)
+                        {
+                            log += "\r\n" + cleanupEx.ToString();
+                        }
+                    }
                 }
 
                 // Sent whether the task succeeded or not; on failure the response carries the
