@@ -28,16 +28,18 @@ namespace FenviVel.QuickBooks
                 // fresh without it.
                 response.first = true;
 
+                RequestProcessor2 requestProcessor = null;
+                string session = null;
                 try
                 {
                     log += "\r\nCreating request processor";
-                    RequestProcessor2 requestProcessor = new RequestProcessor2();
+                    requestProcessor = new RequestProcessor2();
                     log += "\r\nOpening session";
                     requestProcessor.OpenConnection(task.AppID, task.AppName);
                     log += "\r\nBeginning session: " + task.Path;
-                    // Session and connection are closed only on success; an exception skips
-                    // EndSession and CloseConnection.
-                    string session = requestProcessor.BeginSession(task.Path, QBFileMode.qbFileOpenDoNotCare);
+                    // Session and connection are closed here on success; after an exception the
+                    // finally block closes them.
+                    session = requestProcessor.BeginSession(task.Path, QBFileMode.qbFileOpenDoNotCare);
 
                     int remainingCount = 0;
                     string iteratorId = null;
@@ -86,11 +88,12 @@ namespace FenviVel.QuickBooks
                             response.iteratorId = iteratorId;
 
                             // get iterator remaining count
+                            remainingCount = 0;
                             Match iteratorRemainingCountMatch = Regex.Match(responseData, "iteratorRemainingCount=\"(\\d+)\"");
                             if (iteratorRemainingCountMatch.Success)
                             {
-                                // If the attribute is missing, the previous count stays in place;
-                                // a stale nonzero count would repeat the loop.
+                                // If the attribute is missing, the count stays at zero and the
+                                // loop ends.
                                 remainingCount = int.Parse(iteratorRemainingCountMatch.Groups[1].Value);
                             }
                             response.iteratorRemainingCount = remainingCount;
@@ -115,12 +118,31 @@ namespace FenviVel.QuickBooks
                     session = null;
                     log += "\r\nClosing connection";
                     requestProcessor.CloseConnection();
+                    requestProcessor = null;
                     log += "\r\nAll done";
                 }
                 catch (Exception ex)
                 {
                     log += "\r\n" + ex.ToString();
                     response.error = ex.ToString();
+                }
+                finally
+                {
+                    if (requestProcessor != null)
+                    {
+                        try
+                        {
+                            if (session != null)
+                            {
+                                requestProcessor.EndSession(session);
+                            }
+                            requestProcessor.CloseConnection();
+                        }
+                        catch (Exception cleanupEx)
+                        {
+                            log += "\r\n" + cleanupEx.ToString();
+                        }
+                    }
                 }
 
                 // Sent whether or not an exception occurred, so the service always learns the task
