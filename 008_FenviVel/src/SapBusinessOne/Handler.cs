@@ -34,13 +34,14 @@ namespace FenviVel.SapBusinessOne
                 taskResponse.id = sapBusinessOneCreateSalesOrderTask.ID;
                 taskResponse.type = sapBusinessOneCreateSalesOrderTask.Type;
 
+                SAPbobsCOM.Company company = null;
                 try
                 {
                     log += "\r\nCreating company";
                     // A new Company object is created for every task, so each task signs in with
                     // its own server, database and user settings, and no connection is shared
                     // between tasks.
-                    SAPbobsCOM.Company company = new SAPbobsCOM.Company();
+                    company = new SAPbobsCOM.Company();
 
                     // ServerType and Language arrive as integers and are cast straight to the DI
                     // API enums. A value outside the enum is not rejected here; it is passed on to
@@ -73,7 +74,7 @@ namespace FenviVel.SapBusinessOne
                     log += "\r\nResult: " + result;
 
                     // Nothing has been built yet when this check fails. The exception jumps
-                    // straight to the catch block, and Disconnect is not called on this path.
+                    // straight to the catch block, which disconnects.
                     if (result != 0)
                     {
                         int errorCode = company.GetLastErrorCode();
@@ -850,9 +851,8 @@ namespace FenviVel.SapBusinessOne
                         string errorDescription = company.GetLastErrorDescription();
 
                         log += "\r\nDisconnecting";
-                        // Disconnect is called here before the throw, because the catch block does
-                        // not disconnect. Without this, a failed save would leave the connection
-                        // open.
+                        // Disconnect is called here before the throw; the catch block disconnects
+                        // again, which leaves a closed connection as it is.
                         company.Disconnect();
                         log += "\r\nDisconnected";
 
@@ -872,6 +872,11 @@ namespace FenviVel.SapBusinessOne
                     // to the response, so the sender sees the same detail as the local log.
                     log += "\r\n" + exception.ToString();
                     taskResponse.error = exception.ToString();
+
+                    if (company != null)
+                    {
+                        company.Disconnect();
+                    }
                 }
 
                 // The response is sent whether the task succeeded or failed, so every task gets
