@@ -240,11 +240,16 @@ namespace FenviVel.Tests
             Customers();
 
             JObject[] r = Run(new object[] { new { id = "1", type = "infusionList", path = dir, login = "admin", database = "customer", locate = "",
-                filter = "name<>[Cid]", order = "account", responseFields = new[] { "account", "name", "missing" }, paginate = 2 } });
+                filter = "name<>[Cid]", order = "account", responseFields = new[] { "account", "name", "missing" }, paginate = 2 },
+                new { id = "2", type = "infusionList", path = dir, login = "admin", database = "customer", locate = "",
+                filter = "", order = "balance", responseFields = new[] { "balance", "name" }, paginate = 2 } });
+            JObject[] byAccount = r.Where(x => (string)x["id"] == "1").ToArray();
 
-            Assert.Equal("1,Ann,|2,Bob,|4,Dan,|5,Eve,", Rows(r));
-            Assert.Equal(new[] { true, false }, r.Select(x => (bool)x["first"]));
-            Assert.Equal(new[] { false, true }, r.Select(x => (bool)x["last"]));
+            Assert.Equal("1,Ann,|2,Bob,|4,Dan,|5,Eve,", Rows(byAccount));
+            Assert.Equal(new[] { true, false }, byAccount.Select(x => (bool)x["first"]));
+            Assert.Equal(new[] { false, true }, byAccount.Select(x => (bool)x["last"]));
+            // Every balance is 0, so each page boundary falls inside a run of equal split values.
+            Assert.Equal("0,Ann|0,Bob|0,Cid|0,Dan|0,Eve", Rows(r.Where(x => (string)x["id"] == "2").ToArray()));
         }
 
         [Fact]
