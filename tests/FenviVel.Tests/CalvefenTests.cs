@@ -35,6 +35,10 @@ namespace FenviVel.Tests
             Handler.AddMember(ref numbers, new Member { Name = "NumberInSequence", ObjectType = "int", Value = "3" }, ref log);
 
             Assert.Equal("SN010", type.GetProperty("LastNumberInSequence").GetValue(numbers));
+            // A method member sent without arguments, and one whose argument is null.
+            Handler.AddMember(ref numbers, new Member { Name = "SerialNumbers", Method = "Last", Members = new Member[0] }, ref log);
+            Assert.Contains("Created: SN010", log);
+            Assert.False((bool)Handler.CallMembers(numbers, new[] { new Member { Method = "Equals", Arguments = new[] { new Argument { ObjectType = "null" } } } }, ref log));
             type.GetMethod("CheckRules", new[] { typeof(ValidationRuleState) }).Invoke(numbers, new object[] { ValidationRuleState.IncludingProcessing });
             BrokenRuleInfo rule = Assert.Single((List<BrokenRuleInfo>)type.GetMethod("GetBrokenRuleInfo").Invoke(numbers, null));
             Assert.Equal(Csla.Validation.RuleSeverity.Error, rule.Severity);
