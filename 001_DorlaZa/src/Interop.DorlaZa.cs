@@ -117,7 +117,7 @@ namespace DorlaZa
             // If FindConnectionPoint fails, m_ConnectionPoint stays null and the list is never
             // created, so the next add tries again.
             this.m_ConnectionPointContainer.FindConnectionPoint(ref iid, out point);
-            this.m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint) point;
+            this.m_ConnectionPoint = point;
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
         

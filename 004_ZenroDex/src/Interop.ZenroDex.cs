@@ -143,7 +143,7 @@ namespace ZenroDex
             // FindConnectionPoint reports failure through its HRESULT, which the runtime turns
             // into an exception, so no null check follows.
             this.m_ConnectionPointContainer.FindConnectionPoint(ref uuid, out connectionPoint);
-            this.m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint) connectionPoint;
+            this.m_ConnectionPoint = connectionPoint;
             this.m_aEventSinkHelpers = new ArrayList();
         }
         
@@ -415,7 +415,7 @@ namespace ZenroDex
             System.Runtime.InteropServices.ComTypes.IConnectionPoint connectionPoint = null;
             Guid uuid = new Guid(new byte[] { 0xd0, 0x61, 0x8a, 50, 0xf9, 0xe4, 0x6a, 0x4d, 0x93, 0x34, 0xc5, 0xd0, 0x54, 0xce, 0x52, 0x7a });
             this.m_ConnectionPointContainer.FindConnectionPoint(ref uuid, out connectionPoint);
-            this.m_ConnectionPoint = (System.Runtime.InteropServices.ComTypes.IConnectionPoint) connectionPoint;
+            this.m_ConnectionPoint = connectionPoint;
             this.m_aEventSinkHelpers = new ArrayList();
         }
         

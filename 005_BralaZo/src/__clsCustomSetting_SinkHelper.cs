@@ -16,7 +16,7 @@ namespace BralaZo
 		/// </summary>
 		public void CustomSettingChanged(string strKey)
 		{
-			if ((object)(m_CustomSettingChangedDelegate) != null)
+			if (m_CustomSettingChangedDelegate != null)
 				m_CustomSettingChangedDelegate(strKey);
 		}
 

@@ -24,7 +24,7 @@ Guid tmp_Guid;
 			tmp_Guid = new System.Guid((new byte[]{197, 140, 26, 90, 246, 8, 202, 78, 191, 200, 213, 9, 222, 238, 224, 155}));
 
 			m_ConnectionPointContainer.FindConnectionPoint(ref tmp_Guid, out tmp_ConnectionPoint);
-			m_ConnectionPoint = (IConnectionPoint) (tmp_ConnectionPoint);
+			m_ConnectionPoint = tmp_ConnectionPoint;
 
             m_aEventSinkHelpers = new ArrayList();
 
@@ -74,7 +74,7 @@ int tmp_Cookie = 0;
                 {
                     if (m_aEventSinkHelpers != null)
                     {
-                        int tmp_Count = (int)(m_aEventSinkHelpers.Count);
+                        int tmp_Count = m_aEventSinkHelpers.Count;
 int tmp_Ctr = 0;
 if (tmp_Count > tmp_Ctr)
 {
@@ -83,9 +83,9 @@ do
                             BralaZo.__clsCustomSettings_SinkHelper s = (BralaZo.__clsCustomSettings_SinkHelper) (m_aEventSinkHelpers[tmp_Ctr]);
                             if (s.m_CustomSettingChangedDelegate != null)
                             {
-                                if ((Equals(s.m_CustomSettingChangedDelegate, handler) ? 1 : 0) != 0)
+                                if (Equals(s.m_CustomSettingChangedDelegate, handler))
                                 {
-                                    m_aEventSinkHelpers.RemoveAt((int)(tmp_Ctr));
+                                    m_aEventSinkHelpers.RemoveAt(tmp_Ctr);
                                     m_ConnectionPoint.Unadvise(s.m_dwCookie);
                                     // The count was taken before RemoveAt, so 1 means the list is
                                     // now empty and the connection point is released.
@@ -100,7 +100,7 @@ do
                                     break;
                                 }
                             }
-tmp_Ctr = ((int)(tmp_Ctr + 1));
+tmp_Ctr = tmp_Ctr + 1;
                 } while(tmp_Count > tmp_Ctr);
 }
                     }

@@ -19,7 +19,7 @@ namespace BralaZo
 		/// </summary>
 		public void CustomSettingChanged(string strKey, string strValue)
 		{
-			if ((object)(m_CustomSettingChangedDelegate) != null)
+			if (m_CustomSettingChangedDelegate != null)
 				m_CustomSettingChangedDelegate(strKey, strValue);
 		}
 

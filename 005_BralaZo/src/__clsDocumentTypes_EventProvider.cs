@@ -24,7 +24,7 @@ Guid tmp_Guid;
 			tmp_Guid = new System.Guid((new byte[]{5, 58, 195, 33, 26, 82, 95, 70, 134, 177, 160, 183, 193, 172, 94, 137}));
 
 			m_ConnectionPointContainer.FindConnectionPoint(ref tmp_Guid, out tmp_ConnectionPoint);
-			m_ConnectionPoint = (IConnectionPoint) (tmp_ConnectionPoint);
+			m_ConnectionPoint = tmp_ConnectionPoint;
 
             m_aEventSinkHelpers = new ArrayList();
 
@@ -73,7 +73,7 @@ int tmp_Cookie = 0;
                 {
                     if (m_aEventSinkHelpers != null)
                     {
-                        int tmp_Count = (int)(m_aEventSinkHelpers.Count);
+                        int tmp_Count = m_aEventSinkHelpers.Count;
 int tmp_Ctr = 0;
 if (tmp_Count > tmp_Ctr)
 {
@@ -82,9 +82,9 @@ do
                             BralaZo.__clsDocumentTypes_SinkHelper s = (BralaZo.__clsDocumentTypes_SinkHelper) (m_aEventSinkHelpers[tmp_Ctr]);
                             if (s.m_DocumentTypesReadBeforeDelegate != null)
                             {
-                                if ((Equals(s.m_DocumentTypesReadBeforeDelegate, handler) ? 1 : 0) != 0)
+                                if (Equals(s.m_DocumentTypesReadBeforeDelegate, handler))
                                 {
-                                    m_aEventSinkHelpers.RemoveAt((int)(tmp_Ctr));
+                                    m_aEventSinkHelpers.RemoveAt(tmp_Ctr);
                                     m_ConnectionPoint.Unadvise(s.m_dwCookie);
                                     // Count was taken before RemoveAt; 1 means no helper of any of
                                     // the three events remains.
@@ -99,7 +99,7 @@ do
                                     break;
                                 }
                             }
-tmp_Ctr = ((int)(tmp_Ctr + 1));
+tmp_Ctr = tmp_Ctr + 1;
                 } while(tmp_Count > tmp_Ctr);
 }
                     }
@@ -152,7 +152,7 @@ int tmp_Cookie = 0;
                 {
                     if (m_aEventSinkHelpers != null)
                     {
-                        int tmp_Count = (int)(m_aEventSinkHelpers.Count);
+                        int tmp_Count = m_aEventSinkHelpers.Count;
 int tmp_Ctr = 0;
 if (tmp_Count > tmp_Ctr)
 {
@@ -161,9 +161,9 @@ do
                             BralaZo.__clsDocumentTypes_SinkHelper s = (BralaZo.__clsDocumentTypes_SinkHelper) (m_aEventSinkHelpers[tmp_Ctr]);
                             if (s.m_DocumentTypesReadCompletedDelegate != null)
                             {
-                                if ((Equals(s.m_DocumentTypesReadCompletedDelegate, handler) ? 1 : 0) != 0)
+                                if (Equals(s.m_DocumentTypesReadCompletedDelegate, handler))
                                 {
-                                    m_aEventSinkHelpers.RemoveAt((int)(tmp_Ctr));
+                                    m_aEventSinkHelpers.RemoveAt(tmp_Ctr);
                                     m_ConnectionPoint.Unadvise(s.m_dwCookie);
                                     // Count was taken before RemoveAt; 1 means the shared list is
                                     // now empty.
@@ -176,7 +176,7 @@ do
                                     break;
                                 }
                             }
-tmp_Ctr = ((int)(tmp_Ctr + 1));
+tmp_Ctr = tmp_Ctr + 1;
                 } while(tmp_Count > tmp_Ctr);
 }
                     }
@@ -229,7 +229,7 @@ int tmp_Cookie = 0;
                 {
                     if (m_aEventSinkHelpers != null)
                     {
-                        int tmp_Count = (int)(m_aEventSinkHelpers.Count);
+                        int tmp_Count = m_aEventSinkHelpers.Count;
 int tmp_Ctr = 0;
 if (tmp_Count > tmp_Ctr)
 {
@@ -238,9 +238,9 @@ do
                             BralaZo.__clsDocumentTypes_SinkHelper s = (BralaZo.__clsDocumentTypes_SinkHelper) (m_aEventSinkHelpers[tmp_Ctr]);
                             if (s.m_DocumentTypeChangedDelegate != null)
                             {
-                                if ((Equals(s.m_DocumentTypeChangedDelegate, handler) ? 1 : 0) != 0)
+                                if (Equals(s.m_DocumentTypeChangedDelegate, handler))
                                 {
-                                    m_aEventSinkHelpers.RemoveAt((int)(tmp_Ctr));
+                                    m_aEventSinkHelpers.RemoveAt(tmp_Ctr);
                                     m_ConnectionPoint.Unadvise(s.m_dwCookie);
                                     // Count was taken before RemoveAt; 1 means the shared list is
                                     // now empty.
@@ -253,7 +253,7 @@ do
                                     break;
                                 }
                             }
-tmp_Ctr = ((int)(tmp_Ctr + 1));
+tmp_Ctr = tmp_Ctr + 1;
                 } while(tmp_Count > tmp_Ctr);
 }
                     }

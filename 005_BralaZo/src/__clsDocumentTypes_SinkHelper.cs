@@ -18,7 +18,7 @@ namespace BralaZo
 		/// </summary>
 		public void DocumentTypesReadBefore(ref bool Cancel)
 		{
-			if ((object)(m_DocumentTypesReadBeforeDelegate) != null)
+			if (m_DocumentTypesReadBeforeDelegate != null)
 				m_DocumentTypesReadBeforeDelegate(ref Cancel);
 		}
 
@@ -27,7 +27,7 @@ namespace BralaZo
 		/// </summary>
 		public void DocumentTypesReadCompleted()
 		{
-			if ((object)(m_DocumentTypesReadCompletedDelegate) != null)
+			if (m_DocumentTypesReadCompletedDelegate != null)
 				m_DocumentTypesReadCompletedDelegate();
 		}
 
@@ -36,7 +36,7 @@ namespace BralaZo
 		/// </summary>
 		public void DocumentTypeChanged(string Key, string Value)
 		{
-			if ((object)(m_DocumentTypeChangedDelegate) != null)
+			if (m_DocumentTypeChangedDelegate != null)
 				m_DocumentTypeChangedDelegate(Key, Value);
 		}
 

@@ -16,7 +16,7 @@ namespace BralaZo
 		/// </summary>
 		public void NoteChanged(string Key, string Value)
 		{
-			if ((object)(m_NoteChangedDelegate) != null)
+			if (m_NoteChangedDelegate != null)
 				m_NoteChangedDelegate(Key, Value);
 		}
 

@@ -23,7 +23,7 @@ Guid tmp_Guid;
 			tmp_Guid = new System.Guid((new byte[]{145, 157, 94, 69, 254, 255, 104, 65, 176, 228, 100, 74, 1, 193, 150, 183}));
 
 			m_ConnectionPointContainer.FindConnectionPoint(ref tmp_Guid, out tmp_ConnectionPoint);
-			m_ConnectionPoint = (IConnectionPoint) (tmp_ConnectionPoint);
+			m_ConnectionPoint = tmp_ConnectionPoint;
 
             m_aEventSinkHelpers = new ArrayList();
 
@@ -72,7 +72,7 @@ int tmp_Cookie = 0;
                 {
                     if (m_aEventSinkHelpers != null)
                     {
-                        int tmp_Count = (int)(m_aEventSinkHelpers.Count);
+                        int tmp_Count = m_aEventSinkHelpers.Count;
 int tmp_Ctr = 0;
 if (tmp_Count > tmp_Ctr)
 {
@@ -81,9 +81,9 @@ do
                             BralaZo.__clsPorderLines_SinkHelper s = (BralaZo.__clsPorderLines_SinkHelper) (m_aEventSinkHelpers[tmp_Ctr]);
                             if (s.m_LineChangedDelegate != null)
                             {
-                                if ((Equals(s.m_LineChangedDelegate, handler) ? 1 : 0) != 0)
+                                if (Equals(s.m_LineChangedDelegate, handler))
                                 {
-                                    m_aEventSinkHelpers.RemoveAt((int)(tmp_Ctr));
+                                    m_aEventSinkHelpers.RemoveAt(tmp_Ctr);
                                     m_ConnectionPoint.Unadvise(s.m_dwCookie);
                                     // The count was taken before RemoveAt, so 1 means the list is
                                     // now empty and the connection point is released.
@@ -98,7 +98,7 @@ do
                                     break;
                                 }
                             }
-tmp_Ctr = ((int)(tmp_Ctr + 1));
+tmp_Ctr = tmp_Ctr + 1;
                 } while(tmp_Count > tmp_Ctr);
 }
                     }

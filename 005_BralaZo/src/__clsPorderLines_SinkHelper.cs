@@ -16,7 +16,7 @@ namespace BralaZo
 		/// </summary>
 		public void LineChanged(string Key, string Value)
 		{
-			if ((object)(m_LineChangedDelegate) != null)
+			if (m_LineChangedDelegate != null)
 				m_LineChangedDelegate(Key, Value);
 		}
 

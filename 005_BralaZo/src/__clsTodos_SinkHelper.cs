@@ -16,7 +16,7 @@ namespace BralaZo
 		/// </summary>
 		public void TodoChanged(string Key, string Value)
 		{
-			if ((object)(m_TodoChangedDelegate) != null)
+			if (m_TodoChangedDelegate != null)
 				m_TodoChangedDelegate(Key, Value);
 		}
 
