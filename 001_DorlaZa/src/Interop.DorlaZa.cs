@@ -54,13 +54,13 @@ namespace DorlaZa
         /// Called by the COM source through the connection point. With no delegate attached, the
         /// event is ignored and the string stays unchanged.
         /// </summary>
-        public void CurrentActivity(ref string a)
+        public void CurrentActivity(ref string Message)
         {
             if (this.m_CurrentActivityDelegate != null)
             {
                 // The handler receives the string by reference, so any value it assigns is passed
                 // back to the event source.
-                this.m_CurrentActivityDelegate.Invoke(ref a);
+                this.m_CurrentActivityDelegate.Invoke(ref Message);
                 return;
             }
         }
@@ -82,7 +82,7 @@ namespace DorlaZa
         public void add_CurrentActivity(__StdFunctions_CurrentActivityEventHandler handler)
         {
             __StdFunctions_SinkHelper helper;
-            int num;
+            int cookie;
             // Add and remove lock the provider itself, so concurrent subscriptions cannot
             // interleave with Init or with the release of the connection point.
             Monitor.Enter(this);
@@ -97,8 +97,8 @@ namespace DorlaZa
                 helper = new __StdFunctions_SinkHelper();
                 // Advise comes before the delegate is stored, so if it throws, no helper is
                 // recorded. The cookie it returns is the only way to Unadvise this sink later.
-                this.m_ConnectionPoint.Advise(helper, out num);
-                helper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(helper, out cookie);
+                helper.m_dwCookie = cookie;
                 helper.m_CurrentActivityDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }

@@ -190,14 +190,14 @@ namespace ZenroDex
                     if (this.m_aEventSinkHelpers != null)
                     {
                         int count = this.m_aEventSinkHelpers.Count;
-                        for (int num2 = 0; num2 < count; num2++)
+                        for (int i = 0; i < count; i++)
                         {
-                            __clsImportQueueItem_SinkHelper helper = (__clsImportQueueItem_SinkHelper) this.m_aEventSinkHelpers[num2];
+                            __clsImportQueueItem_SinkHelper helper = (__clsImportQueueItem_SinkHelper) this.m_aEventSinkHelpers[i];
                             // A helper carries one delegate, so a helper made for the other event
                             // has null here and is skipped.
                             if ((helper.m_ImportQueueItemSaveCompletedDelegate != null) && helper.m_ImportQueueItemSaveCompletedDelegate.Equals(value))
                             {
-                                this.m_aEventSinkHelpers.RemoveAt(num2);
+                                this.m_aEventSinkHelpers.RemoveAt(i);
                                 // Unadvise runs after the helper has left the list, so the event
                                 // source stops calling this sink before it becomes unreachable
                                 // from here.
@@ -259,12 +259,12 @@ namespace ZenroDex
                     if (this.m_aEventSinkHelpers != null)
                     {
                         int count = this.m_aEventSinkHelpers.Count;
-                        for (int num2 = 0; num2 < count; num2++)
+                        for (int i = 0; i < count; i++)
                         {
-                            __clsImportQueueItem_SinkHelper helper = (__clsImportQueueItem_SinkHelper) this.m_aEventSinkHelpers[num2];
+                            __clsImportQueueItem_SinkHelper helper = (__clsImportQueueItem_SinkHelper) this.m_aEventSinkHelpers[i];
                             if ((helper.m_ImportQueueItemProcessCompletedDelegate != null) && helper.m_ImportQueueItemProcessCompletedDelegate.Equals(value))
                             {
-                                this.m_aEventSinkHelpers.RemoveAt(num2);
+                                this.m_aEventSinkHelpers.RemoveAt(i);
                                 this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                                 if (count <= 1)
                                 {
@@ -456,15 +456,15 @@ namespace ZenroDex
                     if (this.m_aEventSinkHelpers != null)
                     {
                         int count = this.m_aEventSinkHelpers.Count;
-                        for (int num2 = 0; num2 < count; num2++)
+                        for (int i = 0; i < count; i++)
                         {
-                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[num2];
+                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[i];
                             // A helper carries only the delegate for the event it was made for, so
                             // helpers made for the other three events have null here and are
                             // skipped.
                             if ((helper.m_ImportQueueItemProcessCompletedDelegate != null) && helper.m_ImportQueueItemProcessCompletedDelegate.Equals(value))
                             {
-                                this.m_aEventSinkHelpers.RemoveAt(num2);
+                                this.m_aEventSinkHelpers.RemoveAt(i);
                                 // Unadvise runs after the helper has left the list, so the event
                                 // source stops calling this sink before it becomes unreachable
                                 // from here.
@@ -524,12 +524,12 @@ namespace ZenroDex
                     if (this.m_aEventSinkHelpers != null)
                     {
                         int count = this.m_aEventSinkHelpers.Count;
-                        for (int num2 = 0; num2 < count; num2++)
+                        for (int i = 0; i < count; i++)
                         {
-                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[num2];
+                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[i];
                             if ((helper.m_ImportQueueItemsReadCompletedDelegate != null) && helper.m_ImportQueueItemsReadCompletedDelegate.Equals(value))
                             {
-                                this.m_aEventSinkHelpers.RemoveAt(num2);
+                                this.m_aEventSinkHelpers.RemoveAt(i);
                                 this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                                 if (count <= 1)
                                 {
@@ -580,12 +580,12 @@ namespace ZenroDex
                     if (this.m_aEventSinkHelpers != null)
                     {
                         int count = this.m_aEventSinkHelpers.Count;
-                        for (int num2 = 0; num2 < count; num2++)
+                        for (int i = 0; i < count; i++)
                         {
-                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[num2];
+                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[i];
                             if ((helper.m_ImportQueueItemsReadBeforeDelegate != null) && helper.m_ImportQueueItemsReadBeforeDelegate.Equals(value))
                             {
-                                this.m_aEventSinkHelpers.RemoveAt(num2);
+                                this.m_aEventSinkHelpers.RemoveAt(i);
                                 this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                                 if (count <= 1)
                                 {
@@ -636,12 +636,12 @@ namespace ZenroDex
                     if (this.m_aEventSinkHelpers != null)
                     {
                         int count = this.m_aEventSinkHelpers.Count;
-                        for (int num2 = 0; num2 < count; num2++)
+                        for (int i = 0; i < count; i++)
                         {
-                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[num2];
+                            __clsImportQueueItems_SinkHelper helper = (__clsImportQueueItems_SinkHelper) this.m_aEventSinkHelpers[i];
                             if ((helper.m_ImportQueueItemsSaveCompletedDelegate != null) && helper.m_ImportQueueItemsSaveCompletedDelegate.Equals(value))
                             {
-                                this.m_aEventSinkHelpers.RemoveAt(num2);
+                                this.m_aEventSinkHelpers.RemoveAt(i);
                                 this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                                 if (count <= 1)
                                 {
