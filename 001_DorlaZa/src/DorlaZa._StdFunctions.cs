@@ -15,7 +15,7 @@ namespace DorlaZa
     [global::System.Runtime.InteropServices.GuidAttribute("5B8DBAA8-64E2-4B4D-9F79-3B75A3B76751")]
 
     [global::System.Runtime.InteropServices.ComConversionLossAttribute()]
-    [global::System.Runtime.InteropServices.TypeLibTypeAttribute((short)4304)]
+    [global::System.Runtime.InteropServices.TypeLibTypeAttribute(4304)]
     [global::System.Runtime.InteropServices.ComImport()]
 
     public interface _StdFunctions
@@ -27,13 +27,13 @@ namespace DorlaZa
         /// passed by reference as a BSTR, so the component may overwrite the caller's string.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803001A)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803001A)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_SQLWhereCondition([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)] ref string p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803001A)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803001A)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         string get_SQLWhereCondition();
         
@@ -42,12 +42,12 @@ namespace DorlaZa
         /// so widening it here would break the binary layout of the call.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030019)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030019)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_ParentHwnd([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref int p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030019)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030019)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         int get_ParentHwnd();
         
@@ -56,12 +56,12 @@ namespace DorlaZa
         /// stored independently and setting one does not set the other.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030018)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030018)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_ParentFormHwnd([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref int p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030018)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030018)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         int get_ParentFormHwnd();
         
@@ -70,12 +70,12 @@ namespace DorlaZa
         /// converting from int.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030016)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030016)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_MaxDisplayRows([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030016)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030016)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         short get_MaxDisplayRows();
         
@@ -84,12 +84,12 @@ namespace DorlaZa
         /// numeric values the component expects.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030015)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030015)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_StartUpPosition([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref StartUpPositions p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030015)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030015)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         StartUpPositions get_StartUpPosition();
         
@@ -98,32 +98,32 @@ namespace DorlaZa
         /// placing the window sets both before Show.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030014)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030014)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_StartUpLeft([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref int p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030014)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030014)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         int get_StartUpLeft();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030013)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030013)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_StartUpTop([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref int p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030013)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030013)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         int get_StartUpTop();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030012)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030012)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_DescribeCol([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref bool p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030012)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030012)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         bool get_DescribeCol();
         
@@ -132,12 +132,12 @@ namespace DorlaZa
         /// before Show for that call to see it.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030011)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030011)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_GetDataAtLoad([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref bool p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030011)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030011)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         bool get_GetDataAtLoad();
         
@@ -148,7 +148,7 @@ namespace DorlaZa
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Interface)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6003001B)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6003001B)]
         ResultSet Result([global::System.Runtime.InteropServices.InAttribute()] short Index);
         
         /// <summary>
@@ -157,32 +157,32 @@ namespace DorlaZa
         /// must not be reordered.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000E)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000E)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         QuickFilterButtons get_QuickFilterButton();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000E)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000E)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_QuickFilterButton([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref QuickFilterButtons p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000D)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000D)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         SortOrderButtons get_SortOrderButton();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000D)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000D)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_SortOrderButton([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref SortOrderButtons p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000B)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000B)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_UsePinBoard([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref bool p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000B)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000B)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         bool get_UsePinBoard();
         
@@ -192,12 +192,12 @@ namespace DorlaZa
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000A)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000A)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         string get_ConnectionDetails();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6803000A)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6803000A)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_ConnectionDetails([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)] ref string p0);
         
@@ -206,22 +206,22 @@ namespace DorlaZa
         /// 16-bit shorts.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030009)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030009)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         short get_FilterNo();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030009)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030009)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_FilterNo([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030008)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030008)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         short get_ActiveFilterNo();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030008)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030008)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_ActiveFilterNo([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short p0);
         
@@ -230,12 +230,12 @@ namespace DorlaZa
         /// assigned by the type library and must not be renumbered to fill gaps.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030006)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030006)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         short get_CurrentOption();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030006)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030006)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_CurrentOption([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short p0);
         
@@ -244,23 +244,23 @@ namespace DorlaZa
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030005)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030005)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         string get_PreTypedKeys();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030005)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030005)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_PreTypedKeys([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)] ref string p0);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030004)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030004)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         string get_Caption();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030004)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030004)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         void set_Caption([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)] ref string p0);
         
@@ -269,12 +269,12 @@ namespace DorlaZa
         /// an assignable variable rather than a literal.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030002)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030002)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         short get_DataType([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short ColumnNumber);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030001)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030001)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         short get_ReturnOrder([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short ColumnNumber);
         
@@ -284,7 +284,7 @@ namespace DorlaZa
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x68030000)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x68030000)]
         [global::System.Runtime.CompilerServices.SpecialNameAttribute()]
         string get_ColFormat([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref short ColumnNumber);
         
@@ -293,7 +293,7 @@ namespace DorlaZa
         /// may replace the reference the caller holds.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6003001C)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6003001C)]
         void AddSearchOption([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Interface)] ref SearchOption NewSearchOption);
         
         /// <summary>
@@ -301,11 +301,11 @@ namespace DorlaZa
         /// can wrap as a VARIANT gets through without a compile-time type check.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6003001D)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6003001D)]
         void AddSearchOptionEX([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Struct)] ref object NewSearchOption);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6003001E)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6003001E)]
         void Clear();
         
         /// <summary>
@@ -313,30 +313,30 @@ namespace DorlaZa
         /// separate dispatch members, so neither calls the other.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x6003001F)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x6003001F)]
         bool SetDefaultSearch([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref SearchModes SearchMode);
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x60030020)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x60030020)]
         bool SetDefaultSearch2([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref SearchModes SearchMode);
         
         /// <summary>
         /// Show returns a bool. Selected rows are read afterwards through Result.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x60030021)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x60030021)]
         bool Show();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x60030022)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x60030022)]
         void CallBreakout();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x60030025)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x60030025)]
         void ForceUnload();
         
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x60030026)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x60030026)]
         void SortSearchOptions([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] ref SearchOptionSortOrders SortOrder);
         
         /// <summary>
@@ -346,7 +346,7 @@ namespace DorlaZa
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Interface)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)0x60030027)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(0x60030027)]
         VBA.Collection SortItemCollection([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Interface)] ref VBA.Collection Col, [global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Struct)] ref object strPropertyName, [global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.OptionalAttribute()] [global::System.Runtime.InteropServices.DefaultParameterValueAttribute(false)] ref bool blnCompareNumeric);
     }
 }

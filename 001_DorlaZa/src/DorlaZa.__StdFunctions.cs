@@ -12,7 +12,7 @@ namespace DorlaZa
     /// </summary>
     [global::System.Runtime.InteropServices.GuidAttribute("4B89DADF-22A2-4B45-BC61-97CF31C69BC0")]
     
-    [global::System.Runtime.InteropServices.TypeLibTypeAttribute((short)4240)]
+    [global::System.Runtime.InteropServices.TypeLibTypeAttribute(4240)]
     [global::System.Runtime.InteropServices.InterfaceTypeAttribute((short)2)]
     [global::System.Runtime.InteropServices.ComImport()]
     public interface __StdFunctions
@@ -23,7 +23,7 @@ namespace DorlaZa
         /// event from reaching handlers.
         /// </summary>
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.PreserveSig | global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [global::System.Runtime.InteropServices.DispIdAttribute((int)1)]
+        [global::System.Runtime.InteropServices.DispIdAttribute(1)]
         void CurrentActivity([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.OutAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)] ref string Message);
     }
 

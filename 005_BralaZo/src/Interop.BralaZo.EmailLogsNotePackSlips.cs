@@ -11,7 +11,7 @@ namespace BralaZo
     /// walk the logs with foreach but cannot index, add or remove entries through it.
     /// </summary>
     [Guid("C8358AA2-1009-4E2D-A567-8248F34BB13F")]
-    [TypeLibType(((short) (4304)))]
+    [TypeLibType(4304)]
     [ComImport]
     public interface _clsEmailLogs : IEnumerable
     {
@@ -25,7 +25,7 @@ namespace BralaZo
         new IEnumerator GetEnumerator();
     }
 
-    [TypeLibType(((short) (4304)))]
+    [TypeLibType(4304)]
     [ComImport]
     [Guid("C1EB9843-9844-4FAF-AD57-2CC7EF04F8D1")]
     public interface _clsNote
@@ -69,7 +69,7 @@ namespace BralaZo
     }
 
     [Guid("0FA60B53-4854-4CCC-B7DE-452E6A0FC15F")]
-    [TypeLibType(((short) (4304)))]
+    [TypeLibType(4304)]
     [ComImport]
     public interface _clsPackSlips : IEnumerable
     {

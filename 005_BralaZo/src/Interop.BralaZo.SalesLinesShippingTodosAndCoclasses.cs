@@ -9,7 +9,7 @@ namespace BralaZo
 	/// every call goes to the COM component and its failures reach .NET as COMException.
 	/// </summary>
 	[ComImport,
-	 TypeLibType((short) 4304),
+	 TypeLibType(4304),
 	 Guid("7D352CA1-66AA-4CF7-A80A-E1E715CD3AF2")]
 	public interface _clsSalesOrderLines : System.Collections.IEnumerable
 	{
@@ -40,7 +40,7 @@ namespace BralaZo
 	}
 
 	[ComImport,
-	 TypeLibType((short) 4304),
+	 TypeLibType(4304),
 	 Guid("D968DDBA-6302-4927-B335-8A1CC308C1DF")]
 	public interface _clsShippingAddress
 	{
@@ -54,7 +54,7 @@ namespace BralaZo
 	}
 
 	[ComImport,
-	 TypeLibType((short) 4304),
+	 TypeLibType(4304),
 	 Guid("9ED8470F-BD50-4833-AAF5-CD0D64B64F43")]
 	public interface _clsTodos : System.Collections.IEnumerable
 	{

@@ -32,7 +32,7 @@ namespace BralaZo
     /// Dual interface: members can be called through the vtable or through IDispatch by the DispId,
     /// so methods must stay in type-library order and keep their DispIds.
     /// </summary>
-    [ComImport, TypeLibType((short) 0x10d0), Guid("FFC79287-4249-4C02-BC2A-5B2E7940B7F8")]
+    [ComImport, TypeLibType(0x10d0), Guid("FFC79287-4249-4C02-BC2A-5B2E7940B7F8")]
     public interface _clsCustomSettings : System.Collections.IEnumerable
     {
         [MethodImpl(MethodImplOptions.InternalCall), SpecialName, DispId(1745027073)]
@@ -55,7 +55,7 @@ namespace BralaZo
         void RaiseCustomSettingChangedEvent([In, MarshalAs(UnmanagedType.BStr)] string Key, [In, MarshalAs(UnmanagedType.BStr)] string FieldName);
     }
 
-    [ComImport, Guid("6293370A-7A06-497B-9921-1511D4AED51C"), TypeLibType((short) 0x10d0)]
+    [ComImport, Guid("6293370A-7A06-497B-9921-1511D4AED51C"), TypeLibType(0x10d0)]
     public interface _clsDocument
     {
         /// <summary>
@@ -96,14 +96,14 @@ namespace BralaZo
         void CleanUp();
     }
 
-    [ComImport, Guid("A4780D14-950A-4FEC-B5C0-D26655120603"), TypeLibType((short) 0x10d0)]
+    [ComImport, Guid("A4780D14-950A-4FEC-B5C0-D26655120603"), TypeLibType(0x10d0)]
     public interface _clsDocumentType
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60030008)]
         void CleanUp();
     }
 
-    [ComImport, Guid("88049986-9995-4843-B924-A30F50A9ED36"), TypeLibType((short) 0x10d0)]
+    [ComImport, Guid("88049986-9995-4843-B924-A30F50A9ED36"), TypeLibType(0x10d0)]
     public interface _clsDocumentTypes : System.Collections.IEnumerable
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60030006)]
