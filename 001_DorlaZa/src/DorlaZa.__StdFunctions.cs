@@ -7,13 +7,13 @@ namespace DorlaZa
     using global::System.Runtime.InteropServices.ComTypes;
 
     /// <summary>
-    /// Source (event) interface of the dialog, declared dispatch-only by interface type 2. Events
+    /// Source (event) interface of the dialog, declared dispatch-only (InterfaceIsIDispatch). Events
     /// arrive through IDispatch::Invoke by DispId alone.
     /// </summary>
     [global::System.Runtime.InteropServices.GuidAttribute("4B89DADF-22A2-4B45-BC61-97CF31C69BC0")]
     
     [global::System.Runtime.InteropServices.TypeLibTypeAttribute(4240)]
-    [global::System.Runtime.InteropServices.InterfaceTypeAttribute((short)2)]
+    [global::System.Runtime.InteropServices.InterfaceTypeAttribute(global::System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)]
     [global::System.Runtime.InteropServices.ComImport()]
     public interface __StdFunctions
     {

@@ -17,7 +17,7 @@ namespace DorlaZa
         jswContains=3
     }
     
-    [ComImport, Guid("EB5E4FC8-97EC-40D5-8447-CF96BC09ACE3"), ClassInterface((short) 0), DefaultMember("Value")]
+    [ComImport, Guid("EB5E4FC8-97EC-40D5-8447-CF96BC09ACE3"), ClassInterface(ClassInterfaceType.None), DefaultMember("Value")]
     public class ResultSetColsClass : _ResultSetCols, ResultSetCols
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
@@ -172,7 +172,7 @@ namespace DorlaZa
         }
     }
 
-    [ComImport, Guid("759FA9F2-6BB4-4C83-9DE8-F856ED945B1E"), TypeLibType((short) 2), ClassInterface((short) 0)]
+    [ComImport, Guid("759FA9F2-6BB4-4C83-9DE8-F856ED945B1E"), TypeLibType(TypeLibTypeFlags.FCanCreate), ClassInterface(ClassInterfaceType.None)]
     public class FiltersClass : _Filters, Filters
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x68030000)]
@@ -295,7 +295,7 @@ namespace DorlaZa
         jswSerialNumbers=0x6b
     }
     
-    [ClassInterface((short) 0), Guid("0D188C35-064A-4108-A557-19BC783A7173"), TypeLibType((short) 2), ComImport]
+    [ClassInterface(ClassInterfaceType.None), Guid("0D188C35-064A-4108-A557-19BC783A7173"), TypeLibType(TypeLibTypeFlags.FCanCreate), ComImport]
     public class SearchOptionClass : _SearchOption, SearchOption
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60030000)]

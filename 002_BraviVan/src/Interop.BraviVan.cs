@@ -505,11 +505,11 @@ namespace BraviVan
         bool CheckBrarerixVersionFull([In()] short Major, [In()] short Minor, [In()] short Release = 0);
         
         /// <summary>
-        /// TypeLibFunc(64) marks the member as hidden in the type library. It stays callable; only
+        /// TypeLibFuncFlags.FHidden marks the member as hidden in the type library. It stays callable; only
         /// object browsers leave it out.
         /// </summary>
         [MethodImpl(MethodImplOptions.InternalCall)]
-        [TypeLibFunc(64)]
+        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
         [DispId(0x6003008C)]
         void DisableCheckBrarerixVersion();
         

@@ -145,28 +145,28 @@ namespace BralaZo
     /// Source (event) interfaces; their IIDs are the ones the event providers look up, and the DispIds
     /// follow the order of the events in the sink helpers.
     /// </summary>
-    [ComImport, Guid("496ECDEA-1864-4FD3-A9FC-F709EEBF1556"), InterfaceType(2), TypeLibType(4240)]
+    [ComImport, Guid("496ECDEA-1864-4FD3-A9FC-F709EEBF1556"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), TypeLibType(4240)]
     public interface __clsTodos
     {
         [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         void TodoChanged([In, MarshalAs(UnmanagedType.BStr)] string Key, [In, MarshalAs(UnmanagedType.BStr)] string Value);
     }
 
-    [ComImport, Guid("B8D26092-B8C0-4BBC-B822-B0B23108139D"), InterfaceType(2), TypeLibType(4240)]
+    [ComImport, Guid("B8D26092-B8C0-4BBC-B822-B0B23108139D"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), TypeLibType(4240)]
     public interface __clsNotes
     {
         [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         void NoteChanged([In, MarshalAs(UnmanagedType.BStr)] string Key, [In, MarshalAs(UnmanagedType.BStr)] string Value);
     }
 
-    [ComImport, Guid("455E9D91-FFFE-4168-B0E4-644A01C196B7"), InterfaceType(2), TypeLibType(4240)]
+    [ComImport, Guid("455E9D91-FFFE-4168-B0E4-644A01C196B7"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), TypeLibType(4240)]
     public interface __clsPorderLines
     {
         [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         void LineChanged([In, MarshalAs(UnmanagedType.BStr)] string Key, [In, MarshalAs(UnmanagedType.BStr)] string Value);
     }
 
-    [ComImport, Guid("30E8A928-CAB2-4EE9-9DA5-55275D5EFDE6"), InterfaceType(2), TypeLibType(4240)]
+    [ComImport, Guid("30E8A928-CAB2-4EE9-9DA5-55275D5EFDE6"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), TypeLibType(4240)]
     public interface __clsDocuments
     {
         [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
@@ -181,7 +181,7 @@ namespace BralaZo
         void Removed([In, MarshalAs(UnmanagedType.BStr)] string DocumentType);
     }
 
-    [ComImport, Guid("EA0775F3-02B0-4BB5-B4D3-2A8146B42EEF"), InterfaceType(2), TypeLibType(4240)]
+    [ComImport, Guid("EA0775F3-02B0-4BB5-B4D3-2A8146B42EEF"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), TypeLibType(4240)]
     public interface __clsPorder
     {
         [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]

@@ -89,10 +89,10 @@ namespace BralaZo
         [MethodImpl(MethodImplOptions.InternalCall)]
         void Remove([In, Out, MarshalAs(UnmanagedType.Struct)] ref object vntIndexKey);
         /// <summary>
-        /// TypeLibFunc 64 marks this enumerator as hidden, as the standard collection pattern does.
+        /// TypeLibFuncFlags.FHidden marks this enumerator as hidden, as the standard collection pattern does.
         /// </summary>
         [DispId(-4)]
-        [TypeLibFunc(((short) (64)))]
+        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         [MethodImpl(MethodImplOptions.InternalCall)]
         new IEnumerator GetEnumerator();

@@ -33,7 +33,7 @@ namespace BralaZo
 		/// IEnumVARIANT into an IEnumerator so foreach works. Changing the DispId breaks
 		/// enumeration.
 		/// </summary>
-		[TypeLibFunc(0x40), DispId(-4)]
+		[TypeLibFunc(TypeLibFuncFlags.FHidden), DispId(-4)]
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		[return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
 		System.Collections.IEnumerator GetEnumerator();
@@ -183,7 +183,7 @@ namespace BralaZo
 	ClassInterface(ClassInterfaceType.None)]
 	public class clsDocumentTypesClass : _clsDocumentTypes, clsDocumentTypes, __clsDocumentTypes_Event, System.Collections.IEnumerable
 	{
-		[DispId(-4), TypeLibFunc(0x40), MethodImpl(MethodImplOptions.InternalCall)]
+		[DispId(-4), TypeLibFunc(TypeLibFuncFlags.FHidden), MethodImpl(MethodImplOptions.InternalCall)]
 		[return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType="System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
 		public virtual extern System.Collections.IEnumerator GetEnumerator();
 		/// <summary>

@@ -2,10 +2,10 @@ namespace BralaZo {
     
     
     /// <summary>
-    /// Attribute value 16 is TypeLibTypeFlags.FHidden, so browsers that honour the type library
-    /// hide this interface. The interface itself is implemented outside .NET.
+    /// TypeLibTypeFlags.FHidden makes browsers that honour the type library hide this interface.
+    /// The interface itself is implemented outside .NET.
     /// </summary>
-    [System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(16)))]
+    [System.Runtime.InteropServices.TypeLibTypeAttribute(System.Runtime.InteropServices.TypeLibTypeFlags.FHidden)]
     [System.Runtime.InteropServices.ComImportAttribute()]
     [System.Runtime.InteropServices.GuidAttribute("68726AD4-15A1-46D1-B026-3BF6BD2B3038")]
     public interface clsPorder___v1 {

@@ -814,11 +814,11 @@ namespace BralaZo
     }
     
     /// <summary>
-    /// InterfaceType(2) makes this a dispatch-only interface, so calls are matched by DispId rather
+    /// InterfaceIsIDispatch makes this a dispatch-only interface, so calls are matched by DispId rather
     /// than by vtable order. Changing a DispId breaks delivery of that event.
     /// </summary>
     [Guid("15B3EE10-833B-4AB6-9131-90A54DDF641B")]
-    [InterfaceType(2)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeLibType(4240)]
     [ComImport()]
     public interface __clsDocument
@@ -833,7 +833,7 @@ namespace BralaZo
     }
     
     [Guid("864F8F25-A3A4-4C9F-9C2B-81AB059303D0")]
-    [InterfaceType(2)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeLibType(4240)]
     [ComImport()]
     public interface __clsCustomSetting
@@ -845,7 +845,7 @@ namespace BralaZo
     }
     
     [Guid("5A1A8CC5-08F6-4ECA-BFC8-D509DEEEE09B")]
-    [InterfaceType(2)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeLibType(4240)]
     [ComImport()]
     public interface __clsCustomSettings
@@ -857,7 +857,7 @@ namespace BralaZo
     }
     
     [Guid("21C33A05-521A-465F-86B1-A0B7C1AC5E89")]
-    [InterfaceType(2)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeLibType(4240)]
     [ComImport()]
     public interface __clsDocumentTypes

@@ -10,7 +10,7 @@ namespace BralaZo
     /// interfaces, and ComSourceInterfaces wires __clsNotes as the event source for note-changed
     /// notifications.
     /// </summary>
-    [TypeLibType(2)]
+    [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("E06CEDB6-228B-42C0-8C90-1A745E03D5B8")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComSourceInterfaces("BralaZo.__clsNotes\0\0")]

@@ -9,7 +9,7 @@ namespace BralaZo
     /// COM class for the packing slips of an order; it exposes only the listed interfaces and
     /// raises no events.
     /// </summary>
-    [TypeLibType(2)]
+    [TypeLibType(TypeLibTypeFlags.FCanCreate)]
     [Guid("603D385F-D116-441A-B5A6-AF2325C77B25")]
     [ClassInterface(ClassInterfaceType.None)]
     [ComImport]
@@ -33,11 +33,11 @@ namespace BralaZo
         public virtual extern void Remove([In][Out][MarshalAs(UnmanagedType.Struct)] ref object vntIndexKey);
 
         /// <summary>
-        /// TypeLibFunc(64) hides this member from browsers; DispId -4 makes it the COM enumerator
+        /// TypeLibFuncFlags.FHidden hides this member from browsers; DispId -4 makes it the COM enumerator
         /// that foreach uses.
         /// </summary>
         [MethodImpl(MethodImplOptions.InternalCall)]
-        [TypeLibFunc(64)]
+        [TypeLibFunc(TypeLibFuncFlags.FHidden)]
         [DispId(-4)]
         [return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         public virtual extern IEnumerator GetEnumerator();
