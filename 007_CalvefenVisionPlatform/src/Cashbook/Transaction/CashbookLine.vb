@@ -1523,7 +1523,7 @@ Namespace Cashbook.Transaction
           If .GetBoolean("OffsetsExist") Then
             ' Offsets are read only for debtor and creditor lines that have them. The call uses
             ' Id, Account and TransactionDate, so those must be loaded first.
-            LoadProperty(_OffsetLinesProperty, CashbookLineOffsetList.GetList(Me.Id, Me.Account, CType(If(AccountType = CashbookTransactionLineType.DR, PartyType.Customer, PartyType.Supplier), PartyType), Me.TransactionDate))
+            LoadProperty(_OffsetLinesProperty, CashbookLineOffsetList.GetList(Me.Id, Me.Account, If(AccountType = CashbookTransactionLineType.DR, PartyType.Customer, PartyType.Supplier), Me.TransactionDate))
           End If
         End If
 

@@ -47,7 +47,7 @@ Namespace Cashbook.Transaction
                    (From info As POSClearingWizardInfo In Me _
                     Where info.TypeDescription = temp.TypeDescription _
                     AndAlso info.GeneralLedgerAccount = temp.GeneralLedgerAccount _
-                    AndAlso CInt(info.PaymentType) <> CInt(Core.Enumerations.PayProcessDefaultAccountType.Unknown)).FirstOrDefault
+                    AndAlso info.PaymentType <> Core.Enumerations.PayProcessDefaultAccountType.Unknown).FirstOrDefault
 
                 If entry Is Nothing Then
                     ' Only a new entry uses a reference. With IncrementalReference false, every

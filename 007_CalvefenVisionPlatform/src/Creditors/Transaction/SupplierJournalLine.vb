@@ -249,7 +249,7 @@ Namespace Creditors.Transaction
         Private ReadOnly Property ICashTaxTransactionLine_TaxPostings As IEnumerable(Of IPostTaxTransactionLine) Implements ICashTaxTransactionLine.TaxPostings
             Get
                 Dim postings As New Global.System.Collections.Generic.List(Of IPostTaxTransactionLine)
-                Dim transHeader As ISupplierJournalTransaction = DirectCast(DirectCast(Me.Parent, ISupplierJournalTransactionLineList).RootParent, ISupplierJournalTransaction)
+                Dim transHeader As ISupplierJournalTransaction = DirectCast(Me.Parent, ISupplierJournalTransactionLineList).RootParent
                 For Each line In OffsetLines
                     If line.BaseAmount <> 0 Then
                         postings.Add(TaxPosting.NewCashObject(line.SourceId, _
@@ -950,7 +950,7 @@ Namespace Creditors.Transaction
 
         Public ReadOnly Property IsProcessable() As Boolean Implements IProcessable.IsProcessable
             Get
-                Return DirectCast(DirectCast(Me.Parent, ISupplierJournalTransactionLineList).RootParent, IProcessable).IsProcessable
+                Return DirectCast(Me.Parent, ISupplierJournalTransactionLineList).RootParent.IsProcessable
             End Get
         End Property
 
@@ -959,7 +959,7 @@ Namespace Creditors.Transaction
         ''' </summary>
         Public ReadOnly Property IsProcessed() As Boolean Implements IProcessable.IsProcessed
             Get
-                Return If(Me.Parent Is Nothing, False, DirectCast(DirectCast(Me.Parent, ISupplierJournalTransactionLineList).RootParent, IProcessable).IsProcessed)
+                Return If(Me.Parent Is Nothing, False, DirectCast(Me.Parent, ISupplierJournalTransactionLineList).RootParent.IsProcessed)
             End Get
         End Property
 

@@ -878,13 +878,13 @@ Namespace Debtors.Transaction
 
         ReadOnly Property IsProcessable As Boolean Implements IProcessable.IsProcessable
             Get
-                Return DirectCast(DirectCast(Parent, CustomerOffsetAllocationLineList).RootParent, IProcessable).IsProcessable
+                Return DirectCast(Parent, CustomerOffsetAllocationLineList).RootParent.IsProcessable
             End Get
         End Property
 
         ReadOnly Property IsProcessed As Boolean Implements IProcessable.IsProcessed
             Get
-                If Parent IsNot Nothing Then Return DirectCast(DirectCast(Parent, CustomerOffsetAllocationLineList).RootParent, IProcessable).IsProcessed
+                If Parent IsNot Nothing Then Return DirectCast(Parent, CustomerOffsetAllocationLineList).RootParent.IsProcessed
                 Return False
             End Get
         End Property
