@@ -337,7 +337,7 @@ Namespace BusinessActivity
                 writer.WriteString(dr("TransactionDescription").ToString.Trim)
                 writer.WriteEndElement()
 
-                ' Ticket no.17706 - Entries are not populated as expected in the aue file.
+                ' An opening balance entry carries no name, transaction or source document in the aue file.
                 If Not dr("TransactionDescription").ToString.Equals(OPENING_BALANCE_TEXT) Then
 
                     writer.WriteStartElement("Name")

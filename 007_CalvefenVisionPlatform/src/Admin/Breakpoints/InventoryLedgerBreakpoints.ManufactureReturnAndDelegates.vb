@@ -4,7 +4,7 @@ Imports Calvefen.Vision.Platform.Inventory.Transaction
 
 Namespace Admin.Breakpoints
 
-  ' Part 9: Events relating to Manufacture Return
+  ' Events relating to Manufacture Return
 
   Partial Public Class InventoryLedgerBreakpoints
     Inherits BreakpointModuleBase

@@ -389,7 +389,7 @@ Namespace Debtors.Transaction
                     Try
                         .Lines.RaiseListChangedEvents = False
                         For Each line As ISalesTransactionLine In Transaction.Lines
-                            ' As per bug 058436, Preventing Transactions with zero "Quantity for Invoicing".
+                            ' Preventing Transactions with zero "Quantity for Invoicing".
                             If line.QuantityForOrder <> 0 Then
                                 AddNewInvoiceLine(newInvoice, line, Transaction)
                             End If

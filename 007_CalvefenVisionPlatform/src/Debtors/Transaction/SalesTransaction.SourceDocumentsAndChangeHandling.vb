@@ -178,7 +178,7 @@ Namespace Debtors.Transaction
             ' document.
             If Not template.Customer = 0 Then
                 If OrderCustomer <> template.Customer Then
-                    ' #issue 023646 - raise error if selected template is billed to another customer
+                    ' Raise error if selected template is billed to another customer
                     Throw New ArgumentException("Template customer must be the same as the transaction")
 
                 End If

@@ -1204,7 +1204,7 @@ Namespace JobCosting.Transaction
         Private Shared Function MarkupUpdated(ByVal target As T, ByVal e As RuleArgs) As Boolean
             Select Case target.RuleState
                 Case ValidationRuleState.Normal, ValidationRuleState.All
-                    'bug #5109 the recalculation will fail here if not rounded correctly
+                    'The recalculation will fail here if not rounded correctly
                     target.LoadProperty(_ChargeProperty, ((target.Cost * (1 + (target.Markup / 100)))).Round(target.BaseCurrencyDetails.Decimals))
                     ' The unit charge is replaced only when it no longer reproduces the charge, so
                     ' a unit figure that is already consistent keeps its value. Example: quantity
