@@ -1,279 +1,542 @@
-Imports Calvefen.Vision.Platform.Core.Enumerations
-Imports Calvefen.Vision.Platform.Core
+Imports Csla.Validation
 Imports Csla
-Imports Calvefen.Vision.Platform.Common
+Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
-Imports Calvefen.Vision.Platform.Inventory
-Imports Calvefen.Vision.Platform.Inventory.Transaction
-Imports Calvefen.Vision.Platform.Service
-Imports Calvefen.Vision.Platform.Service.Transaction
-Imports Calvefen.Vision.Platform.Validation
+Imports Calvefen.Vision.Platform.Core.ExtendedProperties
+Imports Calvefen.Vision.Platform.Core.Validation
+Imports Calvefen.Vision.Platform.Extensions
+Imports Calvefen.Vision.Platform.Common
+Imports System.Data.SqlClient
+Imports Calvefen.Vision.Platform.Core.Transaction
+Imports Calvefen.Vision.Platform.Licensing
 
 Namespace Debtors.Transaction
 
+    ''' <summary>
+    ''' Invoice Line
+    ''' </summary>
     <Serializable()> _
-    Public NotInheritable Class IRSalesInvoiceLine
-        Inherits SalesInvoiceLine
-        Implements IProductDetail
+    Public MustInherit Class SalesInvoiceLine
+        Inherits SalesLine(Of SalesInvoiceLine)
 
-#Region " Business Properties and Methods "
+#Region "Members"
 
-        Public ReadOnly Property ProductDetails() As ProductDetailInfo Implements IProductDetail.ProductDetails
-            Get
-                ' Detail objects come from the shared cache, keyed by the line's current Account.
-                Return DetailInfoCache.GetCache().GetObject(Of ProductDetailInfo)(Me.Account)
-            End Get
-        End Property
-
-        Public ReadOnly Property LocationDetails() As LocationDetailInfo
-            Get
-                Return DetailInfoCache.GetCache().GetObject(Of LocationDetailInfo)(Me.Location)
-            End Get
-        End Property
-
-        Public ReadOnly Property UnitOfMeasureDetails() As UnitOfMeasureDetailInfo
-            Get
-                Return DetailInfoCache.GetCache().GetObject(Of UnitOfMeasureDetailInfo)(Me.UnitOfMeasure)
-            End Get
-        End Property
-
-        Public Overrides ReadOnly Property UnitOfMeasureFactor() As Decimal
-            Get
-                ' The factor comes from the current product's unit list, so it follows any change
-                ' to Account.
-                Return Me.ProductDetails.ProductUnitOfMeasures.GetProductUnitOfMeasureFactor(Me.UnitOfMeasure)
-            End Get
-        End Property
-
-        Protected Overrides ReadOnly Property AllowNegativeLines() As Boolean
-            Get
-                ' Stock lines may carry negative values.
-                Return True
-            End Get
-        End Property
-
-        Public Overrides ReadOnly Property ExtendedDescription As String
-            Get
-                Return Me.ProductDetails.ExtendedDescription
-            End Get
-        End Property
-
-        Protected Overrides Sub AddBusinessRules()
-            MyBase.AddBusinessRules()
-
-            ' At priority 1 this runs after ValidSaleProduct, which has the default priority. CSLA
-            ' skips it once a lower-priority rule on Account is broken.
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf UpdateProductRelatedProperties, _AccountProperty, 1)
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf CommonRules.ValidSaleProduct, _AccountProperty)
-
-            ' Priority 5 places the stop check after every lower-priority rule on the order
-            ' quantity.
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf CheckStopSalesOrder, _QuantityOrderProperty, 5)
-
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf ValidateLocation, _LocationProperty)
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf ValidateUOM, _UnitOfMeasureProperty)
-
-            ' Changing the product re-runs the location and unit checks, because both depend on
-            ' the product.
-            ValidationRules.AddDependentProperty(_AccountProperty, _LocationProperty)
-            ValidationRules.AddDependentProperty(_AccountProperty, _UnitOfMeasureProperty)
-
-            ' Unit cost is recalculated whenever a quantity or a charge changes.
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf UpdateUnitCost, _QuantityInvoiceProperty, 1)
-            ' For the delivered quantity, this runs at priority 2, after that property's
-            ' priority-1 rules.
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf UpdateUnitCost, _QuantityDeliverProperty, 2)
-
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf UpdateUnitCost, _UnitChargeExclusiveProperty, 1)
-            ValidationRules.AddRule(Of IRSalesInvoiceLine)(AddressOf UpdateUnitCost, _UnitChargeInclusiveProperty, 1)
-        End Sub
+        Protected Shared ReadOnly _HistoricalQuantityDeliveredProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(GetType(SalesInvoiceLine), New PropertyInfo(Of Decimal)("HistoricalQuantityDelivered"))
+        Protected Shared ReadOnly _DeliveredCostProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(GetType(SalesInvoiceLine), New PropertyInfo(Of Decimal)("DeliveredCost"))
 
 #End Region
 
-#Region " Factory Methods "
+#Region "Properties"
 
-        Protected Sub New()
-            'require use of factory method
-        End Sub
-
-        Protected Friend Shared Function GetObject(ByVal edr As ExtendedSafeDataReader, ByVal currencyDetails As CurrencyDetailInfo) As IRSalesInvoiceLine
-            Return DataPortal.FetchChild(Of IRSalesInvoiceLine)(edr, SalesLineType.IR, currencyDetails)
-        End Function
-
-        Protected Friend Shared Function NewObject() As IRSalesInvoiceLine
-            Return DataPortal.CreateChild(Of IRSalesInvoiceLine)()
-        End Function
-
-        Protected Friend Shared Function NewObject(ByVal source As ISalesTransactionLine) As IRSalesInvoiceLine
-            Return DataPortal.CreateChild(Of IRSalesInvoiceLine)(source)
-        End Function
-
-        Private Overloads Sub Child_Create()
-
-            LoadProperty(_AccountTypeProperty, SalesLineType.IR)
-
-            MyBase.Child_Create()
-
-        End Sub
-
-        Private Overloads Sub Child_Create(source As ISalesTransactionLine)
-
-            ' The line type is loaded before the base create so that the base code sees this line
-            ' as IR.
-            LoadProperty(_AccountTypeProperty, SalesLineType.IR)
-            LoadProperty(_QuantityInvoiceProperty, source.QuantityInvoice)
-            LoadProperty(_QuantityDeliverProperty, source.QuantityDeliver)
-            LoadProperty(_QuantityOrderProperty, source.QuantityOrder)
-
-            ' Only product sources carry a meaningful account, location, unit of measure and tax
-            ' code. For other sources, only the quantities are copied.
-            If TypeOf source Is IProductDetail Then
-                LoadProperty(_AccountProperty, source.Account)
-                LoadProperty(_DescriptionProperty, source.Description)
-                LoadProperty(_LocationProperty, source.Location)
-                LoadProperty(_UnitOfMeasureProperty, source.UnitOfMeasure)
-                LoadProperty(_TaxCodeProperty, source.TaxCode)
-            End If
-
-            MyBase.Child_Create(source)
-
-        End Sub
-
-        Private Overloads Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal AccountType As SalesLineType, ByVal currencyDetails As CurrencyDetailInfo)
-            Me.OnFetch(edr, AccountType, currencyDetails)
-        End Sub
-
-        Private Overloads Sub Child_Insert(ByVal parent As SalesInvoice, ByVal isPosted As Boolean)
-            Me.OnInsertUpdate(parent, isPosted)
-        End Sub
-
-        Private Overloads Sub Child_Update(ByVal parent As SalesInvoice, ByVal isPosted As Boolean)
-            Me.OnInsertUpdate(parent, isPosted)
-        End Sub
-
-        Private Overloads Sub Child_DeleteSelf(ByVal parent As SalesInvoice, ByVal isPosted As Boolean)
-            Me.OnDeleteSelf(parent)
-        End Sub
-
-#End Region
-
-    End Class
-
-    <Serializable()>
-    Public NotInheritable Class SBSalesInvoiceLine
-        Inherits SalesInvoiceLine
-        Implements IMeterBillingDetail
-
-#Region " Business Properties and Methods "
-
-        Public ReadOnly Property ServiceItemDetails() As ServiceItemDetailInfo
-            Get
-                ' This is keyed by Account2, not Account. Account holds the meter billing line.
-                Return DetailInfoCache.GetCache().GetObject(Of ServiceItemDetailInfo)(Me.Account2)
-            End Get
-        End Property
-
-        Public ReadOnly Property MeterBillingDetails() As MeterBillingLineDetailInfo Implements IMeterBillingDetail.MeterBillingDetails
-            Get
-                Return DetailInfoCache.GetCache().GetObject(Of MeterBillingLineDetailInfo)(Me.Account)
-            End Get
-        End Property
-
-        Protected Overrides Sub RefreshCharge()
-            If Me.MeterBillingDetails.IsValid Then
-                ' The meter's charge is converted with the buy rate of the customer group's
-                ' currency, e.g. 100 × 1.5 = 150. When the meter billing details are not valid,
-                ' the current charge is kept.
-                Me.ChargeExclusive = (Me.MeterBillingDetails.ActualCharge * Me.CustomerDetails.Group.Currency.BuyRate)
-            End If
-        End Sub
+#Region "Core"
 
         ''' <summary>
-        '''   Location and unit of measure are read-only on this line.</summary>
-        ''' <param name="propertyName">The Property to check.</param>
-        ''' <returns>True if editible, false if ReadOnly.</returns>
-        Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
-            Select Case propertyName
-                ' LoadProperty still sets these in code. Only user writes are refused.
-                Case SalesLine(Of SalesInvoiceLine)._LocationProperty.Name,
-                    SalesLine(Of SalesInvoiceLine)._UnitOfMeasureProperty.Name
-                    Return False
-                Case Else
-                    Return MyBase.CanWriteProperty(propertyName)
-            End Select
-        End Function
+        ''' Quantity maps to the invoiced quantity, so anything in the base class that uses Quantity
+        ''' works on what is invoiced.
+        ''' </summary>
+        Public Overrides Property Quantity() As Decimal
+            Get
+                Return QuantityInvoice
+            End Get
+            Set(ByVal value As Decimal)
+                QuantityInvoice = value
+            End Set
+        End Property
 
-        Protected Overrides Sub AddBusinessRules()
-            MyBase.AddBusinessRules()
+#End Region
 
-            ValidationRules.AddRule(Of SBSalesInvoiceLine)(AddressOf ValidateServiceItem, _Account2Property)
-            ValidationRules.AddRule(Of SBSalesInvoiceLine)(AddressOf ValidateMeterBilling, _AccountProperty, 2)
-            ' At priority 1, the meter billing properties are refreshed before
-            ' ValidateMeterBilling runs at priority 2.
-            ValidationRules.AddRule(Of SBSalesInvoiceLine)(AddressOf UpdateMeterBillingRelatedProperties, _AccountProperty, 1)
+#Region "Read Only"
+
+        Protected ReadOnly Property HistoricalQuantityDelivered() As Decimal
+            Get
+                Return GetProperty(_HistoricalQuantityDeliveredProperty)
+            End Get
+        End Property
+
+        Public ReadOnly Property DeliveredCost() As Decimal
+            Get
+                Return GetProperty(_DeliveredCostProperty)
+            End Get
+        End Property
+
+        Friend ReadOnly Property BaseDeliveredCost() As Decimal
+            Get
+                ' Delivered cost is held in the document currency; dividing by the exchange rate
+                ' gives the base amount. For example, 110 at a rate of 1.1 gives 100. Decimal
+                ' division by a zero rate throws.
+                Return Decimal.Round(Me.DeliveredCost / Me.ExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
+            End Get
+        End Property
+
+#End Region
+
+#End Region
+
+#Region "Business Methods"
+
+        Protected Overrides Sub PropertyHasChanged(ByVal propertyName As String)
+            MyBase.PropertyHasChanged(propertyName)
+
+            If propertyName.Equals(_QuantityDeliverProperty.Name) OrElse _
+                propertyName.Equals(_QuantityInvoiceProperty.Name) Then
+                UpdateQuantities(propertyName)
+            End If
+        End Sub
+
+        Private Sub UpdateQuantities(ByVal PropertyName As String)
+
+            ' Quantities are only kept in line while the root transaction is unprocessed. Once it
+            ' is processed, the stored quantities are left as loaded.
+            If Parent Is Nothing OrElse Not DirectCast(Me.Parent, ISalesTransactionLineList).RootParent.IsProcessed Then
+                With DirectCast(DirectCast(Me.Parent, ISalesTransactionLineList).RootParent.TransactionLines, SalesInvoiceLineList)
+                    ' List change events are switched off while several quantities are set in
+                    ' turn, so the list raises no notice for each step.
+                    Dim RaiseEvents As Boolean = .RaiseListChangedEvents
+                    .RaiseListChangedEvents = False
+                    Try
+                        If PropertyName = _QuantityInvoiceProperty.Name Then
+                            ' A non-zero SourceOrderLineId converts to True. For a line linked to
+                            ' an order, only the part of the running invoiced total that exceeds
+                            ' what was already delivered is delivered. With 2 net invoiced, 5
+                            ' invoiced now and 4 net delivered, 7 > 4 gives a delivery of 2 + 5 -
+                            ' 4 = 3. With 8 net delivered the delivery is 0.
+                            If SourceOrderLineId Then
+                                QuantityDeliver = If(Math.Abs(QuantityNetInvoiced) + Math.Abs(QuantityInvoice) > Math.Abs(QuantityNetDelivered), QuantityNetInvoiced + QuantityInvoice - QuantityNetDelivered, 0)
+                            ElseIf SourceOrderLineId = 0 Then
+                                QuantityDeliver = QuantityInvoice
+                            End If
+                        End If
+                        ' The order quantity is raised to whichever of deliver and invoice has the
+                        ' larger magnitude, keeping its sign. This happens always for lines
+                        ' without an order line, and for lines without a source line whose order
+                        ' is smaller than both. Deliver 3 and invoice 5 gives an order of 5.
+                        If ((Not SourceLineId > 0 AndAlso (Math.Abs(QuantityOrder) < Math.Abs(QuantityDeliver) AndAlso Math.Abs(QuantityOrder) < Math.Abs(QuantityInvoice))) OrElse
+                            SourceOrderLineId = 0) Then
+
+                            QuantityOrder = If(Math.Abs(QuantityDeliver) > Math.Abs(QuantityInvoice), QuantityDeliver, QuantityInvoice)
+
+                        End If
+
+                        ' Licensing and customer stops are applied after the derivation above, so
+                        ' they override it. They only act when the invoice quantity itself
+                        ' changed.
+                        If PropertyName = _QuantityInvoiceProperty.Name Then
+                            If Not LicenseRights.ModuleRights.HasSalesDeliveries Then
+                                QuantityDeliver = QuantityInvoice
+                            ElseIf Parent IsNot Nothing AndAlso DirectCast(Me.Parent, ISalesTransactionLineList).RootParent.OrderCustomerDetails.StopDeliveries Then
+                                QuantityDeliver = 0
+                            End If
+                            If Not LicenseRights.ModuleRights.HasSalesOrders Then
+                                QuantityOrder = QuantityInvoice
+                                CheckRules(DirectCast(_QuantityOrderProperty, Csla.Core.IPropertyInfo))
+                            ElseIf Parent IsNot Nothing AndAlso Not SourceOrderLineId > 0 AndAlso DirectCast(Me.Parent, ISalesTransactionLineList).RootParent.OrderCustomerDetails.StopOrders Then
+                                QuantityOrder = 0
+                            End If
+                        End If
+
+                    Finally
+                        ' The earlier setting is restored, not forced back on, so an outer caller
+                        ' that had already switched events off keeps them off. This sits in
+                        ' Finally so an exception cannot leave the list silenced.
+                        .RaiseListChangedEvents = RaiseEvents
+                    End Try
+                End With
+
+            End If
+
+
+        End Sub
+
+        Protected Overridable Sub OnBeforeInsertUpdate(ByVal IsPosted As Boolean)
+        End Sub
+
+        Protected Overridable Sub OnAfterInsertUpdate(ByVal IsPosted As Boolean)
         End Sub
 
 #End Region
 
-#Region " Factory Methods "
+#Region "Enable/Disable Property Functions"
+
+        Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
+            ' Credit, return, back order and allocated quantities are never editable on an invoice
+            ' line.
+            If propertyName.Equals(_QuantityCreditProperty.Name) OrElse _
+                propertyName.Equals(_QuantityReturnProperty.Name) OrElse _
+                propertyName.Equals(_QuantityBackOrderProperty.Name) OrElse _
+                propertyName.Equals(_QuantityAllocatedProperty.Name) Then
+                Return False
+            End If
+            ' Once a line is linked to an order line, its account type and account are locked.
+            If Not SourceOrderLineId = 0 AndAlso (propertyName.Equals(_AccountTypeProperty.Name) OrElse propertyName.Equals(_AccountProperty.Name)) Then
+                Return False
+            End If
+
+            ' Lines drawn from a sales delivery lock every property whose name contains
+            ' "Quantity", but only while attached to a list.
+            If SourceDocumentType = "SalesDelivery" AndAlso propertyName.Contains("Quantity") AndAlso Me.Parent IsNot Nothing Then
+                Return False
+            End If
+
+            Return MyBase.CanWriteProperty(propertyName)
+        End Function
+
+#End Region
+
+#Region "Business Rules"
+
+        Protected Overrides Sub AddBusinessRules()
+            MyBase.AddBusinessRules()
+
+            'Calculations
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf QuantityChanged, _QuantityInvoiceProperty, -1)
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf CalculateTax, _QuantityInvoiceProperty, 1)
+
+            'Dependent upon the processing
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf QuantityOrderRequired, _QuantityOrderProperty, 1)
+
+            'Invoicing
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityInvoiced, _QuantityInvoiceProperty, 1)
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityDelivered, _QuantityDeliverProperty, 1)
+
+            'Ordering
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityOrdered, _QuantityOrderProperty, 1)
+            ' On QuantityOrder the rules run in priority order: the order check first, then the
+            ' invoiced and delivered cross-checks, then licensing and stops.
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityInvoiced, _QuantityOrderProperty, 2)
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityDelivered, _QuantityOrderProperty, 2)
+
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityOrderBasedOnLicensingAndStops, _QuantityOrderProperty, 3)
+            ValidationRules.AddRule(Of SalesInvoiceLine)(AddressOf ValidateQuantityDeliverBasedOnLicensingAndStops, _QuantityDeliverProperty, 3)
+
+            ' A change to QuantityOrder also re-runs the rules on QuantityDeliver and
+            ' QuantityInvoice, because their checks compare against the order.
+            ValidationRules.AddDependentProperty(_QuantityOrderProperty, _QuantityDeliverProperty)
+            ValidationRules.AddDependentProperty(_QuantityOrderProperty, _QuantityInvoiceProperty)
+            ' WarningTotal is rechecked whenever the invoice quantity changes.
+            ValidationRules.AddDependentProperty(_QuantityInvoiceProperty.Name, "WarningTotal")
+        End Sub
+
+        Private Shared Function ValidateQuantityOrderBasedOnLicensingAndStops(target As SalesInvoiceLine, e As RuleArgs) As Boolean
+
+            If target.Parent IsNot Nothing AndAlso (DirectCast(target.Parent, ISalesTransactionLineList).RootParent.IsProcessed OrElse target.RootParent.AutoGeneratedTransaction) Then Return True
+
+            With target
+
+                If .QuantityOrder <> .QuantityInvoice AndAlso Not LicenseRights.ModuleRights.HasSalesOrders Then
+                    e.Description = "Quantity order must be the same as quantity invoice as there is no licensing for sales orders."
+                    Return False
+                End If
+
+                ' A new line with a non-zero order fails while the customer has stop orders. Only
+                ' removing the line or zeroing the order clears it.
+                If .QuantityOrder <> 0 AndAlso
+                  Not .Parent Is Nothing AndAlso
+                  (Not .SourceOrderLineId > 0) AndAlso
+                  DirectCast(.Parent, ISalesTransactionLineList).RootParent.OrderCustomerDetails.StopOrders Then
+                    e.Description = "This is a new line and stop orders is turned on, so the line is invalid and needs to be removed."
+                    Return False
+                End If
+
+                Return True
+            End With
+
+        End Function
+
+        Private Shared Function ValidateQuantityDeliverBasedOnLicensingAndStops(target As SalesInvoiceLine, e As RuleArgs) As Boolean
+
+            If target.Parent IsNot Nothing AndAlso DirectCast(target.Parent, ISalesTransactionLineList).RootParent.IsProcessed Then Return True
+
+            With target
+
+                If .QuantityDeliver <> .QuantityInvoice AndAlso Not LicenseRights.ModuleRights.HasSalesDeliveries Then
+                    e.Description = "Quantity deliver must be the same as quantity invoice as there is no licensing for sales deliveries."
+                    Return False
+                End If
+
+                ' This check reads DeliveryCustomerDetails. UpdateQuantities reads
+                ' OrderCustomerDetails when zeroing the delivery.
+                If .QuantityDeliver <> 0 AndAlso
+                   Not .Parent Is Nothing AndAlso
+                   DirectCast(.Parent, ISalesTransactionLineList).RootParent.DeliveryCustomerDetails.StopDeliveries Then
+                    e.Description = "Quantity deliver must be zero because stop deliveries is turned on."
+                    Return False
+                End If
+
+                Return True
+            End With
+
+        End Function
+
+#End Region
+
+#Region "Constructors"
 
         Protected Sub New()
-            'require use of factory method
         End Sub
 
-        Protected Friend Shared Function GetObject(ByVal edr As ExtendedSafeDataReader, ByVal currencyDetails As CurrencyDetailInfo) As SBSalesInvoiceLine
-            Return DataPortal.FetchChild(Of SBSalesInvoiceLine)(edr, SalesLineType.SB, currencyDetails)
-        End Function
+#End Region
 
-        Protected Friend Shared Function NewObject() As SBSalesInvoiceLine
-            Return DataPortal.CreateChild(Of SBSalesInvoiceLine)()
-        End Function
+#Region "Factory Methods"
 
-        Protected Friend Shared Function NewObject(ByVal source As ISalesTransactionLine) As SBSalesInvoiceLine
-            Return DataPortal.CreateChild(Of SBSalesInvoiceLine)(source)
-        End Function
-
-        Private Overloads Sub Child_Create()
-
-            ' The line type is loaded before the base create so that the base code sees this line
-            ' as SB.
-            LoadProperty(_AccountTypeProperty, SalesLineType.SB)
-
+        ''' <summary>
+        ''' LoadProperty sets the defaults without running rules or PropertyHasChanged. A new line
+        ''' therefore starts with order, deliver and invoice all at 1 and already consistent. The
+        ''' base Child_Create runs after these defaults are loaded.
+        ''' </summary>
+        Protected Overloads Sub Child_Create()
+            LoadProperty(_IdProperty, GetNextId())
+            LoadProperty(_QuantityInvoiceProperty, Decimal.One)
+            LoadProperty(_QuantityDeliverProperty, Decimal.One)
+            LoadProperty(_QuantityOrderProperty, Decimal.One)
+            LoadProperty(_DeliveryDateProperty, UserDefaultManager.GetManager().CM.SystemDate)
+            ' An Id of 0 asks for the extended property list of a line not yet saved.
+            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(SalesInvoiceLine).Name, 0))
             MyBase.Child_Create()
+        End Sub
+
+        Protected Sub OnFetch(ByVal edr As Data.ExtendedSafeDataReader, ByVal AccountType As Enumerations.SalesLineType, ByVal currencyDetails As CurrencyDetailInfo)
+
+            With edr
+                LoadProperty(_IdProperty, .GetInteger("SalesInvoiceLineId"))
+                LoadProperty(_AccountTypeProperty, AccountType)
+                Select Case AccountType
+                    Case Enumerations.SalesLineType.GL
+                        LoadProperty(_AccountProperty, .GetInteger("AccountId"))
+                    Case Enumerations.SalesLineType.IC, Enumerations.SalesLineType.IR
+                        LoadProperty(_AccountProperty, .GetInteger("ProductId"))
+                        LoadProperty(_LocationProperty, .GetInteger("LocationId"))
+                        LoadProperty(_AssemblyProperty, .GetInteger("AssemblyId"))
+                        LoadProperty(_UnitOfMeasureProperty, .GetInteger("UnitOfMeasureId"))
+                        LoadProperty(_PricingMethodProperty, .GetEnum(Of Enumerations.PricingMethod)("PricingMethodId"))
+                        LoadProperty(_BaseQuantityManufactureProperty, .GetDecimal("BaseQuantityManufacture"))
+                    Case Enumerations.SalesLineType.JC
+                        LoadProperty(_AccountProperty, .GetInteger("JobId"))
+                    Case Enumerations.SalesLineType.SV
+                        LoadProperty(_AccountProperty, .GetInteger("ServiceRequestId"))
+                    Case Enumerations.SalesLineType.SP
+                        LoadProperty(_AccountProperty, .GetInteger("StructuredProductId"))
+                        LoadProperty(_Account2Property, .GetInteger("ProductId"))
+                        LoadProperty(_LocationProperty, .GetInteger("LocationId"))
+                        LoadProperty(_AssemblyProperty, .GetInteger("AssemblyId"))
+                        LoadProperty(_UnitOfMeasureProperty, .GetInteger("UnitOfMeasureId"))
+                        LoadProperty(_PricingMethodProperty, .GetEnum(Of Enumerations.PricingMethod)("PricingMethodId"))
+                        LoadProperty(_BaseQuantityManufactureProperty, .GetDecimal("BaseQuantityManufacture"))
+                    Case Enumerations.SalesLineType.SB
+                        LoadProperty(_AccountProperty, .GetInteger("MeterBillingLineId"))
+                    Case Enumerations.SalesLineType.DP
+                        LoadProperty(_AccountProperty, .GetInteger("DepositAccountId"))
+                End Select
+                
+                LoadProperty(_BaseUnitCostProperty, .GetDecimal("UnitCost"))
+                LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))
+                LoadProperty(_SourceDocumentTypeProperty, .GetString("SourceDocumentType"))
+                LoadProperty(_SourceDocumentNumberProperty, .GetString("SourceDocumentNumber"))
+                LoadProperty(_SourceLineIdProperty, .GetInteger("SourceLineId"))
+                LoadProperty(_SourceOrderIdProperty, .GetInteger("SourceOrderId"))
+                LoadProperty(_SourceOrderLineIdProperty, .GetInteger("SourceOrderLineId"))
+                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                LoadProperty(_AnalysisCodeProperty, .GetInteger("AnalysisCodeId"))
+                LoadProperty(_SalesRepresentativeProperty, .GetInteger("SalesRepresentativeId"))
+                LoadProperty(_ProjectProperty, .GetInteger("ProjectId"))
+                LoadProperty(_QuantityOrderProperty, .GetDecimal("QuantityOrder"))
+                LoadProperty(_QuantityAllocatedProperty, .GetDecimal("QuantityAllocated"))
+                LoadProperty(_QuantityDeliverProperty, .GetDecimal("QuantityDeliver"))
+                LoadProperty(_QuantityInvoiceProperty, .GetDecimal("QuantityInvoice"))
+                LoadProperty(_ChargeExclusiveProperty, .GetDecimal("ForeignCharge"))
+                LoadProperty(_ChargeInclusiveProperty, .GetDecimal("ForeignChargeIncl"))
+                LoadProperty(_UnitChargeExclusiveProperty, .GetDecimal("ForeignUnitCharge"))
+                LoadProperty(_UnitChargeInclusiveProperty, .GetDecimal("ForeignUnitChargeIncl"))
+                LoadProperty(_DiscountPercentageProperty, Decimal.Round(.GetDecimal("DiscountPercentage"), 2, MidpointRounding.AwayFromZero))
+                LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))
+                LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
+                LoadProperty(_BaseTaxProperty, .GetDecimal("Tax"))
+                LoadProperty(_NotesProperty, .GetString("Notes"))
+                LoadProperty(_PriorityProperty, .GetBoolean("Priority"))
+                LoadProperty(_DeliveryDateProperty, .GetDateTime("DeliveryDate"))
+
+                LoadProperty(_QuantityOrderedProperty, .GetDecimal("QuantityOrdered"))
+                LoadProperty(_QuantityCreditedProperty, .GetDecimal("QuantityCredited"))
+                LoadProperty(_QuantityInvoicedProperty, .GetDecimal("QuantityInvoiced"))
+
+                LoadProperty(_QuantityDeliveredProperty, .GetDecimal("QuantityDelivered"))
+                LoadProperty(_QuantityReturnedProperty, .GetDecimal("QuantityReturned"))
+                LoadProperty(_QuantityPackedProperty, .GetDecimal("QuantityPacked"))
+                LoadProperty(_QuantityPickingProperty, .GetDecimal("QuantityPicking"))
+
+                ' The stored unit cost is per unit of measure; dividing by the factor gives the
+                ' base unit cost. A cost of 24 with a factor of 12 loads as 2, and saving
+                ' multiplies it back to 24.
+                LoadProperty(_BaseUnitCostProperty, .GetDecimal("UnitCost").SafeDivide(.GetDecimal("UnitOfMeasureFactor")))
+                ' The stored line charge wins over the stored unit charge. When unit × quantity,
+                ' rounded to the currency's decimals, does not equal the charge, the unit charge
+                ' is rederived from it. A charge of 10.00 on 3 units with a unit of 3.33 gives
+                ' 9.99, so the unit becomes 10.00 / 3. A zero quantity keeps the stored unit. This
+                ' must follow the loads of the quantities and charges above.
+                LoadProperty(_UnitChargeExclusiveProperty, If(Me.Quantity = 0 OrElse Decimal.Round(Me.UnitChargeExclusive * Me.Quantity, currencyDetails.Decimals, MidpointRounding.AwayFromZero) = Me.ChargeExclusive,
+                                                      Me.UnitChargeExclusive, Me.ChargeExclusive.SafeDivide(Me.Quantity)))
+                LoadProperty(_UnitChargeInclusiveProperty, If(Me.Quantity = 0 OrElse Decimal.Round(Me.UnitChargeInclusive * Me.Quantity, currencyDetails.Decimals, MidpointRounding.AwayFromZero) = Me.ChargeInclusive,
+                                                      Me.UnitChargeInclusive, Me.ChargeInclusive.SafeDivide(Me.Quantity)))
+            End With
+
+            ' Extended properties are fetched by Id, so this must come after Id is loaded.
+            LoadProperty(_ExtendedPropertiesProperty, ExtendedPropertyList.GetList(GetType(SalesInvoiceLine).Name, Me.Id))
 
         End Sub
 
-        Private Overloads Sub Child_Create(source As ISalesTransactionLine)
+        Protected Sub OnInsertUpdate(ByVal parent As SalesInvoice, ByVal IsPosted As Boolean)
+            ' A line with no account is neither saved nor are its children, and the before and
+            ' after hooks do not run for it.
+            If Not Account = 0 Then
+                Using OCM = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
-            LoadProperty(_AccountTypeProperty, SalesLineType.SB)
-            ' Quantities are always 1, whatever the source line holds. The source's account,
-            ' location and unit are not copied either.
-            LoadProperty(_QuantityInvoiceProperty, 1D)
-            LoadProperty(_QuantityDeliverProperty, 1D)
-            LoadProperty(_QuantityOrderProperty, 1D)
+                    OnBeforeInsertUpdate(IsPosted)
 
-            MyBase.Child_Create(source)
+                    Using co As SqlCommand = OCM.Connection.CreateCommand
+                        co.CommandType = CommandType.StoredProcedure
+                        co.CommandText = "[dr].[mergeSalesInvoiceLine]"
+                        With co.Parameters
+                            Dim lineId As SqlClient.SqlParameter = .AddWithValue("@SalesInvoiceLineId", Id)
+                            ' For a new line the procedure returns the saved Id through this
+                            ' parameter.
+                            lineId.Direction = ParameterDirection.InputOutput
+                            .AddWithValue("@SalesInvoiceId", parent.Id)
+                            Select Case AccountType
+                                Case Enumerations.SalesLineType.GL
+                                    .AddWithValue("@AccountId", Account)
+                                Case Enumerations.SalesLineType.IC
+                                    .AddWithValue("@ProductId", Account)
+                                    .AddWithValue("@AssemblyId", Assembly)
+                                    ' BaseQuantityManufacture is only sent for unposted saves.
+                                    If Not IsPosted Then
+                                        .AddWithValue("@BaseQuantityManufacture", BaseQuantityManufacture)
+                                    End If
+                                Case Enumerations.SalesLineType.JC
+                                    .AddWithValue("@JobId", Account)
+                                Case Enumerations.SalesLineType.SV
+                                    .AddWithValue("@ServiceRequestId", Account)
+                                Case Enumerations.SalesLineType.IR
+                                    .AddWithValue("@ProductId", Account) 'IR now saves straight to IMProduct, so for invoicing we are previewing the account.
+                                Case Enumerations.SalesLineType.SP
+                                    .AddWithValue("@StructuredProductId", Account)
+                                    .AddWithValue("@ProductId", Account2)
+                                    .AddWithValue("@AssemblyId", Assembly)
+                                    If Not IsPosted Then
+                                        .AddWithValue("@BaseQuantityManufacture", BaseQuantityManufacture)
+                                    End If
+                                Case Enumerations.SalesLineType.SB
+                                    .AddWithValue("@MeterBillingLineId", Account)
+                            End Select
+                            .AddWithValue("@SalesLineTypeId", Convert.ToInt32(AccountType))
+                            .AddWithValue("@LineNo", LineNo)
+                            .AddWithValue("@SourceDocumentId", SourceDocumentId)
+                            .AddWithValue("@SourceDocumentType", SourceDocumentType)
+                            .AddWithValue("@SourceDocumentNumber", SourceDocumentNumber)
+                            .AddWithValue("@SourceLineId", SourceLineId)
+                            .AddWithValue("@SourceOrderId", SourceOrderId)
+                            ' An unposted line with no order line sends NULL rather than 0.
+                            .AddWithValue("@SourceOrderLineId", IIf(IsPosted Or SourceOrderLineId <> 0, SourceOrderLineId, DBNull.Value))
+                            .AddWithValue("@Description", Description)
+                            .AddWithValue("@AnalysisCodeId", AnalysisCode)
+                            .AddWithValue("@SalesRepresentativeId", SalesRepresentative)
+                            .AddWithValue("@ProjectId", Project)
+                            .AddWithValue("@LocationId", Location)
+                            .AddWithValue("@PricingMethodId", PricingMethod)
+                            .AddWithValue("@UnitOfMeasureId", UnitOfMeasure)
+                            .AddWithValue("@UnitOfMeasureFactor", UnitOfMeasureFactor)
+                            .AddWithValue("@QuantityOrder", QuantityOrder)
+                            .AddWithValue("@QuantityDeliver", QuantityDeliver)
+                            .AddWithValue("@QuantityInvoice", QuantityInvoice)
+                            ' Delivered and invoiced costs are only sent when posting; otherwise
+                            ' zero is sent.
+                            .AddWithValue("@QuantityDelivered", If(IsPosted, HistoricalQuantityDelivered, Decimal.Zero))
+                            .AddWithValue("@InvoicedCost", If(IsPosted, BaseCost, Decimal.Zero))
+                            .AddWithValue("@DeliveredCost", If(IsPosted AndAlso TypeOf Me Is ICSalesInvoiceLine, BaseDeliveredCost, 0))
+                            ' The unit cost is sent back per unit of measure, either when posting
+                            ' or when an inventory product allows unit cost editing; otherwise
+                            ' NULL is sent.
+                            .AddWithValue("@UnitCost", IIf(IsPosted OrElse TryCast(Me, ICSalesInvoiceLine)?.ProductDetails.AllowUnitCostEdit, BaseUnitCost * UnitOfMeasureFactor, DBNull.Value))
+                            ' The unprefixed charge, tax and total parameters take base currency
+                            ' amounts. The Foreign ones take document currency amounts.
+                            .AddWithValue("@UnitCharge", BaseUnitChargeExclusive)
+                            .AddWithValue("@UnitChargeIncl", BaseUnitChargeInclusive)
+                            .AddWithValue("@Charge", BaseChargeExclusive)
+                            .AddWithValue("@ChargeIncl", BaseChargeInclusive)
+                            .AddWithValue("@DiscountPercentage", DiscountPercentage)
+                            .AddWithValue("@Discount", BaseDiscount)
+                            .AddWithValue("@TaxCodeId", TaxCode)
+                            .AddWithValue("@Tax", BaseTax)
+                            .AddWithValue("@DeliveryDate", DeliveryDate)
+                            .AddWithValue("@Total", BaseTotal)
+                            .AddWithValue("@ForeignInvoicedCost", If(IsPosted, Cost, Decimal.Zero))
+                            .AddWithValue("@ForeignDeliveredCost", If(IsPosted AndAlso TypeOf Me Is ICSalesInvoiceLine, DeliveredCost, 0))
+                            .AddWithValue("@ForeignUnitCost", IIf(IsPosted, UnitCost, DBNull.Value)) 'voucher
+                            .AddWithValue("@ForeignUnitCharge", UnitChargeExclusive)
+                            .AddWithValue("@ForeignUnitChargeIncl", UnitChargeInclusive)
+                            .AddWithValue("@ForeignCharge", ChargeExclusive)
+                            .AddWithValue("@ForeignChargeIncl", ChargeInclusive)
+                            .AddWithValue("@ForeignDiscount", Discount)
+                            .AddWithValue("@ForeignTax", Tax)
+                            .AddWithValue("@ForeignTotal", Total)
+                            .AddWithValue("@Notes", Notes)
+                            .AddWithValue("@Priority", Priority)
 
+                            ' The sourced-from parameters are only added when SourcedFrom is set.
+                            If Not SourcedFrom Is Nothing Then
+                                .AddWithValue("@SourceFromLocationId", SourcedFrom.SourceFromLocation)
+                                .AddWithValue("@SourceFromQuantity", SourcedFrom.SourceFromQuantity)
+                                .AddWithValue("@SourceFromProductChoiceId", SourcedFrom.MethodChoice)
+                            End If
+
+                            .AddWithValue("@ApplicationKey", "Vision453609U")
+                            co.ExecuteNonQuery()
+                            If Me.IsNew Then
+                                ' Materials are remapped from the temporary Id before Id is
+                                ' replaced, because UpdateLineId needs the old value to find them.
+                                parent.Materials.UpdateLineId(Me.Id, Convert.ToInt32(lineId.Value))
+                                LoadProperty(_IdProperty, Convert.ToInt32(lineId.Value))
+                            End If
+                        End With
+
+                        ' A posted save updates only the extended properties. An unposted save
+                        ' updates every child.
+                        If IsPosted Then
+                            DataPortal.UpdateChild(ExtendedProperties, Me, IsPosted)
+                        Else
+                            FieldManager.UpdateChildren(Me, IsPosted)
+                        End If
+                    End Using
+
+                    OnAfterInsertUpdate(IsPosted)
+
+                End Using
+            End If
         End Sub
 
-        Private Overloads Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal AccountType As SalesLineType, ByVal currencyDetails As CurrencyDetailInfo)
-            Me.OnFetch(edr, AccountType, currencyDetails)
-            ' Runs after OnFetch because MeterBillingDetails is looked up by Account, which
-            ' OnFetch loads. Account2 is derived from the meter billing line's service item. It is
-            ' not read from the record.
-            LoadProperty(_Account2Property, Me.MeterBillingDetails.ServiceItem.Id)
+        Protected Sub OnDeleteSelf(ByVal parent As SalesInvoice)
+            Using OCM = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using co As SqlCommand = OCM.Connection.CreateCommand
+                    co.CommandType = CommandType.StoredProcedure
+                    co.CommandText = "[dr].[deleteSalesInvoiceLine]"
+                    With co.Parameters
+                        .AddWithValue("@SalesInvoiceLineId", Id)
+                    End With
+                    co.ExecuteNonQuery()
+                End Using
+            End Using
         End Sub
 
-        Private Overloads Sub Child_Insert(ByVal parent As SalesInvoice, ByVal isPosted As Boolean)
-            Me.OnInsertUpdate(parent, isPosted)
-        End Sub
-
-        Private Overloads Sub Child_Update(ByVal parent As SalesInvoice, ByVal isPosted As Boolean)
-            Me.OnInsertUpdate(parent, isPosted)
-        End Sub
-
-        Private Overloads Sub Child_DeleteSelf(ByVal parent As SalesInvoice, ByVal isPosted As Boolean)
-            Me.OnDeleteSelf(parent)
+        Protected Overrides Sub CloneAsNew()
+            MyBase.CloneAsNew()
+            ' The order is taken from the invoice quantity before the invoice is reset. A deposit
+            ' line invoiced at 1 therefore clones with order 1, deliver 0 and invoice 0.
+            LoadProperty(_QuantityOrderProperty, QuantityInvoice)
+            LoadProperty(_QuantityBackOrderProperty, 0)
+            LoadProperty(_QuantityDeliverProperty, If(AccountType = Enumerations.SalesLineType.DP, 0, QuantityInvoice))
+            LoadProperty(_QuantityInvoiceProperty, If(AccountType = Enumerations.SalesLineType.DP, 0, QuantityInvoice))
+            LoadProperty(_QuantityReturnProperty, 0)
+            LoadProperty(_QuantityCreditProperty, 0)
+            ' Rules are run as on fetch, because LoadProperty above bypassed them.
+            CheckRules(Validation.ValidationRuleState.OnFetch)
         End Sub
 
 #End Region

@@ -1,503 +1,568 @@
-Imports Calvefen.Vision.Platform.Core.Data
+Imports System.Data.SqlClient
 Imports Csla
-Imports Calvefen.Vision.Platform.Inventory
-Imports Calvefen.Vision.Platform.Core.Enumerations
-Imports Calvefen.Vision.Platform.Core.Authorisation
+Imports Calvefen.Vision.Platform.Admin
 Imports Calvefen.Vision.Platform.Core
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Core.Exception
 Imports Calvefen.Vision.Platform.Core.Transaction
-Imports Calvefen.Vision.Platform.Extensions
+Imports Calvefen.Vision.Platform.Security
+Imports Calvefen.Vision.Platform.Validation
+Imports Calvefen.Vision.Platform.Validation.CommonRules
 
 Namespace Service.Transaction
+
+    ''' <summary>
+    ''' Represents an instance of a Service Journal
+    ''' </summary>
     <Serializable()>
-    Public NotInheritable Class ServiceJournalLineList
-        Inherits CalvefenBusinessListBase(Of ServiceJournalLineList, ServiceJournalLine)
-        Implements IServiceJournalTransactionLineList
+    Partial Public NotInheritable Class ServiceJournal
+        Inherits CalvefenTransactionBase(Of ServiceJournal, ServiceJournalLineList, ServiceJournalLine)
+        Implements IServiceJournalTransaction
+        Implements ITransactionDocument
+        Implements ICloneAsNew
 
+
+#Region " Properties & Methods "
+
+        #Region " Fields "
+        Private Shared ReadOnly _CopyPreviousLinesDateProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDate)
+        Private Shared ReadOnly _CopyPreviousLinesDescriptionProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesDescription)
+        Private Shared ReadOnly _CopyPreviousLinesReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.CopyPreviousLinesReference)
+        Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Description)
+        Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
+        Private Shared ReadOnly _IncrementReferenceProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(c) c.IncrementReference)
+        Private Shared ReadOnly _OffsetMethodProperty As PropertyInfo(Of Enumerations.OffsetMethod) = RegisterProperty(Of Enumerations.OffsetMethod)(Function(c) c.OffsetMethod)
+        #End Region
+
+
+        Public Overrides ReadOnly Property Id() As Integer
+            Get
+                Return GetProperty(_IdProperty)
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property TransactionType() As TransactionType
+            Get
+                Return Core.Enumerations.TransactionType.ServiceJournal
+            End Get
+        End Property
 
         ''' <summary>
-        ''' The lines collection is an unordered collection
-        ''' the SortedBindingList does not handle a refresh all correctly
-        ''' due to the unordered nature of the collection 
-        ''' for that reason all remaining lines are marked as dirty
+        ''' Yet another transaction number property
         ''' </summary>
-        ''' <param name="index"></param>
-        Protected Overrides Sub RemoveItem(ByVal index As Integer)
-            MyBase.RemoveItem(index)
-            Me.ToList.ForEach(Sub(obj)
-                                  If obj.IsDirty = False Then
-                                      DirectCast(obj, ITransactionLine).MarkAsDirty()
-                                  End If
-                              End Sub)
-        End Sub
-
-        ''' <summary>
-        ''' in case the item is inserted outside of the addNewHandler
-        '''(through a cancelnew or insert) ensure that all the other lines are marked as dirty 
-        ''' </summary>
-        ''' <param name="index"></param>
-        ''' <param name="item"></param>
-        ''' <remarks>http://msdn.microsoft.com/en-us/library/ms404330.aspx</remarks>
-        Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As ServiceJournalLine)
-            MyBase.InsertItem(index, item)
-            ' The check is skipped while list change events are off. Child_Fetch turns them off,
-            ' so lines loaded from the database are not marked dirty.
-            If Me.RaiseListChangedEvents Then
-                Me.ToList.ForEach(Sub(obj)
-                                      If obj.IsDirty = False Then
-                                          DirectCast(obj, ITransactionLine).MarkAsDirty()
-                                      End If
-                                  End Sub)
-            End If
-        End Sub
-
-        Protected Overrides Function AddNewCore() As Object
-            Dim NewLine = ServiceJournalLine.NewObject
-            ' The previous line is captured before Add. When RootParent.Lines is this list, the
-            ' new line cannot then be taken as its own predecessor.
-            Dim PreviousLine As ServiceJournalLine = TryCast(Me.RootParent.Lines.LastOrDefault, ServiceJournalLine)
-            Me.Add(NewLine)
-            UpdateNewLineBatchValues(NewLine, PreviousLine)
-            ' Validation runs after the batch values are copied, so the rules see the copied
-            ' description, reference and date.
-            NewLine.RunLineValidationRefreshRules()
-            Return NewLine
-        End Function
-
-
-        Private Sub UpdateNewLineBatchValues(ByVal NewLine As ServiceJournalLine, ByVal previousLine As ServiceJournalLine)
-            Dim Parent As ServiceJournal = TryCast(Me.RootParent, ServiceJournal)
-            ' Nothing is copied for the first line, or when the root is not a ServiceJournal.
-            If Parent IsNot Nothing AndAlso previousLine IsNot Nothing Then
-                If Parent.CopyPreviousLinesDescription Then
-                    NewLine.Description = previousLine.Description
-                End If
-                If Parent.CopyPreviousLinesReference Then
-                    NewLine.Reference = previousLine.Reference
-                End If
-                If Parent.CopyPreviousLinesDate Then
-                    NewLine.TransactionDate = previousLine.TransactionDate
-                End If
-                ' This runs after the reference copy, so when both options are set the incremented
-                ' reference replaces the copied one.
-                If Parent.IncrementReference Then
-                    NewLine.Reference = IncrementReference(previousLine.Reference)
-                End If
-            End If
-        End Sub
-
-        Private Shared Function IncrementReference(ByVal Reference As String) As String
-            Return Commands.CommonCommands.IncrementReferenceNumber(Reference)
-        End Function
-
-        Friend Function ContainsDeleted() As Boolean
-
-            ' Only items that already existed in the database count. Lines added and then removed
-            ' before saving have nothing to delete.
-            For Each child In DeletedList
-                If child.IsNew = False Then
-                    Return True
-                End If
-            Next
-
-            Return False
-
-        End Function
-
-#Region "DataPortal Methods"
-
-
-        Private Sub New()
-            'do not allow to new without the factory methods
-        End Sub
-
-        Friend Shared Function NewList() As ServiceJournalLineList
-            Return DataPortal.CreateChild(Of ServiceJournalLineList)()
-        End Function
-
-        Friend Shared Function GetList(ByVal edr As ExtendedSafeDataReader) As ServiceJournalLineList
-            Return DataPortal.FetchChild(Of ServiceJournalLineList)(edr)
-        End Function
-
-        Private Overloads Sub Child_Create()
-            MyBase.Child_Create()
-        End Sub
-
-        Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
-            ' Events are switched off so that InsertItem does not mark every fetched line dirty.
-            ' The Finally block turns them back on even if reading fails.
-            Me.RaiseListChangedEvents = False
-            Try
-                With edr
-                    Do While .Read
-                        Me.Add(ServiceJournalLine.GetObject(edr))
-                    Loop
-                End With
-            Finally
-                Me.RaiseListChangedEvents = True
-            End Try
-        End Sub
-
-#End Region
-
-        Public ReadOnly Property RootParent As IServiceJournalTransaction Implements IServiceJournalTransactionLineList.RootParent
+        ''' <value></value>
+        ''' <remarks>This obsolete version of the property can be removed in the future</remarks>
+        <Obsolete("This property is now obsolete and TransactionNumber should now be used instead")>
+        Public Property ServiceJournalNumber() As String
             Get
-                Return DirectCast(Parent, IServiceJournalTransaction)
+                ' Reads and writes go straight to TransactionNumber; nothing is stored separately.
+                Return TransactionNumber
             End Get
-        End Property
-    End Class
-
-    <Serializable()>
-    Public NotInheritable Class ServiceOffsetLine
-        Inherits TransactionOffset(Of ServiceOffsetLine)
-        Implements IServiceRequestOffset
-
-        Private Shared ReadOnly _QuantityProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Quantity)
-        Private Shared ReadOnly _LocationProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Location)
-        Private Shared ReadOnly _ProductProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Product)
-        Private Shared ReadOnly _MaximumAccrualValueProperty As PropertyInfo(Of Decimal?) = RegisterProperty(Of Decimal?)(Function(c) c.MaximumAccrualValue)
-        Private Shared ReadOnly _AccrualUnitValueProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.AccrualUnitValue)
-
-#Region "Properties"
-
-        Public Overrides ReadOnly Property CurrencyDetails As Common.CurrencyDetailInfo
-            Get
-                Return BaseCurrencyDetails
-            End Get
-        End Property
-
-        Protected Overrides ReadOnly Property PartyType As PartyType
-            Get
-                Return PartyType.Customer
-            End Get
-        End Property
-
-        Public ReadOnly Property Quantity() As Decimal
-            Get
-                Return GetProperty(_QuantityProperty)
-            End Get
-        End Property
-
-        Public ReadOnly Property Location() As Integer
-            Get
-                Return GetProperty(_LocationProperty)
-            End Get
-        End Property
-
-
-        Private ReadOnly Property Product() As Integer
-            Get
-                Return GetProperty(_ProductProperty)
-            End Get
-        End Property
-
-        Public ReadOnly Property MaximumAccrualValue() As Decimal?
-            Get
-                Return GetProperty(_MaximumAccrualValueProperty)
-            End Get
-        End Property
-
-        Friend ReadOnly Property AccrualUnitValue() As Decimal
-            Get
-                Return GetProperty(_AccrualUnitValueProperty)
-            End Get
-        End Property
-
-
-        ''' <summary>
-        ''' test for max accrual limit
-        ''' </summary>
-        Friend ReadOnly Property AccrualAmount As Decimal
-            Get
-                ' An offset with a zero Amount accrues nothing, whatever its unit value or
-                ' quantity.
-                If Amount <> 0 Then
-                    ' A missing maximum becomes Decimal.MaxValue, so the amount is never capped.
-                    ' Both sides are compared as absolute values. For example, unit value 2.50
-                    ' times quantity 12 gives 30.00; with a maximum of 25 the maximum is returned,
-                    ' and with no maximum 30.00 is returned.
-                    If Math.Abs(Decimal.Round(AccrualUnitValue * CType(Me, IServiceRequestOffset).Quantity, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)) > Math.Abs(MaximumAccrualValue.GetValueOrDefault(Decimal.MaxValue)) Then
-                        Return MaximumAccrualValue.Value
-                    Else
-                        Return Decimal.Round(AccrualUnitValue * CType(Me, IServiceRequestOffset).Quantity, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
-                    End If
-                End If
-                Return 0
-            End Get
-        End Property
-
-        Friend ReadOnly Property LocationDetails As LocationDetailInfo
-            Get
-                Return DetailInfoCache.GetCache.GetObject(Of LocationDetailInfo)(Location)
-            End Get
-        End Property
-
-        Private ReadOnly Property ProductDetails As ProductDetailInfo
-            Get
-                Return DetailInfoCache.GetCache.GetObject(Of ProductDetailInfo)(Product)
-            End Get
-        End Property
-
-
-        Friend ReadOnly Property AccrualControl() As GeneralLedger.AccountDetailInfo
-            Get
-                ' Only diminishing-stock products use the group or location accrual account.
-                ' Products posted by group use the product group's account; all others use the
-                ' location's account.
-                If ProductDetails.IsValid AndAlso ProductDetails.IsDiminishingStock Then
-                    If ProductDetails.PostingMethod = InventoryPostByMethod.ProductGroup Then
-                        Return ProductDetails.Group.ServiceAccrualControl
-                    End If
-                    Return LocationDetails.ServiceAccrualControl
-                End If
-                ' For any other product, the account with id 0 is taken from the cache.
-                Return DetailInfoCache.GetCache.GetObject(Of GeneralLedger.AccountDetailInfo)(0)
-            End Get
-        End Property
-
-        Friend ReadOnly Property ClosingInventoryControl() As GeneralLedger.AccountDetailInfo
-            Get
-                ' This uses the same selection as AccrualControl, but with the cost of service
-                ' accounts.
-                If ProductDetails.IsValid AndAlso ProductDetails.IsDiminishingStock Then
-                    If ProductDetails.PostingMethod = InventoryPostByMethod.ProductGroup Then
-                        Return ProductDetails.Group.CostOfServiceControl
-                    End If
-                    Return LocationDetails.CostOfServiceControl
-                End If
-                Return DetailInfoCache.GetCache.GetObject(Of GeneralLedger.AccountDetailInfo)(0)
-            End Get
-        End Property
-
-        Private ReadOnly Property IServiceRequestOffset_Id As Integer Implements IServiceRequestOffset.Id
-            Get
-                Return MyBase.Id
-            End Get
-        End Property
-
-        Private Property IServiceRequestOffset_Quantity As Decimal Implements IServiceRequestOffset.Quantity
-            Get
-                ' This is the quantity in proportion to the amount applied. For example, Quantity
-                ' 10, Total 200 and Amount 50 give 200 / 50 = 4, then 10 / 4 = 2.5. The result is
-                ' truncated to 10 decimal places.
-                Return Quantity _
-                    .SafeDivide(Total _
-                    .SafeDivide(Amount)) _
-                    .PrecisionTruncate(10)
-            End Get
-            Set(ByVal value As Decimal)
-
+            Set(ByVal Value As String)
+                TransactionNumber = Value
             End Set
         End Property
 
-        Private ReadOnly Property IServiceRequestOffset_TransactionId As Integer Implements IServiceRequestOffset.TransactionId
+        <StringLength(50)>
+        Public Property Description() As String
             Get
-                Return TransactionId
+                Return GetProperty(_DescriptionProperty)
             End Get
+            Set(ByVal Value As String)
+                SetProperty(_DescriptionProperty, Value)
+            End Set
+        End Property
+
+        Public Property OffsetMethod() As Enumerations.OffsetMethod Implements IServiceJournalTransaction.OffsetMethod
+            Get
+                Return GetProperty(_OffsetMethodProperty)
+            End Get
+            Set(ByVal Value As Enumerations.OffsetMethod)
+                SetProperty(_OffsetMethodProperty, Value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Set this property to True if you want 
+        ''' to automatically complete the Description property 
+        ''' in new lines with the same value from the
+        ''' previously entered line.
+        ''' </summary>
+        ''' <value>True/False (Default is False)</value>
+        ''' <returns>True/False</returns>
+        ''' <remarks></remarks>
+        Public Property CopyPreviousLinesDescription() As Boolean Implements IServiceJournalTransaction.CopyPreviousLinesDescription
+            Get
+                Return GetProperty(_CopyPreviousLinesDescriptionProperty)
+            End Get
+            Set(ByVal Value As Boolean)
+                SetProperty(_CopyPreviousLinesDescriptionProperty, Value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Set this property to True if you want 
+        ''' to automatically complete the Reference property 
+        ''' in new lines with the same value from the
+        ''' previously entered line.
+        ''' </summary>
+        ''' <value>True/False (Default is False)</value>
+        ''' <returns>True/False</returns>
+        ''' <remarks></remarks>
+        Public Property CopyPreviousLinesReference() As Boolean Implements IServiceJournalTransaction.CopyPreviousLinesReference
+            Get
+                Return GetProperty(_CopyPreviousLinesReferenceProperty)
+            End Get
+            Set(ByVal value As Boolean)
+                SetProperty(_CopyPreviousLinesReferenceProperty, value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Set this property to True if you want 
+        ''' to automatically complete the Date property 
+        ''' in new lines with the same value from the
+        ''' previously entered line.
+        ''' </summary>
+        ''' <value>True/False (Default is False)</value>
+        ''' <returns>True/False</returns>
+        ''' <remarks></remarks>
+        Public Property CopyPreviousLinesDate() As Boolean Implements IServiceJournalTransaction.CopyPreviousLinesDate
+            Get
+                Return GetProperty(_CopyPreviousLinesDateProperty)
+            End Get
+            Set(ByVal value As Boolean)
+                SetProperty(_CopyPreviousLinesDateProperty, value)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Set this property to True (and CopyPreviousLinesReferences = True) if you want 
+        ''' to automatically increment the Reference property 
+        ''' in new lines.
+        ''' </summary>
+        ''' <value>True/False (Default is False)</value>
+        ''' <returns>True/False</returns>
+        ''' <remarks></remarks>
+        Public Property IncrementReference() As Boolean Implements IServiceJournalTransaction.IncrementReference
+            Get
+                Return GetProperty(_IncrementReferenceProperty)
+            End Get
+            Set(ByVal value As Boolean)
+                SetProperty(_IncrementReferenceProperty, value)
+            End Set
         End Property
 
 #End Region
 
-#Region "Construction"
+#Region " Business Methods "
 
-        Private Sub New()
+
+        Protected Overrides ReadOnly Property TransactionDatesToCheck() As System.Collections.Generic.IEnumerable(Of Date)
+            Get
+                ' Return all the unique dates that a are mentioned in the lines
+                Dim uniqueDates As New List(Of Date)
+                For Each cline As ITransactionLine In Lines
+                    ' Lines of other types are skipped. Each date is kept once, in order of first
+                    ' appearance; for example, lines on days A, B, A give A, B.
+                    If (TypeOf cline Is ServiceJournalLine) AndAlso Not uniqueDates.Contains(CType(cline, ServiceJournalLine).TransactionDate) Then
+                        uniqueDates.Add(CType(cline, ServiceJournalLine).TransactionDate)
+                    End If
+                Next
+                Return uniqueDates
+            End Get
+        End Property
+
+        Protected Overloads Overrides Sub AddGeneralLedgerPostings(ByVal AutoPostings As AutoPostingList, ByVal Postings As System.Collections.Generic.List(Of IPostGLTransactionLine))
+            ' Base postings come first, then each line appends zero or more of its own.
+            MyBase.AddGeneralLedgerPostings(AutoPostings, Postings)
+
+            For Each Line As ServiceJournalLine In Lines
+                ' Add the 0..* GL Postings for each line
+                Line.AddGeneralLedgerPostings(AutoPostings, Postings)
+            Next
 
         End Sub
 
-        Friend Shared Function GetObject(edr As ExtendedSafeDataReader, ServiceRequestId As Integer) As ServiceOffsetLine
-            Return DataPortal.FetchChild(Of ServiceOffsetLine)(edr, ServiceRequestId)
+        Protected Overloads Overrides Sub DoProcess()
+            ' Rules are checked in the update state before anything is written.
+            CheckRules(ValidationRuleState.OnUpdate)
+
+            ' Every line is marked dirty, so that UpdateChildren in DoInsertUpdate writes all
+            ' lines again with the posted state, not just those edited since the last save.
+            Lines.ToList().ConvertAll(Function(obj As ServiceJournalLine) As ITransactionLine
+                                          Return obj
+                                      End Function).ForEach(Sub(obj As ITransactionLine)
+                                                                If Not obj.IsDirty Then
+                                                                    obj.MarkAsDirty()
+                                                                End If
+                                                            End Sub)
+            ' True stores the journal as posted, sends BatchNo and SequenceNo, and logs a Process
+            ' entry instead of Insert or Update.
+            DoInsertUpdate(True)
+        End Sub
+
+
+        Protected Overrides Sub OnChildChanged(e As Csla.Core.ChildChangedEventArgs)
+            MyBase.OnChildChanged(e)
+
+        End Sub
+
+        Public Sub ImportXLS(ByVal filePath As String)
+
+        End Sub
+
+#Region " Common Service Journals "
+
+
+        Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
+
+            ' OffsetMethod can never be written through this check. Create and fetch always fix it
+            ' to ByOffset.
+            If propertyName.Equals(_OffsetMethodProperty.Name) Then
+                Return False
+            End If
+
+            ' IncrementReference can be set only while CopyPreviousLinesReference is True.
+            If propertyName.Equals(_IncrementReferenceProperty.Name) AndAlso Not CopyPreviousLinesReference Then
+                Return False
+            End If
+
+            Return MyBase.CanWriteProperty(propertyName)
         End Function
 
-        Private Sub Child_Fetch(edr As ExtendedSafeDataReader, ServiceRequestId As Integer)
-            Me.OnFetch(edr)
+#End Region
+
+#End Region
+
+#Region " Validation "
+
+        Protected Overrides Sub AddBusinessRules()
+            MyBase.AddBusinessRules()
+            ' Automatic numbers are checked against ServiceJournalNumber values in
+            ' [sv].[ServiceJournal], using this journal's id and IsAutomatic flag.
+            ValidationRules.AddRule(Of ServiceJournal, NoAutoNumberDuplicatesAllowedArgs)(
+                AddressOf Validation.CommonRules.NoDuplicateAutoTransactionNumberAllowed,
+                New NoAutoNumberDuplicatesAllowedArgs(
+                                    _TransactionNumberProperty,
+                                    _IdProperty.Name,
+                                    _IsAutomaticProperty.Name,
+                                    "[sv].[ServiceJournal]",
+                                    "ServiceJournalNumber",
+                                    "ServiceJournalId",
+                                    Nothing))
+
+            ' Runs when CopyPreviousLinesReference is checked, so that IncrementReference can be
+            ' cleared along with it.
+            ValidationRules.AddRule(Of ServiceJournal)(AddressOf IncrementReferenceAllowed, _CopyPreviousLinesReferenceProperty)
+
         End Sub
 
 #End Region
 
-        Private Sub Child_Insert(ByVal parent As ServiceJournalLine)
-            Me.OnInsertUpdate(parent)
+#Region " Factory Methods "
+
+        Private Sub New()
+            ' Require use of factory methods
         End Sub
 
-        Private Sub Child_Update(ByVal parent As ServiceJournalLine)
-            Me.OnInsertUpdate(parent)
-        End Sub
+        Public Overloads Shared Function GetObject(ByVal sourceObject As ITransaction, ByVal transactionNumber As String) As ServiceJournal
 
-#Region "Data Access"
+            ' Resolves the number to an id first. No matching row gives DoesNotExistException.
+            Dim ServiceJournalId As Integer? =
+                  ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
+                                                    WHERE {2} = @TransactionNumber",
+                                                                   "ServiceJournalId",
+                                                                   "[sv].[ServiceJournal]",
+                                                                   "ServiceJournalNumber"),
+                                                               "@TransactionNumber",
+                                                               transactionNumber)
+            If ServiceJournalId.HasValue Then
+
+                Return GetObject(sourceObject, ServiceJournalId.Value)
+            Else
+                Throw New DoesNotExistException(GetType(ServiceJournal))
+            End If
+
+        End Function
+
+#Region " Data Access "
 
         ''' <summary>
-        ''' called after the transaction base has loaded the common properties
+        ''' Used by Csla to create a new instance of the object 
+        ''' and initialise its default values.
         ''' </summary>
-        ''' <param name="edr">a reader object that is not closed until after this step is completed</param>
-        ''' <remarks>the common properties are read directly from the reader</remarks>
-        Private Overloads Sub OnFetch(ByVal edr As ExtendedSafeDataReader)
-            With edr
+        ''' <remarks></remarks>
+        Protected Overrides Sub DataPortal_Create()
 
-                MyBase.LoadProperty(_IdProperty, .GetInteger("ServiceJournalLineOffsetId"))
-                MyBase.LoadProperty(_TransactionIdProperty, .GetInteger("TransactionId"))
-                MyBase.LoadProperty(_TransactionTypeProperty, .GetEnum(Of TransactionType)("TransactionTypeId"))
-                MyBase.LoadProperty(_TransactionDateProperty, .GetDateTime("TransactionDate"))
-                MyBase.LoadProperty(_TransactionNumberProperty, .GetString("Reference"))
-                MyBase.LoadProperty(_ReferenceProperty, .GetString("ExternalReference"))
-                ' Total is signed, so a credit-side transaction gives a negative Total.
-                MyBase.LoadProperty(_TotalProperty, .GetDecimal("Debit") - .GetDecimal("Credit"))
-                MyBase.LoadProperty(_QuantityProperty, .GetDecimal("Quantity"))
-                If .GetDecimal("Quantity") <> 0 Then
-                    ' Outstanding is the unit value (Debit minus Credit, divided by Quantity)
-                    ' times the Outstanding column, rounded to base currency decimals. For
-                    ' example, Debit 300, Credit 0, Quantity 3 and Outstanding 2 give 100 * 2 =
-                    ' 200.00. When Quantity is zero this is skipped and Outstanding keeps its
-                    ' default.
-                    MyBase.LoadProperty(_OutstandingProperty, Decimal.Round((.GetDecimal("Debit") - .GetDecimal("Credit")) / .GetDecimal("Quantity") * .GetDecimal("Outstanding"), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
-                End If
-                MyBase.LoadProperty(_SettlementDiscountProperty, 0D)
-                MyBase.LoadProperty(_AmountProperty, .GetDecimal("Amount"))
-                MyBase.LoadProperty(_SourceIdProperty, .GetInteger("SourceId"))
-                'unposted fields are the same thing
-                MyBase.LoadProperty(_AmountDueProperty, Me.Outstanding)
-                'discount amount is initialised to 0 as multiple discounts
-                MyBase.LoadProperty(_DiscountAmountProperty, 0D)
-
-                'load the service properties
-                LoadProperty(_ProductProperty, .GetInteger("ProductId"))
-                ' The accrual unit value, maximum and location are only read when a product is
-                ' set. Otherwise they stay at 0, Nothing and 0.
-                If Product <> 0 Then
-                    LoadProperty(_AccrualUnitValueProperty, .GetDecimal("AccrualUnitValue"))
-                    LoadProperty(_MaximumAccrualValueProperty, .GetNullableDecimal("MaximumAccrualValue"))
-                    LoadProperty(_LocationProperty, .GetInteger("LocationId"))
-                End If
-
-
-                ' Posted offsets are loaded without running the Amount rules.
-                If Not edr.GetBoolean("IsPosted") Then
-                    ' triggers the conditional validation rule when loaded from database
-                    MyBase.ValidationRules.CheckRules(_AmountProperty)
-                End If
-
-            End With
+            ' The id from GetNextId stands until the merge procedure returns the stored id.
+            LoadProperty(_IdProperty, GetNextId)
+            LoadProperty(_LinesProperty, ServiceJournalLineList.NewList)
+            ' Always defaults to by % as the offset will always add up to 100% if set to by $ as the last line will contain the difference.
+            LoadProperty(_OffsetMethodProperty, Enumerations.OffsetMethod.ByOffset)
+            LoadProperty(_CopyPreviousLinesDescriptionProperty, False)
+            LoadProperty(_CopyPreviousLinesReferenceProperty, False)
+            LoadProperty(_CopyPreviousLinesDateProperty, False)
+            LoadProperty(_IncrementReferenceProperty, False)
+            MyBase.DataPortal_Create()
         End Sub
 
-        Private Sub OnInsertUpdate(ByVal parent As ServiceJournalLine)
 
-            Using ctx As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+        ''' <summary>
+        ''' Used by Csla to populate an instance of this object with data from the database
+        ''' </summary>
+        ''' <param name="criteria"></param>
+        ''' <remarks></remarks>
+        Private Overloads Sub DataPortal_Fetch(ByVal criteria As SingleCriteria(Of ServiceJournal, Integer))
 
-                Using cmd As SqlClient.SqlCommand = ctx.Connection.CreateCommand
+            ' The offset method is not read from the database; a fetched journal always uses
+            ' ByOffset.
+            LoadProperty(_OffsetMethodProperty, Enumerations.OffsetMethod.ByOffset)
+
+            Using CM As Csla.Data.ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using cmd As SqlCommand = CM.Connection.CreateCommand
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandText = "[sv].[mergeServiceJournalLineOffset]"
+                    cmd.CommandText = "[sv].[getServiceJournal]"
+                    cmd.Parameters.AddWithValue("@ServiceJournalId", criteria.Value)
 
-                    With cmd
-                        Dim oId As SqlClient.SqlParameter = .Parameters.AddWithValue("@ServiceJournalLineOffsetId", Id)
-                        ' The id is sent in and read back, so the same procedure serves both
-                        ' insert and update.
-                        oId.Direction = ParameterDirection.InputOutput
+                    Using dr As New ExtendedSafeDataReader(cmd.ExecuteReader)
+                        If dr.Read Then
+                            With dr
+                                LoadProperty(_IdProperty, .GetInteger("ServiceJournalId"))
+                                LoadProperty(_TransactionNumberProperty, .GetString("ServiceJournalNumber"))
+                                ' IsAutomatic follows the current numbering setting, not anything
+                                ' stored with the journal.
+                                If UseAutomaticNumbering Then
+                                    LoadProperty(_IsAutomaticProperty, True)
+                                End If
+                                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                                LoadProperty(_CopyPreviousLinesDescriptionProperty, .GetBoolean("CopyPreviousLinesDescription"))
+                                LoadProperty(_CopyPreviousLinesReferenceProperty, .GetBoolean("CopyPreviousLinesReference"))
+                                LoadProperty(_CopyPreviousLinesDateProperty, .GetBoolean("CopyPreviousLinesDate"))
+                                LoadProperty(_IncrementReferenceProperty, .GetBoolean("IncrementReference"))
 
-                        'Inputs
-                        .Parameters.AddWithValue("@ServiceJournalLineId", parent.Id)
-                        .Parameters.AddWithValue("@Amount", Amount)
-                        .Parameters.AddWithValue("@TransactionId", TransactionId)
+                                ' A journal stored as posted is loaded as processed.
+                                If .GetBoolean("IsPosted") Then
+                                    MarkProcessed()
+                                End If
 
-                        .Parameters.AddWithValue("@ApplicationKey", "YOUR_APPLICATION_KEY")
+                                _CreatedBy = .GetString("CreatedBy")
+                                _CreationDateTime = .GetDateTime("CreatedOn")
+                                _LastModifiedBy = .GetString("LastModifiedBy")
+                                _LastModifiedDateTime = .GetDateTime("LastModifiedOn")
+
+                                ' The lines come in the second result set, so they can be read
+                                ' only after the header.
+                                .NextResult()
+
+                                LoadProperty(_LinesProperty, ServiceJournalLineList.GetList(dr))
 
 
-                        .ExecuteNonQuery()
-
-                        ' The returned id is only taken for a new offset. An existing offset keeps
-                        ' the id it was loaded with.
-                        If Me.IsNew Then
-                            LoadProperty(_IdProperty, CInt(oId.Value))
+                            End With
+                            ' Checking rules in the fetch state lets IncrementReferenceAllowed
+                            ' reset IncrementReference for stored data.
+                            CheckRules(ValidationRuleState.OnFetch)
+                        Else
+                            Throw New DoesNotExistException(GetType(ServiceJournal))
                         End If
-                    End With
-
+                    End Using
                 End Using
-
             End Using
 
         End Sub
 
-#End Region
+        ''' <summary>
+        ''' Used by Csla to persist the state of a new instance of this object to the database
+        ''' </summary>
+        ''' <remarks></remarks>
+        <Transactional(TransactionalTypes.TransactionScope)>
+        Protected Overrides Sub DataPortal_Insert()
 
-    End Class
+            DoInsertUpdate(False)
 
-    <Serializable()>
-    Public NotInheritable Class ServiceOffsetLineList
-        Inherits CalvefenBusinessListBase(Of ServiceOffsetLineList, ServiceOffsetLine)
-
-        Private Sub New()
-            ' require use of factory methods
         End Sub
 
-#Region " Factory Methods "
-
-        Friend Shared Function NewList() As ServiceOffsetLineList
-            Return DataPortal.CreateChild(Of ServiceOffsetLineList)()
-        End Function
-
-        Friend Shared Function GetList(ByVal Id As Integer, ServiceRequestId As Integer) As ServiceOffsetLineList
-            Return DataPortal.FetchChild(Of ServiceOffsetLineList)(Id, ServiceRequestId)
-        End Function
 
         ''' <summary>
-        ''' True when any offset is marked to be processed.
+        ''' Used by Csla to persist the state of an existing instance of this object to the database
         ''' </summary>
-        Friend ReadOnly Property OffsetsMarkedForProcess As Boolean
+        ''' <remarks></remarks>
+        <Transactional(TransactionalTypes.TransactionScope)>
+        Protected Overrides Sub DataPortal_Update()
+
+            DoInsertUpdate(False)
+
+        End Sub
+
+
+        ''' <summary>
+        ''' Used by Csla to delete the state of an instance of this object from the database
+        ''' </summary>
+        ''' <remarks></remarks>
+        <Transactional(TransactionalTypes.TransactionScope)>
+        Private Overloads Sub DataPortal_Delete(ByVal criteria As SingleCriteria(Of ServiceJournal, Integer))
+
+            Using CM As Csla.Data.ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                ' The deletion is logged before the procedure runs.
+                ApplicationLog.WriteEntry(criteria.Value, Me.GetType(), ApplicationLogAction.Delete)
+                Using cmd As SqlCommand = CM.Connection.CreateCommand
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandText = "[sv].[deleteServiceJournal]"
+
+                    With cmd
+                        .Parameters.AddWithValue("@ServiceJournalId", criteria.Value)
+                        .ExecuteNonQuery()
+                    End With
+                End Using
+            End Using
+
+        End Sub
+
+        Private Sub DoInsertUpdate(IsPosted As Boolean)
+            Using CM As Csla.Data.ConnectionManager(Of SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using cmd As SqlCommand = CM.Connection.CreateCommand
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandText = "[sv].[mergeServiceJournal]"
+
+                    With cmd
+                        ' The in-memory id goes in, and the procedure returns the stored id. For a
+                        ' new journal, that returned id replaces the one from GetNextId.
+                        Dim pID As SqlParameter = .Parameters.AddWithValue("@ServiceJournalId", Id)
+                        pID.Direction = ParameterDirection.InputOutput
+                        ' Whatever the procedure returns here is kept as the modification time
+                        ' and, for a new journal, as the creation time.
+                        Dim pLastModifiedOn As SqlParameter = .Parameters.AddWithValue("@LastModifiedOn", Date.Now)
+                        pLastModifiedOn.Direction = ParameterDirection.InputOutput
+
+                        ' A number is drawn only for a new automatic journal, at the moment it is
+                        ' saved. An existing journal keeps the number it was stored with.
+                        If IsAutomatic AndAlso IsNew Then
+                            LoadProperty(_TransactionNumberProperty, Common.TransactionAutoNumber.GetNext(Me.GetType()))
+                        End If
+
+                        .Parameters.AddWithValue("@ServiceJournalNumber", TransactionNumber)
+                        .Parameters.AddWithValue("@Description", Description)
+                        .Parameters.AddWithValue("@UserId", Principal.CurrentPrincipal.UserId)
+                        .Parameters.AddWithValue("@IsPosted", IsPosted)
+                        .Parameters.AddWithValue("@CopyPreviousLinesDescription", CopyPreviousLinesDescription)
+                        .Parameters.AddWithValue("@CopyPreviousLinesReference", CopyPreviousLinesReference)
+                        .Parameters.AddWithValue("@CopyPreviousLinesDate", CopyPreviousLinesDate)
+                        .Parameters.AddWithValue("@IncrementReference", IncrementReference)
+                        .Parameters.AddWithValue("@LastModifiedBy", Principal.CurrentPrincipal.UserName)
+                        .Parameters.AddWithValue("@ApplicationKey", "Vision453609U")
+                        ' Batch and sequence numbers are sent only when posting.
+                        If IsPosted Then
+                            .Parameters.AddWithValue("@BatchNo", BatchNo)
+                            .Parameters.AddWithValue("@SequenceNo", SequenceNo)
+                        End If
+                        .ExecuteNonQuery()
+
+                        _LastModifiedBy = Principal.CurrentPrincipal.UserName
+                        _LastModifiedDateTime = CType(pLastModifiedOn.Value, DateTime)
+
+                        ' IsNew still describes the state before this save, because Csla marks the
+                        ' object old only after the data portal call returns.
+                        If IsNew Then
+                            LoadProperty(_IdProperty, CType(pID.Value, Integer))
+                            _CreatedBy = _LastModifiedBy
+                            _CreationDateTime = _LastModifiedDateTime
+                        End If
+
+                        If IsPosted Then
+                            ApplicationLog.WriteEntry(Id, Me.GetType(), ApplicationLogAction.Process)
+                        Else
+                            ApplicationLog.WriteEntry(Id, Me.GetType(), CType(If(IsNew, ApplicationLogAction.Insert, ApplicationLogAction.Update), ApplicationLogAction))
+                        End If
+
+                        ' Children are saved only after the header row is written and its id is
+                        ' loaded.
+                        FieldManager.UpdateChildren(Me)
+                    End With
+                End Using
+            End Using
+        End Sub
+
+#End Region
+
+#End Region
+
+#Region " ITransactionDocument "
+
+        ''' <summary>
+        ''' Every journal reports 0 as its account.
+        ''' </summary>
+        Private ReadOnly Property IDoc_AccountId As Integer Implements ITransactionDocument.AccountId
             Get
-                Return Me.Any(Function(obj) obj.Process)
+                Return 0
+            End Get
+        End Property
+
+        Private ReadOnly Property IDoc_SourceTransactionType As TransactionType Implements ITransactionDocument.SourceTransactionType
+            Get
+                Return TransactionType
+            End Get
+        End Property
+
+        Private ReadOnly Property IDoc_TransactionId As Integer Implements ITransactionDocument.TransactionId
+            Get
+                Return Id
+            End Get
+        End Property
+
+        Private ReadOnly Property IDoc_TransactionReference As String Implements ITransactionDocument.TransactionReference
+            Get
+                Return TransactionNumber
+            End Get
+        End Property
+
+        Private ReadOnly Property IDoc_TransactionType As TransactionType Implements ITransactionDocument.TransactionType
+            Get
+                Return TransactionType
             End Get
         End Property
 
 #End Region
 
-#Region " Data Access "
 
-        Private Overloads Sub Child_Fetch(Id As Integer, ServiceRequestId As Integer)
-            ' Events are switched off while loading and turned back on in Finally, even if the
-            ' procedure or reader fails.
-            Me.RaiseListChangedEvents = False
-            Try
-                Using ctx As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                    Using cmd = ctx.Connection.CreateCommand
-                        cmd.CommandType = CommandType.StoredProcedure
-                        cmd.CommandText = "[sv].[getServiceJournalLineOffsets]"
-                        cmd.Parameters.AddWithValue("@ServiceJournalLineId", Id)
-                        cmd.Parameters.AddWithValue("@ServiceRequestId", ServiceRequestId)
+#Region "Implementation of ICloneAsNew"
 
-                        ' Each row is turned into an offset while the reader is open. OnFetch
-                        ' reads its columns directly from the current row.
-                        Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)
-                            With edr
-                                Do While .Read
-                                    Me.Add(ServiceOffsetLine.GetObject(edr, ServiceRequestId))
-                                Loop
-                            End With
-                        End Using
-                    End Using
-                End Using
-            Finally
-                Me.RaiseListChangedEvents = True
-            End Try
+        Private Sub ICloneAsNew_CloneAsNew() Implements ICloneAsNew.CloneAsNew
+            ' MarkNew makes the next save an insert. A fresh id and number follow, so the copy
+            ' never shares them with its source.
+            MarkNew()
 
-        End Sub
+            LoadProperty(_IdProperty, GetNextId)
 
+            ' if we are using automatic transaction numbers generate a new one, else clear out any existing number
+            If UseAutomaticNumbering Then
+                ' The default text is kept only until DoInsertUpdate draws the real number,
+                ' because the copy is new and automatic.
+                LoadProperty(_TransactionNumberProperty, Common.TransactionAutoNumber.GetDefaultText)
+                LoadProperty(_IsAutomaticProperty, True)
+            Else
+                ' With manual numbering, the copy starts with an empty number.
+                LoadProperty(_TransactionNumberProperty, String.Empty)
+            End If
 
-        Public Sub Child_Update(ByVal cb As ServiceJournal, ByVal line As ServiceJournalLine)
-
-            ' Every offset is passed to UpdateChild with the journal line as its parent.
-            ' ServiceOffsetLine needs that parent to supply @ServiceJournalLineId.
-            Me.RaiseListChangedEvents = False
-            Try
-                Using enumerator = Me.GetEnumerator
-                    Do While enumerator.MoveNext
-                        DataPortal.UpdateChild(enumerator.Current, line)
-                    Loop
-                End Using
-            Finally
-                Me.RaiseListChangedEvents = True
-            End Try
-
+            ' The fetch state makes IncrementReferenceAllowed apply to the copy as well.
+            CheckRules(ValidationRuleState.OnFetch)
         End Sub
 
 #End Region
 
-    End Class
+        Private Shared Function IncrementReferenceAllowed(target As ServiceJournal, e As Csla.Validation.RuleArgs) As Boolean
+            ' Acts only in the fetch state, which is used on load and on clone. It clears
+            ' IncrementReference when references are not copied, and it never reports a broken
+            ' rule.
+            If target.RuleState <> ValidationRuleState.OnFetch Then Return True
+            If Not target.CopyPreviousLinesReference Then
+                ' reset to default value
+                target.LoadProperty(_IncrementReferenceProperty, False)
+            End If
+            Return True
+        End Function
 
+    End Class
 
 End Namespace
