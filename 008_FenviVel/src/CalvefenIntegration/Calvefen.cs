@@ -151,7 +151,7 @@ namespace FenviVel.CalvefenIntegration
                     object[] newArguments = MakeArguments(member.Arguments, ref log);
 
                     log = log + "\r\nCalling Method: " + member.Method + " on " + parentObject.GetType().ToString();
-                    MethodInfo methodInfo = newArguments.Contains(null) ? FindMethod(parentObject.GetType(), member.Method, newArguments) : parentObject.GetType().GetMethod(member.Method, newArguments.Select(p => p.GetType()).ToArray());
+                    MethodInfo methodInfo = FindMethod(parentObject.GetType(), member.Method, newArguments, BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static);
                     log = log + "\r\nGot Method: " + methodInfo.ToString();
                     log = log + "\r\nGot Arguments: " + newArguments.Length;
                     returnObject = methodInfo.Invoke(parentObject, newArguments.ToArray());
@@ -274,7 +274,7 @@ namespace FenviVel.CalvefenIntegration
                 Type lineItemRecordheaderType = lineItemRecordheaderProp.PropertyType;
                 log = log + "\r\nLine Type: " + lineItemRecordheaderType.ToString();
                 log = log + "\r\nArgument Types: " + types.ToString();
-                MethodInfo methodInfo = newArguments.Contains(null) ? FindMethod(lineItemRecordheaderType, member.Method, newArguments) : lineItemRecordheaderType.GetMethod(member.Method, types);
+                MethodInfo methodInfo = FindMethod(lineItemRecordheaderType, member.Method, newArguments, BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static);
                 log = log + "\r\nMethod: " + methodInfo.ToString();
 
                 object rtn = methodInfo.Invoke(lineItemRecordheaderProp.GetValue(parentObject), newArguments);
@@ -300,9 +300,15 @@ namespace FenviVel.CalvefenIntegration
             return parentObject;
         }
 
-        private static MethodInfo FindMethod(Type type, string name, object[] args)
+        // The method of that name taking these arguments. A null argument has no type to look up by,
+        // so then the first method whose parameters can each take its argument is used.
+        private static MethodInfo FindMethod(Type type, string name, object[] args, BindingFlags flags)
         {
-            return type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static | BindingFlags.FlattenHierarchy).FirstOrDefault(m => m.Name == name && m.GetParameters().Length == args.Length
+            if (!args.Contains(null))
+            {
+                return type.GetMethod(name, flags, null, CallingConventions.Any, args.Select(p => p.GetType()).ToArray(), null);
+            }
+            return type.GetMethods(flags).FirstOrDefault(m => m.Name == name && m.GetParameters().Length == args.Length
                 && m.GetParameters().Select((p, i) => args[i] == null
                     ? (!p.ParameterType.IsValueType || Nullable.GetUnderlyingType(p.ParameterType) != null)
                     : p.ParameterType.IsAssignableFrom(args[i].GetType())).All(ok => ok));
@@ -363,9 +369,8 @@ namespace FenviVel.CalvefenIntegration
                             }
                             log = log + ")";
                             Type argumentType = Type.GetType(argument.ObjectType);
-                            Type[] argTypes = newArguments.Select(p => p == null ? typeof(object) : p.GetType()).ToArray();
 
-                            object item = (newArguments.Contains(null) ? FindMethod(argumentType, argument.Method, newArguments) : argumentType.GetMethod(argument.Method, BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy, null, System.Reflection.CallingConventions.Any, argTypes, null)).Invoke(null, newArguments);
+                            object item = FindMethod(argumentType, argument.Method, newArguments, BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy).Invoke(null, newArguments);
                             passedArguments.Add(item);
                             break;
                     }
@@ -397,11 +402,8 @@ namespace FenviVel.CalvefenIntegration
                     BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy);
             } catch (System.Reflection.AmbiguousMatchException)
             {
-                Type[] types = newArguments.Select(p => p == null ? typeof(object) : p.GetType()).ToArray();
-                methodInfo = newArguments.Contains(null) ? FindMethod(newObjectType, method, newArguments) : newObjectType.GetMethod(method,
-                 BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy,
-                 null, System.Reflection.CallingConventions.Any, types, null
-                 );
+                methodInfo = FindMethod(newObjectType, method, newArguments,
+                 BindingFlags.Static | BindingFlags.Public | BindingFlags.FlattenHierarchy);
             }
             return methodInfo.Invoke(null, newArguments);
         }
