@@ -113,19 +113,7 @@ namespace FenviVel.Infusion
                 {
                     log += "\r\n" + ex.ToString();
                     response.error = ex.ToString();
-
-                    if (s != null)
-                    {
-                        try
-                        {
-                            s.Logout();
-                            s.Destroy();
-                        }
-                        catch (Exception cleanupEx)
-                        {
-                            log += "\r\n" + cleanupEx.ToString();
-                        }
-                    }
+                    log += Release(s);
                 }
 
                 // Sent whether the task succeeded or not; on failure the response carries the

@@ -202,19 +202,7 @@ namespace FenviVel.Infusion
                     log += "\r\n" + ex.ToString();
 
                     response.error = ex.ToString();
-
-                    if ((object)inv != null)
-                    {
-                        try
-                        {
-                            inv.Logout();
-                            inv.Destroy();
-                        }
-                        catch (Exception cleanupEx)
-                        {
-                            log += "\r\n" + cleanupEx.ToString();
-                        }
-                    }
+                    log += Release(inv);
                 }
 
 

@@ -97,6 +97,29 @@ namespace FenviVel.Infusion
 
             return gw;
         }
+
+        /// <summary>
+        /// Logs out of and destroys the gateway that a failed task connected, if it got that far;
+        /// returns what went wrong doing so as log text instead of throwing.
+        /// </summary>
+        private static string Release(object gateway)
+        {
+            if (gateway == null)
+            {
+                return "";
+            }
+            try
+            {
+                dynamic connected = gateway;
+                connected.Logout();
+                connected.Destroy();
+                return "";
+            }
+            catch (Exception cleanupEx)
+            {
+                return "\r\n" + cleanupEx.ToString();
+            }
+        }
         #endregion
     }
 }
