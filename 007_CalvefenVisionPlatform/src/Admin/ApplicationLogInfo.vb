@@ -101,6 +101,7 @@ Namespace Admin
 
     With dr
 
+      _Id = .GetInteger("ApplicationLogId")
       _ObjectId = .GetInteger("ObjectId")
       _ObjectType = .GetString("ObjectType").ToFriendlyName()
       _ActionId = .GetInteger("ActionId")
