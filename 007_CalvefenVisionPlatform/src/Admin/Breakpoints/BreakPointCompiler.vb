@@ -127,10 +127,13 @@ Namespace Admin.Breakpoints
                 ' ends once a compile reports nothing; an empty source always does.
                 While oBreakpointErrors.Count > 0
                     ' Put Errors into ErrorList
-                    ErrorLines.AddRange(oBreakpointErrors.Select(Function(obj) obj.FileName).Distinct)
+                    Dim oFailedFiles As List(Of String) = oBreakpointErrors.Select(Function(obj) obj.FileName).Distinct.ToList
+                    ' An error that names none of the built files cannot be traced to one script, so every built file is dropped.
+                    If Not oFailedFiles.Any(Function(obj) oBreakpointErrors.BuiltFiles.Contains(obj)) Then oFailedFiles = oBreakpointErrors.BuiltFiles.Distinct.ToList
+                    ErrorLines.AddRange(oFailedFiles)
 
                     'Remove Events
-                    bpEvents.MarkNotIncluded(oBreakpointErrors.Select(Function(obj) obj.FileName).Distinct)
+                    bpEvents.MarkNotIncluded(oFailedFiles)
                     ' Recompile
                     oBreakpointErrors = BreakpointCompiler.CompileAndValidate(bpEvents.GetCodeToBuild, bpAssyReferences.GetCustomReferencedAssemblies)
                 End While
@@ -178,6 +181,7 @@ Namespace Admin.Breakpoints
                 Dim sTempProjPath As String = System.IO.Path.Combine(sTempPath, Guid.NewGuid.ToString)
                 If IO.Directory.Exists(sTempProjPath) Then IO.Directory.Delete(sTempProjPath, True)
                 IO.Directory.CreateDirectory(sTempProjPath)
+                Try
                 For Each kvp As KeyValuePair(Of String, String) In source
                     Dim sCodePath As String = IO.Path.Combine(sTempProjPath, kvp.Key)
                     System.IO.File.WriteAllText(sCodePath, kvp.Value)
@@ -229,6 +233,9 @@ Namespace Admin.Breakpoints
                         oResultCollection = New BreakpointErrorList(Nothing, BuiltFiles)
                     End If
                 End Using
+                Finally
+                    If IO.Directory.Exists(sTempProjPath) Then IO.Directory.Delete(sTempProjPath, True)
+                End Try
             End If
             Return oResultCollection
         End Function
