@@ -129,10 +129,14 @@ Namespace Admin.Breakpoints
                     Dim args = plist.Select(Function(p) p.ParameterType).ToArray()
 
                     '	Get method information
-                    Dim method = CompiledType.GetMethod(METHOD_NAME, args)
+                    Dim compiled = CompiledType
+                    If compiled Is Nothing Then
+                        Throw New InvalidOperationException([String].Format("Type for event {0}.{1}.{2} was not found", ModuleName, CategoryName, EventName))
+                    End If
+                    Dim method = compiled.GetMethod(METHOD_NAME, args)
 
                     If method Is Nothing Then
-                        Throw New ArgumentNullException([String].Format("Method {0} was not found", METHOD_NAME))
+                        Throw New MissingMethodException([String].Format("Method {0} was not found", METHOD_NAME))
                     End If
 
                     _delegate = System.Delegate.CreateDelegate(EventInfo.EventHandlerType, method)
