@@ -268,8 +268,9 @@ Namespace Admin.Breakpoints
                             _CreatedBy = _LastModifiedBy
                         End If
 
+                        Dim logAction As ApplicationLogAction = If(Me.Id <= 0, ApplicationLogAction.Add, ApplicationLogAction.Modify)
                         LoadProperty(_IdProperty, DirectCast(outputId.Value, Int32))
-                        ApplicationLog.WriteEntry(Me.Id, Me.GetType, If(Me.IsNew, ApplicationLogAction.Add, ApplicationLogAction.Modify))
+                        ApplicationLog.WriteEntry(Me.Id, Me.GetType, logAction)
                     End Using
                 End Using
             End If
