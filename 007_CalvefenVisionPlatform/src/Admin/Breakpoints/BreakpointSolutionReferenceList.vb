@@ -23,7 +23,7 @@ Public Class BreakpointSolutionReferenceList
     ''' </summary>
     Public Function GetAssemblyNames() As IEnumerable(Of System.Reflection.AssemblyName)
 
-        Return Me.Select(Function(obj) obj.GetAssemblyName()).Distinct()
+        Return Me.Select(Function(obj) obj.GetAssemblyName()).GroupBy(Function(n) n.FullName).Select(Function(g) g.First())
 
     End Function
 
