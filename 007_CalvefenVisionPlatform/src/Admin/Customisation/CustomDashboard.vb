@@ -140,7 +140,7 @@ Namespace Admin.Customisation
 #Region "Import/Export"
 
         Public Sub SaveToBinaryFile(filePath As String)
-            Using stream As FileStream = File.Open(filePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+            Using stream As FileStream = File.Open(filePath, FileMode.Create, FileAccess.ReadWrite)
                 Dim binaryFormatter As BinaryFormatter = New BinaryFormatter()
                 binaryFormatter.Serialize(stream, Me)
             End Using
