@@ -121,6 +121,7 @@ Namespace Admin.Customisation
                 Dim imageBuffer As Image = Image.FromStream(New MemoryStream(DirectCast(edr.GetValue("Icon"), Byte())))
                 _LargeImage = If(imageBuffer.Width = 32 AndAlso imageBuffer.Height = 32, imageBuffer, New Bitmap(imageBuffer, 32, 32))
                 _Image = If(imageBuffer.Width = 16 AndAlso imageBuffer.Height = 16, imageBuffer, New Bitmap(imageBuffer, 16, 16))
+                If imageBuffer IsNot _LargeImage AndAlso imageBuffer IsNot _Image Then imageBuffer.Dispose()
 
             Else
 
