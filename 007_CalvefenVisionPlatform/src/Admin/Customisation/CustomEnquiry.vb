@@ -199,7 +199,7 @@ Namespace Admin.Customisation
         ''' </summary>
         ''' <param name="filePath">Where to store the file</param>
         Public Sub SaveToBinaryFile(ByVal filePath As String)
-            Using fileStream As FileStream = File.Open(filePath, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite)
+            Using fileStream As FileStream = File.Open(filePath, System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite)
                 Dim m_BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
                 m_BinaryFormatter.Serialize(fileStream, Me)
             End Using
@@ -356,7 +356,7 @@ Namespace Admin.Customisation
                     cmd.Parameters.AddWithValue("@TransactionTypeFieldName", TransactionTypeFieldName)
                     cmd.Parameters.AddWithValue("@TransactionIdFieldName", TransactionIdFieldName)
                     cmd.Parameters.AddWithValue("@QueryXML", DataSourceXML)
-                    cmd.Parameters.AddWithValue("@PrimaryDefaultLayout", PrimaryDefaultLayout).SqlDbType = SqlDbType.VarBinary
+                    cmd.Parameters.AddWithValue("@PrimaryDefaultLayout", IIf(PrimaryDefaultLayout Is Nothing, DBNull.Value, PrimaryDefaultLayout)).SqlDbType = SqlDbType.VarBinary
                     cmd.Parameters.AddWithValue("@SecondaryDefaultLayout", IIf(SecondaryDefaultLayout Is Nothing, DBNull.Value, SecondaryDefaultLayout)).SqlDbType = SqlDbType.VarBinary
 
                     cmd.ExecuteNonQuery()
