@@ -203,7 +203,7 @@ Namespace Admin.Customisation
         ''' </summary>
         ''' <param name="filePath">The file path to save to.</param>
         Public Sub SaveToBinaryFile(filePath As [String])
-            Using fs As FileStream = File.Open(filePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+            Using fs As FileStream = File.Open(filePath, FileMode.Create, FileAccess.ReadWrite)
                 Dim bf As New BinaryFormatter()
                 bf.Serialize(fs, Me)
             End Using
@@ -392,7 +392,7 @@ Namespace Admin.Customisation
                     cmd.Parameters.AddWithValue("@TransactionTypeFieldName", TransactionTypeFieldName)
                     cmd.Parameters.AddWithValue("@TransactionIdFieldName", TransactionIdFieldName)
                     cmd.Parameters.AddWithValue("@QueryXML", DataSourceXML)
-                    cmd.Parameters.AddWithValue("@DefaultLayout", DefaultLayout)
+                    cmd.Parameters.AddWithValue("@DefaultLayout", IIf(DefaultLayout Is Nothing, DBNull.Value, DefaultLayout)).SqlDbType = SqlDbType.VarBinary
 
                     cmd.ExecuteNonQuery()
 
