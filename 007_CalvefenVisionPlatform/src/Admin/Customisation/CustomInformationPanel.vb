@@ -85,7 +85,7 @@ Namespace Admin.Customisation
                                                     RegisterProperty(Of Byte())(Function(c) c.DefaultLayout)
 
     Public Sub SaveToBinaryFile(filePath As String)
-      Using fs = File.Open(filePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+      Using fs = File.Open(filePath, FileMode.Create, FileAccess.ReadWrite)
         Dim bf As New BinaryFormatter
         bf.Serialize(fs, Me)
       End Using
