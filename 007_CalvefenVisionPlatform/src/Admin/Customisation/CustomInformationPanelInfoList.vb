@@ -82,7 +82,7 @@ Namespace Admin.Customisation
         Using cm = cn.Connection.CreateCommand
           cm.CommandType = CommandType.Text
           cm.CommandText = String.Format("SELECT {0}, {1}, 
-                                     {2},{3}
+                                     {2},{3}, {8}
                                 FROM {4} 
                                WHERE {5} = @ObjectTypeId 
                                  AND {6} = 1 
@@ -94,7 +94,8 @@ Namespace Admin.Customisation
                           "[admin].[CustomDataLookup]",
                          "ObjectTypeId",
                          "IsActive",
-                         "Description")
+                         "Description",
+                          "IsSystem")
           cm.Parameters.AddWithValue("@ObjectTypeId", Convert.ToInt32(criteria.Value))
           Using dr = New Core.Data.ExtendedSafeDataReader(cm.ExecuteReader)
 
