@@ -202,7 +202,7 @@ Namespace Admin.Customisation
         ''' </summary>
         ''' <param name="filePath">File path to save file</param>
         Public Sub SaveToBinaryFile(ByVal filePath As String)
-            Using stream As Stream = File.Open(filePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+            Using stream As Stream = File.Open(filePath, FileMode.Create, FileAccess.ReadWrite)
                 Dim serializer As New BinaryFormatter
                 serializer.Serialize(stream, Me)
             End Using
