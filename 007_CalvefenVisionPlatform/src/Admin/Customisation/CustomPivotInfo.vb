@@ -177,6 +177,7 @@ Namespace Admin.Customisation
                 ' and is also scaled up to 32x32 for LargeImage.
                 _LargeImage = If(_icon.Width = 32 AndAlso _icon.Height = 32, _icon, New Bitmap(_icon, 32, 32))
                 _Image = If(_icon.Width = 16 AndAlso _icon.Height = 16, _icon, New Bitmap(_icon, 16, 16))
+                If _icon IsNot _LargeImage AndAlso _icon IsNot _Image Then _icon.Dispose()
             Else
                 ' When Icon is NULL, the built-in ReportsAnalytics pictures are used. Dispose
                 ' disposes these as well, because it frees whatever the two properties hold.
