@@ -313,9 +313,9 @@ Namespace Admin.Customisation
 
         ''' <summary>
         ''' On save, derives JobType and ServiceRequestType from AppointmentType. For example, Job
-        ''' gives JobType All and ServiceRequestType None, and All gives All for both. This replaces
-        ''' any narrower type chosen earlier. A value that matches none of the four branches keeps
-        ''' both current values.
+        ''' gives JobType All when it is None and ServiceRequestType None, and All gives All to
+        ''' either type that is None. A narrower type chosen earlier is kept. A value that matches
+        ''' none of the four branches keeps both current values.
         ''' </summary>
         Private Shared Function UpdateAppointmentType(target As CustomScheduler, e As Csla.Validation.RuleArgs) As Boolean
             If Not (target.RuleState = Validation.ValidationRuleState.OnUpdate) Then Return True
@@ -327,14 +327,14 @@ Namespace Admin.Customisation
                 jobAppType = Enumerations.JobAppointmentType.None
                 servReqAppType = Enumerations.ServiceRequestAppointmentType.None
             ElseIf (target.AppointmentType = Enumerations.SchedulerAppointmentType.Job) Then
-                jobAppType = Enumerations.JobAppointmentType.All
+                If (jobAppType = Enumerations.JobAppointmentType.None) Then jobAppType = Enumerations.JobAppointmentType.All
                 servReqAppType = Enumerations.ServiceRequestAppointmentType.None
             ElseIf (target.AppointmentType = Enumerations.SchedulerAppointmentType.ServiceRequest) Then
                 jobAppType = Enumerations.JobAppointmentType.None
-                servReqAppType = Enumerations.ServiceRequestAppointmentType.All
+                If (servReqAppType = Enumerations.ServiceRequestAppointmentType.None) Then servReqAppType = Enumerations.ServiceRequestAppointmentType.All
             ElseIf (target.AppointmentType = Enumerations.SchedulerAppointmentType.All) Then
-                jobAppType = Enumerations.JobAppointmentType.All
-                servReqAppType = Enumerations.ServiceRequestAppointmentType.All
+                If (jobAppType = Enumerations.JobAppointmentType.None) Then jobAppType = Enumerations.JobAppointmentType.All
+                If (servReqAppType = Enumerations.ServiceRequestAppointmentType.None) Then servReqAppType = Enumerations.ServiceRequestAppointmentType.All
             End If
 
             ' LoadProperty is needed because CanWriteProperty would refuse a SetProperty on a type
