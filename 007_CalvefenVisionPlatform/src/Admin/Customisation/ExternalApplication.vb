@@ -216,11 +216,11 @@ Public NotInheritable Class ExternalApplication
 #Region "Factory Methods"
 
     ''' <summary>
-    ''' Loaded as a child through FetchChild, so callers get it from a parent and not straight from
-    ''' the data portal.
+    ''' Loaded through the data portal Fetch, which runs DataPortal_Fetch. Friend, so only callers in
+    ''' this assembly can get it.
     ''' </summary>
     Friend Shared Function GetObject(id As Integer) As ExternalApplication
-        Return DataPortal.FetchChild(Of ExternalApplication)(New SingleCriteria(Of ExternalApplication, Integer)(id))
+        Return DataPortal.Fetch(Of ExternalApplication)(New SingleCriteria(Of ExternalApplication, Integer)(id))
     End Function
 
 #End Region
