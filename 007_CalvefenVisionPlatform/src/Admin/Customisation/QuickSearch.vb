@@ -151,7 +151,7 @@ Public NotInheritable Class CustomSearch
     Public Sub SaveToBinaryFile(ByVal filePath As String)
 
         '1) Create the file stream
-        Using fs As FileStream = File.Open(filePath, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+        Using fs As FileStream = File.Open(filePath, FileMode.Create, FileAccess.ReadWrite)
 
             '2) Create the serialization formatter
             Dim formatter As New BinaryFormatter
@@ -690,6 +690,7 @@ Public Class ExternalApplicationInfo
                 Dim image As Drawing.Image = Drawing.Image.FromStream(New IO.MemoryStream(CType(.GetValue("Icon"), Byte())))
                 _LargeImage = If(image.Width = 32 AndAlso image.Height = 32, image, New Drawing.Bitmap(image, 32, 32))
                 _Image = If(image.Width = 16 AndAlso image.Height = 16, image, New Drawing.Bitmap(image, 16, 16))
+                If Not image Is _LargeImage AndAlso Not image Is _Image Then image.Dispose()
             Else
                 Select Case Type
                     Case ExternalApplicationType.Application, ExternalApplicationType.ApplicationX86
