@@ -519,7 +519,7 @@ Namespace Admin
       GeneralSettings.Add(Me.CreateElement("UserMode", False.ToString))
       DisplaySettings.Add(Me.CreateElement("ApplicationUI", Core.Enumerations.ApplicationUI.Default.ToString))
       DisplaySettings.Add(Me.CreateElement("DefaultFont", "Tahoma"))
-      DisplaySettings.Add(Me.CreateElement("DefaultFontSize", "8.25"))
+      DisplaySettings.Add(Me.CreateElement("DefaultFontSize", (8.25D).ToString))
       DisplaySettings.Add(Me.CreateElement("LowResourceMode", False.ToString))
       DisplaySettings.Add(Me.CreateElement("KioskMode", False.ToString))
       DisplaySettings.Add(Me.CreateElement("UseDirectX", True.ToString))
@@ -605,7 +605,7 @@ Namespace Admin
         Me.LoadProperty(Of Core.Enumerations.ApplicationUI)(_ApplicationUiProperty, Core.Enumerations.ApplicationUI.Default)
       End If
 
-      If Decimal.TryParse(Me.GetValue(document, "DisplaySettings", "DefaultFontSize", "Value"), DecimalSetting) Then
+      If Decimal.TryParse(Me.GetValue(document, "DisplaySettings", "DefaultFontSize", "Value"), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, DecimalSetting) Then
         Me.LoadProperty(Of Decimal)(_DefaultFontSizeProperty, DecimalSetting)
       Else
         Me.LoadProperty(_DefaultFontSizeProperty, 8.25)
