@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
 Imports System.Xml.Linq
@@ -276,9 +277,9 @@ Namespace Admin
             LoadProperty(_ApplicationUiProperty, ApplicationUI.Default)
           End If
 
-          ' Decimal.TryParse uses the current culture, so "8.25" may not parse on a comma-decimal
-          ' machine and would fall back to 8.25.
-          If Decimal.TryParse(GetValue(Document, "DisplaySettings", "DefaultFontSize", "Value"), DecimalValue) Then
+          ' The size is read in the current culture, as DeviceSettings writes it, but without
+          ' thousands separators, so a dotted "8.25" on a comma-decimal machine falls back to 8.25.
+          If Decimal.TryParse(GetValue(Document, "DisplaySettings", "DefaultFontSize", "Value"), NumberStyles.Float, CultureInfo.CurrentCulture, DecimalValue) Then
             LoadProperty(_DefaultFontSizeProperty, DecimalValue)
           Else
             LoadProperty(_DefaultFontSizeProperty, 8.25)
