@@ -198,7 +198,7 @@ Namespace Admin
       ElseIf TypeOf e.ChildObject Is ExtendedPropertyGroupTransactionTypeList Then
         PropertyHasChanged(_TransactionTypesProperty.Name)
       ElseIf TypeOf e.ChildObject Is ExtendedPropertyGroupTransactionType Then
-        PropertyHasChanged(_EnumeratedValueProperty.Name)
+        PropertyHasChanged(_TransactionTypesProperty.Name)
       End If
       MyBase.OnChildChanged(e)
     End Sub
