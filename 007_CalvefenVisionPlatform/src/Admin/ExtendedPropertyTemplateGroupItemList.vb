@@ -26,8 +26,8 @@ Namespace Admin
       If Me.RaiseListChangedEvents Then
         MyBase.OnListChanged(e)
       End If
-      ' Rules run for items added at index 1 and after.
-      If e.ListChangedType = Global.System.ComponentModel.ListChangedType.ItemAdded AndAlso e.NewIndex >= 1 Then
+      ' Rules run for every added item, including the one at index 0.
+      If e.ListChangedType = Global.System.ComponentModel.ListChangedType.ItemAdded AndAlso e.NewIndex >= 0 Then
         Item(e.NewIndex).CheckRules()
       End If
     End Sub
