@@ -194,9 +194,9 @@ Namespace Admin
 
     Public Overloads Function AddNew(Value As String, IsDefault As Boolean) As ExtendedPropertyValue
       Dim child = ExtendedPropertyValue.NewEnumeratedValue()
+      Me.Add(child)
       child.Value = Value
       child.IsDefault = IsDefault
-      Me.Add(child)
       Return child
     End Function
 
