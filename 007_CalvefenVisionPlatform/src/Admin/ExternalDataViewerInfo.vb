@@ -145,6 +145,7 @@ Namespace Admin
           ' directly and is scaled only for the small one.
           _LargeImage = If(bmp.Width = 32 AndAlso bmp.Height = 32, bmp, New System.Drawing.Bitmap(bmp, 32, 32))
           _Image = If(bmp.Width = 16 AndAlso bmp.Height = 16, bmp, New System.Drawing.Bitmap(bmp, 16, 16))
+          If Not bmp Is _LargeImage AndAlso Not bmp Is _Image Then bmp.Dispose()
         Else
           _LargeImage = My.Resources.ExternalApplications32
           _Image = My.Resources.ExternalApplications16
