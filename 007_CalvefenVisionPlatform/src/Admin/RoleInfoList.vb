@@ -72,7 +72,7 @@ Namespace Admin
 
                     cmd.CommandType = CommandType.Text
 
-                    cmd.CommandText = String.Format("SELECT {0}, {1}, {2}, {3} FROM {4} WHERE {5} <> 1", "RoleId", "Title", "Description", "IsSystemRole", "[admin].[Role]", "LastModifiedOn")
+                    cmd.CommandText = String.Format("SELECT {0}, {1}, {2}, {3} FROM {4} WHERE {0} <> 1 AND {5} >= @LastModifiedOn", "RoleId", "Title", "Description", "IsSystemRole", "[admin].[Role]", "LastModifiedOn")
 
                     cmd.Parameters.AddWithValue("@LastModifiedOn", criteria.Value)
 
