@@ -313,7 +313,7 @@ Namespace Admin
                 Throw New SecurityException("System users cannot be deleted")
             End If
 
-            CalvefenGeneralBusinessBase(Of Role).DeleteObject(Id)
+            CalvefenBusinessBase(Of User).DeleteObject(Id)
         End Sub
 
         Private ReadOnly Property ILockableObject_Description() As String Implements ILockableObject.Description
@@ -605,7 +605,7 @@ Namespace Admin
 
 
                         Cmd.Parameters.AddWithValue("@UserId", _UserID)
-                        Cmd.Parameters.AddWithValue("@LastModifiedBy", Security.Principal.CurrentPrincipal.UserId)
+                        Cmd.Parameters.AddWithValue("@LastModifiedBy", Security.Principal.CurrentPrincipal.UserName)
                         ' Only the hash of the new password is sent. PasswordLastChanged is set
                         ' from the server clock by GetDate().
                         Cmd.Parameters.AddWithValue("@Password", PasswordHash.createHash(_Password))
