@@ -123,6 +123,7 @@ Namespace BusinessActivity.Enquiry
         _isCalculateable = .GetBoolean("TaxCodeActive") OrElse .GetBoolean("AccountActive")
         _Calculate = .GetBoolean("IsCalculatable")
         _SavedPreviousCalculatedAmount = .GetDecimal("CalculatedValue")
+        _calculatedAmount = .GetDecimal("CalculatedValue")
         _AmountProperty = .GetDecimal("Value")
         _taxPeriodId = .GetInteger("TaxPeriodId")
 
