@@ -150,7 +150,9 @@ Namespace BusinessActivity
     Private Function GetTempFileName() As String
       ' Path.GetTempFileName creates an empty file at the path it returns. Here ".XML" is appended
       ' to that path, for example "tmp1A2.tmp" becomes "tmp1A2.tmp.XML".
-      Return String.Format("{0}{1}", System.IO.Path.GetTempFileName, ".XML")
+      Dim createdTempFile As String = System.IO.Path.GetTempFileName
+      IO.File.Delete(createdTempFile)
+      Return String.Format("{0}{1}", createdTempFile, ".XML")
     End Function
 
     Protected Function FormatDecimalAmount(decimalValueIn As Decimal) As String
@@ -368,7 +370,7 @@ Namespace BusinessActivity
           ' Local server time.
           cmd.Parameters.AddWithValue("@CreatedDate", DateTime.Now)
           cmd.Parameters.AddWithValue("@UserName", Principal.CurrentPrincipal.UserName)
-          cmd.Parameters.AddWithValue("@FileData", EndPeriod)
+          cmd.Parameters.AddWithValue("@FileData", IO.File.ReadAllBytes(tempFileName))
           cmd.ExecuteNonQuery()
 
         End Using
