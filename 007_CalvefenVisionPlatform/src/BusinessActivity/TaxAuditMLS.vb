@@ -32,6 +32,7 @@ Namespace BusinessActivity
             ' The file is always written to the preview location first, and UTF-8 is declared in
             ' the XML header.
             Dim writer As New Xml.XmlTextWriter(filename, System.Text.Encoding.UTF8)
+            Try
 
             ' Passing True marks the document as standalone in the XML declaration.
             writer.WriteStartDocument(True)
@@ -51,8 +52,10 @@ Namespace BusinessActivity
             writer.WriteEndElement()
 
             writer.WriteEndDocument()
+            Finally
             ' Closing flushes and releases the file before SaveExportFile reads it.
             writer.Close()
+            End Try
             ' In preview mode the file stays only at the preview location.
             If Not previewOnly Then
                 SaveExportFile(filename)
@@ -373,14 +376,13 @@ Namespace BusinessActivity
                 ' value. The footer totals sum the raw Debit and Credit columns, so opening
                 ' balance rows are counted there.
                 sdAmount = If(dr("TransactionDescription").ToString.Equals(OPENING_BALANCE_TEXT), 0, Convert.ToDecimal(dr("Debit")))
-                ' Decimal.ToString follows the current culture and keeps the stored scale. The
-                ' other amounts go through FormatDecimalAmount instead.
-                writer.WriteString(sdAmount.ToString)
+                ' Formatted through FormatDecimalAmount, the same as the other amounts.
+                writer.WriteString(FormatDecimalAmount(sdAmount))
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("Credit")
                 sdAmount = If(dr("TransactionDescription").ToString.Equals(OPENING_BALANCE_TEXT), 0, Convert.ToDecimal(dr("Credit")))
-                writer.WriteString(sdAmount.ToString)
+                writer.WriteString(FormatDecimalAmount(sdAmount))
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("Balance")
