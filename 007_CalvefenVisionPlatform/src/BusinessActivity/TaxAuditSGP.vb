@@ -24,6 +24,7 @@ Namespace BusinessActivity
             ' Close runs before SaveExportFile so the file is complete and released when it is
             ' saved.
             Dim textWriter As New Xml.XmlTextWriter(fileName, System.Text.Encoding.UTF8)
+            Try
 
             ' Passing True writes standalone="yes" in the XML declaration.
             textWriter.WriteStartDocument(True)
@@ -45,7 +46,9 @@ Namespace BusinessActivity
             textWriter.WriteEndElement()
 
             textWriter.WriteEndDocument()
-            textWriter.Close()
+            Finally
+                textWriter.Close()
+            End Try
 
             If Not previewOnly Then
                 Me.SaveExportFile(fileName)
@@ -297,14 +300,13 @@ Namespace BusinessActivity
                 ' Opening-balance rows carry their amount only in Balance, so Debit and Credit are
                 ' forced to 0 for them.
                 amount = If(dr("TransactionDescription").ToString.Equals(OPENING_BALANCE_TEXT), 0, Convert.ToDecimal(dr("Debit")))
-                ' Debit and Credit use Decimal.ToString under the current culture, while Balance
-                ' goes through FormatDecimalAmount.
-                writer.WriteString(amount.ToString)
+                ' Debit and Credit go through FormatDecimalAmount, like Balance.
+                writer.WriteString(FormatDecimalAmount(amount))
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("Credit")
                 amount = If(dr("TransactionDescription").ToString.Equals(OPENING_BALANCE_TEXT), 0, Convert.ToDecimal(dr("Credit")))
-                writer.WriteString(amount.ToString)
+                writer.WriteString(FormatDecimalAmount(amount))
                 writer.WriteEndElement()
 
                 writer.WriteStartElement("Balance")
