@@ -213,7 +213,7 @@ Namespace BusinessActivity
             Return False
         ElseIf (target.TaxBoxAssignmentType = Enumerations.TaxBoxAssignmentType.SalesIncludingTax OrElse _
                 target.TaxBoxAssignmentType = Enumerations.TaxBoxAssignmentType.PurchasesIncludingTax) AndAlso _
-           (UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.GBR.Code AndAlso UserDefaultManager.GetManager.CM.DatabaseCountry <> CountryInfo.MLS.Code AndAlso UserDefaultManager.GetManager.CM.DatabaseCountry <> CountryInfo.SGP.Code) Then
+           (UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.GBR.Code OrElse UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.MLS.Code OrElse UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.SGP.Code) Then
             e.Description = "Invalid Tax Box assignment"
             Return False
         End If
@@ -559,9 +559,8 @@ Public Class TaxBoxAssignmentInfo
 
             _Id = .GetInteger("TaxBoxAssignmentId")
 
-            _AccountType = .GetEnum(Of Enumerations.TaxBoxAssignmentAccountType)("TaxBoxAssignmentTypeId")
+            _AccountType = If(.GetInteger("AccountId") > 0, Enumerations.TaxBoxAssignmentAccountType.Account, Enumerations.TaxBoxAssignmentAccountType.TaxCode)
 
-            ' If AccountType matches neither case, Account, GLAccount and TaxCode all stay 0.
             Select Case _AccountType
                 Case Enumerations.TaxBoxAssignmentAccountType.Account
                     _Account = .GetInteger("AccountId")
