@@ -22,11 +22,11 @@ Namespace BusinessActivity.Transaction
             End If
             If addressStreet.Contains(vbCr) Then
                 AddressLine1 = addressStreet.Split(CChar(vbCr))(0)
-                addressStreet = addressStreet.Split(CChar(vbCr))(1)
+                addressStreet = addressStreet.Substring(addressStreet.IndexOf(CChar(vbCr)) + 1)
 
             ElseIf (addressStreet.Contains(vbLf)) Then
                 AddressLine1 = addressStreet.Split(CChar(vbLf))(0)
-                addressStreet = addressStreet.Split(CChar(vbLf))(1)
+                addressStreet = addressStreet.Substring(addressStreet.IndexOf(CChar(vbLf)) + 1)
             Else
                 AddressLine1 = addressStreet
                 addressStreet = String.Empty
@@ -200,6 +200,7 @@ Namespace BusinessActivity.Transaction
                 strBuilder.Append(String.Empty.PadLeft(946)) 'Spare Area
                 'Output the current reords results to the stream.
                 writer.WriteLine(strBuilder)
+                strBuilder.Clear()
             Next
         End Sub
 
@@ -221,6 +222,7 @@ Namespace BusinessActivity.Transaction
                 strBuilder.Append(String.Empty.PadLeft(695)) 'Spare Area
                 'Output the current reords results to the stream.
                 writer.WriteLine(strBuilder)
+                strBuilder.Clear()
             Next
         End Sub
 
@@ -250,6 +252,7 @@ Namespace BusinessActivity.Transaction
                 strBuilder.Append(String.Empty.PadLeft(643)) 'Spare Area
                 'Output the current reords results to the stream.
                 writer.WriteLine(strBuilder)
+                strBuilder.Clear()
             Next
         End Sub
 
@@ -282,6 +285,7 @@ Namespace BusinessActivity.Transaction
 
                 'Output the current reords results to the stream.
                 writer.WriteLine(strBuilder)
+                strBuilder.Clear()
             Next 'row
         End Sub
 
@@ -301,6 +305,7 @@ Namespace BusinessActivity.Transaction
                 strBuilder.Append(String.Empty.PadLeft(905)) 'Spare Area
                 'Output the current reords results to the stream.
                 writer.WriteLine(strBuilder)
+                strBuilder.Clear()
             Next 'row
         End Sub
         ''' <summary>
