@@ -19,11 +19,11 @@ Namespace BusinessActivity.Transaction
 #Region "properties"
 
         ''' <summary>
-        ''' Shared, so one flag serves every instance in the process. OnChildChanged sets it and the
+        ''' Kept per instance, so each object has its own flag. OnChildChanged sets it and the
         ''' next FilterChanged run clears it, which keeps a line edit from reloading the whole line
         ''' list.
         ''' </summary>
-        Private Shared _blnCheckingChildren As Boolean
+        Private _blnCheckingChildren As Boolean
 
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Id)
         Public Overrides ReadOnly Property Id As Integer
@@ -611,8 +611,8 @@ Namespace BusinessActivity.Transaction
 
             ' OnChildChanged sets this flag. A line edit only re-validates the selection, so the
             ' list is not reloaded and the user's Include choices stay.
-            If _blnCheckingChildren Then
-                _blnCheckingChildren = False
+            If target._blnCheckingChildren Then
+                target._blnCheckingChildren = False
                 Return True
             End If
             target.SetProperty(_TransactionLinesProperty, TaxablePaymentsLineList.GetList(target.StartDate, target.EndDate, target.TaxCodes))
