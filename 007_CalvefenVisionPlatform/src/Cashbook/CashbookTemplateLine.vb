@@ -882,16 +882,16 @@ Namespace Cashbook
 
             Using target.BypassPropertyChecks
                 If target.Parent IsNot Nothing AndAlso DirectCast(target.Parent, CashbookTemplateLineList).RootParent IsNot Nothing Then
-                    ' Line tax is taken as tax-inclusive on Deposit + Payment - DiscountAmount and
-                    ' rounded to the bank account currency's decimals. Example: Payment 90 with
-                    ' DiscountAmount 10 is taxed on 80.
-                    target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.Deposit + target.Payment - target.DiscountAmount, target.TaxCode, DirectCast(target.Parent, CashbookTemplateLineList).RootParent.BankAccountDetails.Currency.Decimals)
+                    ' Line tax is taken as tax-inclusive on Deposit + Payment, which are already net
+                    ' of DiscountAmount, and rounded to the bank account currency's decimals.
+                    ' Example: Payment 90 with DiscountAmount 10 is taxed on 90.
+                    target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.Deposit + target.Payment, target.TaxCode, DirectCast(target.Parent, CashbookTemplateLineList).RootParent.BankAccountDetails.Currency.Decimals)
                     ' Tax must be stored before the base calculation below, which reads target.Tax
                     ' to measure the rounding variance.
                     target.LoadProperty(_TaxProperty, target.vTaxResult.TotalTax)
                     ' vTaxResult is overwritten here, so after the rule it holds the base-currency
                     ' result, not the line-currency one.
-                    target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.BaseDeposit + target.BasePayment - target.BaseDiscountAmount, target.TaxCode, target.BaseCurrencyDetails.Decimals)
+                    target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.BaseDeposit + target.BasePayment, target.TaxCode, target.BaseCurrencyDetails.Decimals)
                     ' Recalculating tax on rounded base amounts can drift from the line tax
                     ' converted at BaseExchangeRate. The difference is booked as a variance so
                     ' BaseTax always equals that converted figure. Example: Tax 15.00 at rate 2
