@@ -136,9 +136,14 @@ Namespace Cashbook
       If (target.IsNew AndAlso String.IsNullOrEmpty(target.Payee)) OrElse target.FieldManager.IsFieldDirty(_AccountProperty) Then
         target.Payee = target.AccountDetails.Description
         ' A TaxCodeId of 0 falls back to the template's GL taxable tax code. This needs the line
-        ' to sit in a list under a template.
+        ' to sit in a list under a template; otherwise the tax code is left as it is.
         If target.AccountDetails.TaxCodeId = 0 Then
-          target.TaxCode = DirectCast(target.Parent, CashbookTemplateLineList).RootParent.Defaults.GL.TaxableTaxCode
+          If Not target.Parent Is Nothing Then
+            Dim rootParent = DirectCast(target.Parent, CashbookTemplateLineList).RootParent
+            If Not rootParent Is Nothing Then
+              target.TaxCode = rootParent.Defaults.GL.TaxableTaxCode
+            End If
+          End If
         Else
           target.TaxCode = target.AccountDetails.TaxCodeId
         End If
