@@ -220,7 +220,7 @@ Namespace Cashbook
 
             ' The tax code default only applies while no tax code is set, so a chosen code is
             ' never replaced.
-            If target.TaxCode = 0 AndAlso Not target.Parent Is Nothing Then
+            If target.TaxCode = 0 AndAlso Not target.Parent Is Nothing AndAlso Not DirectCast(target.Parent, CashbookTemplateLineList).RootParent Is Nothing Then
                 target.TaxCode = DirectCast(target.Parent, CashbookTemplateLineList).RootParent.Defaults.JC.CashbookTaxCode
             End If
 
