@@ -160,6 +160,7 @@ Namespace Cashbook
             updateLine = CashbookTemplateLineJC.NewObject(originalItem)
           Case Core.Enumerations.CashbookTransactionLineType.SPLIT
             If Me.IsSplitList Then
+              Me.RaiseListChangedEvents = True
               Throw New InvalidOperationException("Unable to create cashbook split line in a split line.")
             End If
             Me.RemoveAt(e.NewIndex)
