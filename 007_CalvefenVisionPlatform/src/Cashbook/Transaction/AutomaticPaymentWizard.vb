@@ -305,7 +305,7 @@ Namespace Cashbook.Transaction
                 line.Description = "Automatic Payment"
                 line.TransactionDate = Me.TransactionDate
 
-                NRN = GetNextReferenceNumber(NRN, Me.IncrementalReference)
+                NRN = GetNextReferenceNumber(NRN, Me.IncrementalReference AndAlso offsets.Count > 0)
 
                 line.Reference = NRN
                 line.GroupReference = Me.GroupReference
@@ -533,7 +533,7 @@ Namespace Cashbook.Transaction
                 line.TransactionDate = Me.TransactionDate
 
                 'If incremental reference number increment
-                NRN = GetNextReferenceNumber(NRN, Me.IncrementalReference)
+                NRN = GetNextReferenceNumber(NRN, Me.IncrementalReference AndAlso offsets.Count > 0)
                 line.Reference = NRN
                 line.GroupReference = Me.GroupReference
 
@@ -545,9 +545,11 @@ Namespace Cashbook.Transaction
             Dim offset = line.Offsets.First(Function(c) c.TransactionId = trn.TransactionId)
             offset.Process = True
             offset.Amount = trn.Amount
-            ' Here EFT is set for every line that allows it whenever electronic payment is Yes,
-            ' without looking at supplier banking details.
-            If line.CanWriteProperty("EFT") AndAlso UseElectronicPayment = UseElectronicPayments.Yes Then
+            ' EFT is set only when the supplier has both a branch number and an account number and
+            ' the line allows EFT.
+            If line.CanWriteProperty("EFT") AndAlso UseElectronicPayment = UseElectronicPayments.Yes AndAlso _
+                Not String.IsNullOrEmpty(line.SupplierDetails.BankAccountBankBranchNumber) AndAlso _
+                Not String.IsNullOrEmpty(line.SupplierDetails.BankAccountAccountNumber) Then
                 line.EFT = True
             End If
         Next
@@ -559,13 +561,9 @@ Namespace Cashbook.Transaction
 
     Private Function GetNextReferenceNumber(currentReferenceNumber As String, incrementNumber As Boolean) As String
         'ReferenceNumber
-        Static i As Integer = 0
-        If i > 0 Then
-            If incrementNumber Then
-                currentReferenceNumber = CommonCommands.IncrementReferenceNumber(currentReferenceNumber)
-            End If
+        If incrementNumber Then
+            currentReferenceNumber = CommonCommands.IncrementReferenceNumber(currentReferenceNumber)
         End If
-        i += 1
         Return currentReferenceNumber
 
     End Function
