@@ -75,7 +75,7 @@ Public Class AutomaticPaymentWizardInfo
       Return GetProperty(_AmountProperty)
     End Get
     Set(ByVal value As Decimal)
-      SetProperty(_AmountProperty, value)
+      SetProperty(_AmountProperty, value, Csla.Security.NoAccessBehavior.SuppressException)
     End Set
   End Property
 
