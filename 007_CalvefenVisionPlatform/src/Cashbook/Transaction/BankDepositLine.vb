@@ -168,7 +168,9 @@ Namespace Cashbook.Transaction
         End Sub
 
         Friend Shared Function GetObject(edr As ExtendedSafeDataReader) As BankDepositLine
-            Return DataPortal.FetchChild(Of BankDepositLine)(edr)
+            Dim line = DataPortal.FetchChild(Of BankDepositLine)(edr)
+            line.MarkDirty()
+            Return line
         End Function
 
 #End Region
