@@ -324,11 +324,11 @@ Namespace Cashbook.Transaction
                 Return Text & "1"
             Else
                 'Separate string into numeric and alpha elements and increment 
-                Dim NumericLength As Integer
+                Dim NumericLength As Decimal
 
-                ' The digits after the last non-digit must fit in Int32; a longer run makes
-                ' Int32.Parse throw OverflowException. All-digit text goes through Int64 instead.
-                NumericLength = Int32.Parse(Text.Substring(baseTextStartposition + 1)) + 1 'increment numeric component
+                ' The digits after the last non-digit are parsed as Decimal, so long runs fit.
+                ' All-digit text goes through Int64 instead.
+                NumericLength = Decimal.Parse(Text.Substring(baseTextStartposition + 1)) + 1D 'increment numeric component
 
                 Return Text.Substring(0, baseTextStartposition + 1) & NumericLength.ToString 'return combined string
             End If
@@ -387,10 +387,11 @@ Namespace Cashbook.Transaction
         End Sub
 
         Private Shared Function BalanceValueChanged(ByVal target As BankReconciliation, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            ' On update, the opening balance is reloaded from the latest processed closing
-            ' balance, replacing any typed value. The rule always returns True; it exists to
-            ' trigger recalculation.
-            If target.RuleState = Validation.ValidationRuleState.OnUpdate Then
+            ' On update, when a processed reconciliation exists, the opening balance is reloaded
+            ' from the latest processed closing balance, replacing any typed value. The rule
+            ' always returns True; it exists to trigger recalculation.
+            If target.RuleState = Validation.ValidationRuleState.OnUpdate AndAlso
+                    [Core].Data.ScalarCommand.Execute(Of Integer)("SELECT TOP (1) BankReconciliationId FROM [cb].[BankReconciliation] WHERE BankAccountId = @BankAccountId AND Processed = 1 ORDER BY BankReconciliationId DESC", "@BankAccountId", target.BankAccountId) > 0 Then
                 target.LoadProperty(_BankOpeningBalanceProperty, [Core].Data.ScalarCommand.Execute(Of Decimal)("SELECT TOP (1) ClosingBalance FROM [cb].[BankReconciliation] WHERE BankAccountId = @BankAccountId AND Processed = 1 ORDER BY BankReconciliationId DESC", "@BankAccountId", target.BankAccountId))
             End If
             target.RecalculateHeaderValues()
