@@ -197,7 +197,7 @@ Namespace Cashbook.Transaction
                 LoadProperty(_DebitProperty, .GetDecimal("Debit"))
                 LoadProperty(_CreditProperty, .GetDecimal("Credit"))
                 LoadProperty(_TransactionTypeProperty, CType(.GetInteger("TransactionTypeId"), Core.Enumerations.TransactionType))
-                LoadProperty(_BatchNumberProperty, .GetInteger("BatchNo"))
+                LoadProperty(_BatchNumberProperty, If(.IsDBNull(.GetOrdinal("BatchNo")), Nothing, CType(.GetInteger("BatchNo"), Integer?)))
                 ' Both presented flags come straight from the row, so a line loads with the marks
                 ' that were last stored for it.
                 LoadProperty(_TempPresentedProperty, .GetBoolean("TempPresented"))
@@ -253,6 +253,7 @@ Namespace Cashbook.Transaction
                 bank.SetPresented(value)
             Next
             Me.RaiseListChangedEvents = True
+            Me.ResetBindings()
         End Sub
 
 #End Region
