@@ -301,6 +301,7 @@ Namespace Cashbook.Transaction
                 Catch exIO As IOException
                     'nothing
                 End Try
+                Throw
             End Try
         End Sub
 
