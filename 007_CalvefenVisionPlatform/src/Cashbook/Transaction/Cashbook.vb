@@ -511,9 +511,9 @@ Namespace Cashbook.Transaction
                 Return True
             End If
 
-            ' Once lines exist, the newly chosen bank's currency must match the batch's current
-            ' currency.
-            If BankAccountDetailInfo.GetObject(target.BankAccount).Currency.Id <> target.CurrencyDetails.Id Then
+            ' Once lines exist and the batch has a currency, the newly chosen bank's currency must
+            ' match the batch's current currency.
+            If target.CurrencyDetails IsNot Nothing AndAlso BankAccountDetailInfo.GetObject(target.BankAccount).Currency.Id <> target.CurrencyDetails.Id Then
                 e.Description = String.Format("Lines exist - choose a bank that uses the same currency that the batch entry was started with ({0})", target.CurrencyDetails.Code)
                 Return False
             End If
