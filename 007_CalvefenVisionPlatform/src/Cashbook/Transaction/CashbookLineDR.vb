@@ -409,7 +409,7 @@ Namespace Cashbook.Transaction
                         If Not String.IsNullOrEmpty(target.CustomerDetails.BankAccountAccountNumber) Then
                             target.LoadProperty(_BankAccountAccountNumberProperty, target.CustomerDetails.BankAccountAccountNumber)
                         End If
-                        If Not String.IsNullOrEmpty(target.CustomerDetails.BankAccountAccountNumber) Then
+                        If Not String.IsNullOrEmpty(target.CustomerDetails.BankAccountBankBranchNumber) Then
                             target.LoadProperty(_BankAccountBankBranchNumberProperty, target.CustomerDetails.BankAccountBankBranchNumber)
                         End If
                     Else
