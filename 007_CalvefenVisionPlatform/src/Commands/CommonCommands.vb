@@ -798,12 +798,13 @@ Namespace Commands
                 Return ""
             Else
                 Dim totalTime As Decimal = Convert.ToDecimal(value)
-                Dim hours As Decimal = Math.Truncate(totalTime)
+                Dim totalMinutes As Decimal = Math.Round(Math.Abs(totalTime) * 60, MidpointRounding.AwayFromZero)
+                Dim hours As Decimal = Math.Truncate(totalMinutes / 60)
                 ' Decimal hours become HH:MM, for example 1.5 gives "01:30" and 1.25 gives
-                ' "01:15". Abs keeps minutes positive, so -1.5 gives "-01:30".
-                Dim minutes As Decimal = Math.Abs((totalTime - hours) * 60)
+                ' "01:15". The sign is applied once to the whole value, so -1.5 gives "-01:30".
+                Dim minutes As Decimal = totalMinutes - hours * 60
 
-                Return String.Format("{0:00}:{1:00}", hours, minutes)
+                Return String.Format("{0}{1:00}:{2:00}", If(totalTime < 0 AndAlso totalMinutes > 0, "-", ""), hours, minutes)
             End If
         End Function
 
@@ -887,10 +888,14 @@ Namespace Commands
 
         Public Shared Function CreateFile(ByVal fileData() As Byte, ByVal extension As String) As String
             ' The extension must be given without a dot, since one is added here. GetTempFileName
-            ' also creates an empty .tmp file, and the data is written to the renamed path
-            ' instead.
-            Dim tempFile = System.IO.Path.GetTempFileName().Replace(".tmp", String.Format(".{0}", extension))
+            ' also creates an empty .tmp file, which is removed once the data is written to the
+            ' renamed path.
+            Dim tempName = System.IO.Path.GetTempFileName()
+            Dim tempFile = tempName.Replace(".tmp", String.Format(".{0}", extension))
             System.IO.File.WriteAllBytes(tempFile, fileData)
+            If Not String.Equals(tempName, tempFile, StringComparison.OrdinalIgnoreCase) Then
+                System.IO.File.Delete(tempName)
+            End If
             Return tempFile
         End Function
 
