@@ -457,6 +457,7 @@ Namespace Common
 
     End Class
 
+    <Serializable()> _
     Private Class ReferenceRecord
       Public ReadOnly Property GroupType As String
         Get
