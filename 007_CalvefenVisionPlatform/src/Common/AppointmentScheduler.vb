@@ -209,6 +209,7 @@ Namespace Common
             Else
                 _Image = New Drawing.Bitmap(ImageTemp, 16, 16)
             End If
+            If _LargeImage IsNot ImageTemp AndAlso _Image IsNot ImageTemp Then ImageTemp.Dispose()
 
         Else
             ' The type test comes first, so a custom scheduler always gets the custom icon,
