@@ -673,7 +673,7 @@ Namespace Common
 
             If target.FieldManager.IsFieldDirty(_UseSSLProperty) Then
                 Using (target.BypassPropertyChecks)
-                    target.EmailServerPort = If(target.UseSSL, 443, 25)
+                    target.EmailServerPort = If(target.UseSSL, 587, 25)
                 End Using
                 target.CheckRules(_EmailServerPortProperty)
             End If
