@@ -341,14 +341,14 @@ Namespace Common
 #Region " Caching Helpers "
 
         ''' <summary>
-        ''' The cached copy is cleared only when one exists and CacheHelper reports that
-        ''' "CompanyDetails" needs a refresh since its retrieval time. The next GetObject then
+        ''' The cached copy is cleared only when one exists and either Force is set or CacheHelper
+        ''' reports that "CompanyDetails" needs a refresh since its retrieval time. The next GetObject then
         ''' fetches anew.
         ''' </summary>
         Public Shared Sub InvalidateCache(Optional ByVal Force As Boolean = False)
 
             If cachedObject IsNot Nothing Then
-                If CacheHelper.RefreshRequired("CompanyDetails", _
+                If Force OrElse CacheHelper.RefreshRequired("CompanyDetails", _
                                                cachedObject._retrievedOn) Then
 
                     cachedObject = Nothing
