@@ -168,7 +168,7 @@ Public NotInheritable Class ContractProductChargeRate : Inherits CalvefenGeneral
                 e.Description = "Discount must be between -1,000% and 100%"
                 Return False
             End If
-        ElseIf target.ChargeType = ContractChargeType.Discount AndAlso Not target.ChargeRate.Between(0D, Decimal.MaxValue) Then
+        ElseIf target.ChargeType <> ContractChargeType.Discount AndAlso Not target.ChargeRate.Between(0D, Decimal.MaxValue) Then
             e.Description = $"Charge entered cannot be {If(target.ChargeRate < 0D, "negative", $"greater than {Decimal.MaxValue}")}"
             Return False
         End If
