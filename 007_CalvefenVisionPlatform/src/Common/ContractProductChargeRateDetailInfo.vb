@@ -43,7 +43,7 @@ Namespace Common
     End Property
 
     Private Shared ReadOnly _GroupProperty As PropertyInfo(Of Inventory.ProductGroupDetailInfo) = RegisterProperty(Of Inventory.ProductGroupDetailInfo)(Function(c) c.Group)
-    Private ReadOnly Property Group As Inventory.ProductGroupDetailInfo
+    Public ReadOnly Property Group As Inventory.ProductGroupDetailInfo
       Get
         ' On the first read the group is fetched by _GroupId and stored in the field manager, so
         ' later reads reuse it. Every row that is read triggers its own fetch.
@@ -71,7 +71,7 @@ Namespace Common
     Private _SortCodeId As Int32
 
     Private Shared ReadOnly _ProductProperty As PropertyInfo(Of Inventory.ProductDetailInfo) = RegisterProperty(Of Inventory.ProductDetailInfo)(Function(c) c.Product)
-    Private ReadOnly Property Product As Inventory.ProductDetailInfo
+    Public ReadOnly Property Product As Inventory.ProductDetailInfo
       Get
         If FieldManager.FieldExists(_ProductProperty) = False Then
           ' The product is loaded lazily on the first read, in the same way as Group.
