@@ -423,7 +423,7 @@ Namespace Common
                     ' splits on the colon and keeps the second part. For example, a body ending in
                     ' "rates": {\n "EUR": 0.91\n}\n} reduces to EUR: 0.91, which gives 0.91. Only
                     ' one symbol is requested, so only one pair is expected.
-                    Dim Rate As Decimal = Convert.ToDecimal(data.Substring(data.IndexOf("""rates"": {") + 10).Replace("{", "").Replace("}", "").Replace(vbLf, "").Replace("""", "").Split(Convert.ToChar(":")).ToList()(1).Trim)
+                    Dim Rate As Decimal = Convert.ToDecimal(data.Substring(data.IndexOf("""rates"": {") + 10).Replace("{", "").Replace("}", "").Replace(vbLf, "").Replace("""", "").Split(Convert.ToChar(":")).ToList()(1).Trim, System.Globalization.CultureInfo.InvariantCulture)
 
                     ' A zero or negative parsed rate is replaced by 1, the same fallback used when
                     ' the request or parsing fails. A new currency can therefore start with a rate
