@@ -260,7 +260,7 @@ Namespace Common
             Dim rounding As Integer = CashRounding * 1000
             ' Zero means no cash rounding, and the value is returned untouched.
             If rounding = 0 Then Return value
-            Return ((((Convert.ToInt64(value * 1000) \ rounding) + Decimal.Round(((value * 1000) Mod rounding) / rounding, 0, MidpointRounding.AwayFromZero)) * rounding) / 1000)
+            Return ((((Convert.ToInt64(Decimal.Truncate(value * 1000)) \ rounding) + Decimal.Round(((value * 1000) Mod rounding) / rounding, 0, MidpointRounding.AwayFromZero)) * rounding) / 1000)
         End Function
 
 #End Region
