@@ -76,8 +76,6 @@ Namespace Common
 
             Me.IsReadOnly = True
             RaiseListChangedEvents = True
-            Me.IsReadOnly = False
-            RaiseListChangedEvents = False
 
 
         End Sub
