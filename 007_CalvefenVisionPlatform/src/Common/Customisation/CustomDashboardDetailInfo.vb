@@ -182,6 +182,7 @@ Namespace Common.Customisation
                                         ' becomes 32x32 and 16x16.
                                         _LargeImage = If(img.Width = 32 AndAlso img.Height = 32, img, New Drawing.Bitmap(img, 32, 32))
                                         _Image = If(img.Width = 16 AndAlso img.Height = 16, img, New Drawing.Bitmap(img, 16, 16))
+                                        If img IsNot _LargeImage AndAlso img IsNot _Image Then img.Dispose()
 
                                     Else
                                         _LargeImage = My.Resources.Dashboard32
@@ -422,6 +423,7 @@ Namespace Common.Customisation
 
                                 _LargeImage = If(img.Width = 32 AndAlso img.Height = 32, img, New Drawing.Bitmap(img, 32, 32))
                                 _Image = If(img.Width = 16 AndAlso img.Height = 16, img, New Drawing.Bitmap(img, 16, 16))
+                                If img IsNot _LargeImage AndAlso img IsNot _Image Then img.Dispose()
                             Else
                                 _LargeImage = My.Resources.ExternalApplications32
                                 _Image = My.Resources.ExternalApplications16
