@@ -333,7 +333,8 @@ Namespace Common.Customisation
                                 ' A NULL Icon column falls back to the built-in report icons.
                                 If Not sdr.IsDBNull("Icon") Then
 
-                                    Dim img As Drawing.Image = Drawing.Image.FromStream(New MemoryStream(CType(sdr.GetValue("Icon"), Byte())))
+                                    Dim iconStream As New MemoryStream(CType(sdr.GetValue("Icon"), Byte()))
+                                    Dim img As Drawing.Image = Drawing.Image.FromStream(iconStream)
 
                                     ' Images loaded from an icon never share one instance. A 32x32
                                     ' icon becomes LargeImage and gets a scaled 16x16 copy for
@@ -347,6 +348,11 @@ Namespace Common.Customisation
                                     _Image = If(img.Width = 16 AndAlso img.Height = 16,
                                                 img,
                                                 New Bitmap(img, 16, 16))
+
+                                    If _LargeImage IsNot img AndAlso _Image IsNot img Then
+                                        img.Dispose()
+                                        iconStream.Dispose()
+                                    End If
 
                                 Else
 
