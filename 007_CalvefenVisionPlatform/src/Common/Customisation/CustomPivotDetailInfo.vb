@@ -218,6 +218,7 @@ Public Class CustomPivotDetailInfo
 									' for LargeImage and rescaled only for Image.
 									_LargeImage = If(iconImage.Width = 32 AndAlso iconImage.Height = 32, iconImage, New Bitmap(iconImage, 32, 32))
 									_Image = If(iconImage.Width = 16 AndAlso iconImage.Height = 16, iconImage, New Bitmap(iconImage, 16, 16))
+									If _LargeImage IsNot iconImage AndAlso _Image IsNot iconImage Then iconImage.Dispose()
 
 								End If
 
