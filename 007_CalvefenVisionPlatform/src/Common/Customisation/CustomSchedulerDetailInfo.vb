@@ -214,6 +214,7 @@ Public Class CustomSchedulerDetailInfo
                                     ' a new 32x32 and a new 16x16 bitmap.
                                     _LargeImage = If(iconImage.Width = 32 AndAlso iconImage.Height = 32, iconImage, New Bitmap(iconImage, 32, 32))
                                     _Image = If(iconImage.Width = 16 AndAlso iconImage.Height = 16, iconImage, New Bitmap(iconImage, 16, 16))
+                                    If iconImage IsNot _LargeImage AndAlso iconImage IsNot _Image Then iconImage.Dispose()
 
                                 End If
 
