@@ -312,7 +312,7 @@ Namespace Common
                 LoadProperty(_UseOutlookProperty, replyToUser)
 
                 Dim port As Integer = 25
-                Integer.TryParse(System.Configuration.ConfigurationManager.AppSettings(CONSTANTS.EMAIL_PORT), port)
+                If Not Integer.TryParse(System.Configuration.ConfigurationManager.AppSettings(CONSTANTS.EMAIL_PORT), port) Then port = 25
                 LoadProperty(_PortNumberProperty, port)
 
                 ' Only the text "true", ignoring case, turns login on. Values such as "1" or "yes"
