@@ -170,10 +170,12 @@ Namespace Common
             If Not IconList.ContainsKey(Extension) Then
                 'generate an icon for our extension..
 
-                Dim newFile As String = IO.Path.GetTempFileName().Replace(".tmp", String.Format(".{0}", Extension))
+                Dim tempFile As String = IO.Path.GetTempFileName()
+                Dim newFile As String = tempFile.Replace(".tmp", String.Format(".{0}", Extension))
                 IO.File.WriteAllText(newFile, String.Empty)
                 IconList.Add(Extension, Drawing.Icon.ExtractAssociatedIcon(newFile))
                 IO.File.Delete(newFile)
+                IO.File.Delete(tempFile)
             End If
             Return IconList(Extension)
         End Function
@@ -185,9 +187,9 @@ Namespace Common
         Public Sub LoadFromFile(ByVal FilePath As String)
             If IO.File.Exists(FilePath) Then
 
-                ' Marked new so that the Document getter does not fetch the old bytes, and so that
-                ' CheckAdditionSize counts this item.
-                MyBase.MarkNew()
+                ' Marked dirty; the new bytes set below are what CheckAdditionSize counts for this
+                ' item.
+                MyBase.MarkDirty()
 
                 ' Lowercased so that icon cache keys stay consistent for the same extension.
                 LoadProperty(_FileExtensionProperty, IO.Path.GetExtension(FilePath).ToLower)
@@ -256,8 +258,10 @@ Namespace Common
         ''' A fresh Id and the new state make the next save insert a separate record.
         ''' </summary>
         Private Sub ICloneAsNew_CloneAsNew() Implements ICloneAsNew.CloneAsNew
+            Dim bytes As Byte() = Document
             MarkNew()
             SetProperty(_IdProperty, GetNextId)
+            If bytes IsNot Nothing Then SetProperty(_DocumentProperty, CType(bytes.Clone(), Byte()))
         End Sub
 
         ''' <summary>
@@ -294,7 +298,8 @@ Namespace Common
         End Sub
 
         ''' <summary>
-        ''' Totals FileSize in KB over new items only; existing records are ignored. For example,
+        ''' Totals FileSize in KB over new items and items given a new file; other existing
+        ''' records are ignored. For example,
         ''' two new 60 MB files give 61440 + 61440 = 122880 KB, which is over 102400, so a warning
         ''' is raised. It is a warning rather than an error.
         ''' </summary>
@@ -309,8 +314,8 @@ Namespace Common
                 Return True
             End If
 
-            If target.IsNew Then
-                If target.ParentList.Sum(Function(obj) If(obj.IsNew, obj.FileSize, 0)) > (100 * 1024) Then
+            If target.IsNew OrElse target.FieldManager.IsFieldDirty(_DocumentProperty) Then
+                If target.ParentList.Sum(Function(obj) If(obj.IsNew OrElse obj.FieldManager.IsFieldDirty(_DocumentProperty), obj.FileSize, 0)) > (100 * 1024) Then
                     e.Severity = Csla.Validation.RuleSeverity.Warning
                     e.Description = "Adding more than 100MB of documents could cause storage and performance issues"
                     Return False
