@@ -88,7 +88,7 @@ Namespace Common.Enquiry
         ''' ArgumentNullException.
         ''' </summary>
         Public Sub Export(sFileName As String)
-            Dim xmlOut As IO.TextWriter = New IO.StreamWriter(sFileName)
+            Using xmlOut As IO.TextWriter = New IO.StreamWriter(sFileName)
             Dim sNewtext As New System.Text.StringBuilder
             Dim xmlText As New System.Xml.XmlTextWriter(xmlOut)
 
@@ -113,6 +113,7 @@ Namespace Common.Enquiry
             ' Closing the XmlTextWriter also closes the underlying StreamWriter and releases the
             ' file.
             xmlText.Close()
+            End Using
         End Sub
 
 #End Region
