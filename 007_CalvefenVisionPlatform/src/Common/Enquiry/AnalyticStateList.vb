@@ -37,7 +37,11 @@ Namespace Common.Enquiry
 
             Dim xdoc As New Xml.XmlDocument()
 
-            xdoc.LoadXml(tr.ReadToEnd())
+            Try
+                xdoc.LoadXml(tr.ReadToEnd())
+            Finally
+                tr.Close()
+            End Try
 
             Dim Xnode As Xml.XmlNode = xdoc.SelectSingleNode("/PiviotLayoutObject")
 
