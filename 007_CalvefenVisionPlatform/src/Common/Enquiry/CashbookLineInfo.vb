@@ -587,7 +587,7 @@ Namespace Common.Enquiry
                 LoadProperty(Of String)(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
                 LoadProperty(_ChequeProperty, .GetBoolean("Cheque"))
                 LoadProperty(Of String)(_ChequeNumberProperty, .GetString("ChequeNumber"))
-                LoadProperty(_DiscountPercentageProperty, .GetDecimal("DiscountAmount"))
+                LoadProperty(_DiscountPercentageProperty, DiscountAmount.SafeDivide(Deposit + Payment + DiscountAmount, 0D) * 100)
                 LoadProperty(_BankAccountIdProperty, .GetInteger("BankAccountId"))
                 LoadProperty(_BankAccountCodeProperty, .GetString("BankAccountCode"))
                 LoadProperty(_BankAccountDescriptionProperty, .GetString("BankAccountDescription"))
