@@ -222,10 +222,10 @@ Namespace Common.Enquiry
                 ' The primary key is read as an integer but stored in a String property, so
                 ' callers see its text form.
                 LoadProperty(_PKValueProperty, .GetInteger("PKValue"))
-                ' A trailing "Id" (any case, current culture) is cut off before ToFriendlyName,
+                ' A trailing "Id" or "ID" (capital I) is cut off before ToFriendlyName,
                 ' e.g. "CustomerId" becomes "Customer". A field named just "Id" is cut to an empty
                 ' string.
-                If .GetString("FieldName").EndsWith("Id", StringComparison.CurrentCultureIgnoreCase) Then
+                If .GetString("FieldName").EndsWith("Id", StringComparison.Ordinal) OrElse .GetString("FieldName").EndsWith("ID", StringComparison.Ordinal) Then
                     LoadProperty(_FieldProperty, .GetString("FieldName").Substring(0, .GetString("FieldName").Length - 2).ToFriendlyName())
                 Else
                     LoadProperty(_FieldProperty, .GetString("FieldName").ToFriendlyName())
