@@ -224,7 +224,12 @@ Namespace Common.Enquiry
             ' Mass-update rows whose Field names the record type get only the heading line.
             If NextLine.UpdateType.Equals(ChangeTypeMassUpdate) AndAlso NextLine.Field.Equals(True, "Supplier", "Product", "Account", "Customer", "ProductPrice", "Job", "Project", "Fixed Asset") Then
                 sbTmp.AppendLine("</P></BR>")
-                Log.Add(NextLine.ChangeTime, sbTmp.ToString)
+                Try
+                    Log.Add(NextLine.ChangeTime, sbTmp.ToString)
+                Catch ex As System.Exception
+                    'Ignore
+                End Try
+                sbTmp.Clear()
             Else
                 If NextLine.Level > 0 Then
                     sbTmp.AppendLine(String.Format("</BR><B>{0}</B><UL>", NextLine.ObjectType.ToFriendlyName))
@@ -542,8 +547,8 @@ Namespace Common.Enquiry
                                     ' passes the first test. Later rows replace the message only
                                     ' with a later date, which leaves the most recent clear. The
                                     ' date must also fall on or after the ChangeTime of the last
-                                    ' change row loaded.
-                                    If vDate > IsValueExists AndAlso vDate >= Me(Me.Count - 1).ChangeTime Then
+                                    ' change row loaded, if any.
+                                    If vDate > IsValueExists AndAlso (Me.Count = 0 OrElse vDate >= Me(Me.Count - 1).ChangeTime) Then
                                         'Have a valid date
                                         sbSB = String.Format("<B><FONT COLOR='Purple'>On {0:F} the change log was cleared by {1} on {2} for data before {3:dd MMM yyyy}</FONT></B></BR></BR>", dr.GetDateTime("ActionTime"), HtmlText(dr.GetString("UserName")), HtmlText(dr.GetString("MachineName")), vDate)
                                         'Set the Last Valid Date
