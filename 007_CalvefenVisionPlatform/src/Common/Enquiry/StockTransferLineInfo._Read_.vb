@@ -474,7 +474,7 @@ Namespace Common.Enquiry
                 _ProductCode = .GetString("ProductCode")
                 _ProductDescription = .GetString("ProductDescription")
                 _UnitOfMeasureCode = .GetString("UnitOfMeasureCode")
-                _UnitOfMeasureDescription = .GetString("UnitOfMeasureCode")
+                _UnitOfMeasureDescription = .GetString("UnitOfMeasureDescription")
                 _CostCategoryCode = .GetString("CostCategoryCode")
                 _CostCategoryDescription = .GetString("CostCategoryDescription")
                 _CostCentreCode = .GetString("CostCentreCode")
