@@ -119,10 +119,10 @@ Public Class TransactionParentInfo
                 paramLedgerId.Direction = ParameterDirection.InputOutput
 
                 Using edr As New ExtendedSafeDataReader(command.ExecuteReader)
-                    ' Id holds the account id returned in @AccountId.
-                    LoadProperty(_IdProperty, paramAccountId.Value)
-                    LoadProperty(_LedgerIdProperty, paramLedgerId.Value)
                 End Using
+                ' Id holds the account id returned in @AccountId.
+                LoadProperty(_IdProperty, paramAccountId.Value)
+                LoadProperty(_LedgerIdProperty, paramLedgerId.Value)
             End Using
         End Using
 
