@@ -116,7 +116,8 @@ Public NotInheritable Class Picture
                 ' makes the MemoryStream constructor throw ArgumentNullException, which derives
                 ' from it, so both are reported as an invalid picture.
                 Using ms As New MemoryStream(target.Picture)
-                    Image.FromStream(ms)
+                    Using img As Image = Image.FromStream(ms)
+                    End Using
                 End Using
 
             Catch ex As ArgumentException
