@@ -414,12 +414,12 @@ Public Class Reminder
                     ' that they still hold what was passed in.
                     LoadProperty(_IdProperty, DirectCast(pId.Value, Integer))
                     _LastModifiedDateTime = DirectCast(pDateTimeStamp.Value, Date)
+                    _LastModifiedBy = Calvefen.Vision.Platform.Security.Principal.CurrentPrincipal.UserName
 
                     ' On a first save IsNew is still True here, because the object is marked old
                     ' only after this method returns. So the creation fields are filled once and
                     ' are never overwritten by later saves.
                     If IsNew Then
-                        _LastModifiedBy = Calvefen.Vision.Platform.Security.Principal.CurrentPrincipal.UserName
                         _CreatedBy = _LastModifiedBy
                         _CreationDateTime = _LastModifiedDateTime
                     End If
