@@ -72,6 +72,11 @@ Namespace Common
 
             Using _context = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
+                For Each _deleted As Reminder In DeletedList
+                    Reminder.DeleteObject(_deleted.Id, _deleted.Type)
+                Next
+                DeletedList.Clear()
+
                 For Each _reminder As Reminder In Me
                     DataPortal.UpdateChild(_reminder)
                 Next
