@@ -334,7 +334,7 @@ Public NotInheritable Class SortCode
             Dim _command As New HasReferencesCommand(Me.Id, Not Me.CustomerActive, Not Me.SupplierActive, Not Me.ProductActive, Not Me.JobActive, _
                                                         Not Me.AccountActive, Not Me.FixedAssetActive, Not Me.ServiceActive)
 
-            DataPortal.Execute(_command)
+            _command = DataPortal.Execute(_command)
 
             If _command.HasReferences Then
                 Throw New HasReferencesException(InactiveDeleteRule.FormatErrorMessage("Sort Code", "inactive", _command.Results))
