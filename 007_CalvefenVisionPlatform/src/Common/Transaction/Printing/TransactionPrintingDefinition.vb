@@ -110,6 +110,7 @@ Namespace Common.Transaction.Printing
                         ' types stay Nothing. GetReportInstance and GetReportPlatformInstance then
                         ' fail inside Activator.CreateInstance.
                         If reader.Read Then
+                            _transactionType = criteria.Value
                             ' Type.GetType returns Nothing for a name it cannot resolve, and the
                             ' next line turns that into an exception. A name for a type outside
                             ' this assembly and mscorlib must be assembly-qualified.
