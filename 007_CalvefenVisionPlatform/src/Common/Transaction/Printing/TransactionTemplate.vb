@@ -337,6 +337,7 @@ Public Class TransactionTemplate
     Private Shared Function ValidArchiveSetting(ByVal target As TransactionTemplate, ByVal e As RuleArgs) As Boolean
         If target.Archive = TransactionPrintArchiveDocument.ArchiveLatest And Not target.CanArchiveLatest() Then
             e.Description = String.Format("'{0}' is not a valid archive setting for '{1}' transactions.", TransactionPrintArchiveDocument.ArchiveLatest, target.TransactionType)
+            Return False
         End If
 
         If target.Archive <> TransactionPrintArchiveDocument.None AndAlso UserDefaultManager.CloudMode Then
