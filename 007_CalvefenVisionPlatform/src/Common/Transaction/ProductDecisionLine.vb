@@ -42,10 +42,10 @@ Namespace Common.Transaction
         ''' </summary>
         Public ReadOnly Property TransactionLine() As ISalesTransactionLine Implements IProductDecisionLine.TransactionLine
             Get
-                Return ReadProperty(TransactionLineProperty)
+                Return _TransactionLine
             End Get
         End Property
-        Private Shared ReadOnly TransactionLineProperty As PropertyInfo(Of ISalesTransactionLine) = RegisterProperty(Of ISalesTransactionLine)(Function(c) c.TransactionLine)
+        Private _TransactionLine As ISalesTransactionLine
 
         ''' <summary>
         ''' Gets the parent transaction line identifier
@@ -410,6 +410,7 @@ Namespace Common.Transaction
             ' transactionLine further down.
             If Not transactionLine Is Nothing Then
 
+                _TransactionLine = transactionLine
                 LoadProperty(_TransactionLineIdProperty, transactionLine.Id)
                 LoadProperty(_LocationProperty, transactionLine.Location)
                 LoadProperty(_UnitOfMeasureProperty, edr.GetDecimal("UnitOfMeasureId"))
@@ -434,7 +435,7 @@ Namespace Common.Transaction
                 ' must already be loaded above. For example, 3 units at factor 12 on a candidate
                 ' with factor 6 gives 3 * (12 / 6) = 6. The result is rounded to 4 places with
                 ' halves going away from zero.
-                LoadProperty(_QuantityProperty, Math.Round(transactionLine.Quantity * (transactionLine.UnitOfMeasureFactor / UnitOfMeasurefactor), 4, MidpointRounding.AwayFromZero))
+                LoadProperty(_QuantityProperty, Math.Round(transactionLine.Quantity * transactionLine.UnitOfMeasureFactor.SafeDivide(UnitOfMeasurefactor, 1D), 4, MidpointRounding.AwayFromZero))
             End If
 
             LoadProperty(_PriorityProperty, edr.GetInteger("Priority"))
