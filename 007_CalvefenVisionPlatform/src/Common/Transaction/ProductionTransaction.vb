@@ -60,6 +60,7 @@ Namespace Common.Transaction
             While edr.Read
                 Me.Add(TransactionLineCorrection.GetObject(type, TransactionTypeFullName, edr))
             End While
+            Me.RaiseListChangedEvents = True
         End Sub
 
 #End Region
