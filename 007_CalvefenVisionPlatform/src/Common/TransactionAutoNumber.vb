@@ -42,10 +42,10 @@ Namespace Common
         Private Shared ReadOnly _PrefixProperty As PropertyInfo(Of String) = _
         RegisterProperty(Of String)(Function(c) c.Prefix)
         ''' <summary>
-        ''' The prefix either has no braces at all, or has a brace group made only of y, D, M, _ and
+        ''' The prefix either has no braces at all, or has a brace group made only of y, d, M, _ and
         ''' -. Each group is applied as a date format to the server date when a number is generated.
         ''' </summary>
-        <RegularExpression("^[^{}]+$|.*\{{1}[yDM_-]+\}{1}.*")> _
+        <RegularExpression("^[^{}]+$|.*\{{1}[ydM_-]+\}{1}.*")> _
         Public Property Prefix() As String
             Get
                 Return GetProperty(Of String)(_PrefixProperty)
@@ -108,11 +108,18 @@ Namespace Common
             ' with the prefix. "0" comes back when none match. Table and field names are written
             ' into the SQL text and only the prefix is a parameter, so they must be plain
             ' identifiers.
+            Dim serverDate As DateTime = ScalarCommand.Execute(Of DateTime)("SELECT GETDATE()")
+            Dim datedPrefix As String = target.Prefix
+            Try
+                datedPrefix = String.Format(target.Prefix.Replace("{", "{0:"), serverDate)
+            Catch ex As System.FormatException
+                ' A half-typed brace group such as "INV{" is left to the Prefix pattern rule.
+            End Try
             Dim maxNumberText As String = ScalarCommand.Execute(Of String)(String.Format("SELECT ISNULL(MAX({0}),0) FROM {1} 
 									WHERE LEN({2})= {3} 
-                  AND LEFT({4}, {5}) = @Prefix", target._FieldName, target._tableName, target._FieldName, target.Padding + target.Prefix.Length, target._FieldName, target.Prefix.Length), "@Prefix", target.Prefix)
+                  AND LEFT({4}, {5}) = @Prefix", target._FieldName, target._tableName, target._FieldName, target.Padding + datedPrefix.Length, target._FieldName, datedPrefix.Length), "@Prefix", datedPrefix)
 
-            maxNumberText = Regex.Replace(maxNumberText, "[^\d]", "") ' remove prefix
+            maxNumberText = Regex.Replace(maxNumberText.Substring(If(maxNumberText = "0", 0, datedPrefix.Length)), "[^\d]", "") ' remove prefix
             Dim maxNumber As Integer = Int32.Parse(maxNumberText)
 
             ' A highest stored value of INV00042 yields 42, so NextNumber must be 43 or more.
@@ -313,7 +320,8 @@ Namespace Common
                                     ' server date; "{yyMM}" turns into "{0:yyMM}". A prefix
                                     ' without braces is kept as is, and the number is appended
                                     ' unpadded.
-                                    _NextNumber = String.Format("{0}{1}", String.Format(prefix.Replace("{", "{0:"), serverDate), nextNumberText)
+                                    Dim datedPrefix As String = String.Format(prefix.Replace("{", "{0:"), serverDate)
+                                    _NextNumber = String.Format("{0}{1}", datedPrefix, nextNumberText)
 
                                     ' Count of zeros needed to reach Padding digits. It is zero or
                                     ' negative when the number is already that long, and the loop
@@ -321,10 +329,10 @@ Namespace Common
                                     Dim i As Integer = padding - nextNumberText.Length
 
                                     For inc As Integer = 1 To i
-                                        ' Zeros are inserted at the length of the unformatted
+                                        ' Zeros are inserted at the length of the formatted
                                         ' prefix. For prefix INV, number 42 and Padding 5 this
                                         ' gives INV00042.
-                                        _NextNumber = _NextNumber.Insert(prefix.Length, "0")
+                                        _NextNumber = _NextNumber.Insert(datedPrefix.Length, "0")
                                     Next
 
                                 End If
