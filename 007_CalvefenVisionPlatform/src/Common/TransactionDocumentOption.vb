@@ -98,8 +98,8 @@ Namespace Common
       With edr
         If .IsDBNull("CustomerDocumentOptionId") Then
           ' A NULL option id means no option is stored for this transaction type yet. The row
-          ' still becomes an item, with its Id taken from GetIdValue.
-          LoadProperty(_IdProperty, GetIdValue)
+          ' still becomes an item, with a fresh Id taken from GetNextId.
+          LoadProperty(_IdProperty, GetNextId)
         Else
           LoadProperty(_IdProperty, .GetInteger("CustomerDocumentOptionId"))
         End If
@@ -113,7 +113,7 @@ Namespace Common
     Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal parent As Creditors.Supplier)
       With edr
         If .IsDBNull("SupplierDocumentOptionId") Then
-          LoadProperty(_IdProperty, GetIdValue)
+          LoadProperty(_IdProperty, GetNextId)
         Else
           LoadProperty(_IdProperty, .GetInteger("SupplierDocumentOptionId"))
         End If
