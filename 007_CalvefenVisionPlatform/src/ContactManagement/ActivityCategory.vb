@@ -258,6 +258,7 @@ Namespace ContactManagement
         End Sub
 
         ''' <inheritdoc/>
+        <Transactional(TransactionalTypes.TransactionScope)> _
         Protected Sub DataPortal_Delete(criteria As SingleCriteria(Of ActivityCategory, Integer))
 
             Using cm As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = _
