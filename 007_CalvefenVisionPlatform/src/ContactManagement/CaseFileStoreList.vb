@@ -34,7 +34,7 @@ Namespace ContactManagement
         ''' </summary>
         Public Overloads Function AddNew(CaseFileNumber As String) As CaseFileStore
             Dim cf = CaseFileStore.GetObject(CaseFileNumber)
-            Return AddNew(cf.Id)
+            Return AddNew(cf.CaseFile)
         End Function
 
         ''' <summary>
