@@ -279,6 +279,7 @@ Namespace ContactManagement
         ''' GetCachedObject call goes to the database.
         ''' </summary>
         Private Shared cachedObject As DefaultInfo = Nothing
+        Private Shared ReadOnly cacheLock As New Object()
         ''' <summary>
         ''' Overwritten by RetrieveDate from the fetched row, so the freshness check uses the
         ''' database timestamp rather than the time this object was constructed.
@@ -301,10 +302,12 @@ Namespace ContactManagement
         Friend Shared Function GetCachedObject() As DefaultInfo
             ' No freshness check happens here; whatever is cached is returned. Only GetObject
             ' checks for staleness first.
-            If cachedObject Is Nothing Then
-                cachedObject = DataPortal.Fetch(Of DefaultInfo)()
-            End If
-            Return cachedObject
+            SyncLock cacheLock
+                If cachedObject Is Nothing Then
+                    cachedObject = DataPortal.Fetch(Of DefaultInfo)()
+                End If
+                Return cachedObject
+            End SyncLock
         End Function
 
         ''' <summary>
@@ -324,11 +327,13 @@ Namespace ContactManagement
         ''' is cached.
         ''' </summary>
         Friend Shared Sub InvalidateCache(ByVal Optional Force As Boolean = False)
-            If cachedObject IsNot Nothing Then
-                If CacheHelper.RefreshRequired("CRMDefaults", cachedObject.retrievedOn) Then
-                    cachedObject = Nothing
+            SyncLock cacheLock
+                If cachedObject IsNot Nothing Then
+                    If CacheHelper.RefreshRequired("CRMDefaults", cachedObject.retrievedOn) Then
+                        cachedObject = Nothing
+                    End If
                 End If
-            End If
+            End SyncLock
         End Sub
 
 #End Region
