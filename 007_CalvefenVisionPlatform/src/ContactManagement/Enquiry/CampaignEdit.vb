@@ -355,6 +355,7 @@ Namespace ContactManagement.Enquiry
 
     End Class
 
+    <Serializable()> _
     Public Class CampaignChangeLogInfoList
         Inherits ChangeLogInfoList(Of CampaignChangeLogInfoList)
 
