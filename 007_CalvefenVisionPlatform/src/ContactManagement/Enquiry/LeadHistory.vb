@@ -168,7 +168,7 @@ Namespace ContactManagement.Enquiry
 
             ' The dates were loaded without rules, so the order check runs here. Without this, a
             ' broken rule from earlier dates would stay.
-            target.ValidationRules.CheckRules(_StartDateProperty.Name)
+            target.ValidationRules.CheckRules(_EndDateProperty.Name)
             Return True
         End Function
 
