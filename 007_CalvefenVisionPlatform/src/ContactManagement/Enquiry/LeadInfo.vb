@@ -372,6 +372,16 @@ Namespace ContactManagement.Enquiry
             LoadProperty(_IdProperty, edr.GetInteger("SaleId"))
             LoadProperty(_CodeProperty, edr.GetString("Code"))
             LoadProperty(_DescriptionProperty, edr.GetString("Description"))
+            ' The reference ids are read from the columns named with an Id suffix, e.g. TerritoryId.
+            LoadProperty(_TerritoryProperty, edr.GetInteger("TerritoryId"))
+            LoadProperty(_IndustryProperty, edr.GetInteger("IndustryId"))
+            LoadProperty(_CampaignProperty, edr.GetInteger("CampaignId"))
+            LoadProperty(_SalesCategoryProperty, edr.GetInteger("SalesCategoryId"))
+            LoadProperty(_SalesProcessProperty, edr.GetInteger("SalesProcessId"))
+            LoadProperty(_SalesSourceProperty, edr.GetInteger("SalesSourceId"))
+            LoadProperty(_LeadStageProperty, edr.GetInteger("LeadStageId"))
+            LoadProperty(_OpportunityStageProperty, edr.GetInteger("OpportunityStageId"))
+            LoadProperty(_SalesRepresentativeProperty, edr.GetInteger("SalesRepresentativeId"))
             ' Each code and description pair is read from the same row as the lead. These text
             ' values are not looked up again after loading, so they reflect the row as it was
             ' fetched.
