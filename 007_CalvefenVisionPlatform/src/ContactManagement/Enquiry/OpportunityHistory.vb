@@ -169,7 +169,7 @@ Namespace ContactManagement.Enquiry
 
             ' The dates were loaded without rules, so the order check runs here. Without this, a
             ' broken rule from earlier dates would stay after a preset replaces them.
-            target.ValidationRules.CheckRules(_StartDateProperty.Name)
+            target.ValidationRules.CheckRules(_EndDateProperty.Name)
             Return True
         End Function
 
