@@ -147,8 +147,10 @@ Public NotInheritable Class Lead
 
         ' A sales process change resets the lead to that process's lead stage with the lowest
         ' SortOrder.
-        target.LeadStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
-                                                                                                    AndAlso obj.StageType = StageType.Lead).FirstOrDefault.Id
+        If target.SalesProcessDetails.SalesStages.Any(Function(obj) obj.SalesProcess = target.SalesProcess AndAlso obj.StageType = StageType.Lead) Then
+            target.LeadStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
+                                                                                                        AndAlso obj.StageType = StageType.Lead).FirstOrDefault.Id
+        End If
 
         Return True
 
