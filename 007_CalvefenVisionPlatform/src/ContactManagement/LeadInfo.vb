@@ -193,7 +193,7 @@ Namespace ContactManagement
             _SalesProcess = CommonCommands.FormatCodeAndDescription(edr.GetString("SalesProcessCode"), edr.GetString("SalesProcessDescription"))
             _SalesCategory = CommonCommands.FormatCodeAndDescription(edr.GetString("SalesCategoryCode"), edr.GetString("SalesCategoryDescription"))
             _Customer = CommonCommands.FormatCodeAndDescription(edr.GetString("CustomerCode"), edr.GetString("CustomerName"))
-            _Currency = CommonCommands.FormatCodeAndDescription(edr.GetString("CurrencyCode"), edr.GetString("CurrencyCode"))
+            _Currency = CommonCommands.FormatCodeAndDescription(edr.GetString("CurrencyCode"), edr.GetString("CurrencyDescription"))
             _SalesRepresentative = CommonCommands.FormatCodeAndDescription(edr.GetString("SalesRepresentativeCode"), edr.GetString("SalesRepresentativeName"))
             _Industry = CommonCommands.FormatCodeAndDescription(edr.GetString("IndustryCode"), edr.GetString("IndustryDescription"))
             _Territory = CommonCommands.FormatCodeAndDescription(edr.GetString("TerritoryCode"), edr.GetString("TerritoryDescription"))
