@@ -151,9 +151,11 @@ Public NotInheritable Class Opportunity
         If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         ' Takes the opportunity stage with the lowest SortOrder in the new process, so a process
-        ' change always restarts at its first stage.
-        target.OpportunityStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
-                                                                                                    AndAlso obj.StageType = StageType.Opportunity).FirstOrDefault.Id
+        ' change restarts at its first stage, if it has one.
+        If target.SalesProcessDetails.SalesStages.Any(Function(obj) obj.SalesProcess = target.SalesProcess AndAlso obj.StageType = StageType.Opportunity) Then
+            target.OpportunityStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
+                                                                                                        AndAlso obj.StageType = StageType.Opportunity).FirstOrDefault.Id
+        End If
 
         Return True
 
