@@ -1058,8 +1058,8 @@ Partial Public MustInherit Class Sale(Of T As Sale(Of T))
                 cmd.Parameters.AddWithValue("@Status", IIf(Status = OriginalStatus, DBNull.Value, Status))
                     'Automatically setting OpportunityStage
                 If Me.OriginalStatus = Enumerations.SaleStatus.OpenLead AndAlso Me.Status = Enumerations.SaleStatus.OpenOpportunity AndAlso Me.OpportunityStage = 0 Then
-                    Dim defaultStage As Integer = Me.SalesProcessDetails.SalesStages.
-                        OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = Me.SalesProcess AndAlso obj.StageType = Enumerations.StageType.Opportunity).FirstOrDefault.Id
+                    Dim defaultStage As Integer = If(Me.SalesProcessDetails.SalesStages.
+                        OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = Me.SalesProcess AndAlso obj.StageType = Enumerations.StageType.Opportunity).FirstOrDefault?.Id, 0)
                     If defaultStage > 0 Then
                         LoadProperty(_OpportunityStageProperty, defaultStage)
                         LoadProperty(_ProbabilityProperty, Me.SalesProcessDetails.SalesStages.First(Function(obj) obj.SalesProcess = Me.SalesProcess AndAlso obj.Id = Me.OpportunityStage AndAlso obj.StageType = Enumerations.StageType.Opportunity).Probability)
