@@ -56,7 +56,8 @@ Namespace ContactManagement
                                           "                                     SPS.{9}" & vbCrLf &
                                           "                                FROM {10} SS" & vbCrLf &
                                           "                                LEFT OUTER JOIN {11} SPS" & vbCrLf &
-                                          "                                  ON SS.{12} = SPS.{13}", _
+                                          "                                  ON SS.{12} = SPS.{13}" & vbCrLf &
+                                          "                                 AND SPS.{6} = @SalesProcessId", _
                                           "SalesStageId", _
                                           "Code", _
                                           "Description", _
