@@ -205,9 +205,6 @@ Namespace ContactManagement
         Protected Sub DataPortal_Delete(ByVal criteria As Csla.SingleCriteria(Of Template, Integer))
 
             Using CTX = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                ' The log entry is written before the delete procedure runs, using the Id from the
-                ' criteria.
-                Admin.ApplicationLog.WriteEntry(criteria.Value, Me.GetType(), Core.Enumerations.ApplicationLogAction.Delete)
                 Using cmd = CTX.Connection.CreateCommand
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[crm].[deleteContactManagementTemplate]"
@@ -217,6 +214,9 @@ Namespace ContactManagement
                         .ExecuteNonQuery()
                     End With
                 End Using
+                ' The log entry is written after the delete procedure runs, using the Id from the
+                ' criteria.
+                Admin.ApplicationLog.WriteEntry(criteria.Value, Me.GetType(), Core.Enumerations.ApplicationLogAction.Delete)
             End Using
 
         End Sub
@@ -592,6 +592,9 @@ Namespace ContactManagement
                     End Using
                 End Using
             End Using
+
+            RaiseListChangedEvents = True
+            IsReadOnly = True
         End Sub
 
 #End Region
