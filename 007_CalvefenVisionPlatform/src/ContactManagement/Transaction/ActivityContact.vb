@@ -389,7 +389,7 @@ Namespace ContactManagement.Transaction
             LoadProperty(_PositionProperty, edr.GetString("Position"))
             LoadProperty(_RecipientTypeProperty, recipientType)
             LoadProperty(_IsStoredProperty, False)
-
+            MyBase.Child_Create()
 
         End Sub
         Private Overloads Sub Child_Fetch(edr As ExtendedSafeDataReader)
