@@ -107,6 +107,7 @@ Namespace ContactManagement.Transaction
                 LoadProperty(_IdProperty, .GetInteger("ActivityId"))
                 LoadProperty(_ActivityNumberProperty, .GetString("ActivityNumber"))
                 LoadProperty(_SubjectProperty, .GetString("Subject"))
+                LoadProperty(_AccountProperty, Commands.CommonCommands.FormatCodeAndDescription(.GetString("AccountCode"), .GetString("AccountName")))
                 ' Read with GetValue into a nullable date, so a missing creation date is kept as
                 ' Nothing rather than a default date.
                 LoadProperty(_CreatedOnProperty, .GetValue("CreatedOn"))
