@@ -562,7 +562,7 @@ Namespace ContactManagement.Transaction
                     Using dr As New ExtendedSafeDataReader(cmd.ExecuteReader)
                         ' If the procedure returns no row, this throws instead of leaving a
                         ' half-loaded object.
-                        If Not dr.Read Then Throw New DoesNotExistException(dr.GetType)
+                        If Not dr.Read Then Throw New DoesNotExistException(GetType(CaseFile))
                         LoadProperty(_IdProperty, dr.GetInteger("CaseFileId"))
                         LoadProperty(_CasefileNumberProperty, dr.GetString("CaseFileNumber"))
                         ' IsAutomatic is not stored with the case. It follows the current
