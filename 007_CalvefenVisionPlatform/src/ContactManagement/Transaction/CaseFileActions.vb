@@ -78,7 +78,7 @@ Namespace ContactManagement.Transaction
         Private Overloads Sub Child_Fetch(ByVal edr As Core.Data.ExtendedSafeDataReader, ByVal header As Boolean)
 
             LoadProperty(_LinkTypeProperty, edr.GetEnum(Of CaseFileActionsLinkType)("LinkType"))
-            LoadProperty(_EntityTypeProperty, edr.GetInteger("EntityTypeId"))
+            LoadProperty(_EntityTypeProperty, edr.GetString("EntityType"))
             ' Id holds the linked entity's id (EntityId), not the id of the history row.
             LoadProperty(_IdProperty, edr.GetInteger("EntityId"))
 
