@@ -149,6 +149,7 @@ Namespace Core
                 ' whole refresh is done.
                 Me.IsReadOnly = False
                 Me.RaiseListChangedEvents = False
+                Try
 
                 ' this only works with non cached entities (such as user) or other special scenarios wherw the default call to the server is what is based on a date
                 ' cached objects require a different signature for the criteria
@@ -165,6 +166,7 @@ Namespace Core
 
                     ' When no refresh is required, the list is left exactly as it is.
                     If CacheHelper.RefreshRequired(CacheProperities) Then
+                        Dim retrievedOn As Date = ScalarCommand.Execute(Of Date)("SELECT GETDATE()")
                         list = DataPortal.Fetch(Of T)(New Csla.SingleCriteria(Of T, Date?)(Me.CacheProperities.LastRetrievedOn))
 
 
@@ -174,7 +176,7 @@ Namespace Core
                         Dim removedItems As List(Of Integer) = ItemsRemovedFromCache(CacheProperities.LastRetrievedOn)
                         ' The database server clock is used, so the next refresh compares against
                         ' server time rather than the client clock.
-                        CacheProperities.LastRetrievedOn = ScalarCommand.Execute(Of Date)("SELECT GETDATE()")
+                        CacheProperities.LastRetrievedOn = retrievedOn
 
                         For Each removed In deletedItems
                             Remove(removed)
@@ -185,9 +187,10 @@ Namespace Core
                             Remove(removed)
                         Next
 
-                        ' if the number of returned records are greater than or equal to the number of records in the collection then 
+                        ' if the returned records include every record in the collection then 
                         ' clear the list - this is simplest and most efficient
-                        If list.Count >= Me.Count AndAlso Me.Count > 1 Then
+                        Dim returnedIds = New HashSet(Of Integer)(list.Select(Function(i) i.Id))
+                        If list.Count >= Me.Count AndAlso Me.Count > 1 AndAlso Me.All(Function(existing) returnedIds.Contains(existing.Id)) Then
                             Me.Clear()
                             If list.UseCachedDictionary Then
                                 Me._ObjectDictionary = list.ToDictionary(Function(obj) obj.Id, Function(obj) DirectCast(obj, Object))
@@ -215,8 +218,10 @@ Namespace Core
                     End If
                 End If
 
+                Finally
                 Me.IsReadOnly = True
                 Me.RaiseListChangedEvents = True
+                End Try
             End SyncLock
         End Sub
 
