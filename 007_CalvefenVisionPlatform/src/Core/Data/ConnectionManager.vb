@@ -60,15 +60,26 @@ Namespace Core.Data
         End Enum
 
         Public Function GetCompanyManager(Optional ConnectionType As ConnectionType = ConnectionType.Platform) As ConnectionManager(Of SqlConnection)
+            Dim mgr As ConnectionManager(Of SqlConnection) = Nothing
             Try
-                Dim mgr As ConnectionManager(Of SqlConnection) = ConnectionManager(Of SqlConnection).GetManager(Security.Principal.CurrentPrincipal.CompanyConnectionString, False)
+                mgr = ConnectionManager(Of SqlConnection).GetManager(Security.Principal.CurrentPrincipal.CompanyConnectionString, False)
                 If (mgr.RefCount = 1) Then
                     SetContextInfo(mgr.Connection, ConnectionType)
                 End If
                 Return mgr
             Catch ex As SqlException
+                If mgr IsNot Nothing Then mgr.Dispose()
                 SqlConnection.ClearAllPools()
-                Return ConnectionManager(Of SqlConnection).GetManager(Security.Principal.CurrentPrincipal.CompanyConnectionString, False)
+                mgr = ConnectionManager(Of SqlConnection).GetManager(Security.Principal.CurrentPrincipal.CompanyConnectionString, False)
+                If (mgr.RefCount = 1) Then
+                    Try
+                        SetContextInfo(mgr.Connection, ConnectionType)
+                    Catch
+                        mgr.Dispose()
+                        Throw
+                    End Try
+                End If
+                Return mgr
             End Try
         End Function
 
@@ -124,6 +135,7 @@ Namespace Core.Data
                         _commonState = 1
                     End If
                 Catch ex As System.Exception
+                    _commonState = 0
                 End Try
             End If
             Return (_commonState = 1)
