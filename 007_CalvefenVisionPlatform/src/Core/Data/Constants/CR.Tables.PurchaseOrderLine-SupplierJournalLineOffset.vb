@@ -192,7 +192,7 @@ Namespace Core.Data.Constants
                     Public Const UNIT_COST = "UnitCost"
                     Public Const UNIT_COST_INCL = "UnitCostIncl"
                     Public Const COST = "Cost"
-                    Public Const COST_INCL = "@CostIncl"
+                    Public Const COST_INCL = "CostIncl"
                     Public Const DISCOUNT_PERCENTAGE = "DiscountPercentage"
                     Public Const DISCOUNT = "Discount"
                     Public Const TAX_CODE_ID = "TaxCodeId"
