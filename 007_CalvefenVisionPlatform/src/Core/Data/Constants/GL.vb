@@ -756,7 +756,7 @@ Namespace Core.Data.Constants
                     Public Const TAX_CODE_ID As String = "@TaxCodeId"
                     Public Const SORT_CODE_ID As String = "@SortCodeId"
                     Public Const ANALYSIS_CODE_ID As String = "@AnalysisCodeId"
-                    Public Const IS_ACTIVE As String = "@IsActive "
+                    Public Const IS_ACTIVE As String = "@IsActive"
                     Public Const ALLOW_JOURNAL As String = "@AllowJournal"
                     Public Const ALLOW_AUTO_POSTING As String = "@AllowAutoPosting"
                     Public Const ALLOW_PURCHASE As String = "@AllowPurchase"
