@@ -637,7 +637,7 @@ Partial Public Class IC
 			Public Class PARAMETERS
 				Public Const ASSEMBLY_PRODUCT_ID As String = "@AssemblyProductId"
 				Public Const START_DATE As String = "@StartDate"
-				Public Const END_DATE As String = "@EndDate "
+				Public Const END_DATE As String = "@EndDate"
 			End Class
 			''' <summary>
 			''' These are column names of the rows that getManufactureHistory returns, so they carry
