@@ -3119,15 +3119,15 @@ Namespace Core.Data.Constants
                     Public Const CUSTOMER_ID As String = "CustomerId"
                     Public Const DELIVERY_CUSTOMER_ID As String = "DeliveryCustomerId"
                     ''' <summary>
-                    ''' The value is "DeliveryCustomerId", the same string as the member above. Look
-                    ''' at the value when reading a column through this member.
+                    ''' The value is "DeliveryCustomerCode", following the invoice and order customer
+                    ''' code columns.
                     ''' </summary>
-                    Public Const DELIVERY_CUSTOMER_CODE As String = "DeliveryCustomerId"
+                    Public Const DELIVERY_CUSTOMER_CODE As String = "DeliveryCustomerCode"
                     ''' <summary>
-                    ''' This value is also "DeliveryCustomerId". Check the string when reading
-                    ''' through this member.
+                    ''' The value is "DeliveryCustomerName", following the invoice and order customer
+                    ''' name columns.
                     ''' </summary>
-                    Public Const DELIVERY_CUSTOMER_NAME As String = "DeliveryCustomerId"
+                    Public Const DELIVERY_CUSTOMER_NAME As String = "DeliveryCustomerName"
                     Public Const INVOICE_CUSTOMER_ID As String = "InvoiceCustomerId"
                     Public Const INVOICE_CUSTOMER_CODE As String = "InvoiceCustomerCode"
                     Public Const INVOICE_CUSTOMER_NAME As String = "InvoiceCustomerName"
