@@ -185,9 +185,9 @@ Namespace Core.Data
                 Using cmd As SqlCommand = mgr.Connection.CreateCommand
                     cmd.CommandType = CommandType.Text
                     cmd.CommandText = "SELECT LEFT(CAST(SERVERPROPERTY('productversion') as varchar), 4)"
-                    Return Convert.ToDecimal(cmd.ExecuteScalar) >= MIN_DATABASE_VERSION
+                    Return Convert.ToDecimal(cmd.ExecuteScalar, System.Globalization.CultureInfo.InvariantCulture) >= MIN_DATABASE_VERSION
                 End Using
-            Catch ex As System.Exception
+            Catch ex As System.Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException
                 Return False
             End Try
         End Function
