@@ -61,6 +61,7 @@ Namespace Core.Data
         End Using
 
       Catch ex As SqlException
+        Throw
       End Try
     End Sub
 
