@@ -87,7 +87,7 @@ Namespace Core.Data
             ' False.
             Dim cmd As New ScalarCommand(String.Format("SELECT CAST(1 AS BIT) WHERE EXISTS ({0})", Query), Paramaters, GetType(Boolean))
 
-            DataPortal.Execute(cmd)
+            cmd = DataPortal.Execute(cmd)
 
             Return DirectCast(cmd.Value, Boolean)
 
@@ -134,7 +134,7 @@ Namespace Core.Data
 
             Dim cmd As New ScalarCommand(Query, Paramaters, GetType(T))
 
-            DataPortal.Execute(cmd)
+            cmd = DataPortal.Execute(cmd)
 
             ' DirectCast needs the runtime type of Value to be exactly T. A Nothing Value gives
             ' Nothing, which is the default when T is a value type.
