@@ -14,7 +14,7 @@ Namespace Core
 
         Private objectDictionary As New Generic.Dictionary(Of String, Object)
         Private methodDictionary As New Generic.Dictionary(Of String, System.Reflection.MethodInfo)
-        Private Shared instance As DetailInfoCache = Nothing
+        Private Shared instance As DetailInfoCache = New DetailInfoCache
 
 #End Region
 
@@ -50,19 +50,21 @@ Namespace Core
                     Dim getObjectInfo As Reflection.MethodInfo = methodDictionary(methodKey)
                     objectDictionary.Add(key, getObjectInfo.Invoke(Nothing, New Object() {objectId}))
                 End If
-            End SyncLock
 
-            Return CType(objectDictionary(key), T)
+                Return CType(objectDictionary(key), T)
+            End SyncLock
         End Function
 
         Public Function GetObject(Of T)(ByVal objectId As Integer, ByVal fetchHandler As Func(Of Integer, T)) As T
             ' The handler's method name is part of the key, so two fetch handlers for the same
             ' type and id keep separate entries.
             Dim key As String = String.Format("{0}.{1}.{2}", GetType(T).FullName, fetchHandler.Method.Name, objectId)
-            If Not objectDictionary.ContainsKey(key) Then
-                objectDictionary.Add(key, fetchHandler.Invoke(objectId))
-            End If
-            Return CType(objectDictionary(key), T)
+            SyncLock instance
+                If Not objectDictionary.ContainsKey(key) Then
+                    objectDictionary.Add(key, fetchHandler.Invoke(objectId))
+                End If
+                Return CType(objectDictionary(key), T)
+            End SyncLock
         End Function
 
 #End Region
