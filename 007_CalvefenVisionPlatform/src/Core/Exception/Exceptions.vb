@@ -127,7 +127,7 @@ End Class
 #Region " Constructors "
 
     Public Sub New(ByVal ObjectType As String, ByVal UserName As String)
-        MyBase.New(String.Format("{0} {1} has already been processed by {1}", ObjectType, UserName))
+        MyBase.New(String.Format("This {0} has already been processed by {1}", ObjectType, UserName))
     End Sub
 
 #End Region
