@@ -194,6 +194,7 @@ Namespace Core
 #Region " Locking "
 
         Private Shared _instance As LockManager
+        Private Shared ReadOnly _instanceLock As New Object()
         ''' <summary>
         ''' Holds the lock ids this instance obtained, keyed "TypeName-ObjectId". For example, a
         ''' type named Order with ObjectId 17 gives the key "Order-17". Locks taken through any
@@ -205,9 +206,11 @@ Namespace Core
         ''' <summary>Return the Singleton Instance of the Lock Manager</summary>
         Public Shared Function GetManager() As LockManager
 
-            If _instance Is Nothing Then
-                _instance = New LockManager
-            End If
+            SyncLock _instanceLock
+                If _instance Is Nothing Then
+                    _instance = New LockManager
+                End If
+            End SyncLock
 
             Return _instance
 
@@ -247,7 +250,7 @@ Namespace Core
                     End If
 
                     lockCommand = New RecordLockCommand(ObjectType, ObjectId, Description)
-                    Csla.DataPortal.Execute(Of RecordLockCommand)(lockCommand)
+                    lockCommand = Csla.DataPortal.Execute(Of RecordLockCommand)(lockCommand)
 
                     Try
                         _currentLocks.Add(String.Format("{0}-{1}", ObjectType.Name, ObjectId), lockCommand.LockId)
@@ -316,7 +319,7 @@ Namespace Core
             End If
 
             Dim lockCommand As New LockEnquiryCommand(ObjectType, ObjectId)
-            Csla.DataPortal.Execute(Of LockEnquiryCommand)(lockCommand)
+            lockCommand = Csla.DataPortal.Execute(Of LockEnquiryCommand)(lockCommand)
             If lockCommand.IsLocked Then UserName = lockCommand.UserName
             Return lockCommand.IsLocked
 
@@ -324,7 +327,7 @@ Namespace Core
 
         Private Function IsRecordLocked(LockId As Integer, ByRef UserName As String) As Boolean
             Dim lockCommand As New LockEnquiryCommand(LockId)
-            Csla.DataPortal.Execute(Of LockEnquiryCommand)(lockCommand)
+            lockCommand = Csla.DataPortal.Execute(Of LockEnquiryCommand)(lockCommand)
             If lockCommand.IsLocked Then UserName = lockCommand.UserName
             Return lockCommand.IsLocked
 
