@@ -89,12 +89,12 @@ Namespace Core
                 For nIndex2 As Integer = nIndex To Expression.Length
                     If nIndex2 <> Expression.Length AndAlso Expression.Substring(nIndex2, 1) = "."c Then Exit For 'Decimal place is not zero
                     If nIndex2 = Expression.Length OrElse Not IsNumeric(Expression.Substring(nIndex2, 1)) Then
-                        Expression = Expression.Insert(nIndex2, "$D$")
+                        If nIndex2 > nIndex Then Expression = Expression.Insert(nIndex2, "$D$")
                         Exit For
                     End If
                 Next nIndex2
             End While
-            Expression = Expression.Replace("$D$", System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator & "0")
+            Expression = Expression.Replace("$D$", ".0")
 
             ' Only letters, digits, whitespace, the listed symbols and the culture's separators
             ' pass, and every name must be Mod or a Math member; this runs before anything is
@@ -172,7 +172,7 @@ Namespace Core
                 ' give "Math.Math.". For example "abs(-2)*abs(3)" becomes
                 ' "Math.Abs(-2)*Math.Abs(3)".
                 If (Not validatedMembers.Contains(match.Value)) AndAlso (Not member Is Nothing) Then
-                    Expression = Expression.Replace(match.Value, "Math." & member)
+                    Expression = System.Text.RegularExpressions.Regex.Replace(Expression, "(?<![a-zA-Z_])(?<!Math\.)" & System.Text.RegularExpressions.Regex.Escape(match.Value) & "(?![a-zA-Z_])", "Math." & member)
                 End If
 
                 validatedMembers.Add(match.Value)
