@@ -30,7 +30,7 @@ Namespace Core.Primitive
         Public Shared ReadOnly PNG As New CountryInfo(DatabaseCountry.PapuaNewGuinea, "PNG", "PG", "PGK", True, 12, 1, 1, Decimal.MaxValue)
         Public Shared ReadOnly ZAF As New CountryInfo(DatabaseCountry.SouthAfrica, "ZAF", "ZA", "ZAR", False, 12, 1, 4, Decimal.MaxValue)
         Public Shared ReadOnly GBR As New CountryInfo(DatabaseCountry.UnitedKingdom, "GBR", "GB", "GBP", True, 12, 1, 4, Decimal.MaxValue)
-        Public Shared ReadOnly SGP As New CountryInfo(DatabaseCountry.Singapore, "SGP", "GS", "SGD", True, 12, 1, 1, Decimal.MaxValue)
+        Public Shared ReadOnly SGP As New CountryInfo(DatabaseCountry.Singapore, "SGP", "SG", "SGD", True, 12, 1, 1, Decimal.MaxValue)
         ''' <summary>
         ''' The field name differs from the code, so GetObject("MLS") finds nothing; only "MYS"
         ''' matches.
