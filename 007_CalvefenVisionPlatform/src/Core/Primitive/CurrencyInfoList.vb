@@ -77,7 +77,7 @@ Public NotInheritable Class CurrencyInfoList
             .Add(CurrencyInfo.GetObject("ANG", "Netherlands Antillean Guilder", "ƒ", 2, ".", ",", _
                      "guilder", "cent", 0.01, 1))
                                   
-            .Add(CurrencyInfo.GetObject("AOA", "Angolan Kwanza", "EC$", 2, ".", ",", _
+            .Add(CurrencyInfo.GetObject("AOA", "Angolan Kwanza", "Kz", 2, ".", ",", _
                      "kwanza", "centimo", 0.01, 1))
                      
             .Add(CurrencyInfo.GetObject("ARS", "Argentine Peso", "$", 2, ",", ".", _
@@ -487,7 +487,7 @@ Public NotInheritable Class CurrencyInfoList
                      "manat", "qepik", 0.01, 1))
                                   
             .Add(CurrencyInfo.GetObject("TND", "Tunisian Dinar", "د.ت.‏", 3, ".", ",", _
-                     "dinar", "fil", 0.01, 1))
+                     "dinar", "fil", 0.001, 1))
          
             .Add(CurrencyInfo.GetObject("TOP", "Tongan Pa´anga", "T$", 2, ".", ",", _
                      "pa´anga", "", 0.01, 1))
