@@ -54,6 +54,7 @@ Namespace Core
                 End Using
 
             End Using
+            Me.IsReadOnly = True
 
         End Sub
 
