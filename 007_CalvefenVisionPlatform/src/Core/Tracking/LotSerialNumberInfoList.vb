@@ -51,9 +51,10 @@ Namespace Core.Tracking
                 Using cmd As SqlCommand = ctx.Connection.CreateCommand
                     ' define the expected command type
                     cmd.CommandType = CommandType.Text
-                    ' Placeholder {4} is used twice, so LotNumberId is both selected and filtered
-                    ' on. The lot id goes in as a parameter, not as text in the query.
-                    cmd.CommandText = String.Format("SELECT {0},{1},{2},{3},{4},{5},{6} FROM {7} WHERE {4} = @LotNumberId",
+                    ' Every column of the row is selected, since the row loader reads more than
+                    ' the named ones; placeholder {4} is filtered on. The lot id goes in as a
+                    ' parameter, not as text in the query.
+                    cmd.CommandText = String.Format("SELECT * FROM {7} WHERE {4} = @LotNumberId",
                                 "SerialNumberId",
                                 "SerialNumber",
                                 "SourceProductId",
