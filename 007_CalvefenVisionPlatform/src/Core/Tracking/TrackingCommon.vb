@@ -126,17 +126,19 @@ Namespace Core.Tracking
                 ' newId only counts upward from Integer.MinValue, so the first key given out is
                 ' -2147483647. It wraps back to MinValue before reaching 0, which keeps every
                 ' generated key negative.
+                Dim destinationLotNumberId As Integer
                 SyncLock lockObject
                     newId += 1
                     If newId >= 0 Then
                         newId = Integer.MinValue
                     End If
+                    destinationLotNumberId = newId
                 End SyncLock
 
                 ' The destination row has a fresh negative id, no SourceId, the positive quantity,
                 ' and IsDeleted False whatever the source row had. Every other value is copied
                 ' from the source row.
-                AddLotNumberParamTableRow(sourceTable, newId, 0, lotNumber, useByDate, productId, destinationLocationId.Value, 0, quantity, transactionTypeId, transactionLineId, childLineId, isSaved, False, unitCost, customerId, supplierId, jobId, serviceRequestId, serviceItemId)
+                AddLotNumberParamTableRow(sourceTable, destinationLotNumberId, 0, lotNumber, useByDate, productId, destinationLocationId.Value, 0, quantity, transactionTypeId, transactionLineId, childLineId, isSaved, False, unitCost, customerId, supplierId, jobId, serviceRequestId, serviceItemId)
 
             End If
 
