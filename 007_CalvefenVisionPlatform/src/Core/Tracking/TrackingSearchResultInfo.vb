@@ -236,8 +236,8 @@ Namespace Core.Tracking
                         ' IIf evaluates both branches and returns Object. A missing date is sent
                         ' as DBNull, so the procedure receives SQL NULL.
                         cmd.Parameters.AddWithValue("@UseByDate", IIf(.UseByDate.HasValue, .UseByDate, DBNull.Value))
-                        ' Whitespace-only text is sent as NULL here. IsFiltered only ignores null
-                        ' or empty text, so whitespace still takes part in the in-memory match.
+                        ' Whitespace-only text is sent as NULL here. IsFiltered also ignores null,
+                        ' empty or whitespace-only text in the in-memory match.
                         cmd.Parameters.AddWithValue("@SearchCriteria", IIf(String.IsNullOrWhiteSpace(.SearchCriteria), DBNull.Value, .SearchCriteria))
                         ' For transfers, the location is the source if it is valid, otherwise the
                         ' destination. Example: StockIn with both locations valid gives @IsStockIn
@@ -335,7 +335,7 @@ Namespace Core.Tracking
         ''' an item expiring on the filter date passes and one expiring a day later fails.
         ''' </summary>
         Private Function IsFiltered(resultItem As TrackingSearchResultInfo, useByDate As Nullable(Of Date), criteria As String) As Boolean
-            If String.IsNullOrEmpty(criteria) OrElse resultItem.Number.ToUpper.Contains(criteria.ToUpper) Then
+            If String.IsNullOrWhiteSpace(criteria) OrElse resultItem.Number.ToUpper.Contains(criteria.ToUpper) Then
                 If useByDate.HasValue AndAlso useByDate.HasValue Then
                     ' Items with no use-by date fail any date filter. This includes every serial,
                     ' so with a date set no lot is kept through its serials alone.
