@@ -64,6 +64,8 @@ Namespace Core
                 End Using
             End Using
 
+            Me.IsReadOnly = True
+
         End Sub
 
 
