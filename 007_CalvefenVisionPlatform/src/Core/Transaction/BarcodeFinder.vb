@@ -38,7 +38,7 @@ Namespace Core.Transaction
       Public Shared Function FindProduct(barcode As String) As ProductBarcodeInfo
          Dim cmd As New BarcodeFinder
          cmd.Barcode = barcode
-         DataPortal.Execute(cmd)
+         cmd = DirectCast(DataPortal.Execute(cmd), BarcodeFinder)
 
          Return cmd.Result
       End Function
