@@ -177,7 +177,7 @@ Namespace Core.Transaction
             End Get
         End Property
 
-        Public Shared ReadOnly _CaseFilesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CaseFiles"))
+        Public Shared ReadOnly _CaseFilesExistProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(New PropertyInfo(Of Boolean)("CaseFilesExist"))
         Public ReadOnly Property CaseFilesExist() As Boolean Implements ContactManagement.ICaseFileStoreList.CaseFilesExist
             Get
                 If Me.FieldManager.FieldExists(_CaseFilesProperty) Then
