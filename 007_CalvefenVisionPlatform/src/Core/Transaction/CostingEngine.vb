@@ -39,7 +39,7 @@ Namespace Core.Transaction
             ._transactionUnitCost = TransactionUnitCost
             ._serialNumberIds = SerialNumberIds
          End With
-         DataPortal.Execute(cmd)
+         cmd = DataPortal.Execute(cmd)
          Return cmd.Result
       End Function
 
