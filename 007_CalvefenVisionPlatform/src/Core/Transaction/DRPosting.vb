@@ -280,9 +280,9 @@ Namespace Core.Transaction
                 ' Same rule for the credit input, so debit 0 with credit -60 gives Debit 60 and
                 ' Credit 0.
                 If (credit < 0.0) Then
-                    ._debit = Math.Abs(credit)
+                    ._debit += Math.Abs(credit)
                 ElseIf (credit <> 0.0) Then
-                    ._credit = credit
+                    ._credit += credit
                 End If
 
                 ' Foreign amounts follow the same rule independently of the local ones. Local and
@@ -295,9 +295,9 @@ Namespace Core.Transaction
                 End If
 
                 If (foreignCredit < 0.0) Then
-                    ._foreignDebit = Math.Abs(foreignCredit)
+                    ._foreignDebit += Math.Abs(foreignCredit)
                 ElseIf (foreignCredit <> 0.0) Then
-                    ._foreignCredit = foreignCredit
+                    ._foreignCredit += foreignCredit
                 End If
 
             End With
