@@ -15,12 +15,12 @@ Namespace Core.Transaction
 
         ''' <summary>
         ''' Runs the posting through the CSLA data portal, so DataPortal_Execute and its transaction
-        ''' scope do the work. The result is read from this processor's SourceTransaction. The
-        ''' object returned by DataPortal.Execute is not used.
+        ''' scope do the work. The result is read from the SourceTransaction of the processor
+        ''' returned by DataPortal.Execute.
         ''' </summary>
         Public Shared Function Execute(source As ITransaction) As ITransaction
             Dim processor As ProcessingEngine = New ProcessingEngine() With {.SourceTransaction = source}
-            DataPortal.Execute(Of ProcessingEngine)(processor)
+            processor = DataPortal.Execute(Of ProcessingEngine)(processor)
             Return processor.SourceTransaction
         End Function
 
@@ -1086,7 +1086,7 @@ Namespace Core.Transaction
                                                             Try
                                                                 ctxOffset.ExecuteNonQuery()
                                                             Catch ex As System.Exception
-                                                                Dim offsetReference As String = Calvefen.Vision.Platform.Core.Data.ScalarCommand.Execute(Of String)(String.Format("SELECT {0} FROM {1} WHERE {2}=@TransactionId", "Reference", "[trn].[PostJC]", "TransactionId"), "@TransactionId", os.TransactionId)
+                                                                Dim offsetReference As String = Calvefen.Vision.Platform.Core.Data.ScalarCommand.Execute(Of String)(String.Format("SELECT {0} FROM {1} WHERE {2}=@TransactionId", "Reference", "[trn].[PostSC]", "TransactionId"), "@TransactionId", os.TransactionId)
                                                                 Throw New Calvefen.Vision.Platform.Core.Exception.UnabletoOffsetTransactionException(
                                                                     String.Format("{0} for Service Request {1} by {2}{3}",
                                                                         ln.Reference,
