@@ -73,7 +73,7 @@ Namespace Core.Transaction
                 ' base before its rate applies. For example, 100 with a 5% base and no threshold
                 ' taxes 105. The base tax's own line is added by the recursion below.
                 Dim baseTax = CalculateExclusiveTax(ExclusiveAmount, TaxCodeInfo.BaseTaxId, Precision).TotalTax * Sign
-                TaxableAmount = If(TaxCodeInfo.Threshold <= ((ExclusiveAmount * Sign) + baseTax), (((TaxableAmount * Sign) + baseTax) - TaxCodeInfo.Threshold), 0) 'added basetax
+                TaxableAmount = If(TaxCodeInfo.Threshold <= ((ExclusiveAmount * Sign) + baseTax), (((ExclusiveAmount * Sign) + baseTax) - TaxCodeInfo.Threshold), 0) * Sign 'added basetax
 
                 Taxes.AddTax(TaxCodeId, Math.Round((TaxableAmount * TaxCodeInfo.Rate) / 100, Precision, MidpointRounding.AwayFromZero), TaxableAmount)
                 Return CalculateExclusiveTax(ExclusiveAmount, TaxCodeInfo.BaseTaxId, Taxes, Precision)
