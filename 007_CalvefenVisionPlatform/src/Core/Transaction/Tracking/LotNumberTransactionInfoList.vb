@@ -68,7 +68,7 @@ Namespace Core.Transaction.Tracking
         Protected Overrides Sub ClearItems()
             Me.RaiseListChangedEvents = False
             MyBase.ClearItems()
-            Me.RaiseListChangedEvents = False
+            Me.RaiseListChangedEvents = True
         End Sub
 
 #End Region
