@@ -295,6 +295,7 @@ Namespace Core.Transaction.Tracking
                     Dim resetLine As Int32
                     Dim isNewLine As Boolean
                     Dim isUpdateLine As Boolean = False
+                    Dim resetSourceLocationId As Int32 = sourceLocationId
 
                     For Each lot In availableLotData
                         If (transactionType = TransactionType.Stocktake AndAlso isPosted) _
@@ -304,11 +305,10 @@ Namespace Core.Transaction.Tracking
                             If transactionType = TransactionType.Stocktake Then
                                 If isPosted Then
                                     resetLine = If(lot.Id < 0 AndAlso lot.SourceId > 0, lot.SourceId, lot.Id)
-                                    ' This reassigns the parameter, so once a deleted lot on a
-                                    ' posted stocktake reaches this point, every later row from
-                                    ' this call uses source location 0. That includes the rows for
-                                    ' the current lots below.
-                                    sourceLocationId = 0
+                                    ' Deleted lots on a posted stocktake are reversed with source
+                                    ' location 0. The rows for the current lots below keep the
+                                    ' given source location.
+                                    resetSourceLocationId = 0
                                 End If
                                 isNewLine = False
                             Else
@@ -318,7 +318,7 @@ Namespace Core.Transaction.Tracking
                                 isUpdateLine = lot.IsSaved
                             End If
                             If Not isPosted OrElse writeTrackingOnProcess Then _
-                                TrackingCommon.AddLotNumberParamTableRow(dtLotNumbers, resetLine, lot.SourceId, lot.LotNumber, Nothing, productId, sourceLocationId,
+                                TrackingCommon.AddLotNumberParamTableRow(dtLotNumbers, resetLine, lot.SourceId, lot.LotNumber, Nothing, productId, resetSourceLocationId,
                                                                          destinationLocationId, -lot.Quantity, transactionType, transactionLineId, childLineId,
                                                                          isUpdateLine, isNewLine, trackedUnitCost, customerId, supplierId,
                                                                          jobId, serviceRequestId, serviceItemId)
