@@ -16,7 +16,7 @@ Namespace Core.Transaction
         End Function
 
         Public Shared Function ProduceSavedTransactionDocument(ByVal source As ITransactionDocument, ByVal companyTemplates As Boolean, ByVal userTemplates As Boolean, ByVal previewHandler As Action(Of PrintingEventArgs), ByVal generateHandler As Func(Of PrintingEventArgs, Byte()), ByVal emailPreviewHandler As Action(Of String, String, String, Byte(), String), ByVal LedgerType As LedgerType, ByVal templateName As String, ByVal transactionType As Calvefen.Vision.Platform.Core.Enumerations.TransactionType, Optional Subject As String = "", Optional Body As String = "", Optional AlternateAccountId As Integer? = Nothing, Optional AlternateEmailAddress As String = Nothing) As String
-            Return ProduceSavedDocuments(source, companyTemplates, userTemplates, previewHandler, generateHandler, emailPreviewHandler, LedgerType, templateName, transactionType, Subject, Body)
+            Return ProduceSavedDocuments(source, companyTemplates, userTemplates, previewHandler, generateHandler, emailPreviewHandler, LedgerType, templateName, transactionType, Subject, Body, AlternateAccountId, AlternateEmailAddress)
         End Function
 
         Public Shared Function ArchiveNonArchivedTransactionDocument(ByVal transactionId As Integer, ByVal transactionType As Calvefen.Vision.Platform.Core.Enumerations.TransactionType, ByVal generateHandler As Func(Of PrintingEventArgs, Byte())) As String
@@ -88,7 +88,7 @@ Namespace Core.Transaction
                         End If
                         ' An invalid address list bypasses the email handler above and goes to the
                         ' preview handler whatever the output method is.
-                        If Not validEmailAddress OrElse (item.OutputMethod = Enumerations.TransactionPrintOutputMethod.EmailPreview AndAlso emailPreviewHandler IsNot Nothing) Then
+                        If (Not validEmailAddress OrElse item.OutputMethod = Enumerations.TransactionPrintOutputMethod.EmailPreview) AndAlso emailPreviewHandler IsNot Nothing Then
                             emailPreviewHandler.Invoke(emailAddress, Subject, attachmentName, generatedDocument, Body)
                         End If
                     End If
