@@ -523,11 +523,11 @@ Namespace Core.Transaction
                     If Math.Abs(target.DiscountAmount) > Math.Abs(target.Outstanding) Then
                         target.DiscountAmount = target.Outstanding
                     End If
-                    ' The discount must carry the same sign as Amount; a mismatched sign resets it
-                    ' to 0.
-                    If target.Amount >= 0 AndAlso target.DiscountAmount < 0 Then
+                    ' The discount must carry the same sign as Amount, or as Outstanding when
+                    ' Amount is 0; a mismatched sign resets it to 0.
+                    If (target.Amount > 0 OrElse (target.Amount = 0 AndAlso target.Outstanding >= 0)) AndAlso target.DiscountAmount < 0 Then
                         target.DiscountAmount = 0
-                    ElseIf target.Amount <= 0 AndAlso target.DiscountAmount > 0 Then
+                    ElseIf (target.Amount < 0 OrElse (target.Amount = 0 AndAlso target.Outstanding <= 0)) AndAlso target.DiscountAmount > 0 Then
                         target.DiscountAmount = 0
                     End If
                     target.Process = ((target.Amount = 0) AndAlso (target.DiscountAmount <> 0))
