@@ -52,6 +52,10 @@ Namespace Core.UnitManagement.Base
          Return False
       End Function
 
+      Public Overrides Function GetHashCode() As Integer
+         Return Measure.GetHashCode() Xor Value.GetHashCode()
+      End Function
+
 #End Region
 
    End Class
