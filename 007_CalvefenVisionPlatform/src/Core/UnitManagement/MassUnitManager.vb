@@ -6,7 +6,7 @@ Namespace Core.UnitManagement
 #Region " Static "
 
       ''' <summary>
-      ''' Stone and ShortTon share the symbol "st", so text in symbol format cannot tell them apart.
+      ''' Stone uses "st" and ShortTon uses "tn", so text in symbol format can tell them apart.
       ''' </summary>
       Private Shared ReadOnly _symbolTable As Dictionary(Of Enumerations.MassUnit, String) =
          New Dictionary(Of Enumerations.MassUnit, String) From {
@@ -19,7 +19,7 @@ Namespace Core.UnitManagement
             {Enumerations.MassUnit.Ounce, "oz"},
             {Enumerations.MassUnit.Pound, "lb"},
             {Enumerations.MassUnit.Stone, "st"},
-            {Enumerations.MassUnit.ShortTon, "st"},
+            {Enumerations.MassUnit.ShortTon, "tn"},
             {Enumerations.MassUnit.LongTon, "lt"}}
 
       Private Shared ReadOnly _descriptionTable As Dictionary(Of Enumerations.MassUnit, String) =
