@@ -26,13 +26,13 @@ Namespace Core
                     Dim fileVersionAttribute() As Object = System.Reflection _
                                 .Assembly _
                                 .GetExecutingAssembly() _
-                                .GetCustomAttributes(GetType(System.Reflection.AssemblyVersionAttribute), True)
+                                .GetCustomAttributes(GetType(System.Reflection.AssemblyFileVersionAttribute), True)
 
                     If Not fileVersionAttribute Is Nothing AndAlso fileVersionAttribute.Length > 0 Then
                         _applicationFileVersion = DirectCast(fileVersionAttribute(0), System.Reflection.AssemblyFileVersionAttribute).Version
+                    Else
+                        _applicationFileVersion = My.Application.Info.Version.ToString()
                     End If
-
-                    _applicationFileVersion = My.Application.Info.Version.ToString()
                 End If
                 Return _applicationFileVersion
             End Get
