@@ -250,7 +250,7 @@ Public Class ApprovalGroupLimit
 
                 LoadProperty(_IdProperty, .GetInteger("ApprovalGroupLimitId"))
 
-                LoadProperty(_RequiredProperty, .GetDecimal("IsRequired"))
+                LoadProperty(_RequiredProperty, .GetBoolean("IsRequired"))
                 LoadProperty(_LimitProperty, .GetDecimal("Limit"))
                 LoadProperty(_UserProperty, .GetInteger("UserId"))
 
