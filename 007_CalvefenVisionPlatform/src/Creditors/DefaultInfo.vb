@@ -268,11 +268,13 @@ Public Class DefaultInfo
     ''' freshness check use GetObject.
     ''' </summary>
     Friend Shared Function GetCachedObject() As DefaultInfo
-        If cachedObject Is Nothing Then
-            cachedObject = DataPortal.Fetch(Of DefaultInfo)()
+        Dim current As DefaultInfo = cachedObject
+        If current Is Nothing Then
+            current = DataPortal.Fetch(Of DefaultInfo)()
+            cachedObject = current
         End If
 
-        Return cachedObject
+        Return current
     End Function
 
     ''' <summary>
@@ -292,8 +294,9 @@ Public Class DefaultInfo
     ''' "CreditorDefaults" since that copy's RetrieveDate. With nothing cached, this does nothing.
     ''' </summary>
     Friend Shared Sub InvalidateCache(Optional Force As Boolean = False)
-        If cachedObject IsNot Nothing Then
-            If CacheHelper.RefreshRequired("CreditorDefaults", cachedObject._retrievedOn) Then
+        Dim current As DefaultInfo = cachedObject
+        If current IsNot Nothing Then
+            If CacheHelper.RefreshRequired("CreditorDefaults", current._retrievedOn) Then
                 cachedObject = Nothing
             End If
         End If
