@@ -57,6 +57,7 @@ Namespace Creditors.Enquiry
         End Function
 
         Private Sub Child_Fetch(id As Integer)
+            _Id = id
             Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmdCheck = cm.Connection.CreateCommand
                     cmdCheck.CommandType = CommandType.StoredProcedure
