@@ -113,9 +113,8 @@ Namespace Creditors.Enquiry
         LoadProperty(_TaxCodeCodeProperty, .GetString("TaxCodeCode"))
         LoadProperty(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
         LoadProperty(_TaxProperty, .GetDecimal("Tax"))
-        ' The wrapped date always has a value, so DeliveryDate is never Nothing after loading,
-        ' whatever the column held.
-        LoadProperty(_DeliveryDateProperty, New Nullable(Of Date)(.GetDateTime("DeliveryDate")))
+        ' A null DeliveryDate column loads as Nothing.
+        LoadProperty(_DeliveryDateProperty, .GetNullableDateTime("DeliveryDate"))
         LoadProperty(_NotesProperty, .GetString("Notes"))
         LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))
         LoadProperty(_SourceDocumentTypeProperty, .GetString("SourceDocumentType"))
