@@ -198,6 +198,7 @@ Namespace Admin.Customisation
                 ' property holds the original.
                 _LargeImage = If(_icon.Width = 32 AndAlso _icon.Height = 32, _icon, New Bitmap(_icon, 32, 32))
                 _Image = If(_icon.Width = 16 AndAlso _icon.Height = 16, _icon, New Bitmap(_icon, 16, 16))
+                If _icon IsNot _LargeImage AndAlso _icon IsNot _Image Then _icon.Dispose()
             Else
                 _LargeImage = My.Resources.ReportsAnalytics32
                 _Image = My.Resources.ReportsAnalytics16
