@@ -7,7 +7,7 @@ Imports Calvefen.Vision.Platform.JobCosting.Enquiry
 Public Class JobCostingTests
 
     ' One row holding every named column (DBNull unless given), positioned for a Child_Fetch.
-    Private Shared Function Row(columns As String, ParamArray values() As Object) As ExtendedSafeDataReader
+    Friend Shared Function Row(columns As String, ParamArray values() As Object) As ExtendedSafeDataReader
         Dim table As New DataTable
         For Each name In columns.Split(" "c)
             table.Columns.Add(name, GetType(Object))
