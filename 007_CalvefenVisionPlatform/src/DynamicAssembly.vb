@@ -416,7 +416,7 @@ Public Class DynamicType
     method = Me.GetCompiledType.GetMethod(methodName, paramSignature)
 
     If method Is Nothing Then
-      Throw New ArgumentNullException(String.Format("Method {0} was not found", methodName))
+      Throw New MissingMethodException(String.Format("Method {0} was not found", methodName))
     End If
     Return [Delegate].CreateDelegate(delegateType, method)
 
