@@ -26,9 +26,9 @@ Namespace Admin
 
         Public Overloads Function AddNew(ByVal Value As String, ByVal IsDefault As Boolean) As ExtendedPropertyGroupValue
             Dim item = ExtendedPropertyGroupValue.NewEnumeratedValue()
+            MyBase.Add(item)
             item.Value = Value
             item.IsDefault = IsDefault
-            MyBase.Add(item)
             Return item
         End Function
 
