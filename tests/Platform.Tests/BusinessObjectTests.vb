@@ -2,6 +2,7 @@ Imports System.Data
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Tracking
 Imports Calvefen.Vision.Platform.RENBEVIK
+Imports Calvefen.Vision.Platform.Admin
 
 Public Class BusinessObjectTests
 
@@ -46,6 +47,37 @@ Public Class BusinessObjectTests
         Assert.False(groups(0).IsDirty)
         Assert.Throws(Of InvalidOperationException)(Sub() groups.RemoveAt(0))
         Assert.Equal(2, groups.Count)
+    End Sub
+
+    <Fact>
+    Public Sub EnumeratedValuesAddedByValueKeepOneDefaultAndFlagRepeats()
+        Dim values = Csla.DataPortal.CreateChild(Of ExtendedPropertyValueList)()
+        values.AddNew("Red", True)
+        values.AddNew("Blue", True)
+        Assert.Equal({"Blue"}, values.Where(Function(v) v.IsDefault).Select(Function(v) v.Value))
+        Assert.False(values.AddNew("Red").IsValid)
+
+        Dim groupValues = Csla.DataPortal.CreateChild(Of ExtendedPropertyGroupValueList)()
+        groupValues.AddNew("Red", True)
+        groupValues.AddNew("Blue", True)
+        Assert.Equal({"Blue"}, groupValues.Where(Function(v) v.IsDefault).Select(Function(v) v.Value))
+        Assert.False(groupValues.AddNew("Red").IsValid)
+    End Sub
+
+    <Fact>
+    Public Sub DeviceSettingsFontSizeReadsInTheCurrentCultureAndFallsBackOnADottedSize()
+        Dim file = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(DeviceSettingsInfo).Assembly.Location), "DeviceSettings.config")
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            For Each size In {"8.25", "10,5"}
+                IO.File.WriteAllText(file, $"<DeviceSettings><GeneralSettings><Add Key=""UserMode"" Value=""False"" /></GeneralSettings><DisplaySettings><Add Key=""DefaultFontSize"" Value=""{size}"" /></DisplaySettings></DeviceSettings>")
+                Assert.Equal(If(size = "8.25", 8.25D, 10.5D), Csla.DataPortal.Fetch(Of DeviceSettingsInfo)().DefaultFontSize)
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            IO.File.Delete(file)
+        End Try
     End Sub
 
 End Class
