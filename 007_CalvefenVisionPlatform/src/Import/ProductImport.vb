@@ -1441,7 +1441,7 @@ Namespace Import
                      ._productId = ProductId,
                      ._replacementProductId = ReplacementProductId
                 }
-                Csla.DataPortal.Execute(productReplacement)
+                productReplacement = Csla.DataPortal.Execute(productReplacement)
                 Return productReplacement._result
             End Function
 

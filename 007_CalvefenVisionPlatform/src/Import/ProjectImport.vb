@@ -316,7 +316,7 @@ Namespace Import
                                                                  ._parentProjectId = parentProjectId,
                                                                  ._originalParentProjectId = originalProjectId}
 
-                DataPortal.Execute(cmd)
+                cmd = DataPortal.Execute(cmd)
                 Return cmd._result
             End Function
 

@@ -443,7 +443,7 @@ Namespace Inventory
                                         ._baseUnitOfMeasureId = baseUnitOfMeasureId,
                                         ._originalBaseUnitOfMeasureId = originalUnitOfMeasureId
                                         }
-                DataPortal.Execute(cmd)
+                cmd = DataPortal.Execute(cmd)
                 Return cmd._result
             End Function
 

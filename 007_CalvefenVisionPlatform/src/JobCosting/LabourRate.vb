@@ -392,7 +392,7 @@ Namespace JobCosting
                 ' = True and CheckService = True, so existing service references also block the
                 ' save.
                 Dim result As New HasReferencesCommand(Id, Not JobActive, Not ServiceActive)
-                DataPortal.Execute(result)
+                result = DataPortal.Execute(result)
                 If result.HasReferences Then
                     ' The exception lists each referencing ObjectType/PropertyType pair, and the
                     ' save is aborted before the merge runs.

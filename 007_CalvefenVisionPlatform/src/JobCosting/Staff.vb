@@ -508,7 +508,7 @@ Namespace JobCosting
             ' example, JobActive True with ServiceActive False sends @ActiveJob False and
             ' @ActiveService True, which checks service references only.
             Dim command As New HasReferencesCommand(query, Id, Not JobActive, Not ServiceActive)
-            DataPortal.Execute(command)
+            command = DataPortal.Execute(command)
             Return command
         End Function
 

@@ -731,7 +731,7 @@ Namespace Validation
         ''' </summary>
         Private Shared Function TransactionsFound(recordtype As String, id As Integer, query As String) As Boolean
             Dim cmd As HasReferencesCommand = New HasReferencesCommand(query, id)
-            DataPortal.Execute(cmd)
+            cmd = DataPortal.Execute(cmd)
             If cmd.HasReferences Then
                 Return True
             End If
@@ -897,7 +897,7 @@ Namespace Validation
         ''' </summary>
         Private Shared Function CanDeleteRecord(recordtype As String, id As Integer, query As String, Optional throwError As Boolean = False) As Boolean
             Dim cmd As HasReferencesCommand = New HasReferencesCommand(query, id)
-            DataPortal.Execute(cmd)
+            cmd = DataPortal.Execute(cmd)
             ' The check runs first, and the exception is raised before any return value is
             ' produced. With throwError False, a referenced record simply returns False and no
             ' message is built.

@@ -362,7 +362,7 @@ Public Class InactiveDeleteRule
         Dim command As New HasReferencesCommand(TestQuery, Id)
         ' The query runs on every call, whatever the value of ThrowError. Database or query errors
         ' are not caught here and reach the caller.
-        Csla.DataPortal.Execute(command)
+        command = Csla.DataPortal.Execute(command)
 
         ' When ThrowError is False, a referenced record returns False instead of raising an
         ' exception. When ThrowError is True and nothing refers to the record, the result is True.
@@ -381,7 +381,7 @@ Public Class InactiveDeleteRule
                                                   Optional ByVal ThrowError As Boolean = False) As Boolean
 
         Dim command As New HasReferencesCommand(TestQuery, Id)
-        Csla.DataPortal.Execute(command)
+        command = Csla.DataPortal.Execute(command)
 
         If ThrowError AndAlso command.HasReferences Then
             Throw New Core.Exception.HasReferencesException(FormatErrorMessage(RecordType, "inactive", command.Results))
@@ -397,7 +397,7 @@ Public Class InactiveDeleteRule
                                                 Optional ByVal ThrowError As Boolean = False) As Boolean
 
         Dim command As New HasReferencesCommand(TestQuery, Id)
-        Csla.DataPortal.Execute(command)
+        command = Csla.DataPortal.Execute(command)
 
         If ThrowError AndAlso command.HasReferences Then
             Throw New Core.Exception.HasReferencesException(FormatErrorMessage(RecordType, "active", command.Results))

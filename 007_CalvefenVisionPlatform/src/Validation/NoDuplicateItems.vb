@@ -87,7 +87,7 @@ Namespace Validation
                     ' are excluded so stored copies of records already in the list are not
                     ' counted.
                     Dim dec As New CommonRules.DuplicateExistsCommand(TableName, FieldName, New String() {key}, IdentifierName, pks.ToArray(), Nothing)
-                    DataPortal.Execute(dec)
+                    dec = DataPortal.Execute(dec)
                     If dec.Exists Then idx.Add(Nothing)
                 End If
             End If
@@ -133,7 +133,7 @@ Namespace Validation
             If keys.Count > 0 Then
                 Dim cmd As New CommonRules.DuplicateExistsCommand(TableName, FieldName, keys.ToArray(), IdentifierName, pks.ToArray(), Nothing)
 
-                DataPortal.Execute(cmd)
+                cmd = DataPortal.Execute(cmd)
 
                 For Each s In cmd.Found
                     Dim l As New List(Of V)

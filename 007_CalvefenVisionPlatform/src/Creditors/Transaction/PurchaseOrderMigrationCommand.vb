@@ -54,7 +54,7 @@ Namespace Creditors.Transaction
             End If
             'Create the command, set the properties and execute
             Dim cmd As New PurchaseOrderMigrationCommand With {._newOrder = newOrder, ._sourceOrders = orders}
-            Csla.DataPortal.Execute(cmd)
+            cmd = Csla.DataPortal.Execute(cmd)
             Return cmd._newOrder
         End Function
 

@@ -46,7 +46,7 @@ Namespace Creditors.Transaction
             ''' </summary>
             Public Shared Function ProcessOrder(ByVal PurchaseRequisitionId As Integer, ByVal SupplierId As Integer) As PurchaseOrder
                 Dim cmd As New CreateOrderCommand With {._PurchaseRequisitionId = PurchaseRequisitionId, ._SupplierId = SupplierId, ._CreateOrder = True}
-                DataPortal.Execute(cmd)
+                cmd = DataPortal.Execute(cmd)
                 Return cmd.Order
             End Function
 

@@ -24,7 +24,7 @@ Namespace Creditors.Transaction
         Friend Sub RefreshTransactionOutstandingDetails()
 
             Dim refresh As New RefreshTransactionOutstandingDetailsCommand((From obj In Me Select transactionId = obj.TransactionId.ToString).ToList)
-            DataPortal.Execute(refresh)
+            refresh = DataPortal.Execute(refresh)
             For Each Line As SupplierOffsetLine In Me
                 Dim details As TransactionOffsetRefreshDetailInfo = refresh.RefreshList.FirstOrDefault(Function(obj) obj.TransactionId = Line.TransactionId)
                 Line.RefreshTransactionOutstandingDetails(details)

@@ -319,7 +319,7 @@ Namespace Debtors.Transaction
 
             Dim cmd As New RefreshTransactionOutstandingDetailsCommand(Me.ToList.ConvertAll(Function(obj) obj.TransactionId.ToString))
 
-            DataPortal.Execute(cmd)
+            cmd = DataPortal.Execute(cmd)
 
             For Each offset As CustomerOffsetLine In Me
                 Dim row As TransactionOffsetRefreshDetailInfo = (From detail As TransactionOffsetRefreshDetailInfo In cmd.RefreshList
