@@ -53,6 +53,7 @@ Namespace Reporting.Admin
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
 
         End Sub
 

@@ -42,6 +42,7 @@ Namespace Reporting.Common
                 End Using
 
             End Using
+            IsReadOnly = True
 
         End Sub
 

@@ -567,6 +567,7 @@ Namespace Reporting.ContactManagement
 				End Using
 
 			End Using
+			IsReadOnly = True
 
 		End Sub
 

@@ -71,6 +71,7 @@ Namespace Reporting.Creditors
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

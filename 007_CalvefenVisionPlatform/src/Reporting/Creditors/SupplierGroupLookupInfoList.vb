@@ -152,6 +152,7 @@ Namespace Reporting.Creditors
 
         End Using
       End Using
+      IsReadOnly = True
 
     End Sub
 
@@ -284,6 +285,7 @@ Namespace Reporting.Creditors
 
         End Using
       End Using
+      IsReadOnly = True
 
     End Sub
 

@@ -146,6 +146,7 @@ Namespace Reporting.Debtors
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
         End Sub
 
 #End Region

@@ -167,6 +167,7 @@ Namespace Reporting.Debtors
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
         End Sub
 
 #End Region

@@ -172,6 +172,7 @@ Namespace Reporting.Debtors
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
         End Sub
 
 

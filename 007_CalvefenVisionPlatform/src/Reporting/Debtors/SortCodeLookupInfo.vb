@@ -147,6 +147,7 @@ Namespace Reporting.Debtors
 
                 End Using
             End Using
+            Me.IsReadOnly = True
         End Sub
 
 #End Region

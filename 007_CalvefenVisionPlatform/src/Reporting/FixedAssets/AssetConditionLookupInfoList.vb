@@ -54,6 +54,7 @@ Namespace Reporting.FixedAssets
                     End Using
                 End Using
             End Using
+            IsReadOnly = True
         End Sub
 
 #End Region

@@ -53,6 +53,7 @@ Namespace Reporting.FixedAssets
                     End Using
                 End Using
             End Using
+            IsReadOnly = True
         End Sub
 
 #End Region

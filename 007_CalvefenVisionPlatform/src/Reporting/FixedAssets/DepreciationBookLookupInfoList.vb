@@ -56,6 +56,7 @@ Public NotInheritable Class DepreciationBookLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
 
     End Sub
 

@@ -56,6 +56,7 @@ Public NotInheritable Class FixedAssetGroupLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
 
     End Sub
 

@@ -68,6 +68,7 @@ Public NotInheritable Class FixedAssetLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
 
     End Sub
 

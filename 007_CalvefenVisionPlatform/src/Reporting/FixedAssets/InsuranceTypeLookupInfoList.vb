@@ -65,6 +65,7 @@ Public NotInheritable Class InsuranceTypeLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
 
     End Sub
 

@@ -63,6 +63,7 @@ Public NotInheritable Class LocationLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
 
     End Sub
 

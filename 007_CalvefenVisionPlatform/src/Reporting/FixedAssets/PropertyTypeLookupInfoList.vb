@@ -66,6 +66,7 @@ Public NotInheritable Class PropertyTypeLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
 
     End Sub
 

@@ -51,6 +51,7 @@ Public NotInheritable Class SortCodeLookupInfoList
                 End With
             End Using
         End Using
+        IsReadOnly = True
     End Sub
 
 #End Region

@@ -62,6 +62,7 @@ Namespace Reporting.GeneralLedger
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

@@ -67,6 +67,7 @@ Namespace Reporting.GeneralLedger
                 End Using
 
             End Using
+            IsReadOnly = True
 
         End Sub
 

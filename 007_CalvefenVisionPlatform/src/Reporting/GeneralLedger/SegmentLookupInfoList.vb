@@ -61,6 +61,7 @@ Namespace Reporting.GeneralLedger
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

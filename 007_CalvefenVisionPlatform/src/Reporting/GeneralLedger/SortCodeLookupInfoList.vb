@@ -50,6 +50,7 @@ Namespace Reporting.GeneralLedger
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

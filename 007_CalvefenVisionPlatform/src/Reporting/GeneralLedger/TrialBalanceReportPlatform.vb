@@ -135,6 +135,7 @@ Namespace Reporting.GeneralLedger
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
         End Sub
     End Class
 

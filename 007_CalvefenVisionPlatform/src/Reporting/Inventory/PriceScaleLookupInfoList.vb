@@ -77,6 +77,7 @@ Namespace Reporting.Inventory
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

@@ -67,6 +67,7 @@ Namespace Reporting.Inventory
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

@@ -56,6 +56,7 @@ Namespace Reporting.Inventory
 
                 End Using
             End Using
+            IsReadOnly = True
 
         End Sub
 

@@ -569,6 +569,7 @@ Namespace Reporting.Inventory
                 End Using
 
             End Using
+            Me.IsReadOnly = True
 
         End Sub
 

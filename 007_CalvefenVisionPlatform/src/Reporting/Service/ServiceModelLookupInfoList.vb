@@ -80,6 +80,7 @@ Namespace Reporting.Service
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
 
         End Sub
 

@@ -70,6 +70,7 @@ Namespace Reporting.Service
                     End Using
                 End Using
             End Using
+            Me.IsReadOnly = True
         End Sub
 
 #End Region
