@@ -26,6 +26,13 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub MathsParserPrefixesEachMathNameOnce()
+        Dim refine = GetType(MathsExpressionParser).GetMethod("RefineEvaluationString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Assert.Equal("Math.Exp(1)*Math.E", refine.Invoke(New MathsExpressionParser, New Object() {"Exp(1)*E"}))
+        Assert.Equal("Math.Abs(-2)*Math.Abs(3)", refine.Invoke(New MathsExpressionParser, New Object() {"abs(-2)*Abs(3)"}))
+    End Sub
+
+    <Fact>
     Public Sub DateRangeRuleFailsOnTheEditedDateOnly()
         Dim range As New Period With {.StartDate = #3/1/2024#, .EndDate = #2/1/2024#}
         Dim e As New Csla.Validation.RuleArgs("EndDate")
