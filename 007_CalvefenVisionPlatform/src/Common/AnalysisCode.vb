@@ -353,7 +353,7 @@ Namespace Common
       ' The flags are negated, so True asks the function to check that ledger. For example, with
       ' only CustomersActive False this sends True, False, False, False.
       Dim hasReferencesCmd = New HasReferencesCommand(query, Me.Id, Not Me.CustomersActive, Not Me.SuppliersActive, Not Me.AccountsActive, Not Me.FixedAssetsActive)
-      DataPortal.Execute(hasReferencesCmd)
+      hasReferencesCmd = DataPortal.Execute(hasReferencesCmd)
 
       Return hasReferencesCmd
     End Function

@@ -351,7 +351,7 @@ Namespace Common
             ' Execute the command 
             Dim command As New HasReferencesCommand(query, Id, Not JobActive, Not CaseFileActive, Not ActivityActive, _
                                                        Not ServiceActive, Not ManufacturingActive)
-            DataPortal.Execute(command)
+            command = DataPortal.Execute(command)
             Return command
         End Function
 

@@ -391,7 +391,7 @@ Namespace ContactManagement
             ' False.
             Dim R = New HasReferencesCommand(query, Me.Id, Not RemarkActive, Not EmailActive, _
                                              Not TaskActive, Not PhoneCallActive)
-            DataPortal.Execute(R)
+            R = DataPortal.Execute(R)
             Return R
         End Function
 
