@@ -471,6 +471,7 @@ Namespace Common
         ''' Holds the ObjectType and PropertyType columns of one row from the reference query, as
         ''' read.
         ''' </summary>
+        <Serializable()> _
         Private Class ReferenceRecord
 
             Private _objectType As String

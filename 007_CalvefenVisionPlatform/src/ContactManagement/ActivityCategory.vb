@@ -420,7 +420,7 @@ Namespace ContactManagement
         ''' Holds the ObjectType and PropertyType columns of one row returned by the reference
         ''' query.
         ''' </summary>
-        Private Class ReferenceRecord
+        <Serializable()> Private Class ReferenceRecord
             Private _objectType As String
             Private _propertyType As String
 

@@ -587,6 +587,7 @@ Namespace JobCosting
         ''' One row of the reference query, naming the referencing object type and its property
         ''' type.
         ''' </summary>
+        <Serializable()> _
         Private Class ReferenceRecord
             Private _objectType As String
             Public ReadOnly Property ObjectType As String

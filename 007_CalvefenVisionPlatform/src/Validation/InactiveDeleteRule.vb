@@ -1138,7 +1138,7 @@ Public Class InactiveDeleteRule
     ''' Holds one place that still refers to a record: ObjectType is the kind of record holding the
     ''' reference and PropertyType is the field used.
     ''' </summary>
-    Friend Class ReferenceRecord
+    <Serializable()> Friend Class ReferenceRecord
         Private _objectType As String
         Private _propertyType As String
 
