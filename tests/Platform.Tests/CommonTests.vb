@@ -1,6 +1,8 @@
 Imports System.Data
+Imports System.Reflection
 Imports System.Xml.Linq
 Imports Calvefen.Vision.Platform.Admin.Breakpoints
+Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Common.Enquiry
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
@@ -80,6 +82,42 @@ Public Class CommonTests
             "LastModifiedBy LastModifiedOn AuditNo HasDocument", "Payment", 40D, "ForeignPayment", 40D, "DiscountAmount", 10D))
         Assert.Equal(10D, line.DiscountAmount)
         Assert.Equal(20D, line.DiscountPercentage)
+    End Sub
+
+    <Fact>
+    Public Sub CashRoundingTakesAValueJustUnderAStepToThatStep()
+        Dim currency = CType(Activator.CreateInstance(GetType(CurrencyDetailInfo), True), CurrencyDetailInfo)
+        Dim rounding = GetType(CurrencyDetailInfo).GetField("_CashRoundingProperty", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        GetType(Csla.Core.ManagedObjectBase).GetMethod("LoadProperty", BindingFlags.Instance Or BindingFlags.NonPublic, Nothing,
+                                                       {GetType(Csla.Core.IPropertyInfo), GetType(Object)}, Nothing).Invoke(currency, {rounding, 0.05D})
+        Assert.Equal(12.4D, currency.GetRoundedValue(12.3999D))
+        Assert.Equal(-12.4D, currency.GetRoundedValue(-12.3999D))
+        Assert.Equal(12.35D, currency.GetRoundedValue(12.37D))
+        Assert.Equal(12.4D, currency.GetRoundedValue(12.375D))
+    End Sub
+
+    <Fact>
+    Public Sub ContractPriceRateRefusesANegativeCharge()
+        Dim table As New DataTable
+        For Each name In {"ContractProductChargeRateId", "ContractProductTypeId", "ProductId", "ContractChargeTypeId", "PriceScaleId", "ChargeRate"}
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add(3, 1, 7, 2, 0, 10D)
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        reader.Read()
+        Dim rate = Csla.DataPortal.FetchChild(Of ContractProductChargeRate)(reader)
+        rate.ChargeRate = -5D
+        Assert.Equal("Charge entered cannot be negative", rate.BrokenRulesCollection.GetFirstBrokenRule("ChargeRate").Description)
+        rate.ChargeRate = 5D
+        Assert.True(rate.IsValid)
+    End Sub
+
+    <Fact>
+    Public Sub AutoNumberPrefixTakesADayGroup()
+        Dim pattern = GetType(TransactionAutoNumber).GetProperty("Prefix").GetCustomAttributes(False).OfType(Of ComponentModel.DataAnnotations.RegularExpressionAttribute).Single()
+        Assert.True(pattern.IsValid("INV{yyMMdd}-"))
+        Assert.True(pattern.IsValid("INV"))
+        Assert.False(pattern.IsValid("INV{"))
     End Sub
 
 End Class
