@@ -237,7 +237,7 @@ Namespace Admin.Customisation
           'we need to add this as a varbinary because we want to store the full 
           'array rather than the image itself which would result in a massive
           'buffer being created and the end of the storage.
-          cm.Parameters.AddWithValue("@DefaultLayout", Me.DefaultLayout).SqlDbType = SqlDbType.VarBinary
+          cm.Parameters.AddWithValue("@DefaultLayout", IIf(Me.DefaultLayout Is Nothing, DBNull.Value, Me.DefaultLayout)).SqlDbType = SqlDbType.VarBinary
 
           cm.ExecuteNonQuery()
           LoadProperty(_IdProperty, Convert.ToInt32(pi.Value))

@@ -350,8 +350,8 @@ Namespace Admin.Customisation
                     command.Parameters.AddWithValue("@TransactionTypeFieldName", Me.TransactionTypeFieldName)
                     command.Parameters.AddWithValue("@TransactionIdFieldName", Me.TransactionIdFieldName)
                     command.Parameters.AddWithValue("@QueryXML", Me.DataSourceXML)
-                    command.Parameters.AddWithValue("@DefaultPivotLayout", Me.DefaultPivotLayout).SqlDbType = SqlDbType.VarBinary
-                    command.Parameters.AddWithValue("@DefaultGridLayout", Me.DefaultGridLayout).SqlDbType = SqlDbType.VarBinary
+                    command.Parameters.AddWithValue("@DefaultPivotLayout", IIf(Me.DefaultPivotLayout Is Nothing, DBNull.Value, Me.DefaultPivotLayout)).SqlDbType = SqlDbType.VarBinary
+                    command.Parameters.AddWithValue("@DefaultGridLayout", IIf(Me.DefaultGridLayout Is Nothing, DBNull.Value, Me.DefaultGridLayout)).SqlDbType = SqlDbType.VarBinary
 
                     command.ExecuteNonQuery()
 
