@@ -65,6 +65,7 @@ Public Class ChartInfo
 #Region "Data Access"
 
     Private Sub Child_Fetch(Id As Integer)
+        _id = Id
 
         Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
             Using cmd As SqlClient.SqlCommand = ctx.Connection.CreateCommand

@@ -56,6 +56,7 @@ Namespace GeneralLedger.Enquiry
         End Function
 
         Private Sub Child_Fetch(ByVal Id As Integer)
+            _Id = Id
             Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlCommand = cm.Connection.CreateCommand()
                     cmd.CommandText = "[gl].[getAccountMovementChart]"

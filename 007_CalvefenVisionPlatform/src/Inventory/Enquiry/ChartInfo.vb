@@ -59,6 +59,7 @@ Namespace Inventory.Enquiry
 #Region " Data Access "
 
         Private Sub Child_Fetch(ByVal Id As Integer)
+            _Id = Id
             Using cnn As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = Calvefen.Vision.Platform.Core.Data.ConnectionManager.GetCompanyManager(Calvefen.Vision.Platform.Core.Data.ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlClient.SqlCommand = cnn.Connection.CreateCommand
                     With cmd
