@@ -120,7 +120,7 @@ Namespace Creditors.Enquiry
                 LoadProperty(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
                 LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
                 ' Only deliveries load a delivery date. On a return line it stays at its default.
-                LoadProperty(_DeliveryDateProperty, .GetDateTime("DeliveryDate"))
+                LoadProperty(_DeliveryDateProperty, .GetNullableDateTime("DeliveryDate"))
                 LoadProperty(_NotesProperty, .GetString("Notes"))
 
                 LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))

@@ -138,7 +138,7 @@ Namespace Creditors.Enquiry
                 LoadProperty(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
                 LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
                 ' Only invoices load a delivery date. On a credit line it stays at its default.
-                LoadProperty(_DeliveryDateProperty, New DateTime?(.GetDateTime("DeliveryDate")))
+                LoadProperty(_DeliveryDateProperty, .GetNullableDateTime("DeliveryDate"))
                 LoadProperty(_NotesProperty, .GetString("Notes"))
                 LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))
                 LoadProperty(_SourceDocumentTypeProperty, .GetString("SourceDocumentType"))

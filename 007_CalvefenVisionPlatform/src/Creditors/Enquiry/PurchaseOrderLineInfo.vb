@@ -87,7 +87,7 @@ Namespace Creditors.Enquiry
                 LoadProperty(_TaxCodeCodeProperty, .GetString("TaxCodeCode"))
                 LoadProperty(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
                 LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
-                LoadProperty(_DeliveryDateProperty, .GetDateTime("DeliveryDate"))
+                LoadProperty(_DeliveryDateProperty, .GetNullableDateTime("DeliveryDate"))
                 LoadProperty(_NotesProperty, .GetString("Notes"))
                 LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))
                 LoadProperty(_SourceDocumentTypeProperty, .GetString("SourceDocumentType"))

@@ -144,7 +144,7 @@ Namespace Creditors.Enquiry
         LoadProperty(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
         LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
 
-        LoadProperty(_DeliveryDateProperty, .GetDateTime("DeliveryDate"))
+        LoadProperty(_DeliveryDateProperty, .GetNullableDateTime("DeliveryDate"))
         LoadProperty(_NotesProperty, .GetString("Notes"))
 
         LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))

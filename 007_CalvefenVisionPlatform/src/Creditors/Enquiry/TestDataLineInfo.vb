@@ -123,7 +123,7 @@ Namespace Creditors.Enquiry
                 LoadProperty(_TaxCodeDescriptionProperty, .GetString("TaxCodeDescription"))
                 LoadProperty(_TaxProperty, .GetDecimal("Tax"))
 
-                LoadProperty(_DeliveryDateProperty, .GetDateTime("DeliveryDate"))
+                LoadProperty(_DeliveryDateProperty, .GetNullableDateTime("DeliveryDate"))
 
                 LoadProperty(_NotesProperty, .GetString("Notes"))
 
