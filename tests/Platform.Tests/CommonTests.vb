@@ -2,6 +2,7 @@ Imports System.Data
 Imports System.Reflection
 Imports System.Xml.Linq
 Imports Calvefen.Vision.Platform.Admin.Breakpoints
+Imports Calvefen.Vision.Platform.Commands
 Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Common.Enquiry
 Imports Calvefen.Vision.Platform.Core.Data
@@ -118,6 +119,15 @@ Public Class CommonTests
         Assert.True(pattern.IsValid("INV{yyMMdd}-"))
         Assert.True(pattern.IsValid("INV"))
         Assert.False(pattern.IsValid("INV{"))
+    End Sub
+
+    <Fact>
+    Public Sub HoursShowAsHoursAndMinutesWithTheSignAndNoSixtyMinutes()
+        Assert.Equal("01:30", CommonCommands.FormatHHMM(1.5D))
+        Assert.Equal("-01:15", CommonCommands.FormatHHMM(-1.25D))
+        Assert.Equal("-00:30", CommonCommands.FormatHHMM(-0.5D))
+        Assert.Equal("02:00", CommonCommands.FormatHHMM(1.999D))
+        Assert.Equal("", CommonCommands.FormatHHMM(Nothing))
     End Sub
 
 End Class
