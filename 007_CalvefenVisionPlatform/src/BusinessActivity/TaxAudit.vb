@@ -158,7 +158,7 @@ Namespace BusinessActivity
     Protected Function FormatDecimalAmount(decimalValueIn As Decimal) As String
       ' With 2 currency decimals the format is "n2": 1234567.891 formats to "1,234,567.89" and
       ' returns "1234567.89". Only commas are stripped from the result.
-      Return decimalValueIn.ToString(newDisplayFormat).Replace(",", "")
+      Return decimalValueIn.ToString(newDisplayFormat, System.Globalization.CultureInfo.InvariantCulture).Replace(",", "")
     End Function
 
 #End Region
