@@ -374,7 +374,7 @@ Namespace Cashbook.Transaction
     Private Shared Function ValidateSupplier(target As CashbookLineCR, e As RuleArgs) As Boolean
 
       ' Outside an edit, the supplier bank fields are reloaded unless the line is processed or is
-      ' a cheque. On fetch, stored values are kept unless the supplier has an account number.
+      ' a cheque. On fetch, each stored field is kept unless the supplier has a value for it.
       If target.RuleState <> ValidationRuleState.OnUpdate Then
 
         ' Update Supplier specific fields
@@ -384,7 +384,7 @@ Namespace Cashbook.Transaction
             If Not String.IsNullOrEmpty(target.SupplierDetails.BankAccountAccountNumber) Then
               Call target.LoadProperty(Of String)(CashbookLine._BankAccountAccountNumberProperty, target.SupplierDetails.BankAccountAccountNumber)
             End If
-            If Not String.IsNullOrEmpty(target.SupplierDetails.BankAccountAccountNumber) Then
+            If Not String.IsNullOrEmpty(target.SupplierDetails.BankAccountBankBranchNumber) Then
               Call target.LoadProperty(Of String)(CashbookLine._BankAccountBankBranchNumberProperty, target.SupplierDetails.BankAccountBankBranchNumber)
             End If
           Else
