@@ -1133,15 +1133,15 @@ Namespace Cashbook.Transaction
       If target.AccountType <> CashbookTransactionLineType.SPLIT Then
         Using target.BypassPropertyChecks
           If target.Parent IsNot Nothing AndAlso TryCast(target.Parent, ICashbookTransactionLineList).RootParent IsNot Nothing Then
-            ' Foreign tax is worked out on the net line amount (deposit plus payment, less
-            ' discount), rounded to the decimals of the cashbook's bank currency rather than the
-            ' line currency.
-            target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.Deposit + target.Payment - target.DiscountAmount, _
+            ' Foreign tax is worked out on the net line amount (deposit plus payment, which are
+            ' already net of discount), rounded to the decimals of the cashbook's bank currency
+            ' rather than the line currency.
+            target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.Deposit + target.Payment, _
                                                                  target.TaxCode, CType(target.Parent, ICashbookTransactionLineList).RootParent.BankAccountDetails.Currency.Decimals)
             target.LoadProperty(_TaxProperty, target.vTaxResult.TotalTax)
             ' Base tax is calculated again from the rounded base amounts, not by converting the
             ' foreign tax. The two can differ by a rounding unit.
-            target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.BaseDeposit + target.BasePayment - target.BaseDiscountAmount, _
+            target.vTaxResult = TaxEngine.CalculateInclusiveTax(target.BaseDeposit + target.BasePayment, _
                                                                 target.TaxCode, target.BaseCurrencyDetails.Decimals)
             ' When the converted foreign tax and the base tax differ, the difference goes to
             ' AddTaxVariance. For example, Tax 15.00 at rate 0.5 converts to 30.00; if the base
