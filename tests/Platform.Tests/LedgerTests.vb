@@ -1,4 +1,6 @@
 Imports System.ComponentModel
+Imports System.Data
+Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.GeneralLedger
 
 Public Class LedgerTests
@@ -31,6 +33,43 @@ Public Class LedgerTests
         periods(1).EndDate = #3/31/2021#
         Assert.False(periods(1).IsValid)
         Assert.Equal("This date invalidates future periods.", periods(1).BrokenRulesCollection(0).Description)
+    End Sub
+
+    <Fact>
+    Public Sub TaxRowsLoadTheirCalculatedValueAndAccountType()
+        Dim boxes As New DataTable
+        For Each name In {"TaxBoxId", "Code", "Description", "IsCalculationSheet", "Expression", "IsEditable", "ShowDecimal", "IsComparable", "TaxCodeActive", "AccountActive", "IsCalculatable", "CalculatedValue", "Value", "TaxPeriodId"}
+            boxes.Columns.Add(name, GetType(Object))
+        Next
+        boxes.Rows.Add(1, "G1", "Sales", False, "", False, True, False, True, False, False, 150.25D, 150.25D, 3)
+        Dim reader As New ExtendedSafeDataReader(boxes.CreateDataReader())
+        reader.Read()
+        Dim box = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.Enquiry.TaxBox)(reader)
+        Assert.Equal(150.25D, box.CalculatedAmount)
+
+        Dim assignments As New DataTable
+        For Each name In {"TaxBoxAssignmentId", "AccountId", "TaxCodeId", "TaxBoxId", "TaxBoxAssignmentTypeId"}
+            assignments.Columns.Add(name, GetType(Integer))
+        Next
+        assignments.Rows.Add(5, 12, 0, 2, 5)
+        reader = New ExtendedSafeDataReader(assignments.CreateDataReader())
+        reader.Read()
+        Dim assignment = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.TaxBoxAssignmentInfo)(reader)
+        Assert.Equal(12, assignment.GLAccount)
+        Assert.Equal(0, assignment.TaxCode)
+    End Sub
+
+    <Fact>
+    Public Sub UnbatchedReconciliationLineHasNoBatchNumber()
+        Dim table As New DataTable
+        For Each name In {"TransactionId", "TransactionDate", "BankAccountId", "GroupReference", "Reference", "Description", "Debit", "Credit", "TransactionTypeId", "BatchNo", "TempPresented", "Presented", "ChequeNumber"}
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add(7, #3/1/2024#, 1, "", "R1", "Deposit", 10D, 0D, 1, DBNull.Value, False, False, "")
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        reader.Read()
+        Dim line = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Cashbook.Transaction.BankReconciliationDetailLine)(reader)
+        Assert.Null(line.BatchNumber)
     End Sub
 
 End Class
