@@ -565,9 +565,9 @@ Namespace Core.Transaction
                 ' with debit 0 stores debit 20. No check here rejects a debit and a credit that
                 ' are both non-zero.
                 If credit < 0 Then
-                    ._debit = Math.Abs(credit)
+                    ._debit += Math.Abs(credit)
                 ElseIf credit <> 0 Then
-                    ._credit = credit
+                    ._credit += credit
                 End If
 
 
@@ -623,9 +623,9 @@ Namespace Core.Transaction
                 End If
 
                 If credit < 0 Then
-                    ._debit = Math.Abs(credit)
+                    ._debit += Math.Abs(credit)
                 ElseIf credit <> 0 Then
-                    ._credit = credit
+                    ._credit += credit
                 End If
             End With
             Return jcPosting
