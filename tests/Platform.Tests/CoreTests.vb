@@ -2,6 +2,7 @@ Imports System.Data
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Core.Transaction
 Imports Calvefen.Vision.Platform.Core.UnitManagement
 Imports Calvefen.Vision.Platform.Core.UnitManagement.Enumerations
 Imports Calvefen.Vision.Platform.Security
@@ -85,6 +86,16 @@ Public Class CoreTests
         Assert.True(manager.IsMetric(VolumeUnit.CubicCentimetre))
         Assert.True(manager.IsCubic(VolumeUnit.CubicCentimetre))
         Assert.False(manager.IsMetric(VolumeUnit.GallonUS))
+    End Sub
+
+    <Fact>
+    Public Sub PostingsKeepBothAmountsOfAMixedSignLine()
+        Dim cr = CRPosting.NewObject(1, 1, 100D, -50D, 0D, 100D, -50D, 0D, 1, True, 1D, "", "", "", #3/1/2024#, TransactionType.CustomerJournal, Nothing)
+        Dim dr = DRPosting.NewObject(1, 1, 100D, -50D, 0D, 100D, -50D, 0D, 1, True, 1D, "", "", "", #3/1/2024#, TransactionType.CustomerJournal, Nothing)
+        Dim jc = JCPosting.NewAccountCost(1, 1, 1, 1D, 100D, -50D, 0D, "", "", "", #3/1/2024#, TransactionType.Journal, 0, 0, 0)
+        Assert.Equal({150D, 0D, 150D, 0D}, {cr.Debit, cr.Credit, cr.ForeignDebit, cr.ForeignCredit})
+        Assert.Equal({150D, 0D, 150D, 0D}, {dr.Debit, dr.Credit, dr.ForeignDebit, dr.ForeignCredit})
+        Assert.Equal({150D, 0D}, {jc.Debit, jc.Credit})
     End Sub
 
 End Class

@@ -12,4 +12,11 @@ Public Class UnitManagementTests
         Assert.NotEqual(New Mass With {.Value = 1D, .Measure = MassUnit.Kilogram}, weight)
     End Sub
 
+    <Fact>
+    Public Sub EqualMassesHashAlikeAndShortTonsKeepTheirOwnSymbol()
+        Dim masses As New HashSet(Of Mass) From {New Mass With {.Value = 2D, .Measure = MassUnit.ShortTon}, New Mass With {.Value = 2D, .Measure = MassUnit.ShortTon}}
+        Assert.Single(masses)
+        Assert.NotEqual(New Mass With {.Value = 2D, .Measure = MassUnit.Stone}.ToString(), masses.Single().ToString())
+    End Sub
+
 End Class
