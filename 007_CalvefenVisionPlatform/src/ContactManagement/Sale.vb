@@ -907,6 +907,7 @@ Partial Public MustInherit Class Sale(Of T As Sale(Of T))
         OnInsertUpdate()
     End Sub
 
+    <Transactional(TransactionalTypes.TransactionScope)> _
     Protected Overloads Sub DataPortal_Delete(ByVal criteria As SingleCriteria(Of T, Integer))
         OnDelete(criteria.Value)
     End Sub

@@ -830,6 +830,7 @@ Namespace JobCosting.Transaction
 			End Using
 		End Sub
 
+		<Transactional(TransactionalTypes.TransactionScope)> _
 		Protected Sub DataPortal_Delete(ByVal criteria As SingleCriteria(Of Timesheet, Integer))
 			Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 				'log application event
