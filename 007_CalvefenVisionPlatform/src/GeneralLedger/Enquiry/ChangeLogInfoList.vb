@@ -6,6 +6,7 @@ Namespace GeneralLedger.Enquiry
     ''' <summary>
     ''' Change-log list for general ledger accounts. LogType fixes the log type to Account.
     ''' </summary>
+    <Serializable()> _
     Public Class ChangeLogInfoList
         Inherits ChangeLogInfoList(Of ChangeLogInfoList)
 
