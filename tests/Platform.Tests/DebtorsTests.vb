@@ -1,4 +1,12 @@
+Imports System.Data
+Imports Calvefen.Vision.Platform.Core.Data
+Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.ContactManagement.Transaction
 Imports Calvefen.Vision.Platform.Debtors.MassUpdate
+Imports CrmLead = Calvefen.Vision.Platform.ContactManagement.Enquiry.LeadInfo
+Imports CrmOpportunity = Calvefen.Vision.Platform.ContactManagement.Enquiry.OpportunityInfo
+Imports DebtorLead = Calvefen.Vision.Platform.Debtors.Enquiry.LeadInfo
+Imports DebtorOpportunity = Calvefen.Vision.Platform.Debtors.Enquiry.OpportunityInfo
 
 Public Class DebtorsTests
 
@@ -33,6 +41,58 @@ Public Class DebtorsTests
 
         wizard.TaxStatusFilter = ""
         Assert.Equal("At least 1 item must be selected.", Broken(wizard, "TaxStatusFilter"))
+    End Sub
+
+    ' One lead or opportunity history row, its columns named as in [crm].[SaleExpanded].
+    Private Shared Function SaleRow() As ExtendedSafeDataReader
+        Dim table As New DataTable
+        For Each name In ("SaleId Code Description TerritoryId IndustryId CampaignId SalesCategoryId SalesProcessId SalesSourceId LeadStageId " &
+                          "OpportunityStageId SalesRepresentativeId CampaignCode CampaignDescription SalesProcessCode SalesProcessDescription LeadStageCode " &
+                          "LeadStageDescription OpportunityStageCode OpportunityStageDescription SalesRepresentativeCode SalesRepresentativeName OwnerName " &
+                          "AssignedToName SalesSourceCode SalesSourceDescription TerritoryCode TerritoryDescription IndustryCode IndustryDescription Name " &
+                          "NumberOfEmployees ForeignBudgetValue ForeignEstimatedValue ForeignActualValue LeadProbability OpportunityProbability " &
+                          "EstimatedCompletion ClosedOn ConvertedOn WonOn LostOn CreatedOn HasDocument").Split(" "c)
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add(5, "L005", "Fit-out", 11, 12, 13, 14, 15, 16, 17, 18, 19)
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        reader.Read()
+        Return reader
+    End Function
+
+    <Fact>
+    Public Sub LeadAndOpportunityHistoryRowsCarryTheirReferenceIds()
+        Dim lead = Csla.DataPortal.FetchChild(Of CrmLead)(SaleRow())
+        Assert.Equal({11, 12, 13, 14, 15, 16, 17, 18, 19}, {lead.Territory, lead.Industry, lead.Campaign, lead.SalesCategory, lead.SalesProcess,
+                                                            lead.SalesSource, lead.LeadStage, lead.OpportunityStage, lead.SalesRepresentative})
+        Dim opportunity = Csla.DataPortal.FetchChild(Of CrmOpportunity)(SaleRow())
+        Assert.Equal({11, 12, 13, 14, 15, 16, 17, 18, 19}, {opportunity.Territory, opportunity.Industry, opportunity.Campaign, opportunity.SalesCategory,
+                                                            opportunity.SalesProcess, opportunity.SalesSource, opportunity.LeadStage,
+                                                            opportunity.OpportunityStage, opportunity.SalesRepresentative})
+
+        Dim customerLead = Csla.DataPortal.FetchChild(Of DebtorLead)(SaleRow())
+        Assert.Equal({11, 12, 13, 14, 15, 16, 17, 19}, {customerLead.Territory, customerLead.Industry, customerLead.Campaign, customerLead.SalesCategory,
+                                                        customerLead.SalesProcess, customerLead.SalesSource, customerLead.LeadStage, customerLead.SalesRepresentative})
+        Dim customerOpportunity = Csla.DataPortal.FetchChild(Of DebtorOpportunity)(SaleRow())
+        Assert.Equal({11, 12, 13, 14, 15, 16, 17, 18, 19}, {customerOpportunity.Territory, customerOpportunity.Industry, customerOpportunity.Campaign,
+                                                            customerOpportunity.SalesCategory, customerOpportunity.SalesProcess, customerOpportunity.SalesSource,
+                                                            customerOpportunity.LeadStage, customerOpportunity.OpportunityStage, customerOpportunity.SalesRepresentative})
+    End Sub
+
+    <Fact>
+    Public Sub CaseFileHistoryRowNamesItsEntityType()
+        Dim table As New DataTable
+        For Each name In "LinkType EntityType EntityTypeId EntityId CodeDescription".Split(" "c)
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add(CInt(CaseFileActionsLinkType.Activity), "PhoneCall", 6, 40, "PC0040 (Follow up)")
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        reader.Read()
+
+        Dim action = Csla.DataPortal.FetchChild(Of CaseFileActions)(reader, False)
+        Assert.Equal("Phone Call", action.EntityType)
+        Assert.Equal("Linked phone call PC0040 (Follow up)", action.Actions)
+        Assert.Equal(40, action.Id)
     End Sub
 
 End Class
