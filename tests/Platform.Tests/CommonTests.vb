@@ -130,4 +130,19 @@ Public Class CommonTests
         Assert.Equal("", CommonCommands.FormatHHMM(Nothing))
     End Sub
 
+    <Fact>
+    Public Sub ChangeLogListsOfSerializableEnquiriesSerialize()
+        ' Campaign and Account enquiries hold these lists and are cloned and sent through the data portal.
+        For Each listType In {GetType(Calvefen.Vision.Platform.ContactManagement.Enquiry.CampaignChangeLogInfoList),
+                              GetType(Calvefen.Vision.Platform.GeneralLedger.Enquiry.ChangeLogInfoList)}
+            Dim list = Activator.CreateInstance(listType, True)
+            Using stream As New IO.MemoryStream
+                Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                formatter.Serialize(stream, list)
+                stream.Position = 0
+                Assert.IsType(listType, formatter.Deserialize(stream))
+            End Using
+        Next
+    End Sub
+
 End Class
