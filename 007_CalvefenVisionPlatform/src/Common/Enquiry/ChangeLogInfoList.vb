@@ -224,12 +224,6 @@ Namespace Common.Enquiry
             ' Mass-update rows whose Field names the record type get only the heading line.
             If NextLine.UpdateType.Equals(ChangeTypeMassUpdate) AndAlso NextLine.Field.Equals(True, "Supplier", "Product", "Account", "Customer", "ProductPrice", "Job", "Project", "Fixed Asset") Then
                 sbTmp.AppendLine("</P></BR>")
-                Try
-                    Log.Add(NextLine.ChangeTime, sbTmp.ToString)
-                Catch ex As System.Exception
-                    'Ignore
-                End Try
-                sbTmp.Clear()
             Else
                 If NextLine.Level > 0 Then
                     sbTmp.AppendLine(String.Format("</BR><B>{0}</B><UL>", NextLine.ObjectType.ToFriendlyName))
@@ -245,15 +239,15 @@ Namespace Common.Enquiry
                 ' an empty underline.
                 sbTmp.AppendLine(String.Format("<LI>{0} Changed from {1} to {2}</LI>", HtmlText(NextLine.Field), IIf(String.IsNullOrWhiteSpace(NextLine.OldValue), "<I>NULL</I>", String.Format("<U>{0}</U>", HtmlText(NextLine.OldValue))), IIf(String.IsNullOrWhiteSpace(NextLine.NewValue), "<I>NULL</I>", String.Format("<U>{0}</U>", HtmlText(NextLine.NewValue)))))
                 sbTmp.AppendLine("</UL></P></BR>")
-                ' Every other mass-update row becomes its own block, keyed by its ChangeTime. A
-                ' block for a time already stored is dropped.
-                Try
-                    Log.Add(NextLine.ChangeTime, sbTmp.ToString)
-                Catch ex As System.Exception
-                    'Ignore
-                End Try
-                sbTmp.Clear()
             End If
+            ' Every mass-update row becomes its own block, keyed by its ChangeTime. A block for a
+            ' time already stored is dropped.
+            Try
+                Log.Add(NextLine.ChangeTime, sbTmp.ToString)
+            Catch ex As System.Exception
+                'Ignore
+            End Try
+            sbTmp.Clear()
 
         End Sub
 
