@@ -146,11 +146,10 @@ Public NotInheritable Class Lead
         If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
         ' A sales process change resets the lead to that process's lead stage with the lowest
-        ' SortOrder.
-        If target.SalesProcessDetails.SalesStages.Any(Function(obj) obj.SalesProcess = target.SalesProcess AndAlso obj.StageType = StageType.Lead) Then
-            target.LeadStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
-                                                                                                        AndAlso obj.StageType = StageType.Lead).FirstOrDefault.Id
-        End If
+        ' SortOrder, if it has one.
+        Dim firstStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
+                                                                                                    AndAlso obj.StageType = StageType.Lead).FirstOrDefault
+        If firstStage IsNot Nothing Then target.LeadStage = firstStage.Id
 
         Return True
 

@@ -152,10 +152,9 @@ Public NotInheritable Class Opportunity
 
         ' Takes the opportunity stage with the lowest SortOrder in the new process, so a process
         ' change restarts at its first stage, if it has one.
-        If target.SalesProcessDetails.SalesStages.Any(Function(obj) obj.SalesProcess = target.SalesProcess AndAlso obj.StageType = StageType.Opportunity) Then
-            target.OpportunityStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
-                                                                                                        AndAlso obj.StageType = StageType.Opportunity).FirstOrDefault.Id
-        End If
+        Dim firstStage = target.SalesProcessDetails.SalesStages.OrderBy(Function(o) o.SortOrder).Where(Function(obj) obj.SalesProcess = target.SalesProcess _
+                                                                                                    AndAlso obj.StageType = StageType.Opportunity).FirstOrDefault
+        If firstStage IsNot Nothing Then target.OpportunityStage = firstStage.Id
 
         Return True
 
