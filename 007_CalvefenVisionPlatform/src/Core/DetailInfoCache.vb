@@ -14,7 +14,7 @@ Namespace Core
 
         Private objectDictionary As New Generic.Dictionary(Of String, Object)
         Private methodDictionary As New Generic.Dictionary(Of String, System.Reflection.MethodInfo)
-        Private Shared instance As DetailInfoCache = New DetailInfoCache
+        Private Shared ReadOnly instance As New DetailInfoCache
 
 #End Region
 
@@ -23,9 +23,6 @@ Namespace Core
 #Region " GetCache "
 
         Public Shared Function GetCache() As DetailInfoCache
-            If instance Is Nothing Then
-                instance = New DetailInfoCache
-            End If
             Return instance
         End Function
 
