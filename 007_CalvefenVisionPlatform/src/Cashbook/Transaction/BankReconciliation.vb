@@ -391,7 +391,7 @@ Namespace Cashbook.Transaction
             ' from the latest processed closing balance, replacing any typed value. The rule
             ' always returns True; it exists to trigger recalculation.
             If target.RuleState = Validation.ValidationRuleState.OnUpdate AndAlso
-                    [Core].Data.ScalarCommand.Execute(Of Integer)("SELECT TOP (1) BankReconciliationId FROM [cb].[BankReconciliation] WHERE BankAccountId = @BankAccountId AND Processed = 1 ORDER BY BankReconciliationId DESC", "@BankAccountId", target.BankAccountId) > 0 Then
+                    [Core].Data.ScalarCommand.RecordExists("SELECT BankReconciliationId FROM [cb].[BankReconciliation] WHERE BankAccountId = @BankAccountId AND Processed = 1", "@BankAccountId", target.BankAccountId) Then
                 target.LoadProperty(_BankOpeningBalanceProperty, [Core].Data.ScalarCommand.Execute(Of Decimal)("SELECT TOP (1) ClosingBalance FROM [cb].[BankReconciliation] WHERE BankAccountId = @BankAccountId AND Processed = 1 ORDER BY BankReconciliationId DESC", "@BankAccountId", target.BankAccountId))
             End If
             target.RecalculateHeaderValues()
