@@ -27,7 +27,7 @@ Namespace Admin
         MyBase.OnListChanged(e)
       End If
       ' Rules run for every added item, including the one at index 0.
-      If e.ListChangedType = Global.System.ComponentModel.ListChangedType.ItemAdded AndAlso e.NewIndex >= 0 Then
+      If e.ListChangedType = Global.System.ComponentModel.ListChangedType.ItemAdded Then
         Item(e.NewIndex).CheckRules()
       End If
     End Sub
