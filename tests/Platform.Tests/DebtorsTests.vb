@@ -81,15 +81,9 @@ Public Class DebtorsTests
 
     <Fact>
     Public Sub CaseFileHistoryRowNamesItsEntityType()
-        Dim table As New DataTable
-        For Each name In "LinkType EntityType EntityTypeId EntityId CodeDescription".Split(" "c)
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add(CInt(CaseFileActionsLinkType.Activity), "PhoneCall", 6, 40, "PC0040 (Follow up)")
-        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
-        reader.Read()
-
-        Dim action = Csla.DataPortal.FetchChild(Of CaseFileActions)(reader, False)
+        Dim row = JobCostingTests.Row("LinkType EntityType EntityTypeId EntityId CodeDescription", "LinkType", CInt(CaseFileActionsLinkType.Activity),
+                                      "EntityType", "PhoneCall", "EntityTypeId", 6, "EntityId", 40, "CodeDescription", "PC0040 (Follow up)")
+        Dim action = Csla.DataPortal.FetchChild(Of CaseFileActions)(row, False)
         Assert.Equal("Phone Call", action.EntityType)
         Assert.Equal("Linked phone call PC0040 (Follow up)", action.Actions)
         Assert.Equal(40, action.Id)
