@@ -132,6 +132,7 @@ Namespace Creditors.MassUpdate
       ValidationRules.AddRule(AddressOf ConvertZeroToNull, _ValueToChangeProperty)
       ValidationRules.AddRule(AddressOf CheckCreditLimit, _ValueToChangeProperty)
       ValidationRules.AddRule(AddressOf CheckPercentageRange, _ValueToChangeProperty)
+      ValidationRules.AddRule(AddressOf CheckStringLength, _ValueToChangeProperty)
 
       ' Changing PropertyToChange reruns every ValueToChange rule, because each rule's outcome
       ' depends on which field is chosen.
