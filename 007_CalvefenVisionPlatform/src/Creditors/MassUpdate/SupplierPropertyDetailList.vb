@@ -57,6 +57,7 @@ Namespace Creditors.MassUpdate
       Me.Add(PropertyDetail.GetObject("BlockInvoicePayments", "Block Invoice Payments", "DevExpress.XtraEditors.CheckEdit"))
 
       Me.IsReadOnly = True
+      Me.RaiseListChangedEvents = True
 
     End Sub
 
