@@ -344,7 +344,7 @@ Namespace Creditors
             ' Project is set through its setter, so the rules run again for the cleared value.
             If target.Defaults.CR.ProjectLevel <> TransactionLevelMethod.ByHeader AndAlso target.Project <> 0 Then
                 target.Project = 0
-            ElseIf target.Defaults.DR.ProjectLevel = TransactionLevelMethod.ByHeader Then
+            ElseIf target.Defaults.CR.ProjectLevel = TransactionLevelMethod.ByHeader Then
                 For Each line As PurchaseTemplateLine In target.Lines
                     line.Project = target.Project
                 Next
