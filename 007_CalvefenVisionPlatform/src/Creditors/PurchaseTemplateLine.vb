@@ -455,7 +455,7 @@ Namespace Creditors
         End Function
 
         Protected Shared Function ValidateNegativeQuantity(target As PurchaseTemplateLine, e As RuleArgs) As Boolean
-            If Not target.Parent Is Nothing Then Return True
+            If target.Parent Is Nothing Then Return True
             With target
                 If .Quantity < 0 AndAlso Not .AllowNegativeLines Then
                     e.Description = "This line does not allow negative quantities"
