@@ -187,7 +187,7 @@ Namespace Creditors
                                 ' cost is divided and re-multiplied by the factor, so it is kept.
                                 target.UnitCostExclusive = (If(unitPrice.ExclusiveUnitPrice = 0, target.UnitCostExclusive / target.UnitOfMeasureFactor, unitPrice.ExclusiveUnitPrice) * target.UnitOfMeasureFactor)
                             Else
-                                target.UnitCostInclusive = (If(unitPrice.ExclusiveUnitPrice = 0, target.UnitCostInclusive / target.UnitOfMeasureFactor, unitPrice.InclusiveUnitPrice) * target.UnitOfMeasureFactor)
+                                target.UnitCostInclusive = (If(unitPrice.InclusiveUnitPrice = 0, target.UnitCostInclusive / target.UnitOfMeasureFactor, unitPrice.InclusiveUnitPrice) * target.UnitOfMeasureFactor)
                             End If
 
                         End If
