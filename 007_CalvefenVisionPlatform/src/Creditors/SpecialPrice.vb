@@ -347,9 +347,9 @@ Namespace Creditors
             dt.Columns.Add("ProductType", GetType(String))
             dt.Columns.Add("StructureType", GetType(String))
             dt.Columns.Add("Product", GetType(String))
-            dt.Columns.Add("Currency", GetType(Decimal))
+            dt.Columns.Add("Currency", GetType(String))
             dt.Columns.Add("Quantity", GetType(Decimal))
-            dt.Columns.Add("Value", GetType(String))
+            dt.Columns.Add("Value", GetType(Decimal))
             Return dt
         End Function
 
