@@ -78,7 +78,10 @@ Public NotInheritable Class SpecialPriceDetailList
         ' Keys are looked up in upper case. A missing key gives Nothing, which converts to 0, and
         ' 0 is reported as invalid further down.
         Dim iSupplierId As Integer = CTypeDynamic(Of Integer)(DirectCast(SupplierList, Hashtable)(strSupplier.ToUpperInvariant))
-        Dim enProductType As SpecialPriceProductType = CType([Enum].Parse(GetType(SpecialPriceProductType), strProductType.ToFieldName, True), SpecialPriceProductType)
+        Dim enProductType As SpecialPriceProductType
+        If Not [Enum].TryParse(Of SpecialPriceProductType)(strProductType.ToFieldName, True, enProductType) AndAlso Not String.IsNullOrWhiteSpace(strProductType) Then
+            strError = AppendError(strError, String.Format("Value {0} is not a valid value for Product Type", strProductType))
+        End If
         Dim iItemId As Integer = CTypeDynamic(Of Integer)(DirectCast(ItemsList, Hashtable)(StrItem.ToUpperInvariant))
         Dim iCurrencyId As Integer = 0
         ' Currency codes match without regard to case in the current culture. No match leaves the
@@ -89,11 +92,15 @@ Public NotInheritable Class SpecialPriceDetailList
         End If
 
         Dim dQuantity As Decimal = 0
-        ' A failed parse leaves 0. Non-numeric text has already been recorded as an error, so that
+        ' A failed parse leaves 0. Text that does not parse is always recorded as an error, so that
         ' zero is never stored.
-        Decimal.TryParse(strQuantity, dQuantity)
+        If Not Decimal.TryParse(strQuantity, dQuantity) AndAlso Not String.IsNullOrWhiteSpace(strQuantity) AndAlso IsNumeric(strQuantity) Then
+            strError = AppendError(strError, String.Format("Value {0} is not numeric for Quantity", strQuantity))
+        End If
         Dim dPrice As Decimal = 0
-        Decimal.TryParse(strValue, dPrice)
+        If Not Decimal.TryParse(strValue, dPrice) AndAlso Not String.IsNullOrWhiteSpace(strValue) AndAlso IsNumeric(strValue) Then
+            strError = AppendError(strError, String.Format("Value {0} is not numeric for Value", strValue))
+        End If
 
         ' Blank inputs are skipped here because they were already reported as missing.
         If iSupplierId = 0 AndAlso Not String.IsNullOrWhiteSpace(strSupplier) Then
