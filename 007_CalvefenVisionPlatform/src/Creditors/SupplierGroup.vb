@@ -158,6 +158,7 @@ Namespace Creditors
             ValidationRules.AddRule(Of Object, ValidGeneralLedgerAccountArgs)(AddressOf ValidGeneralLedgerAccount, New ValidGeneralLedgerAccountArgs(_TaxOnInvoiceControlProperty) With {.RequireAllowAutomaticPostings = True})
             ValidationRules.AddRule(Of Object, ValidGeneralLedgerAccountArgs)(AddressOf ValidGeneralLedgerAccount, New ValidGeneralLedgerAccountArgs(_DiscountControlProperty) With {.RequireAllowAutomaticPostings = True})
             ValidationRules.AddRule(Of Object, ValidGeneralLedgerAccountArgs)(AddressOf ValidGeneralLedgerAccount, New ValidGeneralLedgerAccountArgs(_VoluntaryControlProperty) With {.RequireAllowAutomaticPostings = True})
+            ValidationRules.AddRule(Of Object, ValidGeneralLedgerAccountArgs)(AddressOf ValidGeneralLedgerAccount, New ValidGeneralLedgerAccountArgs(_WithholdingControlProperty) With {.RequireAllowAutomaticPostings = True})
             ' The change warning is registered for all five control accounts.
             ValidationRules.AddRule(Of SupplierGroup)(AddressOf CheckOriginalAccount, _CreditorControlProperty)
             ValidationRules.AddRule(Of SupplierGroup)(AddressOf CheckOriginalAccount, _DiscountControlProperty)
