@@ -78,11 +78,14 @@ Namespace Creditors.Transaction
       Me.ValidationRules.AddRule(Of FAPurchaseCreditLine) _
         (AddressOf PurchaseLine(Of PurchaseCreditLine).DuplicateFixedAssetLines, _AccountProperty, 2)
 
-      ' Changing the quantity, discount or tax code re-runs the rules on the exclusive unit cost,
+      ' Changing the quantity, discount or tax code re-runs the rules on both unit costs,
       ' so the credit limit is checked again.
       Me.ValidationRules.AddDependentProperty(_QuantityCreditProperty, _UnitCostExclusiveProperty)
       Me.ValidationRules.AddDependentProperty(_DiscountPercentageProperty, _UnitCostExclusiveProperty)
       Me.ValidationRules.AddDependentProperty(_TaxCodeProperty, _UnitCostExclusiveProperty)
+      Me.ValidationRules.AddDependentProperty(_QuantityCreditProperty, _UnitCostInclusiveProperty)
+      Me.ValidationRules.AddDependentProperty(_DiscountPercentageProperty, _UnitCostInclusiveProperty)
+      Me.ValidationRules.AddDependentProperty(_TaxCodeProperty, _UnitCostInclusiveProperty)
     End Sub
 
     Private Shared Function ValidateFixedAsset(ByVal target As FAPurchaseCreditLine, ByVal e As RuleArgs) As Boolean
@@ -115,7 +118,7 @@ Namespace Creditors.Transaction
       ' CreditLimit is registered on both unit cost properties, but it only checks when the
       ' property name contains the current price entry mode name. Example: base total 1200 less
       ' base tax 200 gives 1000; against a net value of 950 this fails.
-      If e.PropertyName.Contains(target.RootParent?.PriceEntryMode.ToString) AndAlso _
+      If target.RootParent IsNot Nothing AndAlso e.PropertyName.Contains(target.RootParent.PriceEntryMode.ToString) AndAlso _
          (target.BaseTotal - target.BaseTax) > target.FixedAssetCompanyDeprecationBook.AssetNetValue Then
         e.Description = "Cannot credit for more than the asset net value"
         Return False
