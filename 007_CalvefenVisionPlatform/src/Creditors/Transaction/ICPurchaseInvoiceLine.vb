@@ -261,9 +261,9 @@ Namespace Creditors.Transaction
                 LoadProperty(PurchaseInvoiceLine._HistoricalQuantityDeliveredProperty, historicalDelivered)
 
                 If historicalDelivered <> 0 Then
-                    ' The unit cost comes from StockValue, not BaseStockValue, and is rounded to 4
-                    ' places before it is multiplied back.
-                    Dim unitCost As Decimal = Decimal.Round(StockValue / QuantityInvoice, 4, MidpointRounding.AwayFromZero)
+                    ' The unit cost comes from BaseStockValue, so it is in the base currency, and is
+                    ' rounded to 4 places before it is multiplied back.
+                    Dim unitCost As Decimal = Decimal.Round(BaseStockValue / QuantityInvoice, 4, MidpointRounding.AwayFromZero)
 
                     ' Stock value is the order cost for what was already delivered, plus the
                     ' invoice unit cost for the rest. For example, order cost 100, unit cost 12.5,
