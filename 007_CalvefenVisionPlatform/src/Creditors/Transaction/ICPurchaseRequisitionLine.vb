@@ -148,7 +148,7 @@ Namespace Creditors.Transaction
         ''' </summary>
         Private Sub Child_Create(source As IPurchaseTransactionLine)
             LoadProperty(_AccountTypeProperty, PurchaseLineType.IC)
-            LoadProperty(_QuantityOrderedProperty, source.QuantityOrder)
+            LoadProperty(_QuantityOrderProperty, source.QuantityOrder)
             LoadProperty(_LocationProperty, source.Location)
             LoadProperty(_UnitOfMeasureProperty, source.UnitOfMeasure)
             MyBase.Child_Create(source)
