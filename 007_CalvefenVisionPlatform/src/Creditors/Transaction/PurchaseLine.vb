@@ -1495,9 +1495,9 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Sub
 
     Protected Overridable Sub UpdatesForExchangeRateChanged()
-      ' CalculateTax returns early unless CostExclusive is dirty. This recalculates only lines
-      ' whose exclusive cost has been edited.
-      CalculateTax(Me, New Csla.Validation.RuleArgs(_CostExclusiveProperty))
+      ' The tax code is never skipped as not dirty, so every line's base tax is recalculated at
+      ' the new rate.
+      CalculateTax(Me, New Csla.Validation.RuleArgs(_TaxCodeProperty))
     End Sub
     Private Sub IPurchaseTransactionLine_UpdatesForExchangeRateChanged() Implements IPurchaseTransactionLine.UpdatesForExchangeRateChanged
       UpdatesForExchangeRateChanged()
