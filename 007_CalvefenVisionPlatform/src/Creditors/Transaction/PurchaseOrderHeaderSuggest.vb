@@ -424,6 +424,7 @@ Namespace Creditors.Transaction
 
       Finally
         SuggestedOrderLines.RaiseListChangedEvents = True
+        PropertyHasChanged(_SuggestedOrderLinesProperty.Name)
       End Try
     End Sub
 
@@ -438,6 +439,7 @@ Namespace Creditors.Transaction
                                                          End Sub)
       Finally
         SuggestedOrderLines.RaiseListChangedEvents = True
+        PropertyHasChanged(_SuggestedOrderLinesProperty.Name)
       End Try
     End Sub
 
