@@ -246,14 +246,15 @@ Namespace Creditors.Transaction
                     ' Orders just enough units to cover what remains. For example, remaining 100
                     ' at 12 per unit gives ceiling(8.33) = 9.
                     line.QuantityToOrder = Math.Ceiling(remaining / (line.UnitCostExclusive / line.UnitOfMeasureFactor))
+                    Return True
 
                 End If
 
             End If
 
-            ' True also comes back when the line was skipped (already selected, StockFactor above
-            ' 3, or nothing left to cover). A skipped line therefore ends the caller's loop too.
-            Return True
+            ' True also comes back when nothing is left to cover. A line skipped for being already
+            ' selected or for StockFactor above 3 returns False so the caller moves on.
+            Return remaining <= 0
 
         End Function
 
@@ -298,12 +299,13 @@ Namespace Creditors.Transaction
                 ElseIf fieldCoveredDollar > remaining Then
 
                     line.QuantityToOrder = Math.Ceiling(remaining / (line.UnitCostExclusive / line.UnitOfMeasureFactor))
+                    Return True
 
                 End If
 
             End If
 
-            Return True
+            Return remaining <= 0
 
 
         End Function
