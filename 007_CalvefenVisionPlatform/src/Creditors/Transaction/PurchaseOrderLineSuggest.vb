@@ -477,7 +477,7 @@ Namespace Creditors.Transaction
         If Me.BaseQuantityForceOrder - Me.BaseQuantityToOrder > 0 Then Return 0
 
         If Me.StockReplenishmentOption = "Standard" AndAlso Me.StockPerMonth > 0 Then
-          Return Math.Round((Me.BaseQuantityOnHand + Me.BaseQuantitySupplierOrder - Me._BaseQuantityCustomerOrder + Me.BaseQuantityToOrder - Me.BaseReOrderLevel) / Me.StockPerMonth - (Me.DaysToDeliver / 30D), 2, MidpointRounding.AwayFromZero)
+          Return Math.Round((Me.BaseQuantityOnHand + Me.BaseQuantitySupplierOrder - Me.BaseQuantityCustomerOrder + Me.BaseQuantityToOrder - Me.BaseReOrderLevel) / Me.StockPerMonth - (Me.DaysToDeliver / 30D), 2, MidpointRounding.AwayFromZero)
         Else
           Return 12
         End If
@@ -617,8 +617,8 @@ Namespace Creditors.Transaction
           ' The price returned is per base unit, so it is multiplied by the factor to give a price
           ' per chosen unit.
           LoadProperty(UnitCostExclusiveProperty, priceInfo.ExclusiveUnitPrice * UnitOfMeasureFactor)
-          ' Math.Round without a MidpointRounding argument rounds halves to even.
-          LoadProperty(CostExclusiveProperty, Math.Round(UnitCostExclusive * QuantityToOrder, header.SupplierDetails.Group.Currency.Decimals))
+          ' Halves round away from zero, as in the CostExclusive setter and the cost rule.
+          LoadProperty(CostExclusiveProperty, Math.Round(UnitCostExclusive * QuantityToOrder, header.SupplierDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero))
 
           ' Priced a second time at the suggested quantity. The per-base-unit result feeds
           ' SuggestedCost.
@@ -648,7 +648,7 @@ Namespace Creditors.Transaction
 
     Friend Sub RecalculateTopUp()
       _maxId += 1
-      _maxId = _maxId
+      _Id = _maxId
     End Sub
 
 #End Region
