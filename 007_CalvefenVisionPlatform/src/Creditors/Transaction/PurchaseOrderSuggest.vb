@@ -518,11 +518,11 @@ Namespace Creditors.Transaction
             ' from inside a rule.
             Using target.BypassPropertyChecks
                 With target
-                    ' Unlike the fetch default, this stores the whole day difference, not a third
-                    ' of it: 1 Feb to 30 Apr gives 88. An end before the start gives a negative
+                    ' Like the fetch default, this stores a third of the whole day difference:
+                    ' 1 Feb to 30 Apr gives 29. An end before the start gives a negative
                     ' value, which ValidTransactionFrequency rejects the next time it runs while
                     ' history is used.
-                    .TransactionHistoryFrequencyInDays = Convert.ToInt32((.TransactionHistoryEndDate.Date - .TransactionHistoryStartDate.Date).TotalDays)
+                    .TransactionHistoryFrequencyInDays = Convert.ToInt32((.TransactionHistoryEndDate.Date - .TransactionHistoryStartDate.Date).TotalDays / 3)
                 End With
             End Using
             Return True
@@ -591,9 +591,9 @@ Namespace Creditors.Transaction
             LoadProperty(_HistoryTypeProperty, SalesHistoryType.Movement)
             LoadProperty(_ShowAllSupplierProductsProperty, False)
             ' For a mid-month transaction date the window starts on the first of the month three
-            ' months back, e.g. 15 May gives 15 Feb less 14 days, 1 Feb. The day offset uses
-            ' TransactionDate.Day, not the day left after AddMonths.
-            LoadProperty(_TransactionHistoryStartDateProperty, TransactionDate.AddMonths(-3).AddDays(1 - TransactionDate.Day))
+            ' months back, e.g. 15 May gives 1 May, then 1 Feb. The day offset is applied
+            ' before AddMonths, so month-end dates also give the first.
+            LoadProperty(_TransactionHistoryStartDateProperty, TransactionDate.AddDays(1 - TransactionDate.Day).AddMonths(-3))
             ' Three months after the start, less one day: 1 Feb gives 30 Apr. For a 15 May
             ' transaction date, the default window therefore ends before the transaction month and
             ' passes ValidTransactionHistoryDates.
