@@ -153,7 +153,7 @@ Namespace Creditors.Transaction
       ' Only diminishing-stock products carry quantities back to the source order line.
       If Me.ProductDetails.IsDiminishingStock Then
         TransactionHelper.UpdateTransactionQuantities(TransactionType.PurchaseCredit, _
-                                        Me.SourceOrderLineId, Me.QuantityInvoice, _
+                                        Me.SourceOrderLineId, Me.QuantityCredit, _
                                         Me.BaseUnitCostExclusiveWithDiscount, _
                                         Me.SupplierDetails.Group.Currency.Decimals, _
                                         TransactionType.Journal)
