@@ -204,7 +204,7 @@ Namespace Creditors.Transaction
                 If orderQuantityDelivered <> 0 Then
                     ' Unit cost is this line's value divided by the invoiced quantity, rounded to
                     ' 4 places. DoProcess only runs this when QuantityInvoice is not zero.
-                    Dim orderUnitCostExclusive As Decimal = Math.Round(StockValue / QuantityInvoice, 4, MidpointRounding.AwayFromZero)
+                    Dim orderUnitCostExclusive As Decimal = Math.Round(BaseStockValue / QuantityInvoice, 4, MidpointRounding.AwayFromZero)
                     ' Quantity already delivered keeps its order cost and only the rest is valued
                     ' at the current unit cost. For example, invoice 10 with 6 delivered at 60 and
                     ' a unit cost of 11 gives 60 + 11 * 4 = 104.
