@@ -442,6 +442,7 @@ RegisterProperty(Of Boolean)(Function(c) c.ShowHighestPrioritySuppliers)
                 .TransactionHistoryFrequencyInDays = Convert.ToInt32((.TransactionHistoryEndDate.Date - .TransactionHistoryStartDate.Date).TotalDays)
             End With
         End Using
+        target.ValidationRules.CheckRules(_TransactionHistoryFrequencyInDaysProperty.Name)
         Return True
     End Function
 
