@@ -521,7 +521,7 @@ Namespace Dashboard.GL
     ''' </summary>
     <Serializable()> _
     Public NotInheritable Class FinancialPerformanceRollingDetailInfo
-        Inherits DashboardDetailInfoBase(Of FinancialPerformanceDetailInfo)
+        Inherits DashboardDetailInfoBase(Of FinancialPerformanceRollingDetailInfo)
 
         Public Overrides ReadOnly Property Id As Integer
             Get
