@@ -92,6 +92,7 @@ Public Class OutstandingOrderInfo
 
 End Class
 
+<Serializable()>
 Public Class OutstandingOrderInfoList
     Inherits CalvefenReadOnlyListBase(Of OutstandingOrderInfoList, OutstandingOrderInfo)
 
