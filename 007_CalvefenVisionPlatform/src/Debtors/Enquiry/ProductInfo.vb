@@ -107,6 +107,7 @@ Namespace Debtors.Enquiry
         Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
             With edr
 
+                LoadProperty(_IdProperty, .GetInteger("ProductId"))
                 LoadProperty(_ProductProperty, .GetInteger("ProductId"))
                 LoadProperty(_CustomerProductCodeProperty, .GetString("CustomerProductCode"))
                 LoadProperty(_ProductCodeProperty, .GetString("ProductCode"))
