@@ -225,7 +225,7 @@ Namespace Debtors
 
         Else
           'The charge is entered Inclusive of Tax, so return the exclusive and inclusive prices by default
-          .UnitChargeInclusive = .UnitOfMeasureFactor * If(priceDetails.ExclusiveUnitPrice = 0, .UnitChargeInclusive / .UnitOfMeasureFactor, priceDetails.InclusiveUnitPrice)
+          .UnitChargeInclusive = .UnitOfMeasureFactor * If(priceDetails.InclusiveUnitPrice = 0, .UnitChargeInclusive / .UnitOfMeasureFactor, priceDetails.InclusiveUnitPrice)
         End If
 
         ' Always overwritten by the engine's discount, even when the price was kept.
