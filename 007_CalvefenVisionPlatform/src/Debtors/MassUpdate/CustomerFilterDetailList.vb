@@ -70,6 +70,7 @@ Namespace Debtors.MassUpdate
                                        "Calvefen.Vision.WinUI.Reporting.Controls.SalesRepresentativeCheckedComboBoxEdit", _
                                        "SalesRepresentativesFilter"))
 
+            RaiseListChangedEvents = True
             IsReadOnly = True
         End Sub
 
