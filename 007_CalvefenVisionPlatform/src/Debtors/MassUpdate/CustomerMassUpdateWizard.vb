@@ -1,4 +1,5 @@
 Imports System.ComponentModel.DataAnnotations
+Imports System.Globalization
 Imports Csla
 Imports Csla.Data
 Imports Csla.Validation
@@ -201,8 +202,8 @@ Namespace Debtors.MassUpdate
         Private Shared Function CheckCreditLimit(ByVal target As CustomerMassUpdateWizard, ByVal e As RuleArgs) As Boolean
             Dim result As Boolean = True
             If (target.PropertyToChange.Equals("CreditLimit")) Then
-                Dim input As Double = Convert.ToDouble(target.ValueToChange)
-                If input < 0 OrElse input > 100000000 Then
+                Dim input As Double
+                If Not Double.TryParse(Convert.ToString(target.ValueToChange), input) OrElse input < 0 OrElse input > 100000000 Then
                     e.Description = String.Format("The field {0} must be between {1} and {2}.", target.PropertyToChange.ToFriendlyName(), "0", "100000000")
                     Return False
                 End If
@@ -214,8 +215,8 @@ Namespace Debtors.MassUpdate
             Dim result As Boolean = True
             If (target.PropertyToChange.Equals("InterestRate") OrElse target.PropertyToChange.Equals("PromptPaymentDiscount")) Then
                 ' Inclusive 0 to 100 range, so 100 passes and 100.01 fails.
-                Dim input As Decimal = Convert.ToDecimal(target.ValueToChange)
-                If input < 0 OrElse input > 100 Then
+                Dim input As Decimal
+                If Not Decimal.TryParse(Convert.ToString(target.ValueToChange), NumberStyles.Number Or NumberStyles.AllowExponent, CultureInfo.CurrentCulture, input) OrElse input < 0 OrElse input > 100 Then
                     e.Description = String.Format("The field {0} must be between {1} and {2}.", target.PropertyToChange.ToFriendlyName(), "0", "100")
                     Return False
                 End If
@@ -242,7 +243,7 @@ Namespace Debtors.MassUpdate
             ' be cleared. Keep this list in step with ConvertZeroToNull.
             If (target.PropertyToChange.Equals("PromptPaymentText") OrElse target.PropertyToChange.Equals("SortCodeId") OrElse target.PropertyToChange.Equals("AnalysisCodeId") OrElse target.PropertyToChange.Equals("TerritoryId") OrElse target.PropertyToChange.Equals("SalesRepresentativeId") OrElse target.PropertyToChange.Equals("SalesLocationId") OrElse target.PropertyToChange.Equals("HeadOfficeId") OrElse target.PropertyToChange.Equals("IndustryId")) Then
                 Return True
-            ElseIf target.ValueToChange Is Nothing OrElse String.IsNullOrEmpty(target.ValueToChange.ToString()) OrElse target.ValueToChange.ToString().Equals("0") Then
+            ElseIf target.ValueToChange Is Nothing OrElse String.IsNullOrEmpty(target.ValueToChange.ToString()) OrElse (target.ValueToChange.ToString().Equals("0") AndAlso Not (target.PropertyToChange.Equals("CreditLimit") OrElse target.PropertyToChange.Equals("InterestRate") OrElse target.PropertyToChange.Equals("PromptPaymentDiscount"))) Then
                 e.Description = String.Format("The {0} field is required.", target.PropertyToChange.ToFriendlyName())
                 Return False
             End If
