@@ -283,7 +283,7 @@ Namespace Debtors.MassUpdate
         ''' </summary>
         Private Shared Function CheckTransactionsAndCurrency(target As CustomerSourceDetail, e As RuleArgs) As Boolean
             If target.RuleState = ValidationRuleState.Normal Then
-                If _propertyToChange.Equals("GroupId") AndAlso _targetValueToChangeToId <> target.CurrencyId Then
+                If target._propertyToChange.Equals("GroupId") AndAlso target._targetValueToChangeToId <> target.CurrencyId Then
                     ' Queried on every run of the rule for a qualifying row. Loading a list for a
                     ' group change therefore makes one check per customer.
                     Dim hasTransactions As Boolean = HasTransactionsRule.TransactionsExist(GetType(Customer), target.Id)
@@ -318,12 +318,11 @@ Namespace Debtors.MassUpdate
 #Region " Constructors "
 
         ''' <summary>
-        ''' Shared, not per instance. GetObject overwrites these before each fetch, and the rule
-        ''' reads them on every later run. A later GetObject with other arguments therefore changes
-        ''' how the rule judges rows loaded earlier.
+        ''' Held per instance. Child_Fetch stores the values passed to GetObject, and the rule
+        ''' reads them on every later run of this row.
         ''' </summary>
-        Private Shared _propertyToChange As String
-        Private Shared _targetValueToChangeToId As Integer
+        Private _propertyToChange As String
+        Private _targetValueToChangeToId As Integer
 
         ''' <summary>
         ''' Private so that instances are created only through the data portal, by GetObject.
@@ -338,16 +337,16 @@ Namespace Debtors.MassUpdate
 #Region " Dal "
 
         ''' <summary>
-        ''' The shared values must be set before FetchChild, because Child_Fetch ends with
-        ''' CheckRules, and the rule reads them.
+        ''' The values are passed to Child_Fetch and stored before CheckRules, because Child_Fetch
+        ''' ends with CheckRules, and the rule reads them.
         ''' </summary>
         Friend Shared Function GetObject(ByVal propertyToChange As String, ByVal edr As ExtendedSafeDataReader, targetValueToChangeToId As Integer) As CustomerSourceDetail
-            _propertyToChange = propertyToChange
-            _targetValueToChangeToId = targetValueToChangeToId
-            Return DataPortal.FetchChild(Of CustomerSourceDetail)(edr)
+            Return DataPortal.FetchChild(Of CustomerSourceDetail)(edr, propertyToChange, targetValueToChangeToId)
         End Function
 
-        Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
+        Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal propertyToChange As String, ByVal targetValueToChangeToId As Integer)
+            _propertyToChange = propertyToChange
+            _targetValueToChangeToId = targetValueToChangeToId
             With edr
                 LoadProperty(_CodeProperty, .GetString("Code"))
                 LoadProperty(_DescriptionProperty, .GetString("Name"))
