@@ -221,14 +221,14 @@ Namespace Debtors
                 target.Description = [Enum].GetName(GetType(Enumerations.PayProcessDefaultAccountType), target.PaymentType).ToFriendlyName
             End If
 
-            If target.PaymentType <> Enumerations.PayProcessDefaultAccountType.Account Then Return True
+            If target.PaymentType <> Enumerations.PayProcessDefaultAccountType.Account AndAlso target.PaymentType <> Enumerations.PayProcessDefaultAccountType.GiftCard AndAlso target.PaymentType <> Enumerations.PayProcessDefaultAccountType.Deposit Then Return True
 
-            ' clear properties for account type
+            ' clear properties for account, gift card and deposit types
             Using target.BypassPropertyChecks
                 target.SurchargePercentage = 0
                 target.SurchargeClearingAccountId = 0
-                target.AccountId = 0
-                target.PluginRequired = False
+                If target.PaymentType <> Enumerations.PayProcessDefaultAccountType.GiftCard Then target.AccountId = 0
+                If target.PaymentType = Enumerations.PayProcessDefaultAccountType.Account Then target.PluginRequired = False
             End Using
 
             ' force recheck of every rule when payment type changes
