@@ -195,7 +195,7 @@ Namespace Debtors
     End Function
 
     Private Shared Function IsValidUoM(target As SPSalesTemplateLine, e As Csla.Validation.RuleArgs) As Boolean
-      If Not CommonRules.ValidLocation(target, e) Then
+      If Not CommonRules.ValidUnitOfMeasure(target, e) Then
         Return False
       ElseIf Not target.ProductDetails.ProductUnitOfMeasures.Any(Function(obj) obj.Id = target.UnitOfMeasure) Then
         e.Description = "A valid unit of measure used by the product must be selected"
