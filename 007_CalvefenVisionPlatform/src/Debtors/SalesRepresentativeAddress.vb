@@ -158,6 +158,7 @@ Namespace Debtors
         ''' Reads the current row only. The other columns of that row belong to the parent.
         ''' </summary>
         Protected Overloads Sub Child_Fetch(addrType As AddressType, edr As ExtendedSafeDataReader)
+            LoadProperty(_AddressTypeProperty, addrType)
             LoadProperty(_StreetProperty, edr.GetString("Street"))
             LoadProperty(_SuburbProperty, edr.GetString("Suburb"))
             LoadProperty(_StateProperty, edr.GetString("State"))
