@@ -780,7 +780,6 @@ Namespace Debtors
                         LoadProperty(_InstructionsProperty, dr.GetString("DeliveryInstructions"))
                         LoadProperty(_NotesProperty, dr.GetString("Notes"))
                         LoadProperty(_DeliveryAddressIdProperty, dr.GetInteger("DeliveryAddressId"))
-                        LoadProperty(_DeliveryAddressIdProperty, dr.GetInteger("IsFixedPrice"))
                         ' IsAutomatic is not read from the row. It follows the current numbering
                         ' setting for this type, so with auto-numbering on, a fetched template's
                         ' number is read-only through CanWriteProperty.
