@@ -715,7 +715,7 @@ Namespace Debtors
                     ' Reads ChargeExclusive after the zero-quantity branch, so on that path the
                     ' inclusive total is built from zero.
                     target.LoadProperty(_ChargeInclusiveProperty, target.ChargeExclusive + CalculateExclusiveTax(target.ChargeExclusive, target.TaxCode, target.CustomerDetails.Group.Currency.Decimals).TotalTax)
-                    target.LoadProperty(_UnitChargeInclusiveProperty, target.ChargeInclusive.SafeDivide(target.Quantity))
+                    target.LoadProperty(_UnitChargeInclusiveProperty, If(target.Quantity = Decimal.Zero, target.UnitChargeExclusive + CalculateExclusiveTax(target.UnitChargeExclusive, target.TaxCode, 28).TotalTax, target.ChargeInclusive.SafeDivide(target.Quantity)))
 
                 ElseIf e.PropertyName = _ChargeInclusiveProperty.Name Then
                     If target.Quantity = Decimal.Zero Then
