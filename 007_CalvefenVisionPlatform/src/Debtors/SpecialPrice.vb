@@ -70,8 +70,9 @@ Namespace Debtors
             Set(ByVal Value As SpecialPriceTableType)
                 ' Setting TableType also stamps every detail line. Reading SpecialPriceDetails
                 ' here loads the list on first use if it is not loaded yet.
+                Dim details = SpecialPriceDetails
                 Me.SetProperty(_TableTypeProperty, Value)
-                For Each line In SpecialPriceDetails
+                For Each line In details
                     line.TableType = Value
                 Next
             End Set
@@ -409,9 +410,9 @@ Namespace Debtors
             result.Columns.Add("ProductType", GetType(String))
             result.Columns.Add("StructureType", GetType(String))
             result.Columns.Add("Product", GetType(String))
-            result.Columns.Add("Currency", GetType(Decimal))
+            result.Columns.Add("Currency", GetType(String))
             result.Columns.Add("Quantity", GetType(Decimal))
-            result.Columns.Add("Value", GetType(String))
+            result.Columns.Add("Value", GetType(Decimal))
 
             Return result
 
@@ -460,7 +461,7 @@ Namespace Debtors
             LoadProperty(_StartDateProperty, Today)
             ' The default end date is kept far in the future, so a new table passes the date rule
             ' against today's start date.
-            LoadProperty(_EndDateProperty, "31 Dec 2099")
+            LoadProperty(_EndDateProperty, New Date(2099, 12, 31))
 
             MyBase.DataPortal_Create()
 
