@@ -71,11 +71,11 @@ Namespace Debtors
             Return DataPortal.Fetch(Of TerritoryDetailInfo)(New SingleCriteria(Of TerritoryDetailInfo, Integer)(Id))
         End Function
 
-        Public Shared Shadows Function GetObject(ByVal code As String) As IndustryDetailInfo
-            Return IndustryDetailInfo.GetObject(ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
+        Public Shared Shadows Function GetObject(ByVal code As String) As TerritoryDetailInfo
+            Return TerritoryDetailInfo.GetObject(ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
                                                   WHERE {2} = @Code", _
-                                                  "IndustryId", _
-                                                  "[dr].[Industry]", _
+                                                  "TerritoryId", _
+                                                  "[dr].[Territory]", _
                                                   "Code"), _
                                                   "@Code", _
                                                   code).GetValueOrDefault())
