@@ -406,7 +406,7 @@ Public Class CustomerStatementWizard
 
     Private ReadOnly Property Description As String Implements ILockableObject.Description
         Get
-            Return "Periodic Bill Processing"
+            Return "Customer Statement Wizard"
         End Get
     End Property
 
