@@ -153,6 +153,13 @@ Namespace Debtors.Transaction
 						' empty object.
 						If Not sdr.Read Then Throw New DoesNotExistException(GetType(FinanceChargeAudit))
 						LoadProperty(_IdProperty, sdr.GetInteger("FinanceChargeAuditLogId"))
+						LoadProperty(_CustomerIdProperty, sdr.GetInteger("CustomerId"))
+						LoadProperty(_TransactionDateProperty, sdr.GetDateTime("TransactionDate"))
+						LoadProperty(_SourceTransactionIdProperty, sdr.GetInteger("SourceTransactionId"))
+						LoadProperty(_TransactionIdProperty, sdr.GetInteger("TransactionId"))
+						LoadProperty(_PercentageProperty, sdr.GetDecimal("Percentage"))
+						LoadProperty(_OutstandingValueProperty, sdr.GetDecimal("OutstandingValue"))
+						LoadProperty(_FinanceChargeValueProperty, sdr.GetDecimal("FinanceChargeValue"))
 
 					End Using
 				End Using
