@@ -260,7 +260,8 @@ Namespace Debtors.Transaction
                 End If
                 ' Include is cleared at both severities. A user allowed to override must therefore
                 ' tick the row again deliberately.
-                target.Include = False
+                target.LoadProperty(_includeProperty, False)
+                target.OnPropertyChanged(_includeProperty.Name)
                 Return False
             End If
             Return True
