@@ -365,7 +365,7 @@ Namespace Debtors.Transaction
                      .Parameters.AddWithValue("@ReturnedCost", Decimal.Round(QuantityReturn * BaseUnitCost * UnitOfMeasureFactor, CustomerDetails.Group.Currency.Decimals))
                      .Parameters.AddWithValue("@UnitCost", BaseUnitCost * UnitOfMeasureFactor)
                      .Parameters.AddWithValue("@ForeignCreditedCost", Cost)
-                     .Parameters.AddWithValue("@ForeignReturnedCost", Decimal.Round(QuantityReturn * UnitCost, CustomerDetails.Group.Currency.Decimals))
+                     .Parameters.AddWithValue("@ForeignReturnedCost", Decimal.Round(QuantityReturn * UnitCost * UnitOfMeasureFactor, CustomerDetails.Group.Currency.Decimals))
                      .Parameters.AddWithValue("@ForeignUnitCost", UnitCost * UnitOfMeasureFactor)
                      .Parameters.AddWithValue("@ApplicationKey", "YOUR_APPLICATION_KEY")
                      .ExecuteNonQuery()
