@@ -261,7 +261,7 @@ Namespace Debtors.Transaction
         ''' <remarks></remarks>
         Protected Overrides Sub OnChildChanged(e As Csla.Core.ChildChangedEventArgs)
             MyBase.OnChildChanged(e)
-            If TypeOf e.ChildObject Is SalesOrderLineList Then
+            If TypeOf e.ChildObject Is PeriodicBillLineList Then
                 Me.PropertyHasChanged(_LinesProperty.Name)
             End If
         End Sub
