@@ -429,10 +429,9 @@ Namespace Debtors.Transaction
         End Sub
 
         Private Sub Add(ByVal line As ISalesTransactionLine)
-            ' MyBase.AddNew goes through AddNewCore, so the line is created with the last line's
-            ' type (GL if the list is empty) and the header defaults before the source values are
-            ' copied in.
-            Dim newline = MyBase.AddNew()
+            ' The line is created with the source line's type and the header defaults before the
+            ' source values are copied in.
+            Dim newline = DirectCast(AddNew(line.AccountType), PeriodicBillLine)
 
             newline.AccountType = line.AccountType
             newline.Account = line.Account
