@@ -488,9 +488,9 @@ Partial Public Class ReceiptLine
   <StringLength(25)>
   Public Property BankAccountBankBranchNumber As String
     Get
-      ' While the field exists on a cheque line, each read reloads the customer's branch number,
-      ' replacing any value set through the setter.
-      If FieldManager.FieldExists(_BankAccountBankBranchNumberProperty) AndAlso
+      ' On a cheque line the customer's branch number is loaded on the first read only if no
+      ' value was ever stored.
+      If Not FieldManager.FieldExists(_BankAccountBankBranchNumberProperty) AndAlso
         ReceiptType = PayProcessDefaultAccountType.Cheque Then
         LoadProperty(_BankAccountBankBranchNumberProperty, RootParent?.CustomerDetails.BankAccountBankBranchNumber)
       End If
@@ -506,9 +506,9 @@ Partial Public Class ReceiptLine
   <StringLength(25)>
   Public Property BankAccountAccountNumber As String
     Get
-      ' Same as the branch number: each read on a cheque line reloads the customer's account
-      ' number once the field exists.
-      If FieldManager.FieldExists(_BankAccountAccountNumberProperty) AndAlso
+      ' Same as the branch number: on a cheque line the customer's account number is loaded on
+      ' the first read only if no value was ever stored.
+      If Not FieldManager.FieldExists(_BankAccountAccountNumberProperty) AndAlso
         ReceiptType = PayProcessDefaultAccountType.Cheque Then
         LoadProperty(_BankAccountAccountNumberProperty, RootParent?.CustomerDetails.BankAccountAccountNumber)
       End If
