@@ -31,7 +31,7 @@ Namespace Debtors.Transaction
 
         ''' <summary>
         ''' Account holds the structured product, while ProductDetails below is keyed on Account2. A
-        ''' line copied from a standalone product leaves Account2 unloaded in Child_Create.
+        ''' line copied from a standalone product loads only Account2 in Child_Create.
         ''' </summary>
         Public ReadOnly Property StructuredProductDetails() As StructuredProductDetailInfo _
           Implements IStructuredProductDetail.StructuredProductDetails
@@ -252,12 +252,12 @@ Namespace Debtors.Transaction
                 Dim intProduct As Integer = item.ProductDetails.StructuredProduct
 
                 ' A positive structured product means the source product belongs to one. That goes
-                ' in Account with the product in Account2; otherwise the product goes in Account.
+                ' in Account with the product in Account2; otherwise only the product goes in Account2.
                 If intProduct > 0 Then
                     MyBase.LoadProperty(Of Integer)(Me._AccountProperty, intProduct)
                     MyBase.LoadProperty(Of Integer)(Me._Account2Property, source.Account)
                 Else
-                    MyBase.LoadProperty(Of Integer)(Me._AccountProperty, source.Account)
+                    MyBase.LoadProperty(Of Integer)(Me._Account2Property, source.Account)
                 End If
 
                 MyBase.LoadProperty(Of String)(Me._DescriptionProperty, source.Description)
