@@ -190,10 +190,10 @@ Namespace Debtors.Transaction
             Using dt As New DataTable
                 dt.Columns.Add("CurrencyId", GetType(Integer))
                 dt.Rows.Add(CurrencyDetails.Id)
-                ' A currency lock is requested only for a floating rate on a non-base currency. It
+                ' A currency lock is requested for any non-base currency, fixed rate or not. It
                 ' is passed as a one-row table of CurrencyId and is taken before the base rules
                 ' run.
-                If Not ExchangeRateIsFixed And Not CurrencyDetails.IsBaseCurrency Then
+                If Not CurrencyDetails.IsBaseCurrency Then
                     ScalarCommand.ExecuteNonQuery("[gl].[lockCurrencyProcessing]", _
                                                         New Dictionary(Of String, Object) From {
                                                             {"@Currencies", dt}}, False)
