@@ -25,7 +25,7 @@ Namespace Debtors.Transaction
 
 #Region " Properties "
 
-        Protected Shared ReadOnly _HistoricalQuantityReturnedProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(GetType(SalesCreditLine), New PropertyInfo(Of Decimal)("HistoricalQuantityDelivered"))
+        Protected Shared ReadOnly _HistoricalQuantityReturnedProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(GetType(SalesCreditLine), New PropertyInfo(Of Decimal)("HistoricalQuantityReturned"))
 
 #End Region
 
