@@ -361,7 +361,7 @@ Namespace Debtors.Transaction
                 line.ClearUnitCost()
             Next
 
-            If OverrideAutomaticNumbering AndAlso TransactionAutoNumber.UseAutoGenerator(GetType(JobCosting.Transaction.JobRetentionWizard)) Then
+            If OverrideAutomaticNumbering AndAlso invoice.IsAutomatic AndAlso TransactionAutoNumber.UseAutoGenerator(GetType(JobCosting.Transaction.JobRetentionWizard)) Then
                 If invoice.IsAutomatic Then invoice.IsAutomatic = False
                 invoice.TransactionNumber = TransactionAutoNumber.GetNext(GetType(JobCosting.Transaction.JobRetentionWizard))
             End If
