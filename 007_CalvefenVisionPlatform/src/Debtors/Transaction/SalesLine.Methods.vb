@@ -222,7 +222,7 @@ Namespace Debtors.Transaction
 				' example, unit 5 and quantity 3 give 15.
 				ChargeExclusive = UnitChargeExclusive * Quantity
 				ChargeInclusive = UnitChargeInclusive * Quantity
-				BaseUnitCost = line.BaseUnitCost
+				BaseUnitCost = If(parentType Is GetType(SalesInvoice) AndAlso TypeOf source Is SalesDelivery, Math.Abs(line.BaseUnitCost), line.BaseUnitCost)
 				PricingMethod = line.PricingMethod
 				DiscountPercentage = line.DiscountPercentage
 				' Tax is recalculated last so it reflects the copied tax code and charges.
@@ -303,10 +303,10 @@ Namespace Debtors.Transaction
 							Dim templateCurrency As CurrencyDetailInfo = CurrencyDetailInfo.GetObject(template.CurrencyDetails.Id)
 							' A template in a third currency is divided by its own buy rate,
 							' rounded (unit to 4 places, total to the template currency's
-							' decimals), then multiplied by the base currency's buy rate. For
+							' decimals), then multiplied by the document currency's buy rate. For
 							' example, 20 / 2 = 10, then * 1.25 = 12.5.
-							UnitChargeInclusive = Decimal.Round(line.UnitChargeInclusive / templateCurrency.BuyRate, 4, MidpointRounding.AwayFromZero) * BaseCurrencyDetails.BuyRate
-							ChargeInclusive = Decimal.Round(line.ChargeInclusive / templateCurrency.BuyRate, templateCurrency.Decimals, MidpointRounding.AwayFromZero) * BaseCurrencyDetails.BuyRate
+							UnitChargeInclusive = Decimal.Round(line.UnitChargeInclusive / templateCurrency.BuyRate, 4, MidpointRounding.AwayFromZero) * currency.BuyRate
+							ChargeInclusive = Decimal.Round(line.ChargeInclusive / templateCurrency.BuyRate, templateCurrency.Decimals, MidpointRounding.AwayFromZero) * currency.BuyRate
 						End If
 					Else
 						If template.CurrencyDetails.Id = currency.Id Then
@@ -317,8 +317,8 @@ Namespace Debtors.Transaction
 							ChargeExclusive = line.ChargeExclusive * currency.BuyRate
 						Else
 							Dim templateCurrency As CurrencyDetailInfo = CurrencyDetailInfo.GetObject(template.CurrencyDetails.Id)
-							UnitChargeExclusive = Decimal.Round(line.UnitChargeExclusive / templateCurrency.BuyRate, 4, MidpointRounding.AwayFromZero) * BaseCurrencyDetails.BuyRate
-							ChargeExclusive = Decimal.Round(line.ChargeExclusive / templateCurrency.BuyRate, templateCurrency.Decimals, MidpointRounding.AwayFromZero) * BaseCurrencyDetails.BuyRate
+							UnitChargeExclusive = Decimal.Round(line.UnitChargeExclusive / templateCurrency.BuyRate, 4, MidpointRounding.AwayFromZero) * currency.BuyRate
+							ChargeExclusive = Decimal.Round(line.ChargeExclusive / templateCurrency.BuyRate, templateCurrency.Decimals, MidpointRounding.AwayFromZero) * currency.BuyRate
 						End If
 					End If
 					PricingMethod = PricingMethod.Template
