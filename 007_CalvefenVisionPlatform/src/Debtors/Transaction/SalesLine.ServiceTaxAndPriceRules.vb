@@ -133,13 +133,12 @@ Namespace Debtors.Transaction
         ''' <returns></returns>
         ''' <remarks></remarks>
         Protected Shared Function QuantityCannotExceedOne(target As T, e As Csla.Validation.RuleArgs) As Boolean
-            Dim vQuantity As Integer
+            Dim vQuantity As Decimal
 
             e.Description = "Quantity cannot be greater than 1"
 
-            ' Convert.ToInt32 rounds a fractional quantity to the nearest even integer before the
-            ' range check, so 1.4 passes as 1 and 1.6 fails as 2.
-            vQuantity = Convert.ToInt32(CallByName(target, e.PropertyName, CallType.Get))
+            ' The quantity is checked as a decimal, so a fractional quantity such as 1.4 fails.
+            vQuantity = Convert.ToDecimal(CallByName(target, e.PropertyName, CallType.Get))
 
             ' The accepted range is -1 to 1 inclusive, so a negative quantity of one also passes.
             If vQuantity >= -1 AndAlso vQuantity <= 1 Then
@@ -850,9 +849,14 @@ Namespace Debtors.Transaction
                                         target.ChargeExclusive + CalculateExclusiveTax(target.ChargeExclusive,
                                                                                        target.TaxCode,
                                                                                        target.CustomerDetails.Group.Currency.Decimals).TotalTax)
-                    ' The unit inclusive price is divided by Quantity through SafeDivide, and this
-                    ' also runs when Quantity is 0.
-                    target.LoadProperty(_UnitChargeInclusiveProperty, target.ChargeInclusive.SafeDivide(target.Quantity))
+                    ' The unit inclusive price is divided by Quantity through SafeDivide. When Quantity
+                    ' is 0, it is taken from the unit exclusive price instead.
+                    target.LoadProperty(_UnitChargeInclusiveProperty,
+                                        If(target.Quantity = 0,
+                                           target.UnitChargeExclusive + CalculateExclusiveTax(target.UnitChargeExclusive,
+                                                                                              target.TaxCode,
+                                                                                              28).TotalTax,
+                                           target.ChargeInclusive.SafeDivide(target.Quantity)))
 
                     RefreshLineRules(target)
 
