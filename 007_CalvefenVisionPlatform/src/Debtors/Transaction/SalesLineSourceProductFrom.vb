@@ -179,7 +179,7 @@ Namespace Debtors.Transaction
         ' Quantities are held to 4 decimal places, rounding midpoints away from zero.
         SetProperty(_QuantityProperty, Decimal.Round(value, 4, MidpointRounding.AwayFromZero))
         ' The line's QuantityDeliver follows this quantity.
-        If Not Me.Line Is Nothing Then Me.Line.QuantityDeliver = value
+        If Not Me.Line Is Nothing Then Me.Line.QuantityDeliver = Me.Quantity
       End Set
     End Property
 
@@ -396,13 +396,13 @@ Namespace Debtors.Transaction
     Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
       Select Case propertyName
         Case _QuantityProperty.Name
-          Return Me.CanWriteLine(propertyName)
+          Return Me.CanWriteLineProperty(propertyName)
         Case _SourceFromQuantityProperty.Name
           Return Me.MethodChoice = SourceFromProductChoice.Combination
         Case _SourceFromLocationProperty.Name
           Return (Me.MethodChoice <> SourceFromProductChoice.AllFromProduct)
         Case _LocationProperty.Name, _ProductUnitOfMeasureProperty.Name
-          Return Me.CanWriteLine(propertyName)
+          Return Me.CanWriteLineProperty(propertyName)
         Case Else
           Return MyBase.CanWriteProperty(propertyName)
       End Select
@@ -478,14 +478,14 @@ Namespace Debtors.Transaction
         ' All from the source product sources the whole base quantity, using the ratio truncated to a whole number.
         ' For example, base 25 and ratio 12.5 give 25 / 12 = 2.083, which rounds up to 3.
         target.LoadProperty(_SourceFromQuantityProperty, _
-                            Decimal.Ceiling(target.BaseQuantity / Decimal.Truncate(target.SourceFromProductRatio)))
+                            Decimal.Ceiling(target.BaseQuantity.SafeDivide(Decimal.Truncate(target.SourceFromProductRatio))))
       Else
         ' Other choices source only the shortfall beyond stock on hand. For example, base 30,
         ' stock 10 and ratio 12 give 20 / 12 = 1.67, which rounds up to 2. When stock on hand
         ' covers the base quantity, the result is 0.
         target.LoadProperty(_SourceFromQuantityProperty, _
                             Decimal.Ceiling( _
-                            If((target.BaseQuantity - target.StockOnHand) < 0, Decimal.Zero, (target.BaseQuantity - target.StockOnHand) / Decimal.Truncate(target.SourceFromProductRatio))))
+                            If((target.BaseQuantity - target.StockOnHand) < 0, Decimal.Zero, (target.BaseQuantity - target.StockOnHand).SafeDivide(Decimal.Truncate(target.SourceFromProductRatio)))))
       End If
       Return True
     End Function
@@ -581,9 +581,8 @@ Namespace Debtors.Transaction
 
       Dim valid As Boolean = CommonRules.ValidLocation(target, e)
 
-      ' The source location is checked against the sold product's location list, the same list
-      ' used for Location.
-      If Not target.ProductDetails.ProductLocations.Any(Function(obj) obj.Id = target.SourceFromLocation AndAlso obj.AllowSales) Then
+      ' The source location is checked against the source product's location list.
+      If Not target.SourceFromProductDetails.ProductLocations.Any(Function(obj) obj.Id = target.SourceFromLocation AndAlso obj.AllowSales) Then
         e.Description = "A valid source from location that can be sold from by the product must be selected"
         valid = False
 
