@@ -176,7 +176,7 @@ Namespace Debtors.Transaction
           Case SalesLineType.SB
             LoadProperty(_AccountProperty, .GetInteger("MeterBillingLineId"))
           Case SalesLineType.DP
-            LoadProperty(_AccountProperty, .GetInteger("DepositAccountId"))
+            LoadProperty(_AccountProperty, .GetInteger("AccountId"))
         End Select
 
         LoadProperty(_SourceDocumentIdProperty, .GetInteger("SourceDocumentId"))
