@@ -82,7 +82,7 @@ Namespace Debtors.Transaction
         Private Sub PreventDeletionOfProcessedDepositLines(line As SalesOrderLine)
             ' New deposit lines can always be removed. Only saved deposit lines on a processed
             ' order are blocked.
-            If line.AccountType = SalesLineType.DP AndAlso Not line.IsNew Then
+            If (line.AccountType = SalesLineType.DP OrElse TypeOf line Is DPSalesOrderLine) AndAlso Not line.IsNew Then
                 If RootParent.IsProcessed Then
                     Throw New HasReferencesException("Deposit lines cannot be deleted once processed")
                 End If
@@ -353,7 +353,7 @@ Namespace Debtors.Transaction
 
         Private Overloads Sub Add(ByVal line As ISalesTransactionLine)
 
-            Dim newLine As SalesOrderLine = Me.AddNew
+            Dim newLine As SalesOrderLine = CType(Me.AddNew(line.AccountType), SalesOrderLine)
 
             newLine.AccountType = line.AccountType
             newLine.Account = line.Account
