@@ -135,7 +135,7 @@ Namespace Debtors.Transaction
 
                 ' With an empty or unloaded selection this returns False, so
                 ' GeneratePicksReadyToProcess throws rather than returning an empty list.
-                Return Lines.Any(Function(obj) obj.Selected)
+                Return Lines IsNot Nothing AndAlso Lines.Any(Function(obj) obj.Selected)
 
             End If
 
