@@ -97,6 +97,8 @@ Namespace Debtors
 
         Private Sub DataPortal_Fetch(ByVal criteria As Csla.SingleCriteria(Of TransactionAgingDetailInfo, Integer))
 
+            _Id = criteria.Value
+
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd = ctx.Connection.CreateCommand
                     cmd.CommandType = CommandType.Text
