@@ -53,10 +53,11 @@ Public Class DynamicAssembly
   End Function
 
   ''' <summary>
-  ''' Matches compiler output such as "path.N.vb(line) : error CODE: text". Group 2 is N, the
+  ''' Matches compiler output such as "path.N.vb(line) : error CODE: text" or
+  ''' "path.N.cs(line,column): error CODE: text". Group 2 is N, the
   ''' index CodeDOM gives each temporary source file, in the order the units were passed.
   ''' </summary>
-  Shared errorRegex As New Regex("^(.*\.([0-9]+)\.(?:vb|cs))\(([0-9]+)\)\s*:\s*(error|warning)\s+([A-Z0-9]+)\s*:\s+(.*)$", RegexOptions.Singleline)
+  Shared errorRegex As New Regex("^(.*\.([0-9]+)\.(?:vb|cs))\(([0-9]+)(?:,(?<col>[0-9]+))?\)\s*:\s*(error|warning)\s+([A-Z0-9]+)\s*:\s+(.*)$", RegexOptions.Singleline)
   Private Function ParseErrors(results As CompilerResults) As CompilerErrorCollection
     Dim eLine As Integer = 0
     Dim errors As New CompilerErrorCollection()
@@ -74,13 +75,17 @@ Public Class DynamicAssembly
         Dim errorCode As String = errorMatch.Groups(5).Value
         Dim errorDescription As String = errorMatch.Groups(6).Value
 
-        ' Expected layout: one line after the message, then the source line, then the "~"
+        ' Expected VB layout: one line after the message, then the source line, then the "~"
         ' underline line. For a message at Output(k), the source is at k+2 and the mask at k+3,
-        ' and scanning resumes at k+4.
-        eLine += 2
-        Dim sourceText As String = results.Output(eLine)
-        eLine += 1
-        Dim underline As String = results.Output(eLine)
+        ' and scanning resumes at k+4. Output with a column has no source or underline lines.
+        Dim sourceText As String = String.Empty
+        Dim underline As String = String.Empty
+        If Not errorMatch.Groups("col").Success Then
+          eLine += 2
+          sourceText = results.Output(eLine)
+          eLine += 1
+          underline = results.Output(eLine)
+        End If
 
         '      [C]\test.vb(3) : error BC30001: Statement cannot appear wIthin a method body.End of method assumed.
         Dim ce As New ErrorContext(errorFile,
@@ -207,7 +212,7 @@ Public Class CompilationFailure
 
   Public Sub New(errors As CompilerErrorCollection)
     ' The message carries only the first error; the full list is in errors.
-    MyBase.New(String.Format("Compilation failure:{0}{1}", vbCrLf, errors(0).ErrorText))
+    MyBase.New(String.Format("Compilation failure:{0}{1}", vbCrLf, If(errors.Count > 0, errors(0).ErrorText, String.Empty)))
     Me.errors = errors
   End Sub
 
