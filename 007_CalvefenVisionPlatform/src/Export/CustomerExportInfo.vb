@@ -928,7 +928,7 @@ Namespace Export
                 ' Custom fields are loaded only when this access check passes. Otherwise
                 ' _extendedProperties stays Nothing and ExtendedProperties returns Nothing for
                 ' this row.
-                If (Creditors.Enquiry.ExtendedPropertyInfoList.CanAccess) Then
+                If (Debtors.Enquiry.ExtendedPropertyInfoList.CanAccess) Then
                     ' The custom-field child is given this row's Id together with the same reader,
                     ' positioned on the same row. That is why it runs last, after Id has been
                     ' loaded.
