@@ -157,12 +157,12 @@ Partial Public Class ExportWizardTemplate : Inherits CalvefenGeneralBusinessBase
     ''' </summary>
     Private Shared Function CheckValidFilename(ByVal target As ExportWizardTemplate, ByVal e As RuleArgs) As Boolean
 
-        If Not Directory.Exists(Path.GetDirectoryName(target.FileName)) Then
-            e.Description = "This directory does not exist"
-            Return False
-        End If
-
         Try
+            If Not Directory.Exists(Path.GetDirectoryName(target.FileName)) Then
+                e.Description = "This directory does not exist"
+                Return False
+            End If
+
             If String.IsNullOrEmpty(Path.GetFileName(target.FileName)) Then
                 e.Description = "File name is not valid"
                 Return False
