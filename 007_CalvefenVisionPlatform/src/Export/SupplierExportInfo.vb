@@ -752,7 +752,7 @@ Namespace Export
                 LoadProperty(_sortCodeDescriptionProperty, .GetString("SortCodeDescription"))
                 LoadProperty(_taxNumberProperty, .GetString("TaxNumber"))
                 LoadProperty(_accountingmethodProperty, .GetString("AccountingMethod"))
-                LoadProperty(_tradingTermTypeProperty, .GetString("TradingTerm"))
+                LoadProperty(_tradingTermTypeProperty, .GetString("TradingTermType"))
                 LoadProperty(_tradingTermProperty, .GetString("TradingTerm"))
                 ' Decimal values are copied as the reader returns them, with no rounding or range
                 ' check. A credit limit of 1500.00 in the row exports as 1500.00.
