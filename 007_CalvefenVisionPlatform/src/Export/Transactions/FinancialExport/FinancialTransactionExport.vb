@@ -177,10 +177,12 @@ Namespace Export.Transactions.FinancialExport
 															Find(Function(obj) target.PluginId = obj.Id))
 			Else
 				target.LoadProperty(_ExportObjectDefinitionProperty, Nothing)
+				e.Description = "An export plugin must be selected"
+				Return False
 			End If
 
-			' This always passes; the rule only keeps ExportObjectDefinition in step and never
-			' flags PluginId.
+			' This passes once a plugin matches; the rule also keeps ExportObjectDefinition in
+			' step with PluginId.
 			Return True
 
 		End Function
