@@ -73,8 +73,13 @@ Namespace Export.Transactions.FinancialExport.MYOB
 				' The columns are: date, "Jnl", "JNL", reference, account (external when not
 				' blank, else internal), amount as debit minus credit, constant 1, description,
 				' contra account, "N", then three zeros. The amount and the 1 each follow a space.
-				Return $"""{ .TransactionDate.ToShortDateString()}"",""Jnl"",""JNL"",""{ .Reference}"",""{If(String.IsNullOrWhiteSpace(.ExternalAccountNumber), .AccountNumber, .ExternalAccountNumber)}"", {.DebitAmount - .CreditAmount}, {1},""{.Description}"",""{ContraAccount}"",""N"",0,0,0"
+				Return $"""{ .TransactionDate.ToShortDateString()}"",""Jnl"",""JNL"",""{DoubleQuotes(.Reference)}"",""{If(String.IsNullOrWhiteSpace(.ExternalAccountNumber), .AccountNumber, .ExternalAccountNumber)}"", {.DebitAmount - .CreditAmount}, {1},""{DoubleQuotes(.Description)}"",""{ContraAccount}"",""N"",0,0,0"
 			End With
+		End Function
+
+		Private Shared Function DoubleQuotes(value As String) As String
+			If value Is Nothing Then Return Nothing
+			Return value.Replace("""", """""")
 		End Function
 
 		Protected Overrides Sub WriteHeader(sw As StreamWriter)
