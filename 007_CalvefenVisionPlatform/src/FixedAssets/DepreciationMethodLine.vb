@@ -145,9 +145,9 @@ Namespace FixedAssets
 
                 Using cmd = ctx.Connection.CreateCommand
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandText = "[fa].[deleteFixedAssetInsurance]"
+                    cmd.CommandText = "[fa].[deleteDepreciationMethodLine]"
 
-                    cmd.Parameters.AddWithValue("@FixedAssetInsuranceId", ReadProperty(_IdProperty))
+                    cmd.Parameters.AddWithValue("@DepreciationMethodLineId", ReadProperty(_IdProperty))
 
                     cmd.ExecuteNonQuery()
                 End Using
