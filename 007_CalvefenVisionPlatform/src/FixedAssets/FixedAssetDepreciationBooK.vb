@@ -556,12 +556,12 @@ Public NotInheritable Class FixedAssetDepreciationBook
 
     Private Shared Function ValidDepreciationMethod(target As FixedAssetDepreciationBook, e As RuleArgs) As Boolean
       If e.PropertyName.Equals(_DepreciationMethodProperty.Name) Then
-        If Not target.DepreciationBookDetails.IsValid Then
+        If Not target.DepreciationMethodDetails.IsValid Then
           e.Description = "Depreciation method does not exist"
           Return False
         End If
 
-        If Not target.DepreciationBookDetails.Active Then
+        If Not target.DepreciationMethodDetails.Active Then
           e.Description = "Depreciation method must be active"
           Return False
         End If
