@@ -236,8 +236,8 @@ Namespace FixedAssets.Transaction
     End Sub
 
     Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
-      If TypeOf Parent Is DepreciationRun Then
-        If CType(Parent, DepreciationRun).IsProcessed Then Return False
+      If IsProcessed Then
+        Return False
       End If
       ' Units can only be written for the "UOP" method. The method code is set only when the line
       ' is loaded from a reader. Before that it is Nothing, which never equals "UOP", so Units
