@@ -408,7 +408,7 @@ Namespace FixedAssets.Transaction
 
         Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
 
-            If TypeOf Parent Is FixedAssetJournal AndAlso CType(Parent, FixedAssetJournal).IsProcessed Then Return False
+            If IsProcessed Then Return False
 
             If propertyName.Equals(_DebitProperty.Name) Then
 
@@ -420,7 +420,7 @@ Namespace FixedAssets.Transaction
 
             ElseIf propertyName.Equals(_GeneralLedgerTakeUpProperty.Name) Then
 
-                Return FixedAssetDetails.Id > 0 AndAlso DepreciationBookDetails.CompanyBook AndAlso Not FixedAssetDetails.DepreciationBooks.DepreciationBook(Me.DepreciationBook).HasTransactionRecords
+                Return FixedAssetDetails.Id > 0 AndAlso DepreciationBookDetails.CompanyBook AndAlso Not If(FixedAssetDetails.DepreciationBooks.DepreciationBook(Me.DepreciationBook)?.HasTransactionRecords, True)
 
             ElseIf propertyName.Equals(_AccountProperty.Name) Then
 
