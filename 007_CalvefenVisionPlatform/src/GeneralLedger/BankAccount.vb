@@ -353,7 +353,7 @@ Namespace GeneralLedger
         ' An empty or Nothing value passes. The missing-value warning comes from
         ' BankUserNumberValidation.
         If Not String.IsNullOrEmpty(target.BankUserNumber) Then
-            If Not IsNumeric(target.BankUserNumber) Then
+            If Not System.Text.RegularExpressions.Regex.IsMatch(target.BankUserNumber, "\A[0-9]+\z") Then
                 e.Description = "The field only accepts digits 0-9"
                 Return False
             End If
@@ -417,7 +417,7 @@ Namespace GeneralLedger
         If UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.AUS.Code AndAlso
            target.AccountTypeDetails.IsValid AndAlso target.AccountTypeDetails.IsBase AndAlso
             target.CurrencyDetails.IsValid AndAlso target.CurrencyDetails.IsBaseCurrency _
-            AndAlso String.IsNullOrEmpty(target.BankName) Then
+            AndAlso target.FileLayout = 0 Then
             e.Severity = Csla.Validation.RuleSeverity.Warning
             e.Description = "Without this value you will not be able to do bank transfers from this bank"
             Return False
