@@ -318,12 +318,12 @@ Public Class BudgetExportWizard
                                 ' Source period p goes to target period p by position, not by
                                 ' period Id or name.
                                 newRow(2 + p) = dr.GetDecimal("BudgetValue")
+                            End If
 
-                                ' The reader is not advanced after the last source period, so the
-                                ' next While dr.Read moves on to the following account.
-                                If p <> SourceYearPeriodCount Then
-                                    dr.Read()
-                                End If
+                            ' The reader is not advanced after the last source period, so the
+                            ' next While dr.Read moves on to the following account.
+                            If p <> SourceYearPeriodCount Then
+                                dr.Read()
                             End If
                         Next
 
