@@ -346,6 +346,7 @@ Namespace GeneralLedger.MassUpdate
             Me.Add(PropertyDetail.GetObject("AllowService", "Allow Service", "DevExpress.XtraEditors.CheckEdit"))
             Me.Add(PropertyDetail.GetObject("IsActive", "Active", "DevExpress.XtraEditors.CheckEdit"))
 
+            Me.RaiseListChangedEvents = True
             Me.IsReadOnly = True
         End Sub
 
