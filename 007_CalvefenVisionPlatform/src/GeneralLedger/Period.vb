@@ -237,7 +237,7 @@ Public Class Period
                 With Cmd
                     .CommandType = CommandType.StoredProcedure
                     .CommandText = "[gl].[mergePeriod]"
-                    .Parameters.AddWithValue("@PeriodId", ReadProperty(_IdProperty))
+                    .Parameters.AddWithValue("@PeriodId", ReadProperty(_IdProperty)).Direction = ParameterDirection.InputOutput
                     .Parameters.AddWithValue("@YearId", ReadProperty(_YearProperty))
                     .Parameters.AddWithValue("@Description", ReadProperty(_DescriptionProperty))
                     .Parameters.AddWithValue("@StartDate", ReadProperty(_StartDateProperty))
@@ -255,8 +255,6 @@ Public Class Period
                     ApplicationLog.WriteEntry(Id, Me.GetType, If(IsNew, ApplicationLogAction.Create, ApplicationLogAction.Update))
                     ' Pass update down to child object(s)
                     FieldManager.UpdateChildren(Me)
-
-                    ApplicationLog.WriteEntry(Id, Me.GetType, If(IsNew, ApplicationLogAction.Create, ApplicationLogAction.Update))
                 End With
             End Using
 
