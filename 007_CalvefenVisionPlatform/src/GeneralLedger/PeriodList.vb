@@ -40,9 +40,9 @@ Public Class PeriodList
 
             If (SinglePeriodOnly) Then
                 If (Direction = ComponentModel.ListSortDirection.Ascending) Then
-                    endIndex = startIndex + 1
+                    endIndex = Math.Min(startIndex + 1, Me.Count - 1)
                 Else
-                    endIndex = startIndex - 1
+                    endIndex = Math.Max(startIndex - 1, 0)
                 End If
             Else
                 If (Direction = ComponentModel.ListSortDirection.Ascending) Then
