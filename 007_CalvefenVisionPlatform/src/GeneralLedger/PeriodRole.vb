@@ -157,7 +157,7 @@ Public Class PeriodRole
                 With Cmd
                     .CommandType = CommandType.StoredProcedure
                     .CommandText = "[gl].[mergePeriodRole]"
-                    .Parameters.AddWithValue("@PeriodRoleId", ReadProperty(_IdProperty))
+                    .Parameters.AddWithValue("@PeriodRoleId", ReadProperty(_IdProperty)).Direction = ParameterDirection.InputOutput
                     .Parameters.AddWithValue("@PeriodId", parent.Id)
                     .Parameters.AddWithValue("@RoleId", ReadProperty(_RoleProperty))
                     .Parameters.AddWithValue("@IsAllowed", ReadProperty(_AllowedProperty))
