@@ -233,10 +233,10 @@ Namespace GeneralLedger
             If target.AccountType = PROFIT_BROUGHT_FORWARD_ACCOUNT_TYPE Then
                 e.Description = String.Format("Only a single account segment can be defined as a profit brought forward.")
                 Dim args = New System.Collections.Generic.Dictionary(Of String, Object)
-                args.Add("@AccountId", target.Id)
+                args.Add("@SegmentId", target.Id)
                 args.Add("@AccountTypeId", PROFIT_BROUGHT_FORWARD_ACCOUNT_TYPE)
-                returnValue = (ScalarCommand.Execute(Of Integer)(String.Format("SELECT COUNT({0}) FROM {1} WHERE {2} = @AccountTypeId AND {0} <> @AccountId", _
-                                                                         "AccountId", "[gl].[AccountExpanded]", "AccountTypeId"), args) = 0)
+                returnValue = (ScalarCommand.Execute(Of Integer)(String.Format("SELECT COUNT({0}) FROM {1} WHERE {2} = @AccountTypeId AND {3} <> @SegmentId", _
+                                                                         "AccountId", "[gl].[AccountExpanded]", "AccountTypeId", "Segment1"), args) = 0)
             Else
                 returnValue = True
             End If
