@@ -58,7 +58,7 @@ Public NotInheritable Class SegmentLevelLookupInfo
     Public Shared Function GetAllObject() As SegmentLevelLookupInfo
         ' Built directly, not through the data portal. The id of -1 keeps it apart from fetched
         ' rows, and the list fetch never adds it.
-        Return (New SegmentLevelLookupInfo(-1, "0", "All Segment Levels", False))
+        Return (New SegmentLevelLookupInfo(-1, "All Segment Levels", "0", False))
     End Function
 
     Private Sub New(ByVal id As Integer, ByVal SegmentName As String, ByVal SegmentMask As String, ByVal Segmentrequired As Boolean)
