@@ -603,12 +603,14 @@ Namespace GeneralLedger
 
     End Function
 
+    <NonSerialized(), NotUndoable()> _
+    Private _cascadingSortOrder As Boolean
+
     Private Shared Function PreventDuplicateSortOrder(ByVal target As SegmentWizard, ByVal e As RuleArgs) As Boolean
       Dim fieldIndex As Integer = Convert.ToInt32(e.PropertyName.Replace("Segment", "").Replace("SortOrder", ""))
-      ' This is a Shared method, so this one flag is shared by every SegmentWizard instance. It
-      ' stops the cascade below from recursing. Rechecking another sort order runs this same rule
-      ' again, which would otherwise cascade back to this one.
-      Static cascading As Boolean = False
+      ' This flag is held per SegmentWizard instance. It stops the cascade below from recursing.
+      ' Rechecking another sort order runs this same rule again, which would otherwise cascade
+      ' back to this one.
 
       For i As Integer = 1 To 5
         ' Segments not in use are compared too. UpdateSortOrder parks them at their own index, so
@@ -622,15 +624,18 @@ Namespace GeneralLedger
           Return False
         End If
       Next
-      If Not cascading Then
-        cascading = True
-        'unless another rule has disabled us we will cascade
-        If (fieldIndex <> 1) Then target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
-        If (fieldIndex <> 2) Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
-        If (fieldIndex <> 3) Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
-        If (fieldIndex <> 4) Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
-        If (fieldIndex <> 5) Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
-        cascading = False
+      If Not target._cascadingSortOrder Then
+        target._cascadingSortOrder = True
+        Try
+          'unless another rule has disabled us we will cascade
+          If (fieldIndex <> 1) Then target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
+          If (fieldIndex <> 2) Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
+          If (fieldIndex <> 3) Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
+          If (fieldIndex <> 4) Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
+          If (fieldIndex <> 5) Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
+        Finally
+          target._cascadingSortOrder = False
+        End Try
       End If
       Return True
     End Function
