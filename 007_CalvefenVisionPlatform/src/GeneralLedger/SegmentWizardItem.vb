@@ -47,6 +47,11 @@ Namespace GeneralLedger
             End Get
             Set(ByVal value As String)
                 SetProperty(Of String)(_CodeProperty, value)
+                If Parent IsNot Nothing Then
+                    For Each Entry In DirectCast(Parent, SegmentWizardItemList)
+                        If Entry IsNot Me Then Entry.CheckRules(_CodeProperty)
+                    Next
+                End If
             End Set
         End Property
 
@@ -110,6 +115,8 @@ Namespace GeneralLedger
         End Sub
 
         Private Shared Function ValidSegmentMaskLength(ByVal target As SegmentWizardItem, ByVal e As Csla.Validation.RuleArgs) As Boolean
+
+            If target.Parent Is Nothing Then Return True
 
             Dim Args As New Csla.Validation.CommonRules.MaxLengthRuleArgs(e.PropertyName, DirectCast(target.Parent, SegmentWizardItemList).EditMask.Length)
 
