@@ -183,6 +183,7 @@ Namespace GeneralLedger.Transaction
             ' CurrencyDetails must be loaded before FetchAndProcessAffectedTransactions, because
             ' every process method reads it. Nothing is revalued or saved unless the buy or the
             ' sell rate differs from the stored value.
+            _autoPostingList = New AutoPostingList
             CurrencyDetails = Common.CurrencyDetailInfo.GetObject(Me.Id)
             If Me.BuyRate <> CurrencyDetails.BuyRate OrElse
                 Me.SellRate <> CurrencyDetails.SellRate Then
@@ -364,7 +365,7 @@ Namespace GeneralLedger.Transaction
                             Dim GAINACCOUNTID As Integer = .GetInteger("UnrealisedGainAccountId")
                             Dim LOSSACCOUNTID As Integer = .GetInteger("UnrealisedLossAccountId")
                             Dim TRANSID As Integer = .GetInteger("TransactionId")
-                            Dim TRANSDATE As Date = .GetDateTime("TransactionDate")
+                            Dim TRANSDATE As Date = .GetDateTime("TransactionDate").Date
                             If TRANSDATE <= DirectCast(Me.Parent, ICurrencyExchangeRateTransactionLineList).RootParent.TransactionDate.Date Then
                                 TRANSDATE = DirectCast(Me.Parent, ICurrencyExchangeRateTransactionLineList).RootParent.TransactionDate.Date
                             End If
