@@ -347,7 +347,7 @@ Namespace GeneralLedger.Transaction
                     Dim vTotal = target.Debit + target.Credit
                     Dim TaxResult = TaxEngine.CalculateInclusiveTax(vTotal, target.TaxCode, UserDefaultManager.GetManager.CM.Currency.Decimals)
                     ' The tax and cash-tax postings are built from this cached result, not from
-                    ' the stored Tax value. Postings follow the last time this rule ran.
+                    ' the stored Tax value. Postings follow the last time this rule or the fetch ran.
                     target.vTaxResult = TaxResult
                     target.LoadProperty(_TaxProperty, TaxResult.TotalTax)
                 End If
@@ -408,6 +408,7 @@ Namespace GeneralLedger.Transaction
             LoadProperty(_TaxCodeProperty, edr.GetInteger("TaxCodeId"))
             ' Tax is taken as stored and is recalculated only when a tax rule runs.
             LoadProperty(_TaxProperty, edr.GetDecimal("Tax"))
+            vTaxResult = TaxEngine.CalculateInclusiveTax(edr.GetDecimal("Debit") + edr.GetDecimal("Credit"), edr.GetInteger("TaxCodeId"), UserDefaultManager.GetManager.CM.Currency.Decimals)
             LoadProperty(_TaxMethodProperty, edr.GetEnum(Of CashbookTaxMethod)("CashbookTaxMethodId"))
             LoadProperty(_AnalysisCodeProperty, edr.GetInteger("AnalysisCodeId"))
             LoadProperty(_TransactionDateProperty, edr.GetDateTime("TransactionDate"))
@@ -647,7 +648,7 @@ Namespace GeneralLedger.Transaction
                 Dim journal As Journal = CType(CType(Me.Parent, JournalLineList).RootParent, Journal)
 
                 For Each item In Me.vTaxResult.TaxList
-                    Dim DebitNegation As Integer = If(Me.TaxTransactionType = TransactionType.Receipt, -1, 1)
+                    Dim DebitNegation As Integer = If(Me.Credit > 0, -1, 1)
                     result.Add(TaxPosting.NewCashObject(journal.Id, journal.Id, TransactionType.Journal, Me.Id, Me.LineNo,
                                                         (Debit + Credit) * DebitNegation, Description,
                                                         journal.TransactionNumber, Reference, TransactionDate, Me.TaxTransactionType))
