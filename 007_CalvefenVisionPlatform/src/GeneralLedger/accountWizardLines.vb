@@ -270,6 +270,7 @@ Namespace GeneralLedger
                             .Parameters.AddWithValue("@ApplicationKey", "Vision453609U")
 
                             .ExecuteNonQuery()
+                            LoadProperty(_IdProperty, CInt(.Parameters("@AccountId").Value))
                         End With
 
                     End Using
