@@ -526,7 +526,7 @@ Namespace Import
             ValidationRules.AddRule(AddressOf Calvefen.Vision.Platform.Validation.CountryRules.ValidSWIFT, _BankAccountSWIFTProperty, 10)
             ValidationRules.AddRule(Of AccountImport)(AddressOf CommonRules.CheckBSB, _BankAccountBankBranchNumberProperty, 10)
             ValidationRules.AddRule(Of AccountImport)(AddressOf CurrencyIsValid, _BankAccountCurrencyCodeProperty, 10)
-            ValidationRules.AddRule(Of AccountImport)(AddressOf BankNameValidation, _BankAccountAccountNameProperty, 10)
+            ValidationRules.AddRule(Of AccountImport)(AddressOf BankNameValidation, _BankAccoutBankNameProperty, 10)
             ValidationRules.AddRule(Of AccountImport)(AddressOf ShortCodeValidation, _BankAccountBankShortCodeProperty, 10)
             ' Two rules share the user number. One warns when it is missing; the other rejects
             ' non-numeric text.
@@ -536,7 +536,7 @@ Namespace Import
             ' Changing AccountType re-runs the rules on these bank fields. Their outcome depends
             ' on whether the account type is a bank and whether it is the base type.
             ValidationRules.AddDependentProperty(_AccountTypeProperty, _BankAccountCurrencyCodeProperty)
-            ValidationRules.AddDependentProperty(_AccountTypeProperty, _BankAccountAccountNameProperty)
+            ValidationRules.AddDependentProperty(_AccountTypeProperty, _BankAccoutBankNameProperty)
             ValidationRules.AddDependentProperty(_AccountTypeProperty, _BankAccountBankShortCodeProperty)
             ValidationRules.AddDependentProperty(_AccountTypeProperty, _BankAccountBankUserNumberProperty)
 
@@ -628,7 +628,7 @@ Namespace Import
                             "SegmentId"), "@SegmentCode", aSegmentElement)
 
                         'create the where clause for the account code
-                        aWhereElement &= String.Format(" {2} SEGMENT{0} = {1} ", (i + 1), aSegmentCode, IIf(i > 0, " AND ", ""))
+                        aWhereElement &= String.Format(" {2} SEGMENT{0} = {1} ", (i + 1), aSegmentCode, IIf(aWhereElement <> "", " AND ", " WHERE "))
 
                     End If
 
@@ -643,7 +643,7 @@ Namespace Import
             ' The collected segment ids are matched against the SEGMENTn columns of gl.Account. A
             ' result of 0 is taken to mean no existing account, so True means the code is free.
             Dim foundMatch As Integer = ScalarCommand.Execute(Of Integer)( _
-                String.Format("SELECT {0} FROM {1} WHERE {2} ", "AccountId", "[gl].[Account]", aWhereElement))
+                String.Format("SELECT {0} FROM {1} {2} ", "AccountId", "[gl].[Account]", aWhereElement))
 
             Return (foundMatch = 0)
 
@@ -689,9 +689,9 @@ Namespace Import
 
                 Dim segmentCode As String = ""
 
-                ' A code shorter than the segment mask leaves segmentCode empty, and the type
+                ' A code too short to hold the whole segment leaves segmentCode empty, and the type
                 ' lookup then runs with an empty segment code.
-                If target.Code.Length >= segmentLength Then
+                If target.Code.Length >= segmentStartLength + segmentLength Then
 
                     segmentCode = target.Code.Substring(segmentStartLength, segmentLength)
 
@@ -767,6 +767,8 @@ Namespace Import
 
                 End If
 
+                If target.AccountTypeDetails Is Nothing Then Return True
+
                 If Not target.AccountTypeDetails.IsActive Then
 
                     e.Description = "Account Type is not active"
@@ -819,7 +821,7 @@ Namespace Import
             ' An empty number passes here; its absence is reported separately by
             ' BankUserNumberValidation as a warning.
             If Not String.IsNullOrEmpty(target.BankAccountBankUserNumber) AndAlso Not _
-                IsNumeric(target.BankAccountBankUserNumber) Then
+                target.BankAccountBankUserNumber.All(Function(c) c >= "0"c AndAlso c <= "9"c) Then
 
                 e.Description = "The field only accepts digits 0-9"
                 Return False
@@ -840,7 +842,7 @@ Namespace Import
 
             ' Short code rules apply only to bank types, only in an Australian database, and only
             ' for a local bank in base currency.
-            If Not target.AccountTypeDetails.IsBank Then
+            If target.AccountTypeDetails Is Nothing OrElse Not target.AccountTypeDetails.IsBank Then
                 Return True
             End If
 
@@ -885,7 +887,7 @@ Namespace Import
 
             ' Warns only for bank types in an Australian database, for a local bank in base
             ' currency, when the bank name is empty.
-            If Not target.AccountTypeDetails.IsBank Then
+            If target.AccountTypeDetails Is Nothing OrElse Not target.AccountTypeDetails.IsBank Then
                 Return True
             End If
 
@@ -914,7 +916,7 @@ Namespace Import
 
             ' Warns only for bank types in an Australian database, for a local bank in base
             ' currency, when the user number is empty.
-            If Not target.AccountTypeDetails.IsBank Then
+            If target.AccountTypeDetails Is Nothing OrElse Not target.AccountTypeDetails.IsBank Then
                 Return True
             End If
 
