@@ -132,6 +132,7 @@ Namespace Import
                             template = template.Replace(String.Format("@Segment{0}In", i + 1), SegmentId.ToString())
                         End If
                     End If
+                    template = template.Replace(String.Format("@Segment{0}In", i + 1), "null")
 
                     pos += segment.SegmentMask.Length + sep.Length
                 End If
@@ -190,6 +191,7 @@ Namespace Import
 
                     If Not segmentList.Item(i).IsRequired Then
                         If tp = segmentList.Item(i).PaddedSegmentMask Then
+                            pos += segmentList.Item(i).SegmentMask.Length + segmentSep.Length
                             Continue For
                         End If
                     End If
