@@ -35,8 +35,8 @@ Namespace Import
         If Not _CurrencyDetails.ContainsKey(Id) Then
           _CurrencyDetails.Add(Id, CurrencyDetailInfo.GetObject(Id))
         End If
+        Return _CurrencyDetails.FirstOrDefault(Function(c) c.Key.Equals(Id)).Value
       End SyncLock
-      Return _CurrencyDetails.FirstOrDefault(Function(c) c.Key.Equals(Id)).Value
     End Function
 
     Public Function AccountTypeDetail(Id As Integer) As AccountTypeDetailInfo
@@ -44,9 +44,9 @@ Namespace Import
         If Not _AccountTypeDetails.ContainsKey(Id) Then
           _AccountTypeDetails.Add(Id, AccountTypeDetailInfo.GetObject(Id))
         End If
-      End SyncLock
 
-      Return _AccountTypeDetails.FirstOrDefault(Function(c) c.Key.Equals(Id)).Value
+        Return _AccountTypeDetails.FirstOrDefault(Function(c) c.Key.Equals(Id)).Value
+      End SyncLock
     End Function
 
     Private Sub DataPortal_Fetch(criteria As ImportBase.Criteria)
