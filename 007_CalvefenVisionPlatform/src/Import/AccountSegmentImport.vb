@@ -265,12 +265,11 @@ Namespace Import
                 e.Description = String.Format("Only a single account segment can be defined as a profit brought forward.")
 
                 Dim criteria = New Dictionary(Of String, Object) From {
-                    {"@AccountId", target.Id},
+                    {"@SegmentId", target.Id},
                     {"@AccountTypeId", PROFIT_BROUGHT_FORWARD_ACCOUNT_TYPE}
                 }
-                ' Passes only when no other row in the expanded account view already has this
-                ' type.
-                Return ScalarCommand.Execute(Of Integer)(String.Format("SELECT COUNT({0}) FROM {1} WHERE {2} = @AccountTypeId AND {0} <> @AccountId", "AccountId", "[gl].[AccountExpanded]", "AccountTypeId"), criteria) = 0
+                ' Passes only when no account on another level 1 segment already has this type.
+                Return ScalarCommand.Execute(Of Integer)(String.Format("SELECT COUNT({0}) FROM {1} WHERE {2} = @AccountTypeId AND {3} <> @SegmentId", "AccountId", "[gl].[AccountExpanded]", "AccountTypeId", "Segment1"), criteria) = 0
             End If
             Return True
         End Function
