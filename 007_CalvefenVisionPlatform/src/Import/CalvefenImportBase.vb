@@ -243,7 +243,7 @@ Namespace Import
 
             Dim columns As IEnumerable(Of ImportColumnMapping) = Nothing
             Dim values As String = ""
-            Dim clsPrefix = String.Format("{0}", "BankAccount")
+            Dim clsPrefix = String.Format("{0}", "Contact")
 
             columns = (From p As ImportColumnMapping In Mappings.SelectedMappings
                     Where p.ImportClassProperty.StartsWith(clsPrefix)).ToList()
