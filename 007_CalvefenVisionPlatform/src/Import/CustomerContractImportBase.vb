@@ -86,7 +86,7 @@ Namespace Import
     Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
 
       If Not IsNew Then
-        If (propertyName.Equals(_CustomerProperty.Name) OrElse propertyName.Equals(_ContractProperty)) Then
+        If (propertyName.Equals(_CustomerProperty.Name) OrElse propertyName.Equals(_ContractProperty.Name)) Then
           Return False
         End If
       End If
