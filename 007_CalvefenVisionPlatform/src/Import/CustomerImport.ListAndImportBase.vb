@@ -52,14 +52,22 @@ Namespace Import
             ' The leading dot anchors the match to the customer part, so ".45" never matches
             ' "3.145". The database query runs only when validateDatabase is set and no imported
             ' link was found.
-            Return HeadOfficeList.Any(Function(o) o.EndsWith($".{CustomerId}")) _
+            Dim linked As Boolean
+            SyncLock _lockObject
+                linked = HeadOfficeList.Any(Function(o) o.EndsWith($".{CustomerId}"))
+            End SyncLock
+            Return linked _
                 OrElse (validateDatabase AndAlso ScalarCommand.RecordExists("SELECT NULL FROM [dr].[Customer] WHERE CustomerId = @CustomerId AND HeadOfficeId IS NOT NULL", "@CustomerId", CustomerId))
         End Function
 
         Friend Function IsHeadOfficeAccount(ByVal CustomerId As Integer, ByVal validateDatabase As Boolean) As Boolean
             ' The trailing dot anchors the match to the head office part, so "12." never matches
             ' "112.5".
-            Return HeadOfficeList.Any(Function(o) o.StartsWith($"{CustomerId}.")) _
+            Dim linked As Boolean
+            SyncLock _lockObject
+                linked = HeadOfficeList.Any(Function(o) o.StartsWith($"{CustomerId}."))
+            End SyncLock
+            Return linked _
                 OrElse (validateDatabase AndAlso ScalarCommand.RecordExists("SELECT NULL FROM [dr].[Customer] WHERE HeadOfficeId = @CustomerId", "@CustomerId", CustomerId))
         End Function
 
