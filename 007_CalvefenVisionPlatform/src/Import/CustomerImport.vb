@@ -1793,7 +1793,7 @@ Namespace Import
 
         Private ReadOnly Property TaxCodeDetails As TaxCodeDetailInfo Implements ICustomerRules.TaxCodeDetails
             Get
-                Return DetailInfoCache.GetCache().GetObject(Of TaxCodeDetailInfo)(0)
+                Return DetailInfoCache.GetCache().GetObject(Of TaxCodeDetailInfo)(Me.TaxCode)
             End Get
         End Property
 
