@@ -375,7 +375,7 @@ Public Class FixedAssetDepreciationBookImport
                 'Not adjusting the days as setting % asset_service / 100 will result in in setting of 365 to 
                 'a straight line % of 33%
                 target.LoadProperty(_DepreciationDaysProperty,
-                                    Convert.ToInt32((100 / target.DepreciationPercentage) * 365))
+                                    Convert.ToInt32(New Decimal(100).SafeDivide(target.DepreciationPercentage, Decimal.Zero) * 365))
 
             Case Enumerations.DepreciationMethodType.DoubleDecliningBalance
                 ' Double declining doubles the term. Example: 40% gives (100 / 40) * 365 * 2 =
@@ -491,10 +491,10 @@ Public Class FixedAssetDepreciationBookImport
         If target.RuleState <> ValidationRuleState.NoState Then Return True
 
         If e.PropertyName.Equals(_DepreciationMethodProperty.Name) Then
-            If Not target.DepreciationBookDetails.IsValid Then
+            If Not target.DepreciationMethodDetails.IsValid Then
                 e.Description = "Depreciation method does not exist"
                 Return False
-            ElseIf Not target.DepreciationBookDetails.Active Then
+            ElseIf Not target.DepreciationMethodDetails.Active Then
                 e.Description = "Depreciation method must be active"
                 Return False
             End If
