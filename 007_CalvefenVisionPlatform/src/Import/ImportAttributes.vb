@@ -68,6 +68,7 @@ Namespace Import
 
     <AttributeUsage(AttributeTargets.Property, AllowMultiple:=False)>
     Public Class ImportDisplayOnlyAttribute
+        Inherits System.Attribute
 
     End Class
 
