@@ -22,7 +22,7 @@ Namespace Import
         Private Shared ReadOnly _FileColumnProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(GetType(ImportColumnMapping), New PropertyInfo(Of String)("FileColumn"))
         Private Shared ReadOnly _IsNullableProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(GetType(ImportColumnMapping), New PropertyInfo(Of Boolean)("IsNullable"))
 
-        Private Shared newLineRegExPattern As Regex = New Regex(".[\n]")
+        Private Shared newLineRegExPattern As Regex = New Regex("\r?\n")
 
 #End Region
 
@@ -259,7 +259,7 @@ Namespace Import
                     Case GetType(Date)
                         ' String.Format here uses the current culture, so the month abbreviation
                         ' follows it.
-                        sval = String.Format("'{0:dd MMM yyyy}'", DirectCast(value, Date))
+                        sval = String.Format("'{0:dd MMM yyyy HH:mm:ss}'", DirectCast(value, Date))
                     Case GetType(DateTime)
                         sval = String.Format("'{0:dd MMM yyyy HH:mm:ss}'", DirectCast(value, DateTime))
                     Case GetType(Boolean)
