@@ -136,27 +136,25 @@ Namespace Import
 
         Private Shared Function CheckValidFilename(target As ImportWizardTemplate, e As Csla.Validation.RuleArgs) As Boolean
 
-            ' The directory must already exist. This check sits outside the Try, so only the file
-            ' name step below turns exceptions into a rule message.
-            If Not System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(target.FileName)) Then
-                e.Description = "This directory does not exist"
-                Return False
-            Else
-
-                Try
-                    ' A path ending in a separator, such as "C:\Imports\", has no file name and
-                    ' fails here.
-                    If String.IsNullOrEmpty(System.IO.Path.GetFileName(target.FileName)) Then
-                        e.Description = "File name is not valid"
-                        Return False
-                    End If
-                Catch ex As System.Exception
-                    e.Description = "File name is not valid : " + ex.Message
+            ' The directory must already exist. Exceptions from the path checks are turned into a
+            ' rule message.
+            Try
+                If Not System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(target.FileName)) Then
+                    e.Description = "This directory does not exist"
                     Return False
-                End Try
-                Return True
+                End If
 
-            End If
+                ' A path ending in a separator, such as "C:\Imports\", has no file name and
+                ' fails here.
+                If String.IsNullOrEmpty(System.IO.Path.GetFileName(target.FileName)) Then
+                    e.Description = "File name is not valid"
+                    Return False
+                End If
+            Catch ex As System.Exception
+                e.Description = "File name is not valid : " + ex.Message
+                Return False
+            End Try
+            Return True
 
         End Function
 
