@@ -108,7 +108,7 @@ Namespace Import
         Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
 
             If Not IsNew Then
-                If propertyName.Equals(_JobProperty.Name) OrElse propertyName.Equals(_ContractProperty) Then
+                If propertyName.Equals(_JobProperty.Name) OrElse propertyName.Equals(_ContractProperty.Name) Then
                     Return False
                 End If
             End If
