@@ -1229,6 +1229,7 @@ Public Class JobImport
                             LoadProperty(_MaterialMarkUpProperty, .GetDecimal("MaterialMarkUp"))
                             LoadProperty(_PurchaseMarkUpProperty, .GetDecimal("PurchaseMarkUp"))
                             LoadProperty(_SubContractMarkUpProperty, .GetDecimal("SubContractMarkUp"))
+                            LoadProperty(_EquipmentMarkUpProperty, .GetDecimal("EquipmentMarkUp"))
                             LoadProperty(_ContractValueProperty, .GetDecimal("ContractValue"))
                             LoadProperty(_RetentionPolicyCodeProperty, .GetInteger("RetentionPolicyId"))
                             LoadProperty(_CeilingProperty, .GetDecimal("Ceiling"))
