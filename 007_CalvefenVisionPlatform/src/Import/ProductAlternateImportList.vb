@@ -80,6 +80,8 @@ Namespace Import
                                                                        productLookup.TryGetValue(productCodeValue, product)
                                                                        Dim alternate As ProductLookupInfo = Nothing
                                                                        alternateLookup.TryGetValue(alternateProductValue, alternate)
+                                                                       If product Is Nothing OrElse alternate Is Nothing Then Return
+                                                                       AddDuplicate(product.Id, alternate.Id)
                                                                        ' Not criteria.UpdateOnly is passed as the third
                                                                        ' argument.
                                                                        Dim importData As ProductAlternateImport = ProductAlternateImport.GetAlternate(product.Id, alternate.Id, Not criteria.UpdateOnly)
