@@ -79,6 +79,7 @@ Namespace Import
                                                                        productLookup.TryGetValue(productCodeValue, product)
                                                                        Dim associate As ProductLookupInfo = Nothing
                                                                        associateLookup.TryGetValue(associateProductValue, associate)
+                                                                       If product Is Nothing OrElse associate Is Nothing Then Return
                                                                        ' Not criteria.UpdateOnly is passed as the third
                                                                        ' argument.
                                                                        Dim importData As ProductAssociateImport = ProductAssociateImport.GetAssociate(product.Id, associate.Id, Not criteria.UpdateOnly)
