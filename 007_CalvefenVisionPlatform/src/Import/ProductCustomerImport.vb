@@ -188,7 +188,7 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
         ''' </summary>
         Protected Overrides Sub OnPropertyChanged(propertyName As String)
             Dim list As ProductCustomerImportList = TryCast(Parent, ProductCustomerImportList)
-            If (propertyName.Equals(_CustomerCodeProperty.Name)) Then
+            If (list IsNot Nothing AndAlso propertyName.Equals(_CustomerCodeProperty.Name)) Then
                 ' Rows with the same product may have matched this row's old customer or may match
                 ' the new one. ToList takes the matches before any CheckRules call runs.
                 list.Where(Function(obj) obj.ProductCode = ProductCode).ToList.ForEach(Sub(s)
@@ -199,10 +199,18 @@ RegisterProperty(Of Boolean)(Function(c) c.AllowNew)
 
             ' This is the reverse case: rows with the same customer are rechecked, again through
             ' the customer property, because that is where the duplicate rule sits.
-            If (propertyName.Equals(_ProductCodeProperty.Name)) Then
+            If (list IsNot Nothing AndAlso propertyName.Equals(_ProductCodeProperty.Name)) Then
                 list.Where(Function(obj) obj.CustomerCode = CustomerCode).ToList.ForEach(Sub(s)
                                                                                              s.CheckRules(_CustomerCodeProperty)
                                                                                          End Sub)
+
+            End If
+            ' Rows with the same product and customer may have matched this row's old unit or may
+            ' match the new one.
+            If (list IsNot Nothing AndAlso propertyName.Equals(_UnitOfMeasureCodeProperty.Name)) Then
+                list.Where(Function(obj) obj.ProductCode = ProductCode AndAlso obj.CustomerCode = CustomerCode).ToList.ForEach(Sub(s)
+                                                                                                                                     s.CheckRules(_CustomerCodeProperty)
+                                                                                                                                 End Sub)
 
             End If
             MyBase.OnPropertyChanged(propertyName)
