@@ -837,6 +837,7 @@ Namespace Import
             ' Gift cards must be non-diminishing. The dependency below reruns this rule when
             ' DiminishingStock changes.
             ValidationRules.AddRule(Of ProductImport)(AddressOf GiftCardMustBeNonDiminishing, _IsGiftCardProperty, 1)
+            ValidationRules.AddRule(Of ProductImport)(AddressOf GiftCardSettingsValid, _IsGiftCardProperty, 1)
 
             ' One registration per transaction-type flag. The rule reads whichever flag
             ' e.PropertyName names.
