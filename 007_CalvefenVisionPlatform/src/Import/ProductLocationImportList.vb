@@ -100,6 +100,7 @@ Namespace Import
                          ' Only add record to save list
                          ' if it has passed logic above. 
                          Me.AddAsync(result)
+                         AddDuplicate(prod.Id, location.Id)
 
                          For Each ImportItem In criteria.Mappings.SelectedMappings
 
