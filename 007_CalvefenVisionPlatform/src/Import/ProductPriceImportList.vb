@@ -92,6 +92,7 @@ Namespace Import
                                                                                                                                                        Dim AddInvalidValue As New System.Action(Of String, String)(AddressOf ProductPriceScale.InvalidValues.Add)
                                                                                                                                                        'UPDATE PRODUCT WITH COLUMN VALUES IN FILE
                                                                                                                                                        Me.AddAsync(ProductPriceScale)
+                                                                                                                                                       AddDuplicate(ProductValue.Id, priceScaleValue.Id)
                                                                                                                                                        For Each column In criteria.Mappings.SelectedMappings
                                                                                                                                                          ' The key columns were already used to find the row,
                                                                                                                                                          ' so they are not written back as values.
