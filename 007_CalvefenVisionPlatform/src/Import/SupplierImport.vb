@@ -1394,8 +1394,8 @@ Public Class SupplierImport
 
     Private ReadOnly Property TaxCodeDetails As TaxCodeDetailInfo Implements ISupplierRules.TaxCodeDetails
         Get
-            ' This always looks up cache key 0, whatever TaxCode holds.
-            Return DetailInfoCache.GetCache().GetObject(Of TaxCodeDetailInfo)(0)
+            ' This looks up the cache entry keyed by TaxCode.
+            Return DetailInfoCache.GetCache().GetObject(Of TaxCodeDetailInfo)(TaxCode)
         End Get
     End Property
 
