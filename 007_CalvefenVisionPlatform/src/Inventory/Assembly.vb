@@ -479,7 +479,7 @@ vernoChange:
                 target.Components.ToList.ForEach(Sub(s As AssemblyComponent)
                                                      s.Quantity = (s.Quantity * target.BatchQuantity)
                                                  End Sub)
-            ElseIf target.BatchQuantity <> 1 Then
+            ElseIf target.ReadProperty(_BatchQuantityProperty) <> 1 Then
                 target.Components.ToList.ForEach(Sub(s As AssemblyComponent)
                                                      s.Quantity = DecimalExtensions.SafeDivide(s.Quantity, target.ReadProperty(_BatchQuantityProperty))
                                                  End Sub)
