@@ -259,8 +259,8 @@ Namespace Inventory
             If propertyName.Equals(_WastagePercentageProperty.Name) Then
                 Return (Quantity >= 0)
             ElseIf propertyName.Equals(_SetupAndTeardownCostProperty.Name) Then
-                ' Setup and teardown cost is never writable through this override.
-                Return False
+                ' Setup and teardown cost is only writable on labour and overhead lines.
+                Return (ItemType = ComponentItemType.LabourItem OrElse ItemType = ComponentItemType.OverheadCost) AndAlso MyBase.CanWriteProperty(propertyName)
             Else
                 Return MyBase.CanWriteProperty(propertyName)
             End If
@@ -335,7 +335,7 @@ Namespace Inventory
         Private Shared Function ZeroSetupTearDownCost(target As AssemblyComponent, e As RuleArgs) As Boolean
             If target.ItemType <> ComponentItemType.LabourItem AndAlso target.ItemType <> ComponentItemType.OverheadCost AndAlso target.SetupAndTeardownCost <> 0 Then
                 ' The setup cost is only kept for labour and overhead lines. It is cleared with
-                ' property checks bypassed because CanWriteProperty never allows it.
+                ' property checks bypassed because CanWriteProperty does not allow it on other lines.
                 Using target.BypassPropertyChecks
                     target.LoadProperty(_SetupAndTeardownCostProperty, 0D)
                 End Using
