@@ -59,12 +59,12 @@ Public Class AssemblyReplaceWizardLine
         End Get
     End Property
 
-    Private Shared ReadOnly _QuantityProperty As PropertyInfo(Of System.Boolean) = RegisterProperty(Of System.Boolean)(Function(c) c.Quantity)
-    Public Property Quantity() As System.Boolean
+    Private Shared ReadOnly _QuantityProperty As PropertyInfo(Of System.Decimal) = RegisterProperty(Of System.Decimal)(Function(c) c.Quantity)
+    Public Property Quantity() As System.Decimal
         Get
             Return GetProperty(_QuantityProperty)
         End Get
-        Set(ByVal Value As System.Boolean)
+        Set(ByVal Value As System.Decimal)
             SetProperty(_QuantityProperty, Value)
         End Set
     End Property
