@@ -166,10 +166,10 @@ Namespace Inventory.Enquiry
 #Region " Protected Methods "
 
         ''' <summary>
-        ''' Reloads by ProductId, whereas the lazy Components getter loads by AssemblyDetails.Id.
+        ''' Reloads by AssemblyDetails.Id, the same key the lazy Components getter uses.
         ''' </summary>
         Friend Sub RefreshSubAssemblyComponents()
-            LoadProperty(_ComponentsProperty, AssemblyComponentInfoList.GetList(ProductId))
+            LoadProperty(_ComponentsProperty, AssemblyComponentInfoList.GetList(Me.AssemblyDetails.Id))
         End Sub
 
 
