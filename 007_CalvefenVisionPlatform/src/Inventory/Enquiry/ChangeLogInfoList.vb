@@ -13,6 +13,8 @@ Namespace Inventory.Enquiry
         ''' </summary>
         Private Shared _StructuredProductProperty As Boolean = False
 
+        Private Shared ReadOnly _GetListLock As New Object()
+
 #End Region
 
 #Region " Properties "
@@ -50,8 +52,10 @@ Namespace Inventory.Enquiry
         ''' loads.
         ''' </summary>
         Public Shared Shadows Function GetList(ByVal Id As Integer, ByVal StructuredProduct As Boolean) As Enquiry.ChangeLogInfoList
-            _StructuredProductProperty = StructuredProduct
-            Return Common.Enquiry.ChangeLogInfoList(Of ChangeLogInfoList).GetList(Id)
+            SyncLock _GetListLock
+                _StructuredProductProperty = StructuredProduct
+                Return Common.Enquiry.ChangeLogInfoList(Of ChangeLogInfoList).GetList(Id)
+            End SyncLock
         End Function
 
 #End Region
