@@ -217,6 +217,8 @@ Namespace Inventory.Enquiry
                                 Throw New DoesNotExistException(GetType(FinancialInfo))
                             End If
 
+                            LoadProperty(_StructuredProductProperty, criteria.StructuredProduct)
+
                             ' The id column name follows the procedure chosen above.
                             If criteria.StructuredProduct Then
                                 LoadProperty(_IdProperty, .GetInteger("StructuredProductId"))
