@@ -51,7 +51,7 @@ Namespace Inventory.Enquiry
             _LotNumber = edr.GetString("LotNumber")
 
             _UseByDate = edr.GetDateTime("UseByDate")
-            _UseByDate = If(_UseByDate = Nothing, Nothing, _UseByDate)
+            _UseByDate = If(_UseByDate.Value = Date.MinValue, Nothing, _UseByDate)
 
             _Quantity = edr.GetDecimal("Quantity")
             _UnitCost = edr.GetDecimal("UnitCost")
