@@ -948,16 +948,16 @@ Namespace Inventory.Enquiry
         End Sub
 
         ''' <summary>
-        ''' Loads a purchase return line. Quantity, cost, total and tax are negated as outgoing
-        ''' stock, and no margin figures are computed.
+        ''' Loads a purchase return line. Quantity, cost, total, discount and tax are negated as
+        ''' outgoing stock, and no margin figures are computed.
         ''' </summary>
         Private Sub FetchPurchaseReturn(edr As ExtendedSafeDataReader)
             LoadProperty(_IdProperty, edr.GetInteger("PurchaseReturnLineId"))
 
             LoadProperty(_AccountTypeNameProperty, edr.GetString("PurchaseLineType"))
 
-            ' A purchase return sends stock back out, so quantity, cost, total and tax are negated
-            ' here. A purchase delivery keeps the stored signs.
+            ' A purchase return sends stock back out, so quantity, cost, total, discount and tax are
+            ' negated here. A purchase delivery keeps the stored signs.
             LoadProperty(_QuantityProperty, edr.GetDecimal("QuantityReturn") * -1)
             LoadProperty(_BaseQuantityProperty, Math.Round(Quantity * edr.GetDecimal("UnitOfMeasureFactor"), 4, MidpointRounding.AwayFromZero))
             LoadProperty(_UnitPriceExclusiveProperty, edr.GetDecimal("UnitCost"))
@@ -967,7 +967,7 @@ Namespace Inventory.Enquiry
             LoadProperty(_DescriptionProperty, edr.GetString("Description"))
             LoadProperty(_TaxCodeProperty, edr.GetInteger("TaxCodeId"))
             LoadProperty(_DiscountPercentageProperty, edr.GetDecimal("DiscountPercentage"))
-            LoadProperty(_DiscountAmountProperty, edr.GetDecimal("Discount") * 1)
+            LoadProperty(_DiscountAmountProperty, edr.GetDecimal("Discount") * -1)
             LoadProperty(_UnitPriceInclusiveProperty, edr.GetDecimal("UnitCostIncl"))
             LoadProperty(_AnalysisCodeProperty, edr.GetInteger("AnalysisCodeId"))
             LoadProperty(_ProjectProperty, edr.GetInteger("ProjectId"))
