@@ -36,6 +36,7 @@ Namespace Inventory.Enquiry
 #Region " Data Access & Factory Hooks "
 
         Private Sub Child_Fetch(ByVal productId As Integer)
+            _Id = productId
             ' Product details are fetched by their own call before this connection is opened.
             _ProductDetails = ProductDetailInfo.GetObject(productId)
 
