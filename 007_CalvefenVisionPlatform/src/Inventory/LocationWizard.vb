@@ -164,8 +164,8 @@ Public Class LocationWizard
             End If
         Next
 
-        ' At least one valid ticked line must exist before this is called. With an empty builder,
-        ' Remove gets index -1 and throws.
+        ' When no valid ticked line exists the builder is empty and there is nothing to merge.
+        If strBuilderProducts.Length = 0 Then Return
         strProducts = strBuilderProducts.Remove(strBuilderProducts.Length - 1, 1).ToString
 
         ' The MassUpdate connection type is used for the bulk merge rather than the Platform type
