@@ -371,6 +371,7 @@ Namespace Inventory.MassUpdate
 
             Dim sql As String
             Dim desc As String
+            Dim groupId As Object = target.Group
             ' Any value other than the Location name, including a product group value, takes the
             ' product-group branch.
             If _propertynewValue = InventoryPostByMethod.Location.ToString Then
@@ -392,8 +393,9 @@ Namespace Inventory.MassUpdate
                           "InventoryAccountId")
             Else
                 desc = "Product Groups"
-                ' Uses the item's current Group, so only that group's four posting accounts are
-                ' checked.
+                ' Uses the new group when the group itself is changing, otherwise the item's
+                ' current Group, so only that group's four posting accounts are checked.
+                If _propertyToChange.Equals("ProductGroupId") Then groupId = _propertynewValue
                 sql = String.Format("SELECT TOP 1 'a' 
                        FROM {0}
                       WHERE {1} = 1
@@ -404,7 +406,7 @@ Namespace Inventory.MassUpdate
                              OR {7} IS NULL)",
                           "[ic].[ProductGroup]",
                           "IsActive",
-                          "ProductGroupId", target.Group,
+                          "ProductGroupId", "@ProductGroupId",
                           "SalesAccountId",
                           "PurchasesAccountId",
                           "ClosingInventoryAccountId",
@@ -416,7 +418,7 @@ Namespace Inventory.MassUpdate
             e.Severity = Csla.Validation.RuleSeverity.Warning
             e.Description = String.Format("Mandatory postings accounts for one or more active {0} are missing.", desc)
 
-            Dim retVal As Boolean = Not ScalarCommand.RecordExists(sql)
+            Dim retVal As Boolean = Not ScalarCommand.RecordExists(sql, "@ProductGroupId", groupId)
 
             If Not retVal Then
                 target.Include = False
