@@ -370,7 +370,7 @@ Namespace Inventory
                     ' example, passing 1 March returns rows with LastModifiedOn from 1 March
                     ' onward. Without a date, no filter is added.
                     If criteria.Value.HasValue Then
-                        cmd.CommandText &= String.Format(" WHERE {0} >= @LastRetrievalDate",
+                        cmd.CommandText &= String.Format(" WHERE P.{0} >= @LastRetrievalDate",
                                                                  "LastModifiedOn")
                         cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
                     End If
