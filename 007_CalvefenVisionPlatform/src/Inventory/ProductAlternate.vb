@@ -124,6 +124,8 @@ Namespace Inventory
                 Return False
             End If
 
+            If parent.RootParent Is Nothing Then Return True
+
             'Check database as well..
             Dim parameters As New Dictionary(Of String, Object)
             parameters.Add("@AlternateProductId", target.Product)
