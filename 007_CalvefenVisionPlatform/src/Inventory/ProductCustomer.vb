@@ -132,6 +132,8 @@ Public Class ProductCustomer
                 Return False
             End If
 
+            If .RootParent Is Nothing Then Return True
+
             ' Stored rows for the product are checked too, leaving out the row with this record's
             ' id so a saved record being edited is not counted against itself.
             oParams = New Generic.Dictionary(Of String, Object)
