@@ -774,7 +774,7 @@ Namespace Inventory
         WHERE {4} = @ProductId
         AND {5} <= @TransactionDate
         AND {6} >= @TransactionDate
-        AND {7} <= @TrueValue", "[cr].[SpecialPriceDetail]", "[cr].[SpecialPrice]",
+        AND {7} = @TrueValue", "[cr].[SpecialPriceDetail]", "[cr].[SpecialPrice]",
                                                    "SpecialPriceId", "SpecialPriceId",
                                                    "ProductId", "StartDate",
                                                    "EndDate", "IsActive"), arguments)
@@ -808,9 +808,9 @@ ORDER BY {4}, {5}",
 
             ' With no picture stored, Nothing is returned.
             If pictureData IsNot Nothing Then
-                Using memoryStream = New System.IO.MemoryStream(pictureData)
-                    Return Drawing.Image.FromStream(memoryStream)
-                End Using
+                ' The stream must stay open for the lifetime of the returned image.
+                Dim memoryStream = New System.IO.MemoryStream(pictureData)
+                Return Drawing.Image.FromStream(memoryStream)
             End If
 
             Return Nothing
@@ -1517,7 +1517,9 @@ ORDER BY {4}, {5}",
                            (obj.AccountType = Core.Enumerations.SalesLineType.SP AndAlso obj.Account2 = productDetailInfo.Id))).ToList() ' If the sub product is directly referenced
 
             'Stock allocated always WIP so sum of the quantity to deliver.
-            Dim stockAllocated = linesStockAllocated.Sum(Function(obj) Math.Round((If(obj.QuantityDeliver > obj.QuantityAllocated, obj.QuantityDeliver, obj.QuantityDeliver - obj.QuantityAllocated) +
+            ' A line whose allocation covers its delivery adds nothing: GetStockOnHand has already
+            ' taken allocated stock off.
+            Dim stockAllocated = linesStockAllocated.Sum(Function(obj) Math.Round((If(obj.QuantityDeliver > obj.QuantityAllocated, obj.QuantityDeliver, 0D) +
                                                                                    obj.QuantityReturn) * obj.UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero))
 
 
