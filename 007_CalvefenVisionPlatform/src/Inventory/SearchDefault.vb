@@ -74,7 +74,7 @@ Namespace Inventory
 #Region " Authorization Rules "
 
         Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
-            If propertyName.Equals(_TypeProperty) Then
+            If propertyName.Equals(_TypeProperty.Name) Then
                 Return False
             End If
             Return MyBase.CanWriteProperty(propertyName)
