@@ -363,8 +363,11 @@ Partial Public Class StandardCostWizard
     Private Sub ImportTransactionLines(transactionLines As DataTable) Implements ITransaction.ImportTransactionLines
         Dim raiseEvts As Boolean = Products.RaiseListChangedEvents
         Products.RaiseListChangedEvents = False
-        Dim ErrorColumn As New DataColumn("Error", GetType(String))
-        transactionLines.Columns.Add(ErrorColumn)
+        Dim ErrorColumn As DataColumn = transactionLines.Columns("Error")
+        If ErrorColumn Is Nothing Then
+            ErrorColumn = New DataColumn("Error", GetType(String))
+            transactionLines.Columns.Add(ErrorColumn)
+        End If
         Dim TransactionIndex As Integer = 0
         Try
             Using dr As ExtendedSafeDataReader = New ExtendedSafeDataReader(transactionLines.CreateDataReader)
