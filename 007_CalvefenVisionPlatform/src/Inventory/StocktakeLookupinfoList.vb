@@ -200,6 +200,7 @@ Namespace Inventory
                                            "LocationId",
                                            "LocationId",
                                            "Description")
+          cmd.CommandText += String.Format(" WHERE ST.{0} >= @LastRetrievalDate", "LastModifiedOn")
           cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
           Using dr As New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
             While dr.Read()
