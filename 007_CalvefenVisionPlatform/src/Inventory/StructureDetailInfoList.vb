@@ -38,6 +38,10 @@ Public NotInheritable Class StructureDetailInfoList
                 With command
                     .CommandType = System.Data.CommandType.Text
                     .CommandText = String.Format("SELECT * FROM {0}", "[ic].[Structure]")
+                    If ProductId <> 0 Then
+                        .CommandText &= String.Format(" WHERE {0} IN (SELECT {0} FROM {1} WHERE {2} = @ProductId)", "StructureId", "[ic].[ProductStructuredStockStructure]", "ProductId")
+                        .Parameters.AddWithValue("@ProductId", ProductId)
+                    End If
 
                     ' Each row becomes one StructureDetailInfo; an empty table yields an empty,
                     ' still read-only list.
