@@ -1215,7 +1215,7 @@ Namespace Inventory
             End Using
 
             ' Reads with NOLOCK. Any posted sales order line with a positive allocated quantity
-            ' for this Id blocks negative stock.
+            ' for a product generated from this Id blocks negative stock.
             If target.AllowNegativeStock AndAlso
                 ScalarCommand.RecordExists(String.Format("SELECT NULL
 																									FROM {0} SOL WITH (NOLOCK) 
@@ -1227,7 +1227,7 @@ Namespace Inventory
                                                         "SalesOrderId",
                                                         "IsPosted",
                                                         "ProductId",
-                                                        "@ProductId",
+                                                        "ANY (SELECT ProductId FROM [ic].[Product] WHERE StructuredProductId = @ProductId)",
                                                         "QuantityAllocated"),
                                            "@ProductId", target.Id) Then
                 e.Description = "This product has been allocated/reserved so it cannot allow negative stock."
@@ -1264,6 +1264,7 @@ Namespace Inventory
         End Function
 
         Private Shared Function SerialOrLotTracked(target As StructuredProduct, e As RuleArgs) As Boolean
+            If target.RuleState <> ValidationRuleState.None Then Return True
 
             ' Set boolean values
             If e.PropertyName.Equals(_IsSerialTrackedProperty.Name) Then
@@ -1529,8 +1530,8 @@ Namespace Inventory
 
             ' Runs the tracking rules against the loaded values, so broken rules involving units
             ' and tracking show as soon as the record is opened.
-            ValidationRules.CheckRules(_IsLotTrackedProperty)
-            ValidationRules.CheckRules(_IsSerialTrackedProperty)
+            CheckRules(ValidationRuleState.OnFetch, _IsLotTrackedProperty)
+            CheckRules(ValidationRuleState.OnFetch, _IsSerialTrackedProperty)
         End Sub
 
 
