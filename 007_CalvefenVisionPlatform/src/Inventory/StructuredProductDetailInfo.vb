@@ -236,6 +236,7 @@ Namespace Inventory
                                 LoadProperty(_RemarksProperty, .GetString("Remarks"))
                                 LoadProperty(_ExtendedDescriptionProperty, .GetString("ExtendedDescription"))
                                 LoadProperty(_ProductStructureIdProperty, .GetInteger("ProductStructureId"))
+                                LoadProperty(_IsDiminishingStockProperty, .GetBoolean("IsDiminishingStock"))
                             End If
                         End With
                     End Using
