@@ -326,7 +326,7 @@ Namespace Inventory
 
             If e.PropertyName.Equals(_LocationIdProperty.Name) Then
                 Dim structuredProductLocationList = TryCast(target.Parent, StructuredProductLocationList)
-                Dim postingMethod As InventoryPostByMethod? = structuredProductLocationList?.RootParent.PostingMethod
+                Dim postingMethod As InventoryPostByMethod? = structuredProductLocationList?.RootParent?.PostingMethod
 
                 ' The posting method is Nothing when the row has no parent list, and then the
                 ' posting account check is skipped.
