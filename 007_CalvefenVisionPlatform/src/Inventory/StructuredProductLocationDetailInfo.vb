@@ -266,7 +266,7 @@ Public NotInheritable Class StructuredProductLocationDetailInfo
       LoadProperty(_AllowSalesProperty, .GetBoolean("AllowSales"))
       LoadProperty(_AllowPurchasesProperty, .GetBoolean("AllowPurchases"))
       LoadProperty(_AllowJobsProperty, .GetBoolean("AllowJobs"))
-      LoadProperty(_AllowServiceProperty, .GetBoolean("AllowSales"))
+      LoadProperty(_AllowServiceProperty, .GetBoolean("AllowService"))
       LoadProperty(_AllowInventoryProperty, .GetBoolean("AllowInventory"))
       ' DaysToDeliver feeds LeadTime, so the lead time is in days.
       LoadProperty(_LeadTime, .GetDecimal("DaysToDeliver"))
