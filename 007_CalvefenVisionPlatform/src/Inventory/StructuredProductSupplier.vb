@@ -116,7 +116,7 @@ Namespace Inventory
             ValidationRules.AddRule(Of StructuredProductSupplier)(AddressOf UniqueSupplier, _SupplierIdProperty, 3)
             ' Both priority rules run on every priority change. RenumberSupplierPriority always
             ' returns True, so any broken rule about priority comes from UniqueSupplierPriority.
-            ValidationRules.AddRule(Of StructuredProductSupplier)(AddressOf UniqueSupplierPriority, _SupplierPriorityProperty)
+            ValidationRules.AddRule(Of StructuredProductSupplier)(AddressOf UniqueSupplierPriority, _SupplierPriorityProperty, 1)
             ValidationRules.AddRule(Of StructuredProductSupplier)(AddressOf RenumberSupplierPriority, _SupplierPriorityProperty)
 
         End Sub
