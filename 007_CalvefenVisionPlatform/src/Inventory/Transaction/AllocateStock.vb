@@ -117,35 +117,36 @@ Namespace Inventory.Transaction
             ' Events stay off while lines are refreshed or removed, and are turned back on once
             ' the reader loop has finished.
             LineList.RaiseListChangedEvents = False
+            Try
+                'Fire our stored proc now rather than doing it in the DB
+                'for each line - do this once and then for each line
+                'deal with the quantites returned in the dataset 
+                Using cm As ConnectionManager(Of SqlConnection) = Data.ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                    Using cmd As SqlCommand = cm.Connection.CreateCommand
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandText = "[ic].[refreshAllocatedStockLines]"
+                        ' Only lines the user changed are sent, each Id once, so only those are
+                        ' refreshed from the database.
+                        cmd.Parameters.AddTableParameter("@SalesOrderLines", (From p In LineList Where p.IsDirty Select p.Id).Distinct.ToList)
 
-            'Fire our stored proc now rather than doing it in the DB
-            'for each line - do this once and then for each line
-            'deal with the quantites returned in the dataset 
-            Using cm As ConnectionManager(Of SqlConnection) = Data.ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd As SqlCommand = cm.Connection.CreateCommand
-                    cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandText = "[ic].[refreshAllocatedStockLines]"
-                    ' Only lines the user changed are sent, each Id once, so only those are
-                    ' refreshed from the database.
-                    cmd.Parameters.AddTableParameter("@SalesOrderLines", (From p In LineList Where p.IsDirty Select p.Id).Distinct.ToList)
-
-                    Using ecd As New ExtendedSafeDataReader(cmd.ExecuteReader)
-                        Do While ecd.Read
-                            'get our line and pass the values to it
-                            Dim line As AllocateStockLine = (From obj As AllocateStockLine In LineList Where obj.Id = ecd.GetInt32("SalesOrderLineId")).First
-                            ' A line with nothing left outstanding is dropped from the list, so it
-                            ' is neither validated nor saved.
-                            If ecd.GetDecimal("QuantityOutstanding") = 0 Then
-                                LineList.Remove(line)
-                            Else
-                                line.RefreshQuantities(ecd.GetDecimal("QuantityOutstanding"), ecd.GetDecimal("QuantityOrdered"), ecd.GetDecimal("QuantityAllocated"))
-                            End If
-                        Loop
+                        Using ecd As New ExtendedSafeDataReader(cmd.ExecuteReader)
+                            Do While ecd.Read
+                                'get our line and pass the values to it
+                                Dim line As AllocateStockLine = (From obj As AllocateStockLine In LineList Where obj.Id = ecd.GetInt32("SalesOrderLineId")).First
+                                ' A line with nothing left outstanding is dropped from the list, so it
+                                ' is neither validated nor saved.
+                                If ecd.GetDecimal("QuantityOutstanding") = 0 Then
+                                    LineList.Remove(line)
+                                Else
+                                    line.RefreshQuantities(ecd.GetDecimal("QuantityOutstanding"), ecd.GetDecimal("QuantityOrdered"), ecd.GetDecimal("QuantityAllocated"))
+                                End If
+                            Loop
+                        End Using
                     End Using
                 End Using
-            End Using
-
-            LineList.RaiseListChangedEvents = True
+            Finally
+                LineList.RaiseListChangedEvents = True
+            End Try
             ' Validation runs after the refresh, so the rules judge allocations against the
             ' quantities just read from the database.
             If Not IsValid Then
@@ -407,7 +408,7 @@ Namespace Inventory.Transaction
             End If
             ' A customer Id of 0 is stored as "-2", as is an empty product list on the next line.
             LoadProperty(_CustomerIdProperty, If(criteria.CustomerId = 0, "-2", criteria.CustomerId.ToString))
-            LoadProperty(_ProductIdProperty, If(criteria.ProductIds.Count = 0, "-2", criteria.ProductIds.ToString))
+            LoadProperty(_ProductIdProperty, If(criteria.ProductIds.Count = 0, "-2", String.Join(",", criteria.ProductIds)))
             LoadProperty(_ShowUnAllocatedProperty, criteria.ShowUnallocated)
 
             ' Loaded values bypass the rules, so all rules are checked once here.
