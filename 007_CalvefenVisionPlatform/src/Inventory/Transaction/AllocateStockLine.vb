@@ -382,7 +382,7 @@ Namespace Inventory.Transaction
                     With command
                         .Parameters.AddWithValue("@SalesOrderLineId", Me.Id)
                         .Parameters.AddWithValue("@QuantityAllocate", Me.QuantityAllocate)
-                        .Parameters.AddWithValue("@ReserveDate", Me.ReserveDate)
+                        .Parameters.AddWithValue("@ReserveDate", If(Me.ReserveDate.HasValue, CObj(Me.ReserveDate.Value), DBNull.Value))
                         .Parameters.AddWithValue("@LastModifiedBy", Principal.CurrentPrincipal.UserName)
                         .Parameters.AddWithValue("@ApplicationKey", "<APPLICATION_KEY>")
                         .ExecuteNonQuery()
