@@ -32,10 +32,10 @@ Namespace Inventory.Transaction
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand
 
                     cmd.CommandType = CommandType.Text
-                    ' Both bounds use the same parameter, so only rows whose TransactionDate
-                    ' equals dateFrom exactly, time included, are returned. For example, a
-                    ' dateFrom at midnight matches only rows stamped at midnight.
-                    cmd.CommandText = String.Format("SELECT DISTINCT {0} FROM {1} where {2} >= @DateFrom AND {2} <= @DateFrom", "BatchNo", "[trn].[PostIC]", "TransactionDate")
+                    ' Only a lower bound is applied, so all rows whose TransactionDate is on
+                    ' or after dateFrom are returned. For example, a dateFrom at midnight
+                    ' matches every row from that date on, whatever its time.
+                    cmd.CommandText = String.Format("SELECT DISTINCT {0} FROM {1} where {2} >= @DateFrom", "BatchNo", "[trn].[PostIC]", "TransactionDate")
                     cmd.Parameters.AddWithValue("@DateFrom", dateFrom)
 
 
