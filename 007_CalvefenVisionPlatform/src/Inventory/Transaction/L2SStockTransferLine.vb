@@ -262,7 +262,8 @@ Namespace Inventory.Transaction
                                                                                                target.RootParent.Defaults.IC.SalesPricePrecision, target.RootParent.Defaults.DR.AlwaysUseSpecialPrices, 1D, 0)
 
 
-                target.Charge = (If(priceInfo.ExclusiveUnitPrice = 0, target.Charge.SafeDivide(target.UnitOfMeasureFactor), priceInfo.ExclusiveUnitPrice) * target.UnitOfMeasureFactor)
+                If priceInfo.ExclusiveUnitPrice = 0 Then Return True
+                target.Charge = priceInfo.ExclusiveUnitPrice * target.UnitOfMeasureFactor
                 target.Charge -= target.Charge * (priceInfo.DiscountPercentage / 100)
                 target.Charge *= target.Quantity
             End If
