@@ -126,14 +126,14 @@ Namespace Inventory.Transaction
                 ' Quantity.
                 If Not target.SetupAndTeardownUnitCost.HasValue Then
                     target.SetupAndTeardownCost = target.AssemblyDetails.SetupAndTeardownCostTotal
-                    target.SetupAndTeardownUnitCost = target.SetupAndTeardownCost / target.Quantity
+                    target.SetupAndTeardownUnitCost = target.AssemblyDetails.SetupAndTeardownCostTotal.SafeDivide(target.Quantity)
                 Else
                     ' For a line not taken from an order that already has a total, the total is
                     ' kept and the unit cost is re-derived. For example, 10 over Quantity 4 gives
                     ' 2.5. Otherwise the unit cost is fixed and the total scales, e.g. 2.5 times 5
                     ' gives 12.5.
                     If target.SourceOrderLineId = 0 AndAlso target.SetupAndTeardownCost.HasValue Then
-                        target.SetupAndTeardownUnitCost = target.SetupAndTeardownCost / target.Quantity
+                        target.SetupAndTeardownUnitCost = target.SetupAndTeardownCost.Value.SafeDivide(target.Quantity)
                     Else
                         target.SetupAndTeardownCost = target.SetupAndTeardownUnitCost * target.Quantity
                     End If
@@ -177,7 +177,7 @@ Namespace Inventory.Transaction
                         Component.ProductDetails.IsDiminishingStock AndAlso Not Component.ProductDetails.AllowNegativeStock AndAlso Component.ProductDetails.GetStockOnHand(SourceLocationDetails.Id) < GetStockUsedForLocation(SourceLocationDetails.Id, Component.ProductDetails.Id) Then
 
                         If Component.CanManufactureOnTheFly Then
-                            If CanManufactureAssembly(Component.GetQuantityIncludingWastage(QuantityToManufacture * Component.BaseQuantity), AssemblyDetailInfo.GetObjectByProduct(Component.Id), e) Then
+                            If CanManufactureAssembly(Component.GetQuantityIncludingWastage(QuantityToManufacture * Component.BaseQuantity), AssemblyDetailInfo.GetObjectByProduct(Component.ProductDetails.Id), e) Then
                                 Continue For
                             Else
                                 Return False
