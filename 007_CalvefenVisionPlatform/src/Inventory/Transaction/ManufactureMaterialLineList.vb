@@ -53,9 +53,10 @@ Namespace Inventory.Transaction
             Try
                 RaiseListChangedEvents = False
                 For Each line As ManufactureMaterialNode In value
-                    ' Each node goes in at the same index, so the nodes end up in reverse order:
-                    ' A, B, C inserted at 2 end as C, B, A.
+                    ' Each node goes in after the one before it, so the nodes keep their order:
+                    ' A, B, C inserted at 2 end as A, B, C at 2, 3, 4.
                     Me.Insert(index, ManufactureMaterialLine.NewObject(line, RootParent.TransactionType))
+                    index += 1
                 Next
 
             Finally
