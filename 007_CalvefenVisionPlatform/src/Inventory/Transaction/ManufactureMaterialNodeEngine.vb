@@ -127,7 +127,7 @@ Namespace Inventory.Transaction
         End If
       Next
 
-      Return ConfigureNodes(New List(Of ManufactureMaterialNode), nodes, -1, returnMode)
+      Return nodes
 
     End Function
 
