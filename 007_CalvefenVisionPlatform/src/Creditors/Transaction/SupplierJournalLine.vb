@@ -593,7 +593,7 @@ Namespace Creditors.Transaction
             End If
 
             ' Only in the default rule state is the supplier's analysis code copied
-            ' to line level. This state also resets the rate to the buy rate and fixes it. When
+            ' to line level. This state also resets the rate to the buy rate, fixed only for base currency. When
             ' the currency is invalid, the rate falls back to 1 so the base amounts can still be
             ' divided.
             If target.RuleState = ValidationRuleState.PropertyHasChanged Then
@@ -608,7 +608,7 @@ Namespace Creditors.Transaction
                 'per line default
                 If target.CurrencyDetails.IsValid Then
                     target.LoadProperty(Of Decimal)(_ExchangeRateProperty, target.CurrencyDetails.BuyRate)
-                    target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, True)
+                    target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, False)
                     If target.CurrencyDetails.IsBaseCurrency Then
                         target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, True)
                     End If
