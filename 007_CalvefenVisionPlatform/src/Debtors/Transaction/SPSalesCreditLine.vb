@@ -338,14 +338,14 @@ Namespace Debtors.Transaction
 
             If TypeOf source Is IProductDetail Then
                 ' For a product that belongs to a structured product, Account becomes the
-                ' structured product and Account2 the source product. Otherwise the source account
-                ' is used directly.
+                ' structured product and Account2 the source product. Otherwise only the source
+                ' product is loaded, into Account2.
                 Dim tStructuredProduct As Integer = DirectCast(source, IProductDetail).ProductDetails.StructuredProduct
                 If tStructuredProduct > 0 Then
                     LoadProperty(_AccountProperty, tStructuredProduct)
                     LoadProperty(_Account2Property, source.Account)
                 Else
-                    LoadProperty(_AccountProperty, source.Account)
+                    LoadProperty(_Account2Property, source.Account)
                 End If
                 LoadProperty(_DescriptionProperty, source.Description)
                 LoadProperty(_LocationProperty, source.Location)

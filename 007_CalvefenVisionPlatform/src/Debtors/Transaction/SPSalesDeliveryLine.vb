@@ -270,7 +270,7 @@ Namespace Debtors.Transaction
                     LoadProperty(_AccountProperty, StructuredProduct)
                     LoadProperty(_Account2Property, source.Account)
                 Else
-                    LoadProperty(_AccountProperty, source.Account)
+                    LoadProperty(_Account2Property, source.Account)
                 End If
 
                 LoadProperty(_DescriptionProperty, source.Description)

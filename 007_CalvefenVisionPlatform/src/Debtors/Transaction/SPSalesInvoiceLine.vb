@@ -531,8 +531,8 @@ Namespace Debtors.Transaction
                     Me.LoadProperty(_AccountProperty, strPrdID)
                     Me.LoadProperty(_Account2Property, source.Account)
                 Else
-                    ' Account2 stays unloaded when the source product has no structured product.
-                    Me.LoadProperty(_AccountProperty, source.Account)
+                    ' Only Account2 is loaded when the source product has no structured product.
+                    Me.LoadProperty(_Account2Property, source.Account)
                 End If
 
                 Me.LoadProperty(_DescriptionProperty, source.Description)

@@ -402,8 +402,8 @@ Namespace Debtors.Transaction
                 Dim StructuredProduct As Integer = DirectCast(source, IProductDetail).ProductDetails.StructuredProduct
 
                 ' When the source product belongs to a structured product, that structured product
-                ' becomes Account and the source product becomes Account2. Otherwise the source
-                ' account is used as given.
+                ' becomes Account and the source product becomes Account2. Otherwise only the source
+                ' product is loaded, into Account2.
                 If StructuredProduct > 0 Then
                     ' Set the Structured Product as the Account
                     ' Set the template as the account 2
@@ -411,7 +411,7 @@ Namespace Debtors.Transaction
                     LoadProperty(_Account2Property, source.Account)
 
                 Else
-                    LoadProperty(_AccountProperty, source.Account)
+                    LoadProperty(_Account2Property, source.Account)
                 End If
 
                 LoadProperty(_DescriptionProperty, source.Description)
