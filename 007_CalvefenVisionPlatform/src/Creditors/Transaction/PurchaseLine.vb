@@ -2986,9 +2986,10 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
             target.LoadProperty(_UnitCostExclusiveProperty, target.CostExclusive.SafeDivide(target.Quantity))
           End If
           ' The inclusive total is rebuilt from the exclusive total plus its tax at the supplier
-          ' currency's decimals. The unit inclusive cost follows from that total.
+          ' currency's decimals. The unit inclusive cost follows from that total, or with a zero
+          ' quantity from the unit exclusive cost plus its tax.
           target.LoadProperty(_CostInclusiveProperty, target.CostExclusive + CalculateExclusiveTax(target.CostExclusive, target.TaxCode, target.SupplierDetails.Group.Currency.Decimals).TotalTax)
-          target.LoadProperty(_UnitCostInclusiveProperty, target.CostInclusive.SafeDivide(target.Quantity))
+          target.LoadProperty(_UnitCostInclusiveProperty, If(target.Quantity = 0, target.UnitCostExclusive + CalculateExclusiveTax(target.UnitCostExclusive, target.TaxCode, 28).TotalTax, target.CostInclusive.SafeDivide(target.Quantity)))
           RefreshLineRules(target)
 
         ElseIf e.PropertyName = _CostInclusiveProperty.Name Then
