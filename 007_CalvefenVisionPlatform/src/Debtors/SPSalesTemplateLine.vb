@@ -185,7 +185,7 @@ Namespace Debtors
           ' same factor, so the current charge stays as it is.
           target.UnitChargeExclusive = If(objPrice.ExclusiveUnitPrice = 0, target.UnitChargeExclusive / target.UnitOfMeasureFactor, objPrice.ExclusiveUnitPrice) * target.UnitOfMeasureFactor
         Else
-          target.UnitChargeInclusive = If(objPrice.ExclusiveUnitPrice = 0, target.UnitChargeInclusive / target.UnitOfMeasureFactor, objPrice.InclusiveUnitPrice) * target.UnitOfMeasureFactor
+          target.UnitChargeInclusive = If(objPrice.InclusiveUnitPrice = 0, target.UnitChargeInclusive / target.UnitOfMeasureFactor, objPrice.InclusiveUnitPrice) * target.UnitOfMeasureFactor
         End If
 
         ' The discount is always replaced by the engine's value, even when the price was kept.
