@@ -123,6 +123,7 @@ Namespace Debtors.Enquiry
 
     End Class
 
+    <Serializable()> _
     Public Class ProductInfoList
         Inherits CalvefenReadOnlyListBase(Of ProductInfoList, ProductInfo)
 
