@@ -73,6 +73,7 @@ Namespace Debtors.MassUpdate
             Me.Add(PropertyDetail.GetObject("VoluntaryMaximumThreshold", "Voluntary Withholding Maximum Threshold", "Calvefen.Vision.WinUI.Controls.MathCalcEdit"))
 
             ' Locked again so callers cannot add or remove fields once the list is built.
+            Me.RaiseListChangedEvents = True
             Me.IsReadOnly = True
 
         End Sub
