@@ -34,6 +34,7 @@ Namespace JobCosting.MassUpdate
             Me.Add(Platform.Core.MassUpdate.FilterDetail.GetObject("Tax Codes", "Calvefen.Vision.WinUI.Reporting.Controls.TaxCodeCheckedComboBoxEdit", "TaxCodesFilter"))
             Me.Add(Platform.Core.MassUpdate.FilterDetail.GetObject("Project", "Calvefen.Vision.WinUI.Reporting.Controls.ProjectCheckedComboBoxEdit", "ProjectFilter"))
             Me.Add(Platform.Core.MassUpdate.FilterDetail.GetObject("Customer", "Calvefen.Vision.WinUI.Reporting.Controls.CustomerCheckedComboBoxEdit", "CustomerFilter"))
+            Me.RaiseListChangedEvents = True
             Me.IsReadOnly = True
 
         End Sub

@@ -41,6 +41,7 @@ Namespace JobCosting.MassUpdate
             Me.Add(Platform.Core.MassUpdate.PropertyDetail.GetObject("EquipmentMarkUp", "Equipment Markup", "Calvefen.Vision.WinUI.Controls.MathCalcEdit"))
 
             Me.Add(Platform.Core.MassUpdate.PropertyDetail.GetObject("IsActive", "Active", "DevExpress.XtraEditors.CheckEdit"))
+            Me.RaiseListChangedEvents = True
             Me.IsReadOnly = True
 
         End Sub
