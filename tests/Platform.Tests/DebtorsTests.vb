@@ -24,7 +24,7 @@ Public Class DebtorsTests
 
         wizard.PropertyToChange = "InterestRate"
         Assert.Equal(0, wizard.ValueToChange)
-        Assert.Equal("The Interest Rate field is required.", Broken(wizard, "ValueToChange"))
+        Assert.Null(Broken(wizard, "ValueToChange"))
         wizard.ValueToChange = 100.5D
         Assert.Equal("The field Interest Rate must be between 0 and 100.", Broken(wizard, "ValueToChange"))
         wizard.ValueToChange = 100D
