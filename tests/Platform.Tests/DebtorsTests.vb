@@ -43,6 +43,16 @@ Public Class DebtorsTests
         Assert.Equal("At least 1 item must be selected.", Broken(wizard, "TaxStatusFilter"))
     End Sub
 
+    <Fact>
+    Public Sub CustomerMassUpdateMovesFromTheTextFieldToCreditLimit()
+        Dim wizard = CustomerMassUpdateWizard.GetObject()
+        wizard.PropertyToChange = "PromptPaymentText"
+        wizard.ValueToChange = "Net 30"
+        wizard.PropertyToChange = "CreditLimit"
+        Assert.Equal(0, wizard.ValueToChange)
+        Assert.Null(Broken(wizard, "ValueToChange"))
+    End Sub
+
     ' One lead or opportunity history row, its columns named as in [crm].[SaleExpanded].
     Private Shared Function SaleRow() As ExtendedSafeDataReader
         Dim table As New DataTable
