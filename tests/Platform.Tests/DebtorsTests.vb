@@ -53,6 +53,13 @@ Public Class DebtorsTests
         Assert.Null(Broken(wizard, "ValueToChange"))
     End Sub
 
+    <Fact>
+    Public Sub SpecialPriceImportLayoutTakesACurrencyCodeAndAValue()
+        Dim layout = Calvefen.Vision.Platform.Debtors.SpecialPrice.NewObject().ImportLinesLayout()
+        layout.Rows.Add("Account", "C001", "Product", "", "P001", "NZD", 1D, 9.5D)
+        Assert.Equal(9.5D, layout.Rows(0)("Value"))
+    End Sub
+
     ' One lead or opportunity history row, its columns named as in [crm].[SaleExpanded].
     Private Shared Function SaleRow() As ExtendedSafeDataReader
         Dim table As New DataTable
