@@ -37,7 +37,7 @@ Public Class SupplierGroupInfoList
 
                 ' No date loads every group. A date loads only groups changed on or after it.
                 If criteria.Value.HasValue Then
-                    cmd.CommandText &= String.Format(" WHERE {0} >= @LastRetrievalDate", "LastModifiedOn")
+                    cmd.CommandText &= String.Format(" WHERE S.{0} >= @LastRetrievalDate", "LastModifiedOn")
                     cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
                 End If
 

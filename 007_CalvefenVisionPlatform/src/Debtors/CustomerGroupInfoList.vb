@@ -53,7 +53,7 @@ Public Class CustomerGroupInfoList
                 ' Delta load. The >= means a row modified exactly at the last retrieval time is
                 ' fetched again rather than missed.
                 If criteria.Value.HasValue Then
-                    Command.CommandText &= String.Format(" WHERE {0} >= @LastRetrievalDate", "LastModifiedOn")
+                    Command.CommandText &= String.Format(" WHERE S.{0} >= @LastRetrievalDate", "LastModifiedOn")
                     Command.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
                 End If
                 Using dr As New ExtendedSafeDataReader(Command.ExecuteReader)

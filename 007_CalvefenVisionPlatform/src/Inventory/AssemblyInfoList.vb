@@ -61,7 +61,7 @@ Namespace Inventory
                         ' Appending WHERE is only valid because the base text has none. Rows
                         ' modified at or after the given date are returned, for incremental
                         ' refreshes.
-                        cmd.CommandText &= String.Format(" WHERE {0} >= @LastRetrievalDate", "LastModifiedOn")
+                        cmd.CommandText &= String.Format(" WHERE A.{0} >= @LastRetrievalDate", "LastModifiedOn")
                         cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
                     End If
 
