@@ -120,14 +120,14 @@ Public Class ProductAssociate
 
     Private Shared Function CheckDuplicates(ByVal target As ProductAssociate, ByVal e As RuleArgs) As Boolean
         If target.Parent Is Nothing Then Return True
-        ' Past the Nothing check, the parent is expected to be a ProductAssociateList with a
-        ' Product root, because RootParent.Id is read below.
+        ' Past the Nothing check, the parent is expected to be a ProductAssociateList.
         Dim associates As ProductAssociateList = DirectCast(target.Parent, Calvefen.Vision.Platform.Inventory.ProductAssociateList)
         ' The in-memory check catches unsaved duplicates. The item is excluded by its own Id.
         If associates.Any(Function(pl) pl.Product = target.Product AndAlso pl.Id <> target.Id) Then
             e.Description = "Duplicate associate product is not allowed"
             Return False
         End If
+        If associates.RootParent Is Nothing Then Return True
         ' The database check catches stored links for the same base product that are not in this
         ' list. The row with this item's own id is excluded.
         Dim parameters As New Dictionary(Of String, Object)

@@ -121,9 +121,10 @@ Public Class ProductBarcode
             Return False
         End If
 
+        If List.RootParent Is Nothing Then Return True
+
         Dim Params As New Dictionary(Of String, Object)
         Params.Add("@Barcode", target.Barcode)
-        ' Throws if the list is not attached to a Product, because RootParent is then Nothing.
         Params.Add("@ProductId", CType(target.Parent, ProductBarcodeList).RootParent.Id)
 
 
