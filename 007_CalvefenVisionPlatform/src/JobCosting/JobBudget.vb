@@ -284,12 +284,14 @@ Namespace JobCosting
             ' at the conclusion of the process
             Me.Lines.RaiseListChangedEvents = False
 
-            ' add an error column to record lines in error
-            Dim col As New DataColumn("Error", GetType(String))
-            ' The table must not already have an "Error" column, or Add throws before any line is
-            ' imported. Because the column is added after validation, a table that fails
+            ' add an error column to record lines in error, or reuse the one a table of failed
+            ' rows already has. Because the column is added after validation, a table that fails
             ' validation comes back unchanged.
-            lines.Columns.Add(col)
+            Dim col As DataColumn = lines.Columns("Error")
+            If col Is Nothing Then
+                col = New DataColumn("Error", GetType(String))
+                lines.Columns.Add(col)
+            End If
 
             ' Only failed rows advance the index, because removing a successful row shifts the
             ' next one down into the same position. For example, with rows A, B and C, where A
