@@ -11,4 +11,20 @@ Public Class InventoryTests
         Assert.Equal(2, {key, New ProductLocationLineKey(5, 2, 1, 40), New ProductLocationLineKey(5, 3, 1, 40)}.Distinct().Count())
     End Sub
 
+    <Fact>
+    Public Sub AssemblyReplaceLineKeepsADecimalQuantity()
+        Dim line = Csla.DataPortal.FetchChild(Of AssemblyReplaceWizardLine)(JobCostingTests.Row(
+            "AssemblyComponentId Code Description AssemblyCode SortCodeCode SortCodeDescription GroupCode GroupDescription ComponentItemTypeId Quantity",
+            "AssemblyComponentId", 3, "Quantity", 2.5D))
+        Assert.Equal(2.5D, line.Quantity)
+    End Sub
+
+    <Fact>
+    Public Sub LotRowWithoutUseByDateHasNoUseByDate()
+        Dim lot = Csla.DataPortal.FetchChild(Of Enquiry.LotNumbersInfo)(JobCostingTests.Row(
+            "LotNumber UseByDate Quantity UnitCost TransactionDate TransactionType ProductCode ProductDescription LocationCode LocationDescription " &
+            "CustomerCode CustomerName SupplierCode SupplierName", "LotNumber", "L7"))
+        Assert.Null(lot.UseByDate)
+    End Sub
+
 End Class
