@@ -313,9 +313,10 @@ Namespace Inventory.Transaction
                                                   Math.Abs(target.Quantity) * target.UnitOfMeasureFactor, 0,
                                                  target.RootParent.Defaults.IC.SalesPricePrecision,
                                                  target.RootParent.Defaults.DR.AlwaysUseSpecialPrices, 1, 0)
-          ' A zero price keeps the current Charge as the per-unit figure. Otherwise the price is
-          ' per base unit and is scaled up by the unit-of-measure factor.
-          target.Charge = If(.ExclusiveUnitPrice = 0, target.Charge.SafeDivide(target.UnitOfMeasureFactor), .ExclusiveUnitPrice) * target.UnitOfMeasureFactor
+          ' A zero price leaves the charge as it is. Otherwise the price is per base unit and is
+          ' scaled up by the unit-of-measure factor.
+          If .ExclusiveUnitPrice = 0 Then Return True
+          target.Charge = .ExclusiveUnitPrice * target.UnitOfMeasureFactor
           ' For example, a price of 10, factor 6 and 5% discount gives 57; a quantity of 2 then
           ' gives a charge of 114.
           target.Charge -= target.Charge * (.DiscountPercentage / 100)
