@@ -43,10 +43,9 @@ Namespace Inventory
         End Property
 
         ''' <summary>
-        ''' The property registered under Price stores the tax-exclusive amount. Price itself
-        ''' returns either amount according to TaxInclusive.
+        ''' Stores the tax-exclusive amount. Price returns either amount according to TaxInclusive.
         ''' </summary>
-        Private Shared ReadOnly _ExclusiveChargeProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.Price)
+        Private Shared ReadOnly _ExclusiveChargeProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(c) c.ExclusiveCharge)
         Public ReadOnly Property Price() As Decimal
             Get
                 ' TaxInclusive comes from the caller's argument, not from the row.
