@@ -404,7 +404,7 @@ Namespace Inventory
         e.Description = String.Format("{0} Location must be active", strPrefix)
         Return False
       ElseIf e.PropertyName.Equals(_LocationIdProperty.Name) AndAlso
-         TryCast(target.Parent, ProductLocationList)?.RootParent.PostingMethod = Enumerations.InventoryPostByMethod.Location Then
+         TryCast(target.Parent, ProductLocationList)?.RootParent?.PostingMethod = Enumerations.InventoryPostByMethod.Location Then
         ' The description is set first and is only shown when ArePostingAccountsValid returns
         ' False.
         e.Description = "Posting accounts are invalid"
