@@ -53,8 +53,9 @@ Namespace Common.Transaction
             Try
                 Me.RaiseListChangedEvents = False
                 For Each itm In value
-                    ' Each item goes in at the same index, so the last node ends up first.
+                    ' Each item goes in after the one before it, so the nodes keep their order.
                     Insert(index, ManufactureMaterialLine.NewObject(itm, parent))
+                    index += 1
                 Next
             Finally
                 Me.RaiseListChangedEvents = oldRaiseListEventsSetting
@@ -141,9 +142,9 @@ Namespace Common.Transaction
                 Me.RaiseListChangedEvents = False
                 Me.RemoveAt(idx)
 
-                ' The assembly line is removed and its components go in at its old index. Each one
-                ' is inserted at that same index, so they end up in reverse order of the list
-                ' returned. A non-assembly line, or one not in this list, is left unchanged.
+                ' The assembly line is removed and its components go in at its old index, in the
+                ' order of the list returned. A non-assembly line, or one not in this list, is left
+                ' unchanged.
                 InsertRange(idx, ManufactureMaterialNodeEngine.ExplodeNode(line.NodeKey, line.AssemblyId, line.Quantity, line.TransactionLineId, line.Location, line.AssemblyComponentId, ToLowest, returnMode), DirectCast(line, ITrackingTransactionLine).TransactionType)
 
             Finally
