@@ -349,6 +349,7 @@ Public NotInheritable Class RetentionPolicyInfoList
                                                     "[jc].[RetentionPolicy]")
 
                     If criteria.Value.HasValue Then
+                        cmd.CommandText &= String.Format(" WHERE {0} >= @LastRetrievalDate", "LastModifiedOn")
                         cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
                     End If
 
