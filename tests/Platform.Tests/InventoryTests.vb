@@ -1,3 +1,4 @@
+Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.Inventory.Transaction
 
 Public Class InventoryTests
@@ -25,6 +26,12 @@ Public Class InventoryTests
             "LotNumber UseByDate Quantity UnitCost TransactionDate TransactionType ProductCode ProductDescription LocationCode LocationDescription " &
             "CustomerCode CustomerName SupplierCode SupplierName", "LotNumber", "L7"))
         Assert.Null(lot.UseByDate)
+    End Sub
+
+    <Fact>
+    Public Sub AllocateStockFiltersOnTheProductIdsGiven()
+        Dim allocate = AllocateStock.GetObject(0, New List(Of Integer) From {5, 7}, DateChoice.Custom, #1/1/2024#, #1/31/2024#, False)
+        Assert.Equal("5,7", allocate.ProductId)
     End Sub
 
 End Class
