@@ -1,4 +1,7 @@
+Imports System.Data
+Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
+Imports Calvefen.Vision.Platform.Inventory
 Imports Calvefen.Vision.Platform.Inventory.Transaction
 
 Public Class InventoryTests
@@ -32,6 +35,26 @@ Public Class InventoryTests
     Public Sub AllocateStockFiltersOnTheProductIdsGiven()
         Dim allocate = AllocateStock.GetObject(0, New List(Of Integer) From {5, 7}, DateChoice.Custom, #1/1/2024#, #1/31/2024#, False)
         Assert.Equal("5,7", allocate.ProductId)
+    End Sub
+
+    <Fact>
+    Public Sub SupplierTakingAnotherRowsPriorityShiftsThatRowAndStaysValid()
+        Dim table As New DataTable
+        For Each name In {"StructuredProductSupplierId", "SupplierId", "Code", "Notes", "IsBackToBackSupplier", "SupplierPriority"}
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add(1, 10, "", "", False, 1)
+        table.Rows.Add(2, 11, "", "", False, 2)
+        Dim suppliers = Csla.DataPortal.CreateChild(Of StructuredProductSupplierList)()
+        Using reader As New ExtendedSafeDataReader(table.CreateDataReader())
+            While reader.Read()
+                suppliers.Add(Csla.DataPortal.FetchChild(Of StructuredProductSupplier)(reader))
+            End While
+        End Using
+
+        suppliers(1).SupplierPriority = 1
+        Assert.Equal({2, 1}, suppliers.Select(Function(s) s.SupplierPriority))
+        Assert.True(suppliers(1).IsValid)
     End Sub
 
 End Class
