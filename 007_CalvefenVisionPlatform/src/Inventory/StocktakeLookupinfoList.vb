@@ -161,7 +161,7 @@ Namespace Inventory
           ' With a date, only stocktakes modified on or after it are returned; the comparison is
           ' inclusive. Without one, no filter is added.
           If criteria.Value.HasValue Then
-            cmd.CommandText += String.Format(" WHERE {0} >= @LastRetrievalDate", "LastModifiedOn")
+            cmd.CommandText += String.Format(" WHERE ST.{0} >= @LastRetrievalDate", "LastModifiedOn")
             cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
           End If
           Using dr As New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
