@@ -193,7 +193,11 @@ Partial Public Class SupplierImportList
         ' The leading dot makes the match exact. "12.45" marks supplier 45 as a branch, but
         ' "12.145" does not. The database is only queried when validateDatabase is set and no link
         ' was found in memory.
-        Return HeadOfficeList.Any(Function(o) o.EndsWith(String.Format(".{0}", SupplierId))) OrElse
+        Dim linked As Boolean
+        SyncLock _lockObject
+            linked = HeadOfficeList.Any(Function(o) o.EndsWith(String.Format(".{0}", SupplierId)))
+        End SyncLock
+        Return linked OrElse
             (validateDatabase AndAlso ScalarCommand.RecordExists("SELECT NULL FROM [cr].[Supplier] WHERE SupplierId = @SupplierId AND HeadOfficeId IS NOT NULL", "@SupplierId", SupplierId))
     End Function
 
@@ -207,7 +211,11 @@ Partial Public Class SupplierImportList
                                         ByVal validateDatabase As Boolean) As Boolean
         ' The trailing dot makes the match exact. "12.45" marks supplier 12 as a head office, but
         ' "112.45" does not. The database check finds any supplier whose HeadOfficeId is this id.
-        Return HeadOfficeList.Any(Function(o) o.StartsWith(String.Format("{0}.", SupplierId))) OrElse
+        Dim linked As Boolean
+        SyncLock _lockObject
+            linked = HeadOfficeList.Any(Function(o) o.StartsWith(String.Format("{0}.", SupplierId)))
+        End SyncLock
+        Return linked OrElse
             (validateDatabase AndAlso ScalarCommand.RecordExists("SELECT NULL FROM [cr].[Supplier] WHERE HeadOfficeId = @SupplierId", "@SupplierId", SupplierId))
     End Function
 
