@@ -80,6 +80,7 @@ Namespace Import
                                                                        Dim associate As ProductLookupInfo = Nothing
                                                                        associateLookup.TryGetValue(associateProductValue, associate)
                                                                        If product Is Nothing OrElse associate Is Nothing Then Return
+                                                                       AddDuplicate(product.Id, associate.Id)
                                                                        ' Not criteria.UpdateOnly is passed as the third
                                                                        ' argument.
                                                                        Dim importData As ProductAssociateImport = ProductAssociateImport.GetAssociate(product.Id, associate.Id, Not criteria.UpdateOnly)
