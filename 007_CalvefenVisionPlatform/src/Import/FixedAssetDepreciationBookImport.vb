@@ -381,7 +381,7 @@ Public Class FixedAssetDepreciationBookImport
                 ' Double declining doubles the term. Example: 40% gives (100 / 40) * 365 * 2 =
                 ' 1825 days, the same term as 20% straight line.
                 target.LoadProperty(_DepreciationDaysProperty,
-                                    Convert.ToInt32((100 / target.DepreciationPercentage) * 365 * 2))
+                                    Convert.ToInt32(New Decimal(100).SafeDivide(target.DepreciationPercentage, Decimal.Zero) * 365 * 2))
         End Select
 
 
