@@ -120,11 +120,11 @@ Public Class ServiceItemContractImport
 
 #Region "Override Methods"
     ''' <summary>
-    ''' Existing records may not have their service item reassigned.
+    ''' Existing records may not have their service item or contract reassigned.
     ''' </summary>
     Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
         If Not IsNew Then
-            If propertyName.Equals(_ServiceItemProperty.Name) OrElse propertyName.Equals(_ContractProperty) Then
+            If propertyName.Equals(_ServiceItemProperty.Name) OrElse propertyName.Equals(_ContractProperty.Name) Then
                 Return False
             End If
         End If
