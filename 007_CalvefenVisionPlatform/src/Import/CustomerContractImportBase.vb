@@ -26,10 +26,13 @@ Namespace Import
     Public ReadOnly Property Code() As String
       Get
         ' Code is the Id as text, so every row built by DataPortal_Create has a code of "0", which
-        ' is the only code RecordIsNotFound accepts for new rows.
+        ' is the only code RecordIsNotFound accepts for new rows. A fetched code that is not a
+        ' number is kept as it is.
+        If _FetchCode IsNot Nothing Then Return _FetchCode
         Return $"{GetProperty(_IdProperty)}"
       End Get
     End Property
+    Private _FetchCode As String
 
     Private Shared ReadOnly _CustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Customer)
     <RequiredForNew(), IgnoreForUpdate(), ImportProperty("@CustomerId", "Calvefen.Vision.WinUI.Controls.RepositoryItemCustomerLookUpEdit", Nothing, ImportPropertyAttribute.PropertyParentType.Primary)> _
@@ -267,11 +270,16 @@ Namespace Import
               Return
 
             Else
-              ' A non-zero code with no matching row is kept as the Id and marked new, so
-              ' RecordIsNotFound reports that the code does not exist.
+              ' A non-zero code with no matching row is kept (as the Id if it is a number) and
+              ' marked new, so RecordIsNotFound reports that the code does not exist.
               If Not result Then
                 DataPortal_Create()
-                LoadProperty(_IdProperty, criteria.Value)
+                Dim fetchId As Integer
+                If Integer.TryParse(criteria.Value, fetchId) Then
+                  LoadProperty(_IdProperty, fetchId)
+                Else
+                  _FetchCode = criteria.Value
+                End If
                 MarkNew()
                 CheckRules()
                 Return

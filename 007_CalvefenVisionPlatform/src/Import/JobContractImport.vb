@@ -25,7 +25,8 @@ Namespace Import
 
         ''' <summary>
         ''' Code is read-only and built from Id, e.g. Id 42 gives "42". A record from
-        ''' DataPortal_Create has Id 0 and so Code "0", which RecordIsNotFound relies on.
+        ''' DataPortal_Create has Id 0 and so Code "0", which RecordIsNotFound relies on. A fetched
+        ''' code that is not a number is kept as it is.
         ''' </summary>
         <ImportProperty("@Code")>
         <IgnoreForUpdate()>
@@ -34,9 +35,11 @@ Namespace Import
         <Validation.StringLength(25)>
         Public Overloads ReadOnly Property Code As String
             Get
+                If _FetchCode IsNot Nothing Then Return _FetchCode
                 Return String.Format("{0}", GetProperty(_IdProperty))
             End Get
         End Property
+        Private _FetchCode As String
 
 
         Private Shared ReadOnly _JobProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Job)
@@ -317,7 +320,12 @@ Namespace Import
                                 CheckRules()
                             Else
                                 DataPortal_Create()
-                                LoadProperty(_IdProperty, criteria.Value)
+                                Dim fetchId As Integer
+                                If Integer.TryParse(criteria.Value, fetchId) Then
+                                    LoadProperty(_IdProperty, fetchId)
+                                Else
+                                    _FetchCode = criteria.Value
+                                End If
                                 MarkNew()
                                 CheckRules()
                             End If
