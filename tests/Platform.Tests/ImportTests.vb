@@ -17,4 +17,19 @@ Public Class ImportTests
         Assert.False(list.ParentProjectValid(3))
     End Sub
 
+    Private Class Row
+        Public Property Note As String
+        Public Property Taken As Date
+    End Class
+
+    <Fact>
+    Public Sub ImportedValuesKeepTheCharacterBeforeALineFeedAndTheTimeOfDay()
+        Dim note = PropertyColumnMapping.NewMapping(GetType(Row).GetProperty("Note"))
+        Dim convert = GetType(ImportColumnMapping).GetMethod("ConvertValue", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Assert.Equal("ab" & Environment.NewLine & "cd", convert.Invoke(note, New Object() {GetType(String), "ab" & vbLf & "cd"}))
+
+        Dim taken = PropertyColumnMapping.NewMapping(GetType(Row).GetProperty("Taken"))
+        Assert.EndsWith(" 10:30:00'", taken.GetFormattedValue(New Row With {.Taken = #3/1/2024 10:30:00 AM#}))
+    End Sub
+
 End Class
