@@ -481,7 +481,7 @@ Namespace Creditors.Transaction
             ' date are frozen once any offset is marked for processing. Under ByOffset, Debit and
             ' Credit are derived from the offsets. The rate can only be edited for a valid foreign
             ' currency.
-            If TypeOf Me.Parent Is SupplierJournal AndAlso DirectCast(Me.Parent, SupplierJournal).IsProcessed Then
+            If Me.IsProcessed Then
                 Return False
             ElseIf propertyName.Equals(_SupplierProperty.Name) AndAlso Me.OffsetLines.OffsetsMarkedForProcess Then
                 Return False

@@ -494,7 +494,7 @@ Namespace Debtors.Transaction
             ' date are frozen once any offset is marked for processing. Under ByOffset, Debit and
             ' Credit are derived from the offsets. The rate can only be edited for a valid foreign
             ' currency.
-            If TypeOf Me.Parent Is CustomerJournal AndAlso DirectCast(Me.Parent, CustomerJournal).IsProcessed Then
+            If Me.IsProcessed Then
                 Return False
             ElseIf propertyName.Equals(_CustomerProperty.Name) AndAlso Me.OffsetLines.OffsetsMarkedForProcess Then
                 Return False

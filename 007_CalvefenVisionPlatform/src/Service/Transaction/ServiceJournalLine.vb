@@ -375,10 +375,8 @@ Namespace Service.Transaction
         Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
             ' A processed ServiceJournal parent makes every property read-only, ahead of the other
             ' checks.
-            If TypeOf Parent Is ServiceJournal Then
-                If CType(Parent, ServiceJournal).IsProcessed Then
-                    Return False
-                End If
+            If IsProcessed Then
+                Return False
             End If
 
             ' Once any offset is marked for process, the request and date can no longer change. A
