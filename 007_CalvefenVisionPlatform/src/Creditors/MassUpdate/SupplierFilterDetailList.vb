@@ -36,6 +36,7 @@ Namespace Creditors.MassUpdate
       Me.Add(FilterDetail.GetObject("Analysis Codes", "Calvefen.Vision.WinUI.Reporting.Controls.SupplierAnalysisCodeCheckedComboBoxEdit", "AnalysisCodesFilter"))
       Me.Add(FilterDetail.GetObject("Tax Status", "Calvefen.Vision.WinUI.Reporting.Controls.EnumerationCheckedComboBoxEdit", "TaxStatusFilter", New SupplierTaxStatus()))
 
+      Me.RaiseListChangedEvents = True
       Me.IsReadOnly = True
 
     End Sub

@@ -51,6 +51,7 @@ Public Class AccountFilterDetailList
         Me.Add(FilterDetail.GetObject("Sort Codes", "Calvefen.Vision.WinUI.Reporting.Controls.AccountSortCodeCheckedComboBoxEdit", "SortCodeFilter"))
         Me.Add(FilterDetail.GetObject("Tax Codes", "Calvefen.Vision.WinUI.Reporting.Controls.TaxCodeCheckedComboBoxEdit", "TaxCodeFilter"))
         Me.Add(FilterDetail.GetObject("Account Types", "Calvefen.Vision.WinUI.Reporting.Controls.AccountTypeCheckedComboBoxEdit", "AccountTypeFilter"))
+        RaiseListChangedEvents = True
         IsReadOnly = True
     End Sub
 

@@ -37,6 +37,7 @@ Namespace Inventory.MassUpdate
             Dim costingMethod As InventoryCostingMethod
             Me.Add(FilterDetail.GetObject("Costing Methods", "Calvefen.Vision.WinUI.Reporting.Controls.EnumerationCheckedComboBoxEdit", "CostingMethodsFilter", costingMethod))
 
+            Me.RaiseListChangedEvents = True
             Me.IsReadOnly = True
 
         End Sub

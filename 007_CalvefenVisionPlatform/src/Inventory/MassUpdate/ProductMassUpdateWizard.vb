@@ -532,6 +532,7 @@ Namespace Inventory.MassUpdate
             ' type is carried with it.
             Add(PropertyDetail.GetObject("InventoryPostByMethodId", "Posting Method", "Calvefen.Vision.WinUI.Controls.EnumerationLookUpEdit", CType(Nothing, InventoryPostByMethod)))
 
+            RaiseListChangedEvents = True
             Me.IsReadOnly = True
 
         End Sub
