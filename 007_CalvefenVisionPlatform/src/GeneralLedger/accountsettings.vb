@@ -637,6 +637,9 @@ Namespace GeneralLedger
 
         End Function
 
+        <NonSerialized(), NotUndoable()> _
+        Private _ancillaryCheck As Boolean
+
         ''' <summary>
         ''' Rejects a sort order equal to any other segment's sort order.
         ''' </summary>
@@ -644,11 +647,9 @@ Namespace GeneralLedger
 
             Dim sortOrder As Integer = Convert.ToInt32(e.PropertyName.Replace("Segment", "").Replace("SortOrder", ""))
 
-            ' This flag is Static inside a Shared function, so every instance and every thread
-            ' shares it. It makes only the outermost call recheck the other four sort orders.
-            ' Those rechecks run this same rule again, and without the flag each one would fan out
-            ' again, recursing indefinitely.
-            Static ancillaryCheck As Boolean = False
+            ' This flag is held per instance. It makes only the outermost call recheck the other
+            ' four sort orders. Those rechecks run this same rule again, and without the flag each
+            ' one would fan out again, recursing indefinitely.
 
             For i = 1 To 5
                 If i <> sortOrder Then
@@ -664,14 +665,17 @@ Namespace GeneralLedger
 
             ' If a duplicate was found above, the function has already returned, so the other four
             ' sort orders are rechecked only when this one passes.
-            If Not ancillaryCheck Then
-                ancillaryCheck = True
-                If sortOrder <> 1 Then target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
-                If sortOrder <> 2 Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
-                If sortOrder <> 3 Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
-                If sortOrder <> 4 Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
-                If sortOrder <> 5 Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
-                ancillaryCheck = False
+            If Not target._ancillaryCheck Then
+                target._ancillaryCheck = True
+                Try
+                    If sortOrder <> 1 Then target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
+                    If sortOrder <> 2 Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
+                    If sortOrder <> 3 Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
+                    If sortOrder <> 4 Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
+                    If sortOrder <> 5 Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
+                Finally
+                    target._ancillaryCheck = False
+                End Try
             End If
 
             Return True
