@@ -36,6 +36,14 @@ Public Class LedgerTests
     End Sub
 
     <Fact>
+    Public Sub SinglePeriodPermissionFromTheLastOrFirstPeriodCopiesNothing()
+        Dim periods = Csla.DataPortal.CreateChild(Of PeriodList)()
+        periods.CreateNewYear(2)
+        periods.ApplyPermission(1, True, ListSortDirection.Ascending)
+        periods.ApplyPermission(0, True, ListSortDirection.Descending)
+    End Sub
+
+    <Fact>
     Public Sub TaxRowsLoadTheirCalculatedValueAndAccountType()
         Dim boxes As New DataTable
         For Each name In {"TaxBoxId", "Code", "Description", "IsCalculationSheet", "Expression", "IsEditable", "ShowDecimal", "IsComparable", "TaxCodeActive", "AccountActive", "IsCalculatable", "CalculatedValue", "Value", "TaxPeriodId"}
