@@ -146,7 +146,7 @@ Namespace Creditors
                         ' leaves the current cost unchanged.
                         target.UnitCostExclusive = If(priceInfo.ExclusiveUnitPrice = 0, target.UnitCostExclusive / target.UnitOfMeasureFactor, priceInfo.ExclusiveUnitPrice) * target.UnitOfMeasureFactor
                     Else
-                        target.UnitCostInclusive = If(priceInfo.ExclusiveUnitPrice = 0, target.UnitCostInclusive / target.UnitOfMeasureFactor, priceInfo.InclusiveUnitPrice) * target.UnitOfMeasureFactor
+                        target.UnitCostInclusive = If(priceInfo.InclusiveUnitPrice = 0, target.UnitCostInclusive / target.UnitOfMeasureFactor, priceInfo.InclusiveUnitPrice) * target.UnitOfMeasureFactor
                     End If
                 End If
             End If
