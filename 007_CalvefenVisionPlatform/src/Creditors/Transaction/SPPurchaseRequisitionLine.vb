@@ -184,7 +184,7 @@ Namespace Creditors.Transaction
 
       ' Quantity, location and unit of measure are taken from the source before the base create
       ' receives it.
-      LoadProperty(PurchaseLine(Of PurchaseRequisitionLine)._QuantityOrderedProperty, source.QuantityOrder)
+      LoadProperty(PurchaseLine(Of PurchaseRequisitionLine)._QuantityOrderProperty, source.QuantityOrder)
       LoadProperty(PurchaseLine(Of PurchaseRequisitionLine)._LocationProperty, source.Location)
       LoadProperty(PurchaseLine(Of PurchaseRequisitionLine)._UnitOfMeasureProperty, source.UnitOfMeasure)
 
