@@ -525,6 +525,7 @@ Namespace Creditors.Transaction
                     .TransactionHistoryFrequencyInDays = Convert.ToInt32((.TransactionHistoryEndDate.Date - .TransactionHistoryStartDate.Date).TotalDays / 3)
                 End With
             End Using
+            target.ValidationRules.CheckRules(_TransactionHistoryFrequencyInDaysProperty.Name)
             Return True
         End Function
 
