@@ -158,7 +158,7 @@ Namespace Creditors.Transaction
                 If Me.ProductDetails.IsDiminishingStock Then
                     ' Source order line quantities are adjusted only for diminishing-stock
                     ' products.
-                    Core.Transaction.TransactionHelper.UpdateTransactionQuantities(TransactionType.PurchaseCredit, Me.SourceOrderLineId, Me.QuantityInvoice, Me.BaseUnitCostExclusiveWithDiscount, SupplierDetails.Group.Currency.Decimals, TransactionType.Journal)
+                    Core.Transaction.TransactionHelper.UpdateTransactionQuantities(TransactionType.PurchaseCredit, Me.SourceOrderLineId, Me.QuantityCredit, Me.BaseUnitCostExclusiveWithDiscount, SupplierDetails.Group.Currency.Decimals, TransactionType.Journal)
                 End If
             End If
         End Sub
