@@ -152,8 +152,8 @@ Namespace Creditors.MassUpdate
     Private Shared Function CheckCreditLimit(ByVal target As SupplierMassUpdateWizard, ByVal e As RuleArgs) As Boolean
 
       If target.PropertyToChange.Equals("CreditLimit") Then
-        Dim value As Double = Convert.ToDouble(target.ValueToChange)
-        If value < 0 OrElse value > 100000000 Then
+        Dim value As Double
+        If Not Double.TryParse(Convert.ToString(target.ValueToChange), value) OrElse value < 0 OrElse value > 100000000 Then
           e.Description = String.Format("The field {0} must be between {1} and {2}.", target.PropertyToChange.ToFriendlyName, "0", "100000000")
           Return False
         End If
@@ -206,8 +206,8 @@ Namespace Creditors.MassUpdate
     Private Shared Function CheckPercentageRange(ByVal target As SupplierMassUpdateWizard, ByVal e As RuleArgs) As Boolean
 
       If target.PropertyToChange.Equals("PromptPaymentDiscount") OrElse target.PropertyToChange.Equals("WithholdingRate") Then
-        Dim value As Decimal = Convert.ToDecimal(target.ValueToChange)
-        If Not (value >= 0 AndAlso value <= 100) Then
+        Dim value As Decimal
+        If Not Decimal.TryParse(Convert.ToString(target.ValueToChange), value) OrElse Not (value >= 0 AndAlso value <= 100) Then
           e.Description = String.Format("The field {0} must be between {1} and {2}.", target.PropertyToChange.ToFriendlyName, "0", "100")
           Return False
         End If
