@@ -1,6 +1,7 @@
 Imports System.Data
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Creditors.Enquiry
+Imports Calvefen.Vision.Platform.Creditors.MassUpdate
 Imports Calvefen.Vision.Platform.Creditors.Transaction
 Imports Calvefen.Vision.Platform.Core.Enumerations
 
@@ -9,7 +10,7 @@ Public Class CreditorsTests
     ''' <summary>
     ''' A suggested order line read the way the suggest-orders procedure returns it.
     ''' </summary>
-    Private Shared Function SuggestLine(id As Integer, code As String, description As String, supplierCode As String) As PurchaseOrderLineSuggest
+    Private Shared Function SuggestLine(id As Integer, code As String, description As String, supplierCode As String, Optional setUp As Action(Of DataRow) = Nothing) As PurchaseOrderLineSuggest
         Dim table As New DataTable
         For Each name In {"Id", "ProductId", "UnitOfMeasureId", "LocationId", "DaysToDeliver", "SupplierUnitOfMeasureId"}
             table.Columns.Add(name, GetType(Integer))
@@ -37,6 +38,7 @@ Public Class CreditorsTests
         row("SupplierProductCode") = supplierCode
         row("UnitOfMeasureFactor") = 1D
         row("SupplierSellRate") = 1D
+        If setUp IsNot Nothing Then setUp(row)
         table.Rows.Add(row)
         Using reader As New ExtendedSafeDataReader(table.CreateDataReader())
             reader.Read()
@@ -57,6 +59,26 @@ Public Class CreditorsTests
         Assert.Same(bolt, list.SearchTextRecord("Bolt"))
         Assert.False(list.HasSearchText("washer"))
         Assert.Null(list.SearchTextRecord("washer"))
+    End Sub
+
+    <Fact>
+    Public Sub NegativeCustomerOrdersAddNoMonthsOfStock()
+        Dim line = SuggestLine(1, "BOLT-10", "Hex bolt", "", Sub(row)
+                                                                  row("StockReplenishmentOption") = "Standard"
+                                                                  row("StockPerMonth") = 10D
+                                                                  row("CustomerOrders") = -30D
+                                                              End Sub)
+        Assert.Equal(0D, line.MonthsOfStockFactor)
+    End Sub
+
+    <Fact>
+    Public Sub SupplierMassUpdateChecksTextLengthAndNonNumericValue()
+        Dim wizard = SupplierMassUpdateWizard.GetObject()
+        wizard.PropertyToChange = "PromptPaymentText"
+        wizard.ValueToChange = New String("x"c, 51)
+        Assert.Equal("The field Prompt Payment Text cannot exceed 50 characters", wizard.BrokenRulesCollection.GetFirstBrokenRule("ValueToChange")?.Description)
+        wizard.PropertyToChange = "CreditLimit"
+        Assert.Equal(0, wizard.ValueToChange)
     End Sub
 
     <Fact>
