@@ -80,4 +80,20 @@ Public Class LedgerTests
         Assert.Null(line.BatchNumber)
     End Sub
 
+    <Fact>
+    Public Sub FinancialExportLinesDoubleTheQuotesInQuotedText()
+        Dim table As New DataTable
+        For Each name In {"Reference", "ExternalReference", "TransactionType", "AccountCode", "AlternativeCode", "TransactionDate", "Description", "Debit", "Credit"}
+            table.Columns.Add(name, GetType(Object))
+        Next
+        table.Rows.Add("R""1", "", "", "100", "", #3/1/2024#, "12"" pipe", 5D, 0D)
+        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
+        reader.Read()
+        Dim info = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Export.Transactions.FinancialExport.TransactionInfo)(reader)
+        Dim line = New Calvefen.Vision.Platform.Export.Transactions.FinancialExport.MYOB.FinancialTransactionExportDefinition().TransactionConverter(info)
+        Assert.Contains(",""R""""1"",", line)
+        Assert.Contains(",""12"""" pipe"",", line)
+        Assert.StartsWith("""R""""1"",", New Calvefen.Vision.Platform.Export.Transactions.FinancialExport.HandiSoft.FinancialTransactionExportDefinition().TransactionConverter(info))
+    End Sub
+
 End Class
