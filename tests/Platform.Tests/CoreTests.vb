@@ -1,4 +1,5 @@
 Imports System.Data
+Imports Calvefen.Vision.Platform
 Imports Calvefen.Vision.Platform.Core
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
@@ -31,6 +32,13 @@ Public Class CoreTests
         Dim refine = GetType(MathsExpressionParser).GetMethod("RefineEvaluationString", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Assert.Equal("Math.Exp(1)*Math.E", refine.Invoke(New MathsExpressionParser, New Object() {"Exp(1)*E"}))
         Assert.Equal("Math.Abs(-2)*Math.Abs(3)", refine.Invoke(New MathsExpressionParser, New Object() {"abs(-2)*Abs(3)"}))
+    End Sub
+
+    <Fact>
+    Public Sub CSharpCompileErrorsAreParsed()
+        Dim code As New DynamicAssembly With {.Provider = DynamicAssembly.ProviderType.CSharp}
+        code.Add(DynamicType.FromSource("class Broken { int x = ; }"))
+        Assert.NotEmpty(code.Compile())
     End Sub
 
     <Fact>
