@@ -96,6 +96,7 @@ Namespace ExpressionSet
       Next
 
       If Not assembly.Compile() Is Nothing Then
+        If dt.Errors.Count = 0 Then Throw New CompilationFailure(dt.Errors)
         ' Only the first error is reported, with its underlined source.
         Dim err As ErrorContext = dt.Errors(0)
         Throw New Exception(String.Format("Expression error;{2}{0}{2}{1}", err.UnderlinedSource, err.ErrorText, vbCrLf))
