@@ -131,9 +131,8 @@ Public Class ReceiptLineList
     End Function
 
     ''' <summary>
-    ''' Adds one line for each active default whose PaymentType is below Deposit, and each line gets
-    ''' the same amount. For example, three such defaults with amount 50 give three lines of 50.
-    ''' When no rows match, nothing is added.
+    ''' Adds one line with the whole amount, for the first active default by SortOrder whose
+    ''' PaymentType is below Deposit. When no row matches, nothing is added.
     ''' </summary>
     Friend Overloads Sub Add(ByVal amount As Decimal)
 
