@@ -222,12 +222,11 @@ Public Class SupplierSourceDetail
 #Region " Business Logic "
 
     ''' <summary>
-    ''' These values are Shared, so every SupplierSourceDetail reads the same pair. GetObject
-    ''' overwrites them before each fetch, and any rule run afterwards sees whatever was stored
-    ''' last.
+    ''' Held per instance. Child_Fetch stores the values passed to GetObject, and the rules read
+    ''' them on every later run of this row.
     ''' </summary>
-    Private Shared _propertyToChange As String
-    Private Shared _targetValueToChangeTo As Object
+    Private _propertyToChange As String
+    Private _targetValueToChangeTo As Object
 
     ''' <summary>
     ''' Two rules hang off Include and one off WithholdingMethod. Child_Fetch calls CheckRules(), so
@@ -249,7 +248,7 @@ Public Class SupplierSourceDetail
         ' String.Equals is an exact, case-sensitive match on "IsActive". AndAlso short-circuits,
         ' so the target value is only converted to Boolean for an included supplier when the bulk
         ' change is to IsActive.
-        If _propertyToChange.Equals("IsActive") AndAlso target.Include AndAlso Convert.ToBoolean(_targetValueToChangeTo) = False Then
+        If target._propertyToChange.Equals("IsActive") AndAlso target.Include AndAlso Convert.ToBoolean(target._targetValueToChangeTo) = False Then
             ' The UNION covers plain products and structured products. RecordExists is true if
             ' either branch returns a row. Only back-to-back links with a non-zero ordering method
             ' on an active product count.
@@ -285,10 +284,10 @@ Public Class SupplierSourceDetail
 
         ' The rule does nothing unless rules run in the property-changed state and the bulk change is to
         ' "GroupId", matched exactly.
-        If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso _propertyToChange.Equals("GroupId") Then
+        If target.RuleState = Validation.ValidationRuleState.PropertyHasChanged AndAlso target._propertyToChange.Equals("GroupId") Then
             ' The bulk target value is converted to Int32 and compared with this supplier's
             ' CurrencyId. A value that cannot convert throws here.
-            If Convert.ToInt32(_targetValueToChangeTo) <> target.CurrencyId Then
+            If Convert.ToInt32(target._targetValueToChangeTo) <> target.CurrencyId Then
                 If HasTransactionsRule.TransactionsExist(GetType(Supplier), target.Id) Then
                     e.Description = "Cannot change to selected group as it uses a different currency and transactions exist for this supplier."
                     ' LoadProperty clears Include without the change notification or rule rerun
@@ -315,7 +314,7 @@ Public Class SupplierSourceDetail
     ''' suppliers are reported as errors and excluded.
     ''' </summary>
     Private Shared Function CheckValidWithholdingTaxMethod(target As SupplierSourceDetail, e As RuleArgs) As Boolean
-        If _propertyToChange.Equals("WithholdingRate") AndAlso target.WithholdingMethod = WithholdingAmountWithheldMethod.None Then
+        If target._propertyToChange.Equals("WithholdingRate") AndAlso target.WithholdingMethod = WithholdingAmountWithheldMethod.None Then
             e.Description = "Cannot update Withholding Tax Rate as Withholding Tax Method is not set."
             e.Severity = RuleSeverity.Error
             target.Include = False
@@ -342,13 +341,9 @@ Public Class SupplierSourceDetail
     ''' <param name="targetValueToChangeTo">Value that is being bulk changed</param>
     ''' <returns>A ready to use instance of <see cref="SupplierSourceDetail"/></returns>
     Friend Shared Function GetObject(propertyToChange As String, edr As ExtendedSafeDataReader, targetValueToChangeTo As Object) As SupplierSourceDetail
-        ' Both values must be stored before FetchChild, because Child_Fetch runs the rules, and
-        ' the rules read these Shared fields.
-        _propertyToChange = propertyToChange
-        _targetValueToChangeTo = targetValueToChangeTo
         ' FetchChild calls Child_Fetch with the reader positioned on the current row. The caller
         ' owns the reader and advances it.
-        Dim returnValue As SupplierSourceDetail = DataPortal.FetchChild(Of SupplierSourceDetail)(edr)
+        Dim returnValue As SupplierSourceDetail = DataPortal.FetchChild(Of SupplierSourceDetail)(edr, propertyToChange, targetValueToChangeTo)
         Return returnValue
     End Function
 
@@ -357,7 +352,11 @@ Public Class SupplierSourceDetail
     ''' </summary> 
     ''' <param name="edr">An open Data Reader.</param>
 
-    Private Sub Child_Fetch(edr As ExtendedSafeDataReader)
+    Private Sub Child_Fetch(edr As ExtendedSafeDataReader, propertyToChange As String, targetValueToChangeTo As Object)
+        ' Both values are stored before the rules run at the end of the fetch, because the rules
+        ' read them.
+        _propertyToChange = propertyToChange
+        _targetValueToChangeTo = targetValueToChangeTo
         With edr
             ' Column names differ from property names in places: "Name" feeds Description,
             ' "SupplierId" feeds Id, and "IsActive" feeds Active.

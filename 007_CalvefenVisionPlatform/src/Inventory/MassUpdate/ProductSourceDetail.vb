@@ -232,7 +232,7 @@ Namespace Inventory.MassUpdate
         Private Shared Function CheckValidSerialTracked(ByVal target As ProductSourceDetail, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' Duplicate serial numbers only apply to serial-tracked items, so all other items are
             ' excluded.
-            If _propertyToChange.Equals("AllowDuplicateSerialNo") Then
+            If target._propertyToChange.Equals("AllowDuplicateSerialNo") Then
                 If Not target.SerialTracked Then
                     e.Description = "Cannot update 'Allow Duplicate Serial Numbers' setting as this item must be 'Serial Tracked'."
                     ' Warning severity does not mark the object invalid. The item leaves the
@@ -247,7 +247,7 @@ Namespace Inventory.MassUpdate
 
         Private Shared Function CheckValidLotTracked(ByVal target As ProductSourceDetail, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' The use-by-date requirement only applies to lot-tracked items.
-            If _propertyToChange.Equals("IsLotUseByDateReqd") Then
+            If target._propertyToChange.Equals("IsLotUseByDateReqd") Then
                 If Not target.LotTracked Then
                     e.Description = "Cannot update 'Lot Use By Date Required' setting as this item must be 'Lot Tracked'."
                     e.Severity = Csla.Validation.RuleSeverity.Warning
@@ -262,7 +262,7 @@ Namespace Inventory.MassUpdate
             ' Only FIFO, LIFO and Serial costing are refused outright. Other costing methods are
             ' refused only when a negative balance exists and non-diminishing stock is not
             ' allowed.
-            If _propertyToChange.Equals("AllowNegativeStock") Then
+            If target._propertyToChange.Equals("AllowNegativeStock") Then
                 ' Skips items whose Include is already False.
                 If target.Include Then
                     e.Severity = Csla.Validation.RuleSeverity.Warning
@@ -292,7 +292,7 @@ Namespace Inventory.MassUpdate
         End Function
 
         Private Shared Function CheckDiminishingStock(ByVal target As ProductSourceDetail, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If _propertyToChange.Equals("IsDiminishingStock") Then
+            If target._propertyToChange.Equals("IsDiminishingStock") Then
                 ' AndAlso binds tighter than OrElse, so QoHExists alone excludes the item. The
                 ' other three conditions only matter together, for example a diminishing item with
                 ' non-Standard costing and no non-diminishing allowance.
@@ -313,7 +313,7 @@ Namespace Inventory.MassUpdate
         End Function
 
         Private Shared Function HasSerialNumbers(ByVal target As ProductSourceDetail, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If _propertyToChange.Equals("IsSerialTracked") Then
+            If target._propertyToChange.Equals("IsSerialTracked") Then
                 Dim parameters As New Dictionary(Of String, Object)
                 parameters.Add("@ProductId", target.Id)
                 ' Any serial number still available for this product blocks turning serial
@@ -331,7 +331,7 @@ Namespace Inventory.MassUpdate
         End Function
 
         Private Shared Function HasLotNumbers(ByVal target As ProductSourceDetail, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            If _propertyToChange.Equals("IsLotTracked") Then
+            If target._propertyToChange.Equals("IsLotTracked") Then
                 Dim parameters As New Dictionary(Of String, Object)
                 parameters.Add("@ProductId", target.Id)
                 ' Lots with a quantity other than zero block the change, including lots with a
@@ -350,17 +350,17 @@ Namespace Inventory.MassUpdate
         Private Shared Function CheckPostByMethod(ByVal target As ProductSourceDetail, ByVal e As Csla.Validation.RuleArgs) As Boolean
             ' Only posting-method and product-group changes are checked here; every other setting
             ' passes.
-            If Not _propertyToChange.Equals("InventoryPostByMethodId") AndAlso Not _propertyToChange.Equals("ProductGroupId") Then Return True
+            If Not target._propertyToChange.Equals("InventoryPostByMethodId") AndAlso Not target._propertyToChange.Equals("ProductGroupId") Then Return True
 
-            If _propertyToChange.Equals("InventoryPostByMethodId") Then
+            If target._propertyToChange.Equals("InventoryPostByMethodId") Then
 
                 ' Excludes a switch from ProductGroup to Location when the inventory defaults post
                 ' by ProductGroup, and a switch from Location to ProductGroup when the defaults
                 ' post by Location. The new value is compared with the enum member name as text.
-                If _propertynewValue = InventoryPostByMethod.Location.ToString AndAlso target.PostByMethod = InventoryPostByMethod.ProductGroup AndAlso DefaultInfo.GetObject.PostByMethod = InventoryPostByMethod.ProductGroup OrElse _
-                    _propertynewValue = InventoryPostByMethod.ProductGroup.ToString AndAlso target.PostByMethod = InventoryPostByMethod.Location AndAlso DefaultInfo.GetObject.PostByMethod = InventoryPostByMethod.Location Then
+                If target._propertynewValue = InventoryPostByMethod.Location.ToString AndAlso target.PostByMethod = InventoryPostByMethod.ProductGroup AndAlso DefaultInfo.GetObject.PostByMethod = InventoryPostByMethod.ProductGroup OrElse _
+                    target._propertynewValue = InventoryPostByMethod.ProductGroup.ToString AndAlso target.PostByMethod = InventoryPostByMethod.Location AndAlso DefaultInfo.GetObject.PostByMethod = InventoryPostByMethod.Location Then
 
-                    e.Description = String.Format("Unable to change posting method - inventory defaults not set to allow {0}", _propertynewValue.ToFriendlyName)
+                    e.Description = String.Format("Unable to change posting method - inventory defaults not set to allow {0}", target._propertynewValue.ToFriendlyName)
                     e.Severity = Csla.Validation.RuleSeverity.Warning
                     target.Include = False
 
@@ -374,7 +374,7 @@ Namespace Inventory.MassUpdate
             Dim groupId As Object = target.Group
             ' Any value other than the Location name, including a product group value, takes the
             ' product-group branch.
-            If _propertynewValue = InventoryPostByMethod.Location.ToString Then
+            If target._propertynewValue = InventoryPostByMethod.Location.ToString Then
                 desc = "Locations"
                 ' Checks every active location, not just this product, so one location without all
                 ' four posting accounts excludes every item in the run.
@@ -395,7 +395,7 @@ Namespace Inventory.MassUpdate
                 desc = "Product Groups"
                 ' Uses the new group when the group itself is changing, otherwise the item's
                 ' current Group, so only that group's four posting accounts are checked.
-                If _propertyToChange.Equals("ProductGroupId") Then groupId = _propertynewValue
+                If target._propertyToChange.Equals("ProductGroupId") Then groupId = target._propertynewValue
                 sql = String.Format("SELECT TOP 1 'a' 
                        FROM {0}
                       WHERE {1} = 1
@@ -449,24 +449,23 @@ Namespace Inventory.MassUpdate
 #End Region
 
 #Region " Data Access "
-        Private Shared _propertyToChange As String
-        Private Shared _propertynewValue As String
+        Private _propertyToChange As String
+        Private _propertynewValue As String
         ''' <summary>
-        ''' Sets shared fields that every validation rule reads, so all items fetched afterwards are
-        ''' checked against the same setting name and new value. A later call replaces them for
-        ''' every instance.
+        ''' The setting name and new value are held per instance: Child_Fetch stores them, and every
+        ''' validation rule of this item reads them.
         ''' </summary>
         Friend Shared Function GetObject(ByVal edr As ExtendedSafeDataReader, ByVal markUpPerc As Decimal, ByVal propertyToChange As String, ByVal propertynewValue As String) As ProductSourceDetail
-            _propertyToChange = propertyToChange
-            _propertynewValue = propertynewValue
-            Return DataPortal.FetchChild(Of ProductSourceDetail)(edr, markUpPerc)
+            Return DataPortal.FetchChild(Of ProductSourceDetail)(edr, markUpPerc, propertyToChange, propertynewValue)
         End Function
 
         ''' <summary>
         ''' Include is loaded as True before the rules run, so each item starts selected and the
         ''' rules can only clear it.
         ''' </summary>
-        Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal markUpPerc As Decimal)
+        Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal markUpPerc As Decimal, ByVal propertyToChange As String, ByVal propertynewValue As String)
+            _propertyToChange = propertyToChange
+            _propertynewValue = propertynewValue
             With edr
                 LoadProperty(_CodeProperty, .GetString("Code"))
                 LoadProperty(_DescriptionProperty, .GetString("Description"))
