@@ -182,8 +182,8 @@ Namespace Creditors.MassUpdate
 
     ''' <summary>
     ''' PromptPaymentText and the three optional lookups may be empty. Every other field fails on
-    ''' Nothing, "" or "0". So a value of 0 fails here, even though the range checks accept 0. A
-    ''' False check box gives "False" and passes.
+    ''' Nothing or "", and on "0" unless it is one of the three numbers whose range checks accept 0.
+    ''' A False check box gives "False" and passes.
     ''' </summary>
     Private Shared Function Required(ByVal target As SupplierMassUpdateWizard, ByVal e As RuleArgs) As Boolean
 
@@ -191,7 +191,7 @@ Namespace Creditors.MassUpdate
         Return True
       End If
 
-      If target.ValueToChange Is Nothing OrElse String.IsNullOrEmpty(target.ValueToChange.ToString()) OrElse target.ValueToChange.ToString.Equals("0") Then
+      If target.ValueToChange Is Nothing OrElse String.IsNullOrEmpty(target.ValueToChange.ToString()) OrElse (target.ValueToChange.ToString.Equals("0") AndAlso Not (target.PropertyToChange.Equals("CreditLimit") OrElse target.PropertyToChange.Equals("PromptPaymentDiscount") OrElse target.PropertyToChange.Equals("WithholdingRate"))) Then
         e.Description = String.Format("The {0} field is required.", target.PropertyToChange.ToFriendlyName)
         Return False
       End If

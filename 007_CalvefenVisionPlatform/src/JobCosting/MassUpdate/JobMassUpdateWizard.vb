@@ -160,9 +160,8 @@ Namespace JobCosting.MassUpdate
         End Function
 
         ''' <summary>
-        ''' A value fails when it is Nothing, empty, or prints as "0". Example: the Integer 0 that
-        ''' OnPropertyChanged loads for a markup field prints "0" and fails until the user enters
-        ''' another value.
+        ''' A value fails when it is Nothing, empty, or prints as "0". The markups take "0":
+        ''' OnPropertyChanged loads 0 for them and their range check accepts it.
         ''' </summary>
         Private Shared Function Required(ByVal target As JobMassUpdateWizard, e As Csla.Validation.RuleArgs) As Boolean
             If target.PropertyToChange.Equals("AnalysisCodeId") OrElse
@@ -179,7 +178,7 @@ Namespace JobCosting.MassUpdate
 
             If target.ValueToChange Is Nothing OrElse
         String.IsNullOrEmpty(target.ValueToChange.ToString()) OrElse
-        target.ValueToChange.ToString.Equals("0") Then
+        (target.ValueToChange.ToString.Equals("0") AndAlso Not target.PropertyToChange.EndsWith("MarkUp")) Then
                 e.Description = String.Format("The {0} field is required.", target.PropertyToChange.ToFriendlyName)
                 Return False
             End If
