@@ -79,6 +79,7 @@ Public Class CreditorsTests
         Assert.Equal("The field Prompt Payment Text cannot exceed 50 characters", wizard.BrokenRulesCollection.GetFirstBrokenRule("ValueToChange")?.Description)
         wizard.PropertyToChange = "CreditLimit"
         Assert.Equal(0, wizard.ValueToChange)
+        Assert.Null(wizard.BrokenRulesCollection.GetFirstBrokenRule("ValueToChange"))
     End Sub
 
     <Fact>
