@@ -322,9 +322,9 @@ Namespace Creditors
         End Function
 
         Private Shared Function ProjectRequired(target As PurchaseTemplate, e As RuleArgs) As Boolean
-            ' Applies only when the DR defaults force a project and keep projects at header level.
+            ' Applies only when the CR defaults force a project and keep projects at header level.
             ' A project of 0 then shows the message.
-            If Not target.Defaults.DR.ForceProject OrElse Not target.Defaults.DR.ProjectLevel = TransactionLevelMethod.ByHeader Then
+            If Not target.Defaults.CR.ForceProject OrElse Not target.Defaults.CR.ProjectLevel = TransactionLevelMethod.ByHeader Then
                 Return True
             End If
 
@@ -355,7 +355,7 @@ Namespace Creditors
         End Function
 
         Private Shared Function AnalysisCodeRequired(target As PurchaseTemplate, e As RuleArgs) As Boolean
-            If Not target.Defaults.DR.ForceAnalysisCode OrElse Not target.Defaults.DR.AnalysisCodeLevel = TransactionLevelMethod.ByHeader Then
+            If Not target.Defaults.CR.ForceAnalysisCode OrElse Not target.Defaults.CR.AnalysisCodeLevel = TransactionLevelMethod.ByHeader Then
                 Return True
             End If
 
@@ -552,8 +552,8 @@ Namespace Creditors
 
             ' Comes after Supplier, so at header level the source's analysis code replaces the one
             ' copied from the supplier.
-            If Defaults.DR.AnalysisCodeLevel = TransactionLevelMethod.ByHeader Then AnalysisCode = sourceTransaction.AnalysisCode
-            If Defaults.DR.ProjectLevel = TransactionLevelMethod.ByHeader Then Project = sourceTransaction.Project
+            If Defaults.CR.AnalysisCodeLevel = TransactionLevelMethod.ByHeader Then AnalysisCode = sourceTransaction.AnalysisCode
+            If Defaults.CR.ProjectLevel = TransactionLevelMethod.ByHeader Then Project = sourceTransaction.Project
 
             For Each line As IPurchaseTransactionLine In sourceTransaction.Lines
                 ' JC, JS, FA and SV lines are left out of the template.
@@ -565,10 +565,10 @@ Namespace Creditors
                     templateLine.Description = line.Description
                     templateLine.Notes = line.Notes
 
-                    ' Analysis code and project are copied per line only when the DR defaults keep
+                    ' Analysis code and project are copied per line only when the CR defaults keep
                     ' them at line level. At header level they were set on the header above.
-                    If Defaults.DR.AnalysisCodeLevel = TransactionLevelMethod.ByLine Then templateLine.AnalysisCode = line.AnalysisCode
-                    If Defaults.DR.ProjectLevel = TransactionLevelMethod.ByLine Then templateLine.Project = line.Project
+                    If Defaults.CR.AnalysisCodeLevel = TransactionLevelMethod.ByLine Then templateLine.AnalysisCode = line.AnalysisCode
+                    If Defaults.CR.ProjectLevel = TransactionLevelMethod.ByLine Then templateLine.Project = line.Project
 
                     ' Location and unit of measure are copied only for IC lines.
                     If templateLine.AccountType = PurchaseLineType.IC Then
