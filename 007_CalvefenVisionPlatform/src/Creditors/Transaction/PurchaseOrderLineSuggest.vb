@@ -638,7 +638,7 @@ Namespace Creditors.Transaction
         Else
 
           LoadProperty(UnitCostExclusiveProperty, baseUnitOfMeasureCost * UnitOfMeasureFactor)
-          LoadProperty(CostExclusiveProperty, Math.Round(UnitCostExclusive * QuantityToOrder, header.SupplierDetails.Group.Currency.Decimals))
+          LoadProperty(CostExclusiveProperty, Math.Round(UnitCostExclusive * QuantityToOrder, header.SupplierDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero))
 
         End If
       End If
