@@ -576,9 +576,10 @@ Namespace Creditors
                             .LoadProperty(_UnitCostExclusiveProperty, .CostExclusive.SafeDivide(.Quantity))
                         End If
                         ' The inclusive values are built from the exclusive cost just stored, so
-                        ' this must come after the unit cost step above.
+                        ' this must come after the unit cost step above. With a zero quantity the
+                        ' unit inclusive cost comes from the unit exclusive cost plus its tax.
                         .LoadProperty(_CostInclusiveProperty, .CostExclusive + CalculateExclusiveTax(.CostExclusive, .TaxCode, .SupplierDetails.Group.Currency.Decimals).TotalTax)
-                        .LoadProperty(_UnitCostInclusiveProperty, .CostInclusive.SafeDivide(.Quantity))
+                        .LoadProperty(_UnitCostInclusiveProperty, If(.Quantity = 0, .UnitCostExclusive + CalculateExclusiveTax(.UnitCostExclusive, .TaxCode, 28).TotalTax, .CostInclusive.SafeDivide(.Quantity)))
                     ElseIf e.PropertyName = _CostInclusiveProperty.Name Then
                         If .Quantity = 0 Then
                             .LoadProperty(_UnitCostInclusiveProperty, .CostInclusive)
