@@ -77,10 +77,11 @@ Namespace Creditors
                 Return GetProperty(_TableTypeProperty)
             End Get
             Set(ByVal value As SpecialPriceTableType)
-                SetProperty(_TableTypeProperty, value)
                 ' Every loaded detail is kept on the same table type as its header. Reading
-                ' SpecialPriceDetails here loads the list if it is not loaded yet.
-                For Each detail In SpecialPriceDetails
+                ' SpecialPriceDetails before the new type is set loads the stored type's lines.
+                Dim details = SpecialPriceDetails
+                SetProperty(_TableTypeProperty, value)
+                For Each detail In details
                     detail.TableType = value
                 Next
             End Set
@@ -389,7 +390,7 @@ Namespace Creditors
             LoadProperty(_IsActiveProperty, True)
             LoadProperty(_TableTypeProperty, SpecialPriceTableType.Price)
             LoadProperty(_StartDateProperty, Today)
-            LoadProperty(_EndDateProperty, "31 Jan 2099")
+            LoadProperty(_EndDateProperty, New Date(2099, 1, 31))
             MyBase.DataPortal_Create()
         End Sub
 
