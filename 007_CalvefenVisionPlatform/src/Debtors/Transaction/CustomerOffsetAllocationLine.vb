@@ -358,14 +358,14 @@ Namespace Debtors.Transaction
 
         Private Function GetChildDebitOffset() As Decimal
             If RootParent IsNot Nothing AndAlso IsParentTransaction Then
-                Return DirectCast(RootParent, CustomerOffsetAllocation).Lines.ToList.Sum(Function(obj) If(obj.OffsetAmount + OffsetAmountAdjustment > 0, 0D, -(obj.OffsetAmount + OffsetAmountAdjustment)))
+                Return OffsetLines.ToList.Sum(Function(obj) If(obj.OffsetAmount + obj.OffsetAmountAdjustment > 0, 0D, -(obj.OffsetAmount + obj.OffsetAmountAdjustment)))
             End If
             Return 0
         End Function
 
         Private Function GetChildCreditOffset() As Decimal
             If RootParent IsNot Nothing AndAlso IsParentTransaction Then
-                Return DirectCast(RootParent, CustomerOffsetAllocation).Lines.ToList.Sum(Function(obj) If(obj.OffsetAmount + OffsetAmountAdjustment > 0, obj.OffsetAmount + OffsetAmountAdjustment, 0D))
+                Return OffsetLines.ToList.Sum(Function(obj) If(obj.OffsetAmount + obj.OffsetAmountAdjustment > 0, obj.OffsetAmount + obj.OffsetAmountAdjustment, 0D))
             End If
             Return 0
         End Function
