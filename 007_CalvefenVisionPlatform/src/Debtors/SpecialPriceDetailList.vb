@@ -69,14 +69,16 @@ Public NotInheritable Class SpecialPriceDetailList
             eText = AppendError(eText, "No value was provided for Structure Type")
         End If
 
-        Dim AccountTypeValue As Enumerations.SpecialPriceAccountType = _
-            System.Enum.Parse(GetType(Enumerations.SpecialPriceAccountType), _
-                              AccountType.ToFieldName(), True)
+        Dim AccountTypeValue As Enumerations.SpecialPriceAccountType
+        If Not System.Enum.TryParse(AccountType.ToFieldName(), True, AccountTypeValue) AndAlso Not String.IsNullOrWhiteSpace(AccountType) Then
+            eText = AppendError(eText, (String.Format("Value {0} is not a valid value for Account", AccountType)))
+        End If
 
         Dim CustomerID As Integer = CTypeDynamic(Of Integer)(CType(CustomerList, Hashtable)(Customer.ToUpperInvariant()))
-        Dim ProductTypeValue As Enumerations.SpecialPriceProductType = _
-            System.Enum.Parse(GetType(Enumerations.SpecialPriceProductType), _
-                              ProductType.ToFieldName(), True)
+        Dim ProductTypeValue As Enumerations.SpecialPriceProductType
+        If Not System.Enum.TryParse(ProductType.ToFieldName(), True, ProductTypeValue) AndAlso Not String.IsNullOrWhiteSpace(ProductType) Then
+            eText = AppendError(eText, (String.Format("Value {0} is not a valid value for Product Type", ProductType)))
+        End If
         Dim ProductID As Integer = CTypeDynamic(Of Integer)(CType(ItemsList, Hashtable)(Product.ToUpperInvariant()))
 
         Dim CurrencyID As Integer = 0
@@ -85,10 +87,14 @@ Public NotInheritable Class SpecialPriceDetailList
         If (cur IsNot Nothing) Then CurrencyID = cur.Id
 
         Dim Qty As Decimal = 0.00
-        ' TryParse leaves 0 when the text cannot be read as a Decimal.
-        Decimal.TryParse(Quantity, Qty)
+        ' TryParse leaves 0 when the text cannot be read as a Decimal, which is then an error.
+        If Not Decimal.TryParse(Quantity, Qty) AndAlso Not String.IsNullOrWhiteSpace(Quantity) AndAlso IsNumeric(Quantity) Then
+            eText = AppendError(eText, (String.Format("Value {0} is not numeric for Quantity", Quantity)))
+        End If
         Dim Val As Decimal = 0.00
-        Decimal.TryParse(Value, Val)
+        If Not Decimal.TryParse(Value, Val) AndAlso Not String.IsNullOrWhiteSpace(Value) AndAlso IsNumeric(Value) Then
+            eText = AppendError(eText, (String.Format("Value {0} is not numeric for Value", Value)))
+        End If
 
         If CustomerID = 0 AndAlso Not String.IsNullOrWhiteSpace(Customer) Then eText = AppendError(eText, (String.Format("Value {0} is not a valid value for Customer", Customer)))
         If ProductID = 0 AndAlso Not String.IsNullOrWhiteSpace(Product) Then eText = AppendError(eText, (String.Format("Value {0} is not a valid value for {1} (product column)", Product, ProductType.ToFriendlyName)))
