@@ -1,5 +1,6 @@
 Imports Calvefen.Vision.Platform.Common.Enquiry
 Namespace Debtors.Enquiry
+<Serializable()> _
 Public Class ChangeLogInfoList
     Inherits Calvefen.Vision.Platform.Common.Enquiry.ChangeLogInfoList(Of ChangeLogInfoList)
 

@@ -216,6 +216,7 @@ End Class
 ''' Represents a Customer Casefile History enquiry.
 ''' </summary>
 ''' <remarks>Inherits from the Generic Casefile History enquiry</remarks>
+<Serializable()> _
 Public Class CaseFileHistory
     Inherits ContactManagement.Enquiry.CaseFileHistory(Of CaseFileHistory)
 
