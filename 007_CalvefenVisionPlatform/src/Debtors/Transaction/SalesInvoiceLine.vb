@@ -324,7 +324,7 @@ Namespace Debtors.Transaction
                     Case Enumerations.SalesLineType.SB
                         LoadProperty(_AccountProperty, .GetInteger("MeterBillingLineId"))
                     Case Enumerations.SalesLineType.DP
-                        LoadProperty(_AccountProperty, .GetInteger("DepositAccountId"))
+                        LoadProperty(_AccountProperty, .GetInteger("AccountId"))
                 End Select
                 
                 LoadProperty(_BaseUnitCostProperty, .GetDecimal("UnitCost"))
