@@ -99,13 +99,13 @@ Namespace Debtors.Transaction
             If detail IsNot Nothing Then
                 ' On this line type Account holds the structured product and Account2 the product.
                 ' A source product that belongs to a structured product (id above zero) fills
-                ' both; otherwise the source account becomes Account and Account2 stays unset.
+                ' both; otherwise only the source product is loaded, into Account2.
                 Dim structuredProduct As Integer = detail.ProductDetails.StructuredProduct
                 If structuredProduct > 0 Then
                     LoadProperty(_AccountProperty, structuredProduct)
                     LoadProperty(_Account2Property, source.Account)
                 Else
-                    LoadProperty(_AccountProperty, source.Account)
+                    LoadProperty(_Account2Property, source.Account)
                 End If
                 ' Description, location, unit and tax code are copied only from product lines;
                 ' other sources keep only the quantity.
