@@ -361,11 +361,6 @@ Namespace Debtors.Transaction
                 line.ClearUnitCost()
             Next
 
-            If OverrideAutomaticNumbering AndAlso invoice.IsAutomatic AndAlso TransactionAutoNumber.UseAutoGenerator(GetType(JobCosting.Transaction.JobRetentionWizard)) Then
-                If invoice.IsAutomatic Then invoice.IsAutomatic = False
-                invoice.TransactionNumber = TransactionAutoNumber.GetNext(GetType(JobCosting.Transaction.JobRetentionWizard))
-            End If
-
             Return CType(CType(invoice, Core.Transaction.ITransaction).Process, SalesInvoice)
         End Function
 
