@@ -438,6 +438,7 @@ Namespace Inventory.Transaction
             'Create the stock tranfer
             If StockList.Any(Function(obj) obj.Include AndAlso obj.QuantityToTransfer > 0) Then
                 Dim newTransfer As StockTransfer = Core.Transaction.CalvefenTransactionBase(Of StockTransfer, StockTransferLineList, StockTransferLine).NewObject(Nothing, True, False)
+                newTransfer.TransactionDate = TransactionDate
                 ' TransferNumber is copied only when the new transfer allows the number to be
                 ' written.
                 If newTransfer.CanWriteProperty("TransactionNumber") Then newTransfer.TransactionNumber = TransferNumber
