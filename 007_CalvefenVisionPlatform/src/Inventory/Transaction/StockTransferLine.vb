@@ -150,9 +150,9 @@ Namespace Inventory.Transaction
 
         Public ReadOnly Property UnitCost() As Decimal Implements IStockTransferLine.UnitCost
             Get
-                If Quantity = 0 Then Return 0
+                If BaseQuantity = 0 Then Return 0
                 ' Cost per base unit. For example, a cost of 120.00 on 2 units of factor 12 (24
-                ' base units) gives 5.0000. A zero quantity returns 0 instead of dividing.
+                ' base units) gives 5.0000. A zero base quantity returns 0 instead of dividing.
                 Return Decimal.Round((Cost / BaseQuantity), 4, MidpointRounding.AwayFromZero)
             End Get
         End Property
