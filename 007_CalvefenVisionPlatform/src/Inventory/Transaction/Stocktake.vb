@@ -487,10 +487,9 @@ Namespace Inventory.Transaction
                             .AddWithValue("@Description", Me.Description)
                             .AddWithValue("@UserId", Security.Principal.CurrentPrincipal().UserId)
                             .AddWithValue("@IsPosted", IsPosted)
-                            ' @TransactionDate is sent CountedOn, not the TransactionDate
-                            ' property, so the stored transaction date always equals the count
-                            ' date.
-                            .AddWithValue("@TransactionDate", CountedOn)
+                            ' @TransactionDate is sent the TransactionDate property, which may
+                            ' differ from the count date.
+                            .AddWithValue("@TransactionDate", TransactionDate)
                             .AddWithValue("@CountedOn", CountedOn)
                             .AddWithValue("@StartBatchNo", StartBatchNo)
                             .AddWithValue("@Product", ProductOptions)
