@@ -56,10 +56,9 @@ Namespace Inventory.Transaction
                 Return GetProperty(_StartBatchNoProperty)
             End Get
             Set(ByVal value As Integer)
-                ' LoadProperty skips the authorization, change notification and rule checks that
-                ' SetProperty runs. ValidateBatchNumber therefore runs only when rules are checked
-                ' explicitly, not when this value is assigned.
-                LoadProperty(_StartBatchNoProperty, value)
+                ' SetProperty runs the authorization, change notification and rule checks, so
+                ' ValidateBatchNumber runs when this value is assigned.
+                SetProperty(_StartBatchNoProperty, value)
             End Set
         End Property
 
@@ -155,12 +154,14 @@ Namespace Inventory.Transaction
             Get
                 ' Computed from the current lines on each read; the registered property is never
                 ' stored. ProductLines is empty until PopulateProductList has run.
+                If ProductLines Is Nothing Then Return 0
                 Return (From obj As StocktakeWizardLine In ProductLines Where obj.Include = True).Count
             End Get
         End Property
 
         Public ReadOnly Property ProductLinesTotalCount() As Integer
             Get
+                If ProductLines Is Nothing Then Return 0
                 Return ProductLines.Count
             End Get
         End Property
