@@ -169,7 +169,7 @@ Namespace Inventory.Transaction
             If target.StocktakeNumber <> "" Then
                 e.Severity = Csla.Validation.RuleSeverity.Warning
                 e.Description = "This item is already in an existing stocktake."
-                target.Include = False
+                target.LoadProperty(_IncludeProperty, False)
                 Return False
             End If
             Return True
