@@ -580,8 +580,8 @@ Namespace Inventory
                         e.Description = "Maximum markup percentage cannot be less than -100%"
                         Return False
                     End If
-                    ' Uses the minimum's Value, so this check relies on the minimum being set.
-                    If target.MaximumMarkupPercentage.Value < target.MinimumMarkupPercentage.Value Then
+                    ' Skipped while the minimum is empty, since the minimum's own rule reports that.
+                    If target.MinimumMarkupPercentage.HasValue AndAlso target.MaximumMarkupPercentage.Value < target.MinimumMarkupPercentage.Value Then
                         e.Description = "Maximum markup percentage cannot be less than the minimum markup percentage"
                         Return False
                     End If
