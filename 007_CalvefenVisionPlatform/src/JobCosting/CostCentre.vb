@@ -181,15 +181,15 @@ Namespace JobCosting
         End Function
 
         Private Shared Function ValidateIsProfitAndLossAccountWarning(target As CostCentre, e As Csla.Validation.RuleArgs) As Boolean
-            ' Unlike the HasFlag test in ValidateGeneralLedgerAccount, this condition holds only
-            ' when PostByMethod has no flag other than CostCentre, and that includes zero. A
-            ' combined setting therefore skips the warning.
-            If Not ((target.Defaults.JC.PostByMethod Or Enumerations.JobPostByMethod.CostCentre) = Enumerations.JobPostByMethod.CostCentre) Then Return True
+            ' As with the HasFlag test in ValidateGeneralLedgerAccount, the warning applies
+            ' whenever PostByMethod includes CostCentre, alone or combined, and never when it
+            ' is zero.
+            If Not target.Defaults.JC.PostByMethod.HasFlag(Enumerations.JobPostByMethod.CostCentre) Then Return True
             Return CommonRules.ProfitAndLossAccountWarning(target, e)
         End Function
 
         Private Shared Function ValidateIsBalanceSheetAccountWarning(target As CostCentre, e As Csla.Validation.RuleArgs) As Boolean
-            If Not ((target.Defaults.JC.PostByMethod Or Enumerations.JobPostByMethod.CostCentre) = Enumerations.JobPostByMethod.CostCentre) Then Return True
+            If Not target.Defaults.JC.PostByMethod.HasFlag(Enumerations.JobPostByMethod.CostCentre) Then Return True
             Return CommonRules.BalanceSheetAccountWarning(target, e)
         End Function
 
