@@ -736,9 +736,8 @@ Namespace JobCosting.Enquiry
                 LoadProperty(_TransactionDateProperty, .GetDateTime("TransactionDate"))
 
                 LoadProperty(_PartyTypeProperty, Enumerations.PartyType.Customer)
-                ' The party id comes from the CustomerId column, while the code and name come from
-                ' the order customer columns.
-                LoadProperty(_PartyIdProperty, .GetInteger("CustomerId"))
+                ' The party id, code and name all come from the order customer columns.
+                LoadProperty(_PartyIdProperty, .GetInteger("OrderCustomerId"))
                 LoadProperty(_PartyCodeProperty, .GetString("OrderCustomerCode"))
                 LoadProperty(_PartyDescriptionProperty, .GetString("OrderCustomerName"))
 
