@@ -313,9 +313,9 @@ Namespace JobCosting.Enquiry
             LoadProperty(_ExchangeRateIsFixedProperty, edr.GetBoolean("ExchangeRateIsFixed"))
             LoadProperty(_NotesProperty, edr.GetString("Notes"))
             LoadProperty(_TransactionDateProperty, edr.GetDateTime("TransactionDate"))
-            ' Reads the same "Reference" column as LineReference; with both L.* and H.* selected,
-            ' the column name appears twice in the result.
-            LoadProperty(_ReferenceProperty, edr.GetString("Reference"))
+            ' Reads the header's Reference under its own alias; with both L.* and H.* selected,
+            ' the "Reference" column name appears twice in the result.
+            LoadProperty(_ReferenceProperty, edr.GetString("HeaderReference"))
             ' This runs after TransactionNumber is loaded from "TransactionNumber" above, so the
             ' estimate number is the value the line keeps.
             LoadProperty(_TransactionNumberProperty, edr.GetString("JobEstimateNumber"))
@@ -375,7 +375,7 @@ Namespace JobCosting.Enquiry
                     ' The date, job and posted filters apply to the header columns, so the lines
                     ' match the estimates returned by JobEstimateHeaderInfoList for the same
                     ' criteria.
-                    cm.CommandText = String.Format("SELECT L.*, H.*  " & _
+                    cm.CommandText = String.Format("SELECT L.*, H.*, H.[Reference] AS HeaderReference " & _
                                                    "  FROM {0} L " & _
                                                    " INNER JOIN {1} H " & _
                                                    "    ON L.{2} = H.{3} " & _
