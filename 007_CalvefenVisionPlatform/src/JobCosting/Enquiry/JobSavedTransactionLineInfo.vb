@@ -635,7 +635,7 @@ Namespace JobCosting.Enquiry
                     LoadProperty(_AccountProperty, .GetInteger("SupplierId"))
                     LoadProperty(_AccountCodeProperty, .GetString("SupplierCode"))
                     LoadProperty(_AccountDescriptionProperty, .GetString("SupplierName"))
-                    LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Staff)
+                    LoadProperty(_ObjectTypeProperty, Enumerations.ObjectType.Supplier)
                 Else
                     ' This branch is reached only when the product, staff and supplier ids are all
                     ' zero. JobId is taken without a zero check, so such a line reports ObjectType
@@ -696,6 +696,8 @@ Namespace JobCosting.Enquiry
                     Case Else
                         quantity = edr.GetDecimal("QuantityInvoice")
                 End Select
+                LoadProperty(_QuantityInvoicedProperty, .GetDecimal("QuantityInvoice"))
+                LoadProperty(_QuantityDeliveredProperty, .GetDecimal("QuantityDeliver"))
                 extendedCostInvoice = Decimal.Round(unitCost * quantity, CurrencyDetailInfo.GetObject(1).Decimals)
                 Dim gpCalculated As Boolean = quantity > 0.0D
             End With
