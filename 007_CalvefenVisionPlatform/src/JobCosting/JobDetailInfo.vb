@@ -487,10 +487,10 @@ Namespace JobCosting
         ''' </summary>
         Public ReadOnly Property TotalActualCosts As Decimal
             Get
-                ' Unlike CostToDate, this sums every posting line for the job without the
-                ' IsActualCost filter, and it is queried afresh on each read.
+                ' Like CostToDate, this sums only posting lines flagged IsActualCost, but it
+                ' is queried afresh on each read.
                 Return ScalarCommand.Execute(Of Decimal)( _
-                    "SELECT SUM(Debit-Credit) FROM [trn].[PostJC] WHERE JobId = @JobId", "@JobId", Id)
+                    "SELECT SUM(Debit-Credit) FROM [trn].[PostJC] WHERE IsActualCost = 1 AND JobId = @JobId", "@JobId", Id)
             End Get
         End Property
 
