@@ -317,7 +317,7 @@ Namespace JobCosting.MassUpdate
 
         Private ReadOnly Property DescriptionImpl As String Implements ILockableObject.Description
             Get
-                Return "Product Mass Update Wizard"
+                Return "Job Mass Update Wizard"
             End Get
         End Property
 
