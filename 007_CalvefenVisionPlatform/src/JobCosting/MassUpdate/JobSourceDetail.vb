@@ -192,6 +192,7 @@ Namespace JobCosting.MassUpdate
                 LoadProperty(_PurchasesMarkupProperty, .GetDecimal("PurchaseMarkUp"))
                 LoadProperty(_SubContractMarkupProperty, .GetDecimal("SubContractMarkUp"))
                 LoadProperty(_EquipmentMarkupProperty, .GetDecimal("EquipmentMarkUp"))
+                LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
             End With
         End Sub
 
