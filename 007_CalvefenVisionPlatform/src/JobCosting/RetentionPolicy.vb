@@ -87,7 +87,7 @@ Namespace JobCosting
         Private Shared ReadOnly _OriginalCeilingProperty As PropertyInfo(Of Decimal) = _
             RegisterProperty(Of Decimal)(Function(c) c.OriginalCeiling)
         ''' <summary>
-        ''' This property is read-only and private, and is set only by the fetch.
+        ''' This property is read-only and private, and is set only by the fetch and the save.
         ''' </summary>
         Private ReadOnly Property OriginalCeiling As Decimal
             Get
@@ -408,6 +408,7 @@ Namespace JobCosting
 
                         ' Set properties accordingly
                         LoadProperty(_IdProperty, CInt(Identity.Value))
+                        LoadProperty(_OriginalCeilingProperty, Ceiling)
                         _LastModifiedDateTime = CDate(LastModified.Value)
                         _LastModifiedBy = Principal.CurrentPrincipal().UserName
                         ' IsNew is still True here on insert, because the object is only marked
