@@ -415,6 +415,7 @@ Namespace JobCosting
 
                                 LoadProperty(_IdProperty, DR.GetInteger("StaffId"))
                                 LoadProperty(_CodeProperty, DR.GetString("Code"))
+                                LoadProperty(_SalutationProperty, DR.GetString("Salutation"))
                                 LoadProperty(_LastNameProperty, DR.GetString("LastName"))
                                 LoadProperty(_FirstNameProperty, DR.GetString("FirstName"))
                                 LoadProperty(_TelephoneProperty, .GetString("Telephone"))
