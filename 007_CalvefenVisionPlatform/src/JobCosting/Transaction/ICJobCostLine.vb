@@ -144,13 +144,13 @@ Namespace JobCosting.Transaction
             ' is replaced.
             If propertyName.Equals(_TrackingProperty.Name) AndAlso Me.Tracking IsNot Nothing Then
                 Me.Tracking.TrackingTransactionLine = Me
-            ElseIf propertyName.Equals(_QuantityProperty.Name) AndAlso Me.Tracking IsNot Nothing Then
+            ElseIf propertyName.Equals(_QuantityProperty.Name) Then
                 Try
                     ' A change of sign clears serial and lot numbers, because a positive quantity
                     ' issues stock and a negative one returns it. For example, 5 to -2 clears
                     ' them, 5 to 3 keeps them, and 5 to 0 clears them. The tracking rule is then
                     ' rechecked in the OnFetch state.
-                    If (Me.Quantity <= 0 AndAlso Me.QuantityTrackingOldValue > 0) OrElse (Me.Quantity >= 0 AndAlso Me.QuantityTrackingOldValue < 0) Then
+                    If Me.Tracking IsNot Nothing AndAlso ((Me.Quantity <= 0 AndAlso Me.QuantityTrackingOldValue > 0) OrElse (Me.Quantity >= 0 AndAlso Me.QuantityTrackingOldValue < 0)) Then
                         Me.Tracking.SerialNumbers.Clear()
                         Me.Tracking.LotNumbers.Clear()
                         CheckRules(ValidationRuleState.OnFetch, _TrackingProperty)
