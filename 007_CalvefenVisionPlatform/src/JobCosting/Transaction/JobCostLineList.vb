@@ -224,8 +224,8 @@ Public Class JobCostLineList
     End Sub
 
     Friend Function ContainsDeleted() As Boolean
-        ' This returns True when no deleted line is new, which also covers an empty deleted list.
-        Return Not DeletedList.Any(Function(obj) obj.IsNew)
+        ' This returns True when at least one deleted line was previously saved, and False for an empty deleted list.
+        Return DeletedList.Any(Function(obj) Not obj.IsNew)
     End Function
 
 #End Region
