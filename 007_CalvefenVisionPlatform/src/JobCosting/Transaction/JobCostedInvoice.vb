@@ -89,7 +89,10 @@ Namespace JobCosting.Transaction
 
         Public ReadOnly Property JobDetails() As JobDetailInfo
             Get
-                ' The job is read from the cache by id, so it follows Job as soon as that is set.
+                ' Freshly loaded job details are used when present. Otherwise the job is read from
+                ' the cache by id.
+                Dim details As JobDetailInfo = ReadProperty(_JobDetailsProperty)
+                If details IsNot Nothing Then Return details
                 Return GetCache().GetObject(Of JobDetailInfo)(Job)
             End Get
         End Property
