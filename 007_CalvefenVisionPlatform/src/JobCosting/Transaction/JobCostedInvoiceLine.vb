@@ -2112,7 +2112,7 @@ Namespace JobCosting.Transaction
 
         ''' <summary>
         ''' Every fetched line is shown and not ignored, since only such lines are ever saved.
-        ''' BaseTax is not read here.
+        ''' BaseTax and Tax are read from the saved row.
         ''' </summary>
         Private Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader, ByVal parent As JobCostedInvoice)
 
@@ -2253,6 +2253,7 @@ Namespace JobCosting.Transaction
                 LoadProperty(_UnitChargeProperty, .GetDecimal("ForeignUnitCharge"))
                 LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))
                 LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
+                LoadProperty(_BaseTaxProperty, .GetDecimal("Tax"))
 
 
                 ' Load the markup percentage. Markup is not invoiced, as we don't really invoice inventory this way,
