@@ -1407,6 +1407,7 @@ Namespace JobCosting.Transaction
             LoadProperty(_RetentionDueDateProperty, Reader.GetNullableDateTime("RetentionDueDate"))
             LoadProperty(_RetentionCommittedProperty, Reader.GetBoolean("RetentionCommitted"))
             LoadProperty(_RetentionTaxCodeProperty, Reader.GetInteger("RetentionTaxCodeId"))
+            LoadProperty(_BaseRetentionTaxProperty, TaxEngine.CalculateExclusiveTax(BaseRetentionAmount, RetentionTaxCode, BaseCurrencyDetails.Decimals).TotalTax)
             ' HeadOffice is true when this customer is the job's head office customer.
             LoadProperty(_HeadOfficeProperty, Customer = JobDetails.CustomerDetails.HeadOffice)
 
