@@ -853,9 +853,9 @@ Public NotInheritable Class JobCreditLine
 
     Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
 
-        ' Once the credit is processed, no property on the line can be written. Before that, only
-        ' AnalysisCode, SalesRepresentative and LineNo pass this check; every other property is
-        ' refused here even where a setter exists.
+        ' Once the credit is processed, no property on the line can be written. Before that,
+        ' AnalysisCode and SalesRepresentative depend on the defaults; every other property can
+        ' be written.
         If (Me.RootParent IsNot Nothing) AndAlso Me.RootParent.IsProcessed Then
             Return False
         End If
@@ -870,7 +870,7 @@ Public NotInheritable Class JobCreditLine
             Return True
         End If
 
-        Return False
+        Return True
     End Function
 
 #End Region
@@ -881,8 +881,10 @@ Public NotInheritable Class JobCreditLine
         MyBase.AddBusinessRules()
 
         ' CalculateTax runs at priority 0, after TaxCodeRequired at priority -1. It is attached to
-        ' TaxCode, so changing the tax code recalculates tax.
+        ' TaxCode, Quantity and UnitCharge, so changing any of them recalculates tax.
         Me.ValidationRules.AddRule(Of JobCreditLine)(AddressOf CalculateTax, _TaxCodeProperty, 0)
+        Me.ValidationRules.AddRule(Of JobCreditLine)(AddressOf CalculateTax, _QuantityProperty, 0)
+        Me.ValidationRules.AddRule(Of JobCreditLine)(AddressOf CalculateTax, _UnitChargeProperty, 0)
         Me.ValidationRules.AddRule(Of JobCreditLine)(AddressOf TaxCodeRequired, _TaxCodeProperty, Priority:=-1)
         Me.ValidationRules.AddRule(Of JobCreditLine)(AddressOf AnalysisCodeRequired, _AnalysisCodeProperty)
         Me.ValidationRules.AddRule(Of JobCreditLine)(AddressOf SalesRepresentativeRequired, _SalesRepresentativeProperty)
@@ -1263,12 +1265,14 @@ Public NotInheritable Class JobCreditLine
             Me.LoadProperty(_EstimatedQuantityProperty, .GetDecimal("EstimatedQuantity"))
             Me.LoadProperty(_BaseUnitCostProperty, .GetDecimal("UnitCost"))
 
+            Me.LoadProperty(_BaseUnitChargeProperty, .GetDecimal("UnitCharge"))
             Me.LoadProperty(_ClaimedBaseChargeProperty, .GetDecimal("ClaimedCharge"))
             Me.LoadProperty(_EstimatedBaseChargeProperty, .GetDecimal("EstimatedCharge"))
             Me.LoadProperty(_UnitChargeProperty, .GetDecimal("ForeignUnitCharge"))
 
             Me.LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))
             Me.LoadProperty(_TaxProperty, .GetDecimal("ForeignTax"))
+            Me.LoadProperty(_BaseTaxProperty, .GetDecimal("Tax"))
 
             ' Markup is worked out again from the loaded unit figures, because it is not read from
             ' the database. Example: UnitCharge 15 against UnitCost 12 gives 25.00%.
