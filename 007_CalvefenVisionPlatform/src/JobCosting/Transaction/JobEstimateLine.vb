@@ -495,7 +495,7 @@ Namespace JobCosting.Transaction
 #Region " Public Methods "
 
         Public Function IsAnyDeletedLineUsed() As Boolean
-            Return Me.DeletedList().Any(Function(o) o.IsNew AndAlso o.IsInvoiced)
+            Return Me.DeletedList().Any(Function(o) Not o.IsNew AndAlso o.IsInvoiced)
         End Function
 
 #End Region
