@@ -395,9 +395,9 @@ Namespace JobCosting.Transaction
         ''' </summary>
         Friend ReadOnly Property BaseUnitCost() As Decimal Implements IJobTransactionLine.BaseUnitCost
             Get
-                ' Divides directly, so ExchangeRate must be non-zero here. Example: unit cost 10
-                ' at rate 0.8 gives 12.5000.
-                Return Math.Round(Me.UnitCost / Me.ExchangeRate, 4, MidpointRounding.AwayFromZero)
+                ' Uses SafeDivide, as base cost does, since the rate may be zero. Example: unit
+                ' cost 10 at rate 0.8 gives 12.5000.
+                Return Math.Round(DecimalExtensions.SafeDivide(Me.UnitCost, Me.ExchangeRate), 4, MidpointRounding.AwayFromZero)
             End Get
         End Property
         Public ReadOnly Property BaseCost() As Decimal Implements IJobTransactionLine.BaseCost
@@ -1503,8 +1503,9 @@ Namespace JobCosting.Transaction
             ' The copy gets a new id and quantity 1, is marked new and is revalidated.
             Dim item As JobLine(Of T) = CType(Me.Clone, JobLine(Of T))
             item.LoadProperty(_IdProperty, GetNextId)
-            ' Loaded without rules, so the refresh afterwards recomputes the totals.
+            ' Loaded without rules, so the quantity rules are run next to recompute the totals.
             item.LoadProperty(_QuantityProperty, 1)
+            item.CheckRules(_QuantityProperty)
             item.MarkNew()
             item.RunLineValidationRefreshRules()
             Return item
