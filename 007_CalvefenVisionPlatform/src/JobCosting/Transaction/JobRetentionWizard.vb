@@ -411,7 +411,7 @@ Namespace JobCosting.Transaction
       ' The customer is fetched again on every rule run. A customer that fails validation skips
       ' the check. A reference that is only whitespace counts as missing.
       Dim custInfo As CustomerDetailInfo = CustomerDetailInfo.GetObject(target.CustomerId)
-      If custInfo.IsValid AndAlso custInfo.ReferenceRequired AndAlso String.IsNullOrWhiteSpace(target.Reference) Then
+      If target.Include AndAlso custInfo.IsValid AndAlso custInfo.ReferenceRequired AndAlso String.IsNullOrWhiteSpace(target.Reference) Then
         e.Description = "Reference requires a value"
         Return False
       End If
@@ -448,8 +448,8 @@ Namespace JobCosting.Transaction
         LoadProperty(_DueDateProperty, .GetDateTime("DueOn"))
         LoadProperty(_referenceProperty, Reference)
         LoadProperty(_IncludeProperty, False)
-        ' Rules run at load, so rows whose customer requires a reference show the error before the
-        ' user edits anything.
+        ' Rules run at load, so each row starts with its rules checked before the user edits
+        ' anything.
         CheckRules()
 
       End With
