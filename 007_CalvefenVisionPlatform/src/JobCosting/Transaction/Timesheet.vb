@@ -460,6 +460,7 @@ Namespace JobCosting.Transaction
 										' Reaching this point needs an empty error buffer.
 										' acType.Value depends on a missing or unknown AccountType
 										' having already written an error.
+										objLines = Nothing
 										objLines = Lines.AddNew(acType.Value)
 
 										If Commands.CommonCommands.CheckReadOnly(sbError, "AccountType", objLines, iAccount, sAccount, "") Then objLines.Account = iAccount.Value
@@ -494,7 +495,7 @@ Namespace JobCosting.Transaction
 											Lines.Remove(objLines)
 										End If
 									Catch ex As Exception
-										Lines.Remove(objLines)
+										If objLines IsNot Nothing Then Lines.Remove(objLines)
 										sbError.AppendLine(ex.Message)
 									End Try
 								End If
