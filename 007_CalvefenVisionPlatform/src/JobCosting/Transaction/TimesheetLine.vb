@@ -711,10 +711,13 @@ Namespace JobCosting.Transaction
             If target.RuleState <> ValidationRuleState.OnChange Then Return True
 
             Dim parts() As String = target.QtyHoursMinutes.Split(CChar(":"))
+            If parts.Length < 2 Then Return True
+            Dim hoursPart As String = parts(0).TrimStart(CChar("-"))
+            If hoursPart = "" Then hoursPart = "0"
             ' The sign is dropped here. Setting EndDateTime through the setter runs DatesChanged,
             ' which takes the sign back from the text. For example, "-1:45" puts the end 1.75
             ' hours after the start, and QtyHours becomes -1.75.
-            target.EndDateTime = target.StartDateTime.AddHours(CDec(Math.Abs(Convert.ToDecimal(parts(0))) + (Math.Abs(Convert.ToDecimal(parts(1))) / 60)))
+            target.EndDateTime = target.StartDateTime.AddHours(CDec(Math.Abs(Convert.ToDecimal(hoursPart)) + (Math.Abs(Convert.ToDecimal(parts(1))) / 60)))
             Return True
         End Function
 
