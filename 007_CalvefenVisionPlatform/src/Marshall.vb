@@ -16,6 +16,7 @@ Public Module Marshall
       Return Activator.CreateInstance(Of T)()
 
     Else
+      SyncLock Marshall.MarshallProcess
       ' URLs belong to the helper process, so they are forgotten when it exits.
       If remoteProc IsNot Nothing AndAlso remoteProc.HasExited Then
         remoteProc = Nothing
@@ -39,7 +40,7 @@ Public Module Marshall
           ' on success, otherwise error text.
           remoteProc.StandardInput.WriteLine(String.Format("{0}:{1}", T_type.Assembly.FullName, T_type.FullName))
           url = remoteProc.StandardOutput.ReadLine
-          If url.StartsWith("url:") Then
+          If url IsNot Nothing AndAlso url.StartsWith("url:") Then
             url = url.Substring(4)
           Else
             ' On failure, the helper's remaining output joins the message and the next call
@@ -56,6 +57,7 @@ Public Module Marshall
       End If
 
       Return DirectCast(Activator.GetObject(T_type, url), T)
+      End SyncLock
     End If
   End Function
 
