@@ -126,8 +126,8 @@ Namespace RENBEVIK
         If NonTaxableAmount <> 0 Then
           If Not accountToDebit Is Nothing Then
             Lines.Add(JournalLine.GetObject(accountToDebit,
+                                            TransactionNumber,
                                             accountDescription,
-                                            "",
                                             -NonTaxableAmount,
                                             0,
                                             Import.NonTaxableTaxCodeDetails))
