@@ -235,7 +235,7 @@ Namespace RENBEVIK
 						accountDescription = String.Format("Store: {0}, Office Expenses", StoreNo)
 					Case "H"
 						accountDetail = accountDefaults.HappyMealPromotionExpenseAccount
-						accountDescription = String.Format("Store: {0}, Food", StoreNo)
+						accountDescription = String.Format("Store: {0}, Happy Meal Promotion", StoreNo)
 					Case "L"
 						accountDetail = accountDefaults.LinenExpenseAccount
 						accountDescription = String.Format("Store: {0}, Linen", StoreNo)
