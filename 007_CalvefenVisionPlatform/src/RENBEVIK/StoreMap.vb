@@ -258,7 +258,7 @@ Public NotInheritable Class StoreMap
 
     Private Shared Function ValidStoreNumber(ByVal target As StoreMap, ByVal e As RuleArgs) As Boolean
         ' Admin rows skip the digit check, so stored admin values keep whatever format they have.
-        If Not target.IsAdmin AndAlso Not Csla.Validation.CommonRules.RegExMatch(target, New Csla.Validation.CommonRules.RegExRuleArgs(e.PropertyName, "[0-9][0-9][0-9][0-9]")) Then
+        If Not target.IsAdmin AndAlso Not Csla.Validation.CommonRules.RegExMatch(target, New Csla.Validation.CommonRules.RegExRuleArgs(e.PropertyName, "^[0-9][0-9][0-9][0-9]$")) Then
             e.Description = "The store number must be 4 numeric digits"
             Return False
         End If
@@ -350,7 +350,7 @@ Public NotInheritable Class StoreMap
         ' The lookup is skipped only when the id is zero and the account is not required. Any
         ' non-zero id is always looked up, so an inactive or unknown bank account fails even when
         ' sales import is off.
-        If (Not target.RootParent?.ImportSalesJournals OrElse target.IsAdmin) AndAlso target.BankAccount = 0 Then
+        If (Not If(target.RootParent?.ImportSalesJournals, False) OrElse target.IsAdmin) AndAlso target.BankAccount = 0 Then
             Return True
         Else
             Dim bankAccountInfo = BankAccountDetailInfo.GetObject(target.BankAccount)
