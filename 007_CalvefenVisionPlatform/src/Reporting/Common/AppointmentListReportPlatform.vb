@@ -335,7 +335,7 @@ Public Class AppointmentListReportPlatform
         LoadProperty(_IncludeSubProjectProperty, False)
         ' This value must be a system time-zone id, because GetReportData looks it up with
         ' FindSystemTimeZoneById. An unknown id makes that lookup throw.
-        LoadProperty(_TimeZoneProperty, System.TimeZone.CurrentTimeZone.StandardName)
+        LoadProperty(_TimeZoneProperty, TimeZoneInfo.Local.Id)
 
         ' The PeriodChoice rules run first, so that the dates follow CurrentPeriod before the full
         ' check below.
