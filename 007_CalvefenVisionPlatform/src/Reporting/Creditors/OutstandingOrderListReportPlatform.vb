@@ -121,7 +121,7 @@ Namespace Reporting.Creditors
     ''' takes the id list, so ids 3,7 come back as their two codes joined with a comma, e.g. "A,B".
     ''' The NVARCHAR(255) output cuts longer lists off at 255 characters.
     ''' </summary>
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierSortCodeCheckedComboBoxEdit",
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierCheckedComboBoxEdit",
     ParameterControlCategory.Filtering, 4,
      "DECLARE @Output NVARCHAR(255) " &
      "SELECT @Output = COALESCE(@Output +',', '') + [Code] " &
