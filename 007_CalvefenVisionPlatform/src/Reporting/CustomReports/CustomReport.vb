@@ -161,7 +161,6 @@ Namespace Reporting.CustomReports
               LoadProperty(_ReportNameProperty, .GetString("ReportName"))
               LoadProperty(_ReportGroupProperty, .GetString("ReportGroup"))
               LoadProperty(_ToolTipTextProperty, .GetString("ToolTipText"))
-              ' The ReportData column must hold a value. DBNull cannot be cast to Byte().
               LoadProperty(_ReportDataProperty, DirectCast(.GetValue("ReportData"), Byte()))
             End With
 
@@ -225,7 +224,7 @@ Namespace Reporting.CustomReports
             .AddWithValue("@Reportname", ReportName)
             .AddWithValue("@ReportGroup", ReportGroup)
             .AddWithValue("@TooltipText", ToolTipText)
-            .AddWithValue("@ReportData", ReportData)
+            .Add("@ReportData", SqlDbType.VarBinary).Value = If(ReportData, CObj(DBNull.Value))
             .AddWithValue("@LastModifiedBy", Principal.CurrentPrincipal().UserName)
             .AddWithValue("@ApplicationKey", "Vision453609U")
 
