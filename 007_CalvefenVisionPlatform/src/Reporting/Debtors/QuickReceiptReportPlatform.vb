@@ -73,7 +73,7 @@ Namespace Reporting.Debtors
 		End Sub
 
 		Public Shared Function GetReport(ByVal defaultTemplate As String) As QuickReceiptReportPlatform
-			Return GetObject("Sales Order", defaultTemplate)
+			Return GetObject("Quick Receipt", defaultTemplate)
 		End Function
 
 #End Region
