@@ -79,7 +79,7 @@ Public Class OutstandingOrderListReportPlatform
     End Property
 
 	Private Shared ReadOnly _AccountsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Accounts)
-	<ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
+	<ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
 	Public Property Accounts() As String
 		Get
 			Return GetProperty(_AccountsProperty)
