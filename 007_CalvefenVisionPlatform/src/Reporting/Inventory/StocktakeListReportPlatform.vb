@@ -24,7 +24,7 @@ Namespace Reporting.Inventory
     ''' </summary>
     <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.StocktakeCheckedComboBoxEdit",
       ParameterControlCategory.Filtering, 0,
-      "DECLARE @Output NVARCHAR(25) SELECT @Output = COALESCE(@Output +',', '') + [StocktakeNumber] FROM [ic].[Stocktake] WHERE [StocktakeId] IN ({0});SELECT @Output")>
+      "DECLARE @Output NVARCHAR(MAX) SELECT @Output = COALESCE(@Output +',', '') + [StocktakeNumber] FROM [ic].[Stocktake] WHERE [StocktakeId] IN ({0});SELECT @Output")>
     Public Property Stocktakes() As String
       Get
         Return GetProperty(_StocktakeIdProperty)
