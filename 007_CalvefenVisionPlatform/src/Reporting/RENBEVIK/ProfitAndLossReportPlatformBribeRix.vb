@@ -67,7 +67,7 @@ Namespace Reporting.RENBEVIK
     ''' The query text replaces {0} with the selected StoreMapId list and joins the matching
     ''' StoreNumber values into one comma-separated string.
     ''' </summary>
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.StoreCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output + ',', '') + [StoreNumber] FROM [renbevik].[StoreMap] WHERE [StoreMapId] IN ({0});SELECT @Output")>
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.StoreCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(MAX) SELECT @Output = COALESCE(@Output + ',', '') + [StoreNumber] FROM [renbevik].[StoreMap] WHERE [StoreMapId] IN ({0});SELECT @Output")>
     Public Property Store() As String
       Get
         Return GetProperty(_StoreProperty)
