@@ -132,7 +132,7 @@ Namespace Reporting
         Public Const SALES_QUOTE_STATUS_ID As String = "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [SalesQuoteStatus] FROM [core].[SalesQuoteStatus] WHERE [SalesQuoteStatusId] IN ({0});SELECT @Output"
         Public Const JOB_ESTIMATE_STATUS_ID As String = "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [JobEstimateStatus] FROM [core].[JobEstimateStatus] WHERE [JobEstimateStatusId] IN ({0});SELECT @Output"
 
-        Public Const STOCKTAKE_ID As String = "DECLARE @Output NVARCHAR(25) SELECT @Output = COALESCE(@Output +',', '') + [StocktakeNumber] FROM [ic].[Stocktake] WHERE [StocktakeId] IN ({0});SELECT @Output"
+        Public Const STOCKTAKE_ID As String = "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [StocktakeNumber] FROM [ic].[Stocktake] WHERE [StocktakeId] IN ({0});SELECT @Output"
 
 
     End Module
