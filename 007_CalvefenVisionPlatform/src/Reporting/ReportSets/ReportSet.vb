@@ -400,7 +400,7 @@ Namespace Reporting.ReportSets
                             LoadProperty(_FileDestinationProperty, .GetString("FileDestination"))
                             LoadProperty(_EmailProperty, .GetString("Email"))
                             LoadProperty(_ScheduleTypeProperty, .GetEnum(Of ScheduleTypes)("ScheduleTypeId"))
-                            LoadProperty(_StartDateTimeProperty, .GetDateTime("ScheduleStartTime"))
+                            LoadProperty(_StartDateTimeProperty, .GetNullableDateTime("ScheduleStartTime"))
                             LoadProperty(_FrequencyProperty, .GetEnum(Of ScheduleFrequency)("ScheduleFrequencyId"))
                             ' ScheduleType is loaded above, so this test sees the stored type.
                             ' ScheduleDetail is routed to the days list that matches that type,
@@ -476,7 +476,7 @@ Namespace Reporting.ReportSets
                         .AddWithValue("@Printer", Printer)
                         .AddWithValue("@Email", Email)
                         .AddWithValue("@ScheduleTypeId", ScheduleType)
-                        .AddWithValue("@StartDateTime", DBNull.Value)
+                        .AddWithValue("@StartDateTime", If(StartDateTime.HasValue, CObj(StartDateTime.Value), DBNull.Value))
                         .AddWithValue("@ScheduleFrequencyId", Frequency)
                         ' DaysOfWeek and DaysOfMonth share the single ScheduleDetail column. Only
                         ' the list for the current schedule type is written, and any other type
