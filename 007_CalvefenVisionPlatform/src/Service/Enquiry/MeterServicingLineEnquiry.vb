@@ -348,9 +348,10 @@ Namespace Service.Enquiry
 
         Private ReadOnly Property ObjectId As Integer Implements IEnquiryDetail.ObjectId
             Get
-                ' For a service model enquiry the row links to its service item. Every other
-                ' enquiry type gets the fixed value 1.
+                ' For a service model enquiry the row links to its service item, and for a service
+                ' item enquiry to its customer. Every other enquiry type gets the fixed value 1.
                 If EnquiryObjectTypeId = Enumerations.ObjectType.ServiceModel Then Return ServiceItemId
+                If EnquiryObjectTypeId = Enumerations.ObjectType.ServiceItem Then Return CustomerId
                 Return 1
             End Get
         End Property
