@@ -79,8 +79,7 @@ Namespace Service.Enquiry
                 _Code = .GetString("Code")
                 _Description = .GetString("Description")
                 _Active = .GetBoolean("IsActive")
-                ' ActivationDate is declared nullable but is loaded with GetDateTime.
-                _ActivationDate = .GetDateTime("ActivationDate")
+                _ActivationDate = .GetNullableDateTime("ActivationDate")
                 _Remarks = .GetString("Remarks")
             End With
         End Sub
