@@ -405,6 +405,7 @@ Namespace Service.Enquiry
             LoadProperty(_SortCodeCodeProperty, edr.GetString("SortCodeCode"))
             LoadProperty(_SortCodeDescriptionProperty, edr.GetString("SortCodeDescription"))
             LoadProperty(_UniqueIdentifierProperty, edr.GetString("UniqueIdentifier"))
+            LoadProperty(_NotesProperty, edr.GetString("Notes"))
         End Sub
 #End Region
 
