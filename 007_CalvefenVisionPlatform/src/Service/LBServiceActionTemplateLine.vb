@@ -45,7 +45,7 @@ Namespace Service
                     Return True
 
                 ' Cost and charge fields are never user-editable here. LabourRateOrTypeChanged
-                ' loads cost, unit cost and charge directly.
+                ' loads cost, unit cost, unit charge and charge directly.
                 Case ServiceActionTemplateLine._CostProperty.Name _
                     , ServiceActionTemplateLine._UnitCostProperty.Name
                     Return False
@@ -142,6 +142,9 @@ Namespace Service
                     ' trigger this rule again.
                     target.LoadProperty(_CostProperty, target.UnitCost * target.Quantity)
                 End If
+
+                ' Unit charge follows the charge rate and coefficient in the same way as unit cost.
+                target.LoadProperty(_UnitChargeProperty, target.LabourRateDetails.ChargeRate * labourTypeCoefficient)
 
                 ' Rounded to the base currency's decimals, away from zero. For example, 12.345 × 1
                 ' at 2 decimals gives 12.35.
