@@ -326,7 +326,7 @@ Namespace Service
             ' Marks the copy as new so the next save inserts it. The fresh id keeps the merge away
             ' from the source line's row.
             MarkNew()
-            SetProperty(_IdProperty, GetNextId)
+            LoadProperty(_IdProperty, GetNextId)
 
         End Sub
 
