@@ -336,6 +336,7 @@ Public NotInheritable Class ServiceActionTemplate
           LoadProperty(_DescriptionProperty, dr.GetString("Description"))
           LoadProperty(_ReferenceProperty, dr.GetString("Reference"))
           LoadProperty(_NotesProperty, dr.GetString("Notes"))
+          LoadProperty(_ProjectProperty, dr.GetInteger("ProjectId"))
           ' Not stored with the record. It is worked out again from the current numbering setting
           ' on every fetch.
           LoadProperty(_IsAutomaticProperty, DirectCast(Me, Core.IAutoNoOverride).UseAutomaticNumbering)
