@@ -483,6 +483,9 @@ Namespace Service
                         Case ServiceLineType.IC
                             cmd.Parameters.AddWithValue("@ProductId", Account)
                             cmd.Parameters.AddWithValue("@UnitOfMeasureId", UnitOfMeasure)
+                        Case ServiceLineType.PI
+                            cmd.Parameters.AddWithValue("@SupplierId", Account)
+                            cmd.Parameters.AddWithValue("@ProductId", Account2)
                     End Select
                     cmd.Parameters.AddWithValue("@LineNo", LineNo)
                     cmd.Parameters.AddWithValue("@TransactionNumber", String.Empty)
