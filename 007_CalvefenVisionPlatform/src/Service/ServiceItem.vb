@@ -644,11 +644,14 @@ Namespace Service
                     e.Description = "Fixed asset must be active"
                     Return False
                 End If
-                ScalarCommand.RecordExists(String.Format(
+                If ScalarCommand.RecordExists(String.Format(
                     "SELECT NULL FROM {0} WHERE {1} = @FixedAssetId AND {2} <> @Id",
                                             "[sv].[ServiceItem]", "FixedAssetId", "ServiceItemId"),
                                              New Dictionary(Of String, Object)() From {{"@FixedAssetId", target.FixedAsset},
-                                                                                       {"@Id", target.Id}})
+                                                                                       {"@Id", target.Id}}) Then
+                    e.Description = "Fixed asset is already linked to another service item"
+                    Return False
+                End If
             End If
             Return True
         End Function
@@ -689,7 +692,7 @@ Namespace Service
                 e.Description = "Invoice Customer is required when active meters are applied"
                 Return False
             End If
-            If target.Customer > 0 Then
+            If target.InvoiceCustomer > 0 Then
                 If Not CommonRules.ValidCustomer(target, e) Then
                     Return False
                 End If
@@ -754,13 +757,14 @@ Namespace Service
         End Function
 
         ''' <summary>
-        ''' Runs on every FixedAsset rule check, including when it is set to 0, and always clears
-        ''' Product so the two links stay exclusive. LoadProperty bypasses CanWriteProperty and does
+        ''' Runs on every FixedAsset rule check; when an asset is linked it clears Product so the
+        ''' two links stay exclusive. LoadProperty bypasses CanWriteProperty and does
         ''' not fire rules, so Product and UniqueIdentifier are rechecked explicitly. The recheck
         ''' uses the OnFetch state so that state-guarded rules skip. It is only done from a plain
         ''' pass, to avoid nesting.
         ''' </summary>
         Private Shared Function FixedAssetChanged(target As ServiceItem, e As RuleArgs) As Boolean
+            If target.FixedAsset <= 0 Then Return True
             target.LoadProperty(_ProductProperty, 0)
             target.LoadProperty(_UniqueIdentifierProperty, target.FixedAssetDetails.SerialNumber)
             If target.RuleState = ValidationRuleState.None Then
