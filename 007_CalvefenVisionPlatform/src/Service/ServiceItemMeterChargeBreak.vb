@@ -264,7 +264,7 @@ Namespace Service
     Private Sub CloneAsNew() Implements ICloneAsNew.CloneAsNew
 
       Me.MarkNew()
-      SetProperty(_IdProperty, Me.GetNextId)
+      LoadProperty(_IdProperty, Me.GetNextId)
 
     End Sub
 
