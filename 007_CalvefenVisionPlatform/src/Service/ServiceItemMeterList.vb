@@ -103,7 +103,7 @@ Public NotInheritable Class ServiceItemMeterList
                             itm.ServiceNextDueOn = (itm.ServiceStartDate.Value).AddMonths(smdi.ServiceMonths.GetValueOrDefault(1))
                         End If
                         If itm.CanWriteProperty("ServiceOccurences") Then
-                            itm.ServiceOccurences = itm.ServiceOccurences
+                            itm.ServiceOccurences = smdi.ServiceOccurences
                         End If
                     End If
 
@@ -160,7 +160,7 @@ Public NotInheritable Class ServiceItemMeterList
                         End If
                     End If
 
-                    Me.Add(itm)
+                    If Not Me.Contains(itm) Then Me.Add(itm)
                 End If
             Next
         Finally
