@@ -62,7 +62,7 @@ Namespace Service
             RaiseListChangedEvents = False
             Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
                 Using cmd As SqlClient.SqlCommand = cm.Connection.CreateCommand()
-                    cmd.CommandType = CommandType.Text
+                    cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[sv].[getServiceModelInfo]"
                     cmd.CommandTimeout = Database.DefaultExtendedCommandTimeOut
 
