@@ -257,7 +257,7 @@ Public NotInheritable Class ServiceModelMeterChargeBreak
         ' Marking the clone new and giving it a fresh Id makes the next save go through the insert
         ' path instead of overwriting the source record.
         Me.MarkNew()
-        SetProperty(_IdProperty, GetNextId)
+        LoadProperty(_IdProperty, GetNextId)
     End Sub
 
 #End Region
