@@ -250,6 +250,9 @@ Namespace Service
                                 LoadProperty(_IssueProperty, .GetString("Issue"))
                                 LoadProperty(_ResolutionProperty, .GetString("Resolution"))
                                 LoadProperty(_DescriptionProperty, .GetString("Description"))
+                                LoadProperty(_LoggedDateProperty, .GetNullableDateTime("LoggedOn"))
+                                LoadProperty(_StartDateProperty, .GetNullableDateTime("StartedOn"))
+                                LoadProperty(_ActualCompletionProperty, .GetNullableDateTime("CompletedOn"))
 
                                 _RequestTemplateId = .GetInteger("ServiceRequestTemplateId")
                                 _ServiceItemId = .GetInteger("ServiceItemId")
