@@ -409,7 +409,7 @@ Namespace Service
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
 
                 Using cm = ctx.Connection.CreateCommand
-                    cm.CommandType = CommandType.Text
+                    cm.CommandType = CommandType.StoredProcedure
                     cm.CommandText = "[sv].[getServiceRequestTemplateInfo]"
 
                     If criteria.Value.HasValue Then
