@@ -407,7 +407,7 @@ Namespace Service.Transaction
             If target.RuleState <> ValidationRuleState.Normal Then
                 Dim asm As AssemblyDetailInfo = DetailInfoCache.GetCache.GetObject(Of AssemblyDetailInfo)(target.Assembly)
 
-                If Not IsReturn AndAlso asm.IsCurrentVersion AndAlso asm.ProductDetails.GetStockOnHand(target.Location) >= target.Quantity Then
+                If Not IsReturn AndAlso asm.IsCurrentVersion AndAlso asm.ProductDetails.GetStockOnHand(target.Location) >= target.BaseQuantity Then
                     target.LoadProperty(_BaseQuantityManufactureProperty, CDec(0))
                 ElseIf asm.IsCurrentVersion AndAlso (Not asm.Components.Any(Function(comp) comp.ProductDetails.IsSerialTracked OrElse comp.ProductDetails.IsLotTracked)) Then
                     target.LoadProperty(_BaseQuantityManufactureProperty, CDec(0))
