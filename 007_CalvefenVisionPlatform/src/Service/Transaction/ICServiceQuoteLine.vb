@@ -208,8 +208,9 @@ Namespace Service.Transaction
                 ' zero engine price keeps the current charge by dividing it by the factor and then
                 ' multiplying by it again.
                 target.UnitCharge = CDec(If(PriceDetails.ExclusiveUnitPrice = 0, Platform.Extensions.DecimalExtensions.SafeDivide(target.UnitCharge, target.UnitOfMeasureFactor), PriceDetails.ExclusiveUnitPrice) * target.UnitOfMeasureFactor)
-                ' The discount is taken off after scaling. Example: 18.00 at 10% gives 16.20.
-                target.UnitCharge -= CDec(target.UnitCharge * (PriceDetails.DiscountPercentage / 100))
+                ' The discount is taken off after scaling. Example: 18.00 at 10% gives 16.20. A
+                ' kept charge is not discounted again.
+                If PriceDetails.ExclusiveUnitPrice <> 0 Then target.UnitCharge -= CDec(target.UnitCharge * (PriceDetails.DiscountPercentage / 100))
             End If
 
             Return True
