@@ -289,8 +289,8 @@ Public NotInheritable Class MeterReading
                 ' Events stay off during the bulk add so each new line does not raise its own
                 ' change notification.
                 Lines.RaiseListChangedEvents = False
-                ' Declared outside the loop, so it still holds the previous row's line until
-                ' AddNew succeeds for this row.
+                ' Declared outside the loop, and cleared before each AddNew so that it never
+                ' holds the previous row's line.
                 Dim ml As MeterReadingLine = Nothing
                 Using dr = New ExtendedSafeDataReader(transactionLines.CreateDataReader())
                     Do While dr.Read
@@ -352,6 +352,7 @@ Public NotInheritable Class MeterReading
                                 Try
                                     ' AddNew places the line in Lines at once, so every failure
                                     ' path below must remove it again.
+                                    ml = Nothing
                                     ml = Lines.AddNew
 
                                     If CommonCommands.CheckReadOnly(sb,
@@ -415,7 +416,7 @@ Public NotInheritable Class MeterReading
                                     End If
 
                                 Catch ex As System.Exception
-                                    Lines.Remove(ml)
+                                    If ml IsNot Nothing Then Lines.Remove(ml)
                                     ' Any exception while filling the line discards the line and
                                     ' records the message against this row.
                                     sb.AppendLine(ex.Message)
