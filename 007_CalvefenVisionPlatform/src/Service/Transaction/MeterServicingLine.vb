@@ -456,6 +456,9 @@ Namespace Service.Transaction
         Private Shared Function ValidDueDate(ByVal target As MeterServicingLine,
                                              ByVal e As RuleArgs) As Boolean
 
+            ' Abandon if the meter information doesn't exist; ValidServiceItemMeter reports it
+            If target.ServiceItemMeterDetails Is Nothing Then Return True
+
             ' The line was calculated with a warning, but the meter no longer has one. This means
             ' the warning was already dealt with after this line was calculated.
             If target.Warning AndAlso Not target.ServiceItemMeterDetails.ServiceWarning Then
