@@ -257,7 +257,7 @@ Namespace Service.Transaction
                         target.LoadProperty(Of Decimal)(_ExchangeRateProperty, target.CurrencyDetails.SellRate)
                         ' A base-currency supplier gets its rate fixed; an unknown currency falls
                         ' back to a rate of 1 that is left floating.
-                        If (target.CurrencyDetails.IsBaseCurrency) Then target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, True)
+                        target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, target.CurrencyDetails.IsBaseCurrency)
                     Else
                         target.LoadProperty(Of Decimal)(_ExchangeRateProperty, 1)
                         target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, False)
