@@ -524,7 +524,7 @@ Namespace Service.Transaction
                     .SourceDocumentType = source.TransactionType.ToString("g")
 
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("Project") Then
-                        Me.Project = source.Project
+                        .Project = doc.Project
                     End If
 
                     'Only by header will be implemented
