@@ -423,7 +423,7 @@ Namespace Service.Transaction
             Get
                 ' Same conversion per unit. For example, UnitCost 50.0000 at rate 1.25 gives 40.00
                 ' in base-currency decimals.
-                Return Decimal.Round(Me.UnitCost / Me.ExchangeRate, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
+                Return Decimal.Round(Me.UnitCost.SafeDivide(Me.ExchangeRate), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
             End Get
         End Property
 
@@ -1048,12 +1048,12 @@ Namespace Service.Transaction
         End Sub
 
         Protected Sub Child_Create(ByVal source As ServiceActionLine)
+            Child_Create()
+
             ' Copy extnded properties list
             If source.ExtendedProperties IsNot Nothing Then
                 LoadProperty(_ExtendedPropertiesProperty, source.ExtendedProperties.Clone)
             End If
-
-            Child_Create()
         End Sub
 
 
