@@ -503,6 +503,7 @@ Namespace Service.Transaction
             SetProperty(_ServiceInvoiceRunWizardListProperty, ServiceInvoiceRunWizardInfoList.GetList(TransactionDate, _
                 IncludeMeters, _
                 IncludeServiceRequests, _
+                ServiceItems, _
                 Customers, _
                 Groups, _
                 SortCodes, _

@@ -380,13 +380,13 @@ Namespace Service.Transaction
         ''' <param name="industries">target industries</param>
         ''' <param name="territories">target territories</param>
         ''' <returns>wizard item list</returns>
-        Public Shared Function GetList(transactionDate As Date, IncludeMeters As Boolean, IncludeServiceRequests As Boolean, customers As String, groups As String, sortCodes As String, industries As String, territories As String, requestTypes As String, departments As String, areas As String, priorities As String, statuses As String) As ServiceInvoiceRunWizardInfoList
+        Public Shared Function GetList(transactionDate As Date, IncludeMeters As Boolean, IncludeServiceRequests As Boolean, serviceItems As String, customers As String, groups As String, sortCodes As String, industries As String, territories As String, requestTypes As String, departments As String, areas As String, priorities As String, statuses As String) As ServiceInvoiceRunWizardInfoList
             ' FetchChild runs in the calling process and passes these arguments by position to the
             ' matching Child_Fetch. Eleven of them are strings, so swapping two filter arguments
             ' still compiles but silently sends each filter to the wrong stored procedure
             ' parameter.
             Return DataPortal.
-                FetchChild(Of ServiceInvoiceRunWizardInfoList)(transactionDate, IncludeMeters, IncludeServiceRequests, customers, groups, sortCodes, industries, territories, requestTypes, departments, areas, priorities, statuses)
+                FetchChild(Of ServiceInvoiceRunWizardInfoList)(transactionDate, IncludeMeters, IncludeServiceRequests, serviceItems, customers, groups, sortCodes, industries, territories, requestTypes, departments, areas, priorities, statuses)
         End Function
 
         ''' <summary>
@@ -400,7 +400,7 @@ Namespace Service.Transaction
         ''' <param name="sortCodes">target sort codes</param>
         ''' <param name="industries">target industries</param>
         ''' <param name="territories">target territories</param>
-        Private Sub Child_Fetch(transactionDate As DateTime, IncludeMeters As Boolean, IncludeServiceRequests As Boolean, customers As String, groups As String, sortCodes As String, industries As String, territories As String, requestTypes As String, departments As String, areas As String, priorities As String, statuses As String)
+        Private Sub Child_Fetch(transactionDate As DateTime, IncludeMeters As Boolean, IncludeServiceRequests As Boolean, serviceItems As String, customers As String, groups As String, sortCodes As String, industries As String, territories As String, requestTypes As String, departments As String, areas As String, priorities As String, statuses As String)
             ' Bound controls are not notified of each Add while the list is loaded. Notification
             ' is turned back on after the loop.
             RaiseListChangedEvents = False
@@ -414,6 +414,7 @@ Namespace Service.Transaction
                 cmd.Parameters.AddWithValue("@TransactionDate", transactionDate)
                 ' Each filter string is sent as a table parameter. The filtering itself is done by
                 ' the procedure, not by this code.
+                cmd.Parameters.AddTableParameter("@ServiceItemId", serviceItems)
                 cmd.Parameters.AddTableParameter("@CustomerId", customers)
                 cmd.Parameters.AddTableParameter("@GroupId", groups)
                 cmd.Parameters.AddTableParameter("@SortCodeId", sortCodes)
