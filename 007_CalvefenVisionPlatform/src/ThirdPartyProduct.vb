@@ -54,7 +54,7 @@ Public Class ThirdPartyProduct
     Private Shared Function GetThirdPartyProductId(ByVal code As String) As Integer
         Dim ProductId As Integer = 0
 
-        Dim con As New SqlConnection
+        Using con As New SqlConnection
         With con
             .ConnectionString = Data.ConnectionManager.CommonConnection
             .Open()
@@ -70,7 +70,7 @@ Public Class ThirdPartyProduct
             .Parameters.AddWithValue("@Code", If(code, String.Empty))
         End With
 
-        Dim res As SqlDataReader = cmd.ExecuteReader()
+        Using res As SqlDataReader = cmd.ExecuteReader()
 
         While res.Read
             Console.WriteLine(res(0).ToString)
@@ -78,14 +78,14 @@ Public Class ThirdPartyProduct
             ProductId = res.GetInt16(0)
         End While
 
-        res.Close()
-        con.Close()
+        End Using
+        End Using
 
         Return ProductId
     End Function
 
     Private Shared Sub UpdateThirdPartyTool(id As Integer, ByVal code As String, ByVal description As String, ByVal isActive As Boolean, ByVal version As String)
-        Dim con As New SqlConnection
+        Using con As New SqlConnection
         With con
             .ConnectionString = Data.ConnectionManager.CommonConnection
             .Open()
@@ -114,6 +114,6 @@ Public Class ThirdPartyProduct
             .ExecuteNonQuery()
         End With
 
-        con.Close()
+        End Using
     End Sub
 End Class
