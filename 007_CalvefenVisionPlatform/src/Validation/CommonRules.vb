@@ -1729,7 +1729,7 @@ Public Class CommonRules
         Dim productParsed As Integer
         ' The usage flag is checked only after the basic check passes, and its message then
         ' replaces the basic one.
-        If basicValid AndAlso Integer.TryParse(Convert.ToString(CallByName(target, e.PropertyName, CallType.Get)), productParsed) Then
+        If basicValid AndAlso Integer.TryParse(Convert.ToString(CallByName(target, e.PropertyName, CallType.Get)), productParsed) AndAlso productParsed <> 0 Then
             Dim productObject = DetailInfoCache.GetCache.GetObject(Of Inventory.ProductDetailInfo)(productParsed)
             If Not productObject.AllowService Then
                 e.Description = "This product is not flagged for service transactions"
@@ -1746,7 +1746,7 @@ Public Class CommonRules
         Dim basicValid As Boolean = ValidProduct(target, e)
 
         Dim productParsed As Integer
-        If basicValid AndAlso Integer.TryParse(Convert.ToString(CallByName(target, e.PropertyName, CallType.Get)), productParsed) Then
+        If basicValid AndAlso Integer.TryParse(Convert.ToString(CallByName(target, e.PropertyName, CallType.Get)), productParsed) AndAlso productParsed <> 0 Then
             Dim productObject = DetailInfoCache.GetCache.GetObject(Of Inventory.ProductDetailInfo)(productParsed)
             ' The product must be flagged for jobs.
             If Not productObject.AllowJobs Then
@@ -2497,7 +2497,7 @@ Public Class CommonRules
             Dim active = ScalarCommand.Execute(Of Integer?)("SELECT IsActive FROM [sv].[ServiceActionTemplate] WHERE ServiceActionTemplateId = @Id", "@Id", templateId)
             ' A missing row or NULL becomes Integer.MaxValue, which is neither 0 nor 1, so it
             ' fails.
-            e.Description = String.Format("{0} {1}", If(active.GetValueOrDefault(Integer.MaxValue) = 0, "Invalid", "Inactive"), e.PropertyName.ToFriendlyName)
+            e.Description = String.Format("{0} {1}", If(active.GetValueOrDefault(Integer.MaxValue) = 0, "Inactive", "Invalid"), e.PropertyName.ToFriendlyName)
             Return active.GetValueOrDefault(Integer.MaxValue) = 1
         Else
             e.Description = String.Format("Invalid Argument {0}", e.PropertyName.ToFriendlyName)
