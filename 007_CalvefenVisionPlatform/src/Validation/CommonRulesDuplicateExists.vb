@@ -101,7 +101,7 @@ Partial Public Class CommonRules
                     ' VARCHAR lets GetString read columns that are not text. DISTINCT reports each
                     ' matching value once. NOLOCK means rows from uncommitted inserts can also
                     ' count as matches.
-                    cmd.CommandText = String.Format("SELECT DISTINCT CAST({0} AS VARCHAR) 
+                    cmd.CommandText = String.Format("SELECT DISTINCT CAST({0} AS VARCHAR(MAX)) 
                                  FROM {1} T WITH (NOLOCK) 
                                  JOIN @values as V 
                                    ON {0} = V.ParamValue", _FieldName, _TableName)
