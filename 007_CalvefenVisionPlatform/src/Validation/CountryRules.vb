@@ -173,7 +173,7 @@ Namespace Validation
                     ' This is the new (June 2013) format for tax numbers.
                     ' Starts with IE followed by 7 digits & 1 or 2 characters
                     ' Trim the starting IE before validating the check digit
-                    If Not CheckMod23Irish(TaxNumber.Replace("IE", String.Empty)) Then
+                    If Not CheckMod23Irish(TaxNumber.Substring(2)) Then
                         errMessage = "Check digit is wrong."
                         isValid = False
                     End If
@@ -228,7 +228,7 @@ Namespace Validation
             If MaxLength = 9 Then
                 ' A nine-character number adds its ninth letter with weight 9, counting A as 1. A
                 ' trailing "A" adds 9, so the sum above becomes 121.
-                Sum += (Asc(TaxNumber.Substring(8)) - 64) * 9
+                Sum += (Asc(TaxNumber.Substring(8).ToUpper) - 64) * 9
             End If
 
             Remainder = Sum Mod 23
@@ -240,7 +240,7 @@ Namespace Validation
             CheckCharacter = Chr(64 + Remainder).ToString
 
             ' The check letter is always the eighth character, whichever format was given.
-            Return (CheckCharacter = TaxNumber.Substring(7, 1))
+            Return (CheckCharacter = TaxNumber.Substring(7, 1).ToUpper)
         End Function
 
         ''' <summary>
@@ -343,7 +343,7 @@ Namespace Validation
                                 For j As Integer = 0 To ird.Length - 1
                                     total += Convert.ToInt32(ird.Substring(j, 1)) * weighting(j)
                                 Next
-                                If 11 - total Mod 11 <> CheckNumber Then
+                                If (11 - total Mod 11) Mod 11 <> CheckNumber Then
                                     e.Description = "The IRD is not valid."
                                     Return False
                                 End If
