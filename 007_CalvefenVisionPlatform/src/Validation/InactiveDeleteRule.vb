@@ -694,7 +694,7 @@ Public Class InactiveDeleteRule
                 ''' active.
                 ''' </summary>
                 Friend Const SERVICE_REQUEST_TEMPLATE As String = "SELECT TOP 1 'Service Request' AS ObjectType, 'Request Template' AS PropertyType FROM [sv].[ServiceRequestExpanded] SRE INNER JOIN [sv].[ServiceRequest] SR ON SR.ServiceRequestId = SRE.ServiceRequestId WHERE SRE.ServiceRequestTemplateId = @Id AND SRE.OpenStatus <> 'Closed' UNION ALL SELECT TOP 1 'Service Item Meter' AS ObjectType, 'Request Template' AS PropertyType FROM [sv].[ServiceItemMeter] WHERE ServiceRequestTemplateId = @Id AND IsActive = 1 UNION ALL SELECT TOP 1 'Meter' AS ObjectType, 'Request Template' AS PropertyType FROM [sv].[Meter] WHERE ServiceRequestTemplateId = @Id AND IsActive = 1 "
-                Friend Const SERVICE_ACTION_TEMPLATE As String = "SELECT TOP 1 'Service Request Template' AS ObjectType, 'Service Request Template' AS PropertyType FROM [sv].[ServiceRequestTemplate] WHERE ServiceRequestTemplateId = @Id AND IsActive = 1"
+                Friend Const SERVICE_ACTION_TEMPLATE As String = "SELECT TOP 1 'Service Request Template' AS ObjectType, 'Service Request Template' AS PropertyType FROM [sv].[ServiceRequestTemplate] WHERE ServiceActionTemplateId = @Id AND IsActive = 1"
 
             End Class
 
