@@ -136,10 +136,13 @@ Namespace Validation
                 cmd = DataPortal.Execute(cmd)
 
                 For Each s In cmd.Found
-                    Dim l As New List(Of V)
-                    l = New List(Of V)
-                    values.Add(s, l)
+                    Dim l As List(Of V) = Nothing
+                    If Not values.TryGetValue(s, l) Then
+                        l = New List(Of V)
+                        values.Add(s, l)
+                    End If
                     l.Add(Nothing)
+                    If l.Count = 2 Then checkOther(l(0))
                 Next s
             End If
 
@@ -167,7 +170,7 @@ Namespace Validation
 
             insItem(item, True)
 
-            If (wasDup <> (values(newKey).Count > 1)) Then
+            If (wasDup <> (newKey IsNot Nothing AndAlso values(newKey).Count > 1)) Then
                 runRules(item)
             End If
 
@@ -183,7 +186,7 @@ Namespace Validation
                 delItem(item)
                 insItem(item, True)
             End If
-            Return values(newKey).Count > 1
+            Return newKey IsNot Nothing AndAlso values(newKey).Count > 1
         End Function
 
         Private Sub ListChanged(sender As Object, e As System.ComponentModel.ListChangedEventArgs)
@@ -193,7 +196,9 @@ Namespace Validation
                 Case ComponentModel.ListChangedType.ItemAdded
                     AddItem(list(e.NewIndex))
                 Case ComponentModel.ListChangedType.ItemDeleted
-                    RemoveItem(list(e.NewIndex))
+                    For Each gone In currentKey.Keys.Where(Function(x) Not list.Contains(x)).ToList()
+                        RemoveItem(gone)
+                    Next
                 Case ComponentModel.ListChangedType.ItemChanged
                     ItemChanged(list(e.NewIndex))
             End Select
