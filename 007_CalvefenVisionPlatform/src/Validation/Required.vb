@@ -37,7 +37,7 @@ Namespace Validation
         TestValue = CDec(value) <> 0
       Else
         ' Text that is empty or only whitespace fails.
-        TestValue = Not String.IsNullOrWhiteSpace(TryCast(value, String))
+        TestValue = Not (TypeOf value Is String AndAlso String.IsNullOrWhiteSpace(CStr(value)))
       End If
 
       Return TestValue
@@ -57,7 +57,7 @@ Namespace Validation
         Return False
       Else
         ' Whitespace-only text passes here, unlike RequiredAttribute.
-        If String.IsNullOrEmpty(TryCast(value, String)) Then
+        If TypeOf value Is String AndAlso String.IsNullOrEmpty(CStr(value)) Then
           Return False
         Else
           Return True
@@ -88,7 +88,7 @@ Namespace Validation
       ElseIf value Is Nothing Then
         Return False
       Else
-        If String.IsNullOrEmpty(TryCast(value, String)) Then
+        If TypeOf value Is String AndAlso String.IsNullOrEmpty(CStr(value)) Then
           Return False
         Else
           Return True
