@@ -204,7 +204,7 @@ Namespace Inventory.Transaction
         ''' </summary>
         Public Function StocktakeObjectIsValid() As Boolean
 
-            ' Assumes PopulateProductList has run; ProductLines is not loaded on create.
+            If ProductLines Is Nothing Then Return False
             If (From obj As StocktakeWizardLine In ProductLines _
                 Where obj.Include = True).Count < 1 Then
                 Return False
