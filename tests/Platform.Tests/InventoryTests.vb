@@ -32,6 +32,14 @@ Public Class InventoryTests
     End Sub
 
     <Fact>
+    Public Sub StocktakeWizardRowAlreadyInAStocktakeLoadsUnticked()
+        Dim line = Csla.DataPortal.FetchChild(Of StocktakeWizardLine)(JobCostingTests.Row(
+            "ProductId Code Description SortCodeCode SortCodeDescription GroupCode GroupDescription LocationCode LocationDescription BinNo StocktakeNumber",
+            "ProductId", 5, "StocktakeNumber", "ST1"))
+        Assert.False(line.Include)
+    End Sub
+
+    <Fact>
     Public Sub AllocateStockFiltersOnTheProductIdsGiven()
         Dim allocate = AllocateStock.GetObject(0, New List(Of Integer) From {5, 7}, DateChoice.Custom, #1/1/2024#, #1/31/2024#, False)
         Assert.Equal("5,7", allocate.ProductId)
