@@ -223,12 +223,12 @@ Namespace Service.Transaction
                 Tracking.TrackingTransactionLine = Me
             End If
 
-            If propertyName.Equals(ServiceActionLine._QuantityProperty.Name) AndAlso Tracking IsNot Nothing Then
+            If propertyName.Equals(ServiceActionLine._QuantityProperty.Name) Then
                 ' The tracked count is reset when the quantity crosses zero. A change from 5 to -2
                 ' or from -3 to 0 clears it, but a change from 0 to 4 does not.
                 Try
                     'If the quantity changes sign then clear the tracking dictionary
-                    If ((Me.Quantity <= 0 AndAlso Me.QuantityTrackingOldValue > 0) OrElse (Me.Quantity >= 0 AndAlso Me.QuantityTrackingOldValue < 0)) Then
+                    If Tracking IsNot Nothing AndAlso ((Me.Quantity <= 0 AndAlso Me.QuantityTrackingOldValue > 0) OrElse (Me.Quantity >= 0 AndAlso Me.QuantityTrackingOldValue < 0)) Then
                         Me.Tracking.SerialNumbers.Clear()
                         Me.Tracking.LotNumbers.Clear()
                         'Reset the tracking object
