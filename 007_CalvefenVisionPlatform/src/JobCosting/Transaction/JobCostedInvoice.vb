@@ -2256,6 +2256,7 @@ Namespace JobCosting.Transaction
                             LoadProperty(_RetentionDueDateProperty, dr.GetNullableDateTime("RetentionDueDate"))
                             LoadProperty(_RetentionCommittedProperty, dr.GetBoolean("RetentionCommitted"))
                             LoadProperty(_RetentionTaxCodeProperty, dr.GetInteger("RetentionTaxCodeId"))
+                            LoadProperty(_BaseRetentionTaxProperty, CalculateExclusiveTax(BaseRetentionAmount, RetentionTaxCode, BaseCurrencyDetails.Decimals).TotalTax)
                             ' HeadOffice is True when the stored customer is the job customer's
                             ' head office.
                             LoadProperty(_HeadOfficeProperty, Me.Customer = Me.JobDetails.CustomerDetails.HeadOffice)

@@ -1902,6 +1902,7 @@ Namespace JobCosting.Transaction
                             LoadProperty(_RetentionDueDateProperty, dr.GetNullableDateTime("RetentionDueDate"))
                             LoadProperty(_RetentionCommittedProperty, dr.GetBoolean("RetentionCommitted"))
                             LoadProperty(_RetentionTaxCodeProperty, dr.GetInteger("RetentionTaxCodeId"))
+                            LoadProperty(_BaseRetentionTaxProperty, TaxEngine.CalculateExclusiveTax(BaseRetentionAmount, RetentionTaxCode, BaseCurrencyDetails.Decimals).TotalTax)
 
                             ' HeadOffice is not stored. It is inferred from whether the saved
                             ' customer is the job customer's head office.
