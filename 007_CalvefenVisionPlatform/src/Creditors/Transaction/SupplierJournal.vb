@@ -443,6 +443,7 @@ Namespace Creditors.Transaction
 
                                 Try
 
+                                    sjLine = Nothing
                                     sjLine = Me.Lines.AddNew
 
                                     If CommonCommands.CheckReadOnly(ErrorDescription, "Supplier", sjLine, SupplierId, SupplierLkUp) Then sjLine.Supplier = SupplierId

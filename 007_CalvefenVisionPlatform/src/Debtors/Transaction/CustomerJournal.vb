@@ -312,6 +312,7 @@ Namespace Debtors.Transaction
                 ' error.
                 If sb.Length <= 0 Then
                   Try
+                    line = Nothing
                     line = Lines.AddNew()
                     If Commands.CommonCommands.CheckReadOnly(sb, "Customer", line, customer, customerCodeStr, "") Then
                       line.Customer = customer.Value

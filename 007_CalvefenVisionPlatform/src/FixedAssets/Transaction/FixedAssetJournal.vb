@@ -439,6 +439,7 @@ Namespace FixedAssets.Transaction
 
                                     Try
 
+                                        line = Nothing
                                         line = Lines.AddNew()
 
                                         If CommonCommands.CheckReadOnly(sb, "FixedAsset", line, fixedAsset, fixedAssetError) Then

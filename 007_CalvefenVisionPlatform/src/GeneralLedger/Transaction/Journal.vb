@@ -423,6 +423,7 @@ Namespace GeneralLedger.Transaction
                                 ' without error.
                                 If Sb.Length <= 0 Then
                                     Try
+                                        NewRecord = Nothing
                                         NewRecord = Lines.AddNew()
 
                                         If CommonCommands.CheckReadOnly(Sb, "Account", NewRecord, AccountId, ErrDescription, "") Then NewRecord.Account = AccountId
