@@ -20,8 +20,8 @@ Namespace Service.Enquiry
             LoadProperty(_TransactionTypeProperty, edr.GetEnum(Of Core.Enumerations.TransactionType)("TransactionType"))
             LoadProperty(_TransactionIdProperty, edr.GetInteger("TransactionId"))
             LoadProperty(_TransactionNumberProperty, edr.GetString("TransactionNumber"))
-            ' Only TransactionDate is nullable here. CreatedOn, LastModifiedOn and DeliveryDate
-            ' use the non-nullable getter, so those columns are expected to hold values.
+            ' TransactionDate and DeliveryDate are nullable here. CreatedOn and LastModifiedOn use
+            ' the non-nullable getter, so those columns are expected to hold values.
             LoadProperty(_TransactionDateProperty, edr.GetNullableDateTime("TransactionDate"))
             LoadProperty(_ReferenceProperty, edr.GetString("Reference"))
             LoadProperty(_PartyObjectTypeProperty, edr.GetEnum(Of Core.Enumerations.ObjectType)("PartyType"))
@@ -40,7 +40,7 @@ Namespace Service.Enquiry
             LoadProperty(_LineNumberProperty, edr.GetInteger("LineNo"))
             LoadProperty(_NotesProperty, edr.GetString("Notes"))
             LoadProperty(_DescriptionProperty, edr.GetString("Description"))
-            LoadProperty(_DeliveryDateProperty, edr.GetDateTime("DeliveryDate"))
+            LoadProperty(_DeliveryDateProperty, edr.GetNullableDateTime("DeliveryDate"))
             LoadProperty(_QuantityProperty, edr.GetNullableDecimal("Quantity"))
             ' Column and property names differ: UnitPrice feeds UnitCostExclusive, UnitPriceIncl
             ' feeds UnitCostInclusive, Price feeds ExtendedPrice, and Discount feeds
