@@ -70,4 +70,14 @@ Public Class ServiceTests
         Assert.Equal({"11 21 first", "12 22 second"}, loaded)
     End Sub
 
+    <Fact>
+    Public Sub RowsWithoutADateHaveNoDate()
+        ' The saved-line row leaves DeliveryDate empty.
+        Dim delivery = Csla.DataPortal.FetchChild(Of ServiceItemDeliveryLineInfo)(SavedLine(TransactionType.SalesDelivery, 7, 21))
+        Assert.Null(delivery.DeliveryDate)
+
+        Dim bulletin = Csla.DataPortal.FetchChild(Of ServiceModelBulletinInfo)(JobCostingTests.Row("ServiceModelId Code Description IsActive ActivationDate Remarks", "ServiceModelId", 3))
+        Assert.Null(bulletin.ActivationDate)
+    End Sub
+
 End Class
