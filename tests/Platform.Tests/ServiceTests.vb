@@ -80,4 +80,14 @@ Public Class ServiceTests
         Assert.Null(bulletin.ActivationDate)
     End Sub
 
+    <Fact>
+    Public Sub ReadOnlyChargeBreakClonesAsANewLine()
+        ' A break outside a meter's list is read-only, as under a meter with service usage.
+        Dim line = Csla.DataPortal.CreateChild(Of ServiceItemMeterChargeBreak)()
+        Dim sourceId = line.Id
+        DirectCast(line, ICloneAsNew).CloneAsNew()
+        Assert.True(line.IsNew)
+        Assert.NotEqual(sourceId, line.Id)
+    End Sub
+
 End Class
