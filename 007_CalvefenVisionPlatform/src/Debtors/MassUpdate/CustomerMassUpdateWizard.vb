@@ -367,7 +367,7 @@ Namespace Debtors.MassUpdate
 
         Private ReadOnly Property ILockableObject_Description As String Implements ILockableObject.Description
             Get
-                Return "Product Mass Update Wizard"
+                Return "Customer Mass Update Wizard"
             End Get
         End Property
 
