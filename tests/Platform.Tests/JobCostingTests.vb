@@ -3,6 +3,7 @@ Imports Calvefen.Vision.Platform.Common.Enquiry
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.JobCosting.Enquiry
+Imports Calvefen.Vision.Platform.JobCosting.MassUpdate
 
 Public Class JobCostingTests
 
@@ -40,6 +41,27 @@ Public Class JobCostingTests
         Assert.Equal(4, viewer.TransactionId)
         Assert.Equal(TransactionType.SalesDelivery, viewer.TransactionType)
         Assert.Equal("Sales Delivery", viewer.TransactionTypeName)
+    End Sub
+
+    <Fact>
+    Public Sub JobReturnLineNamesTheCustomerItShows()
+        Dim columns = "SalesReturnLineId QuantityReturn UnitCharge Charge Total LineNo Description TaxCodeId DiscountPercentage Discount UnitChargeIncl " &
+            "AnalysisCodeId ProjectId Tax SalesRepresentativeId SourceOrderId SourceOrderLineId ProjectCode ProjectDescription AnalysisCodeCode " &
+            "AnalysisCodeDescription SalesRepresentativeCode SalesRepresentativeName TaxCodeCode TaxCodeDescription UnitOfMeasureCode " &
+            "UnitOfMeasureDescription Notes SalesOrderNumber SalesOrderReference SalesReturnId SalesReturnNumber TransactionDate CustomerId " &
+            "OrderCustomerId OrderCustomerCode OrderCustomerName CreatedBy CreatedOn LastModifiedBy LastModifiedOn Reference AuditNo HasDocument"
+        Dim line = Csla.DataPortal.FetchChild(Of DeliveryLineInfo)(Row(columns, "SalesReturnLineId", 12, "CustomerId", 5, "OrderCustomerId", 9,
+                                                                       "OrderCustomerCode", "ACME"), TransactionType.SalesReturn)
+        Assert.Equal(9, line.PartyId)
+        Assert.Equal("ACME", line.PartyCode)
+    End Sub
+
+    <Fact>
+    Public Sub MassUpdateJobRowKeepsItsActiveState()
+        Dim columns = "JobId Code Description JobGroupId SortCodeId PriorityId StatusId TaxCodeId LabourMarkUp MaterialMarkUp PurchaseMarkUp " &
+            "SubContractMarkUp EquipmentMarkUp IsActive"
+        Dim job = Csla.DataPortal.FetchChild(Of JobSourceDetail)(Row(columns, "JobId", 3, "Code", "J3", "IsActive", True))
+        Assert.True(job.Active)
     End Sub
 
 End Class
