@@ -90,7 +90,7 @@ Namespace Reporting.FixedAssets
         End Property
 
         Private Shared ReadOnly _FixedAssetsProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.FixedAssets)
-        <ReportRequired(), ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.FixedAssetGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [fa].[FixedAsset] WHERE [FixedAssetId] IN ({0});SELECT @Output")>
+        <ReportRequired(), ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.FixedAssetCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [fa].[FixedAsset] WHERE [FixedAssetId] IN ({0});SELECT @Output")>
         Public Property FixedAssets() As String
             Get
                 Return GetProperty(_FixedAssetsProperty)
