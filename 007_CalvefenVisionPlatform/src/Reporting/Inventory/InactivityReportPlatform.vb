@@ -229,7 +229,7 @@ Public Class InactivityReportPlatform
     ''' <returns>A string in CSV format of ids</returns>
     ''' <remarks></remarks>
     <ReportRequired()> _
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.SupplierGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] " & _
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.ProductGroupCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] " & _
                                                                                                                                          "FROM [ic].[ProductGroup] WHERE [ProductGroupId] IN ({0});" & _
                                                                                                                                          "SELECT @Output")> _
     Public Property Groups() As String
