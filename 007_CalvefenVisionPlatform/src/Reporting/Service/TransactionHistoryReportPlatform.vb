@@ -186,12 +186,8 @@ Public Class TransactionHistoryReportPlatform
 
     Private Shared ReadOnly _RequestTypesProperty As PropertyInfo(Of String) = _
         RegisterProperty(Of String)(Function(c) c.RequestTypes)
-    ''' <summary>
-    ''' The property and parameter are named for request types, but the editor control is
-    ''' CostCategoryCheckedComboBoxEdit.
-    ''' </summary>
     <ReportRequired()>
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.CostCategoryCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8,
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.RequestTypeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8,
         "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] FROM [sv].[RequestType] WHERE [RequestTypeId] IN ({0});SELECT @Output")>
     Public Property RequestTypes As String
         Get
