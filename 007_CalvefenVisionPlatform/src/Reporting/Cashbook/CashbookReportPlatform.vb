@@ -73,7 +73,7 @@ Public Class CashbookReportPlatform
 
     Private Shared ReadOnly _BankAccountProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.BankAccount)
     <Required()>
-    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.BankAccountCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
+    <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.BankAccountCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
     Public Property BankAccount() As String
         Get
             Return GetProperty(_BankAccountProperty)
