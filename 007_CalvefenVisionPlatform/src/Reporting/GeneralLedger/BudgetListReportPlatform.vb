@@ -80,7 +80,7 @@ Namespace Reporting.GeneralLedger
         ''' description query, so it must be a comma separated list of ids.
         ''' </summary>
         <Required()> _
-        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountTypeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = [Name] FROM [gl].[AccountType] WHERE [AccountTypeId] IN ({0}); SELECT @Output")> _
+        <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountTypeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Name] FROM [gl].[AccountType] WHERE [AccountTypeId] IN ({0}); SELECT @Output")> _
         Public Property AccountTypes() As String
             Get
                 Return GetProperty(_AccountTypesProperty)
