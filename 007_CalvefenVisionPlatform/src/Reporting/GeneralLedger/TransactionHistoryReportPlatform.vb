@@ -108,7 +108,7 @@ Namespace Reporting.GeneralLedger
         Private Shared ReadOnly _AccountIdProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AccountId)
         <Required()>
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountCheckedComboBoxEdit", ParameterControlCategory.Filtering, 3,
-            "DECLARE @Output NVARCHAR(255) SELECT @Output = [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
+            "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [AccountCode] FROM [gl].[AccountExpanded] WHERE [AccountId] IN ({0}); SELECT @Output")>
         Public Property AccountId() As String
             Get
                 Return GetProperty(_AccountIdProperty)
@@ -121,7 +121,7 @@ Namespace Reporting.GeneralLedger
         Private Shared ReadOnly _AccountTypesProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AccountTypes)
         <Required()>
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountTypeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 4,
-            "DECLARE @Output NVARCHAR(255) SELECT @Output = [Name] FROM [gl].[AccountType] WHERE [AccountTypeId] IN ({0}); SELECT @Output")>
+            "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Name] FROM [gl].[AccountType] WHERE [AccountTypeId] IN ({0}); SELECT @Output")>
         Public Property AccountTypes() As String
             Get
                 Return GetProperty(_AccountTypesProperty)
