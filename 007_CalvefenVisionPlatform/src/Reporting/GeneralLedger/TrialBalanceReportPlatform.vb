@@ -300,13 +300,13 @@ Namespace Reporting.GeneralLedger
         Private Shared ReadOnly _AccountIdProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.AccountId)
 
         ''' <summary>
-        ''' {0} receives the selected account type ids, and the query returns a name read into a
-        ''' 255-character variable.
+        ''' {0} receives the selected account type ids, and the query returns their names, joined by
+        ''' commas, read into a 255-character variable.
         ''' </summary>
         <Required()>
         <ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.AccountTypeCheckedComboBoxEdit", ParameterControlCategory.Filtering, 2,
                          "DECLARE @Output NVARCHAR(255) " &
-                         "SELECT @Output = [Name] FROM [gl].[AccountType] " &
+                         "SELECT @Output = COALESCE(@Output +',', '') + [Name] FROM [gl].[AccountType] " &
                          "WHERE [AccountTypeId] IN ({0}); " &
                          "SELECT @Output")>
         Public Property AccountTypes As String
