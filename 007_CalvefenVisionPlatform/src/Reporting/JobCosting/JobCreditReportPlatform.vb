@@ -49,7 +49,7 @@ Namespace Reporting.JobCosting
         End Sub
 
         Public Shared Function GetReport(ByVal defaultTemplate As String) As JobCreditReportPlatform
-            Return GetObject("Costed Invoice", defaultTemplate)
+            Return GetObject("Job Credit", defaultTemplate)
         End Function
 
         Public Overrides Function GetReportData() As System.Data.DataSet
