@@ -970,7 +970,7 @@ Namespace JobCosting.Transaction
                     ' In the Validation state nothing is manufactured in three cases:
                     ' current-version stock covers a line that is not a return, components are
                     ' serial or lot tracked, or the product may go negative.
-                    If Not returned AndAlso assembly.IsCurrentVersion AndAlso assembly.ProductDetails.GetStockOnHand(target.Location) >= target.Quantity Then
+                    If Not returned AndAlso assembly.IsCurrentVersion AndAlso assembly.ProductDetails.GetStockOnHand(target.Location) >= target.BaseQuantity Then
                         target.LoadProperty(_BaseQuantityManufactureProperty, 0)
                     ElseIf assembly.IsCurrentVersion AndAlso assembly.Components.Any(Function(comp) comp.ProductDetails.IsSerialTracked OrElse comp.ProductDetails.IsLotTracked) Then
                         'the join line info will be stripped, load it to 0 so we can calculate correct values
