@@ -568,7 +568,7 @@ Namespace Service.Transaction
                 ' Multiply by unit of measure and apply the discount.
                 target.UnitCharge = If(prcInfo.ExclusiveUnitPrice = 0, (target.UnitCharge.SafeDivide(target.UnitOfMeasureFactor)), prcInfo.ExclusiveUnitPrice) * target.UnitOfMeasureFactor
                 ' The discount is applied to the scaled charge: 24.00 less 10% is 21.60.
-                target.UnitCharge = target.UnitCharge - target.UnitCharge * (prcInfo.DiscountPercentage / 100)
+                If prcInfo.ExclusiveUnitPrice <> 0 Then target.UnitCharge = target.UnitCharge - target.UnitCharge * (prcInfo.DiscountPercentage / 100)
             End If
             Return True
 
