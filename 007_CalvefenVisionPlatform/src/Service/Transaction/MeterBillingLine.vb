@@ -558,6 +558,9 @@ Public NotInheritable Class MeterBillingLine
 
     Private Shared Function ValidDueDate(target As MeterBillingLine, e As Csla.Validation.RuleArgs) As Boolean
 
+        ' No service item meter is reported by ValidServiceItemMeter.
+        If target.ServiceItemMeterDetails Is Nothing Then Return True
+
         ' No severity is set here or in the next check, so both fail with the default error
         ' severity.
         If target.Warning AndAlso

@@ -77,13 +77,13 @@ Namespace Service.Transaction
 
         Public ReadOnly Property MeterCode As String
             Get
-                Return ServiceItemMeterDetails.Code
+                Return MeterDetails.Code
             End Get
         End Property
 
         Public ReadOnly Property MeterDescription As String
             Get
-                Return ServiceItemMeterDetails.Description
+                Return MeterDetails.Description
             End Get
         End Property
 
