@@ -18,6 +18,16 @@ Public Class CoreTests
         Public Property PeriodChoice As FinancialPeriodAndDateChoice Implements IDateRange.PeriodChoice
     End Class
 
+    Private Class Line
+        Inherits CalvefenGeneralBusinessBase(Of Line)
+        Public Property Code As String
+        Public Overrides ReadOnly Property Id As Integer
+            Get
+                Return 0
+            End Get
+        End Property
+    End Class
+
     <Fact>
     Public Sub MathsParserClampsPlainNumbersAndRefusesUnknownNames()
         Dim parser As New MathsExpressionParser
@@ -59,6 +69,39 @@ Public Class CoreTests
         Assert.False(required.IsValid(CType(0, BudgetType)))
         Assert.True(required.IsValid(False))
         Assert.True(New ReportRequiredAttribute().IsValid("  "))
+    End Sub
+
+    <Fact>
+    Public Sub EmptyProductPassesTheServiceAndJobProductRules()
+        Assert.True(CommonRules.ValidServiceProduct(New With {.Account = 0}, New Csla.Validation.RuleArgs("Account")))
+        Assert.True(CommonRules.ValidJobProduct(New With {.Account = 0}, New Csla.Validation.RuleArgs("Account")))
+    End Sub
+
+    <Fact>
+    Public Sub TaxNumberRulesAcceptValidIrishAndIrdNumbers()
+        Dim rule = Function(name As String, number As String) CBool(GetType(CountryRules).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, New Object() {New With {.Number = number}, New Csla.Validation.RuleArgs("Number")}))
+        Assert.True(rule("ValidIrishTaxNumber", "IE1234562IE"))
+        Assert.True(rule("ValidIrishTaxNumber", "IE1234567fa"))
+        Assert.True(rule("ValidIRD", "10070490"))
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateCodeClearsWhenTheOtherLineIsDeletedOrBlanked()
+        Dim list As New ComponentModel.BindingList(Of Line)
+        Dim rechecked As New List(Of Line)
+        Dim codes As New NoDuplicateItems(Of String, Line)(list, Nothing, Nothing, Function(x) x.Id, Nothing, Function(x) x.Code, Sub(x) rechecked.Add(x))
+        Dim first As New Line With {.Code = "A"}, second As New Line With {.Code = "A"}
+        list.Add(first) : list.Add(second)
+        Assert.True(codes.IsDuplicate(first))
+        rechecked.Clear()
+        list.RemoveAt(1)
+        Assert.False(codes.IsDuplicate(first))
+        Assert.Contains(first, rechecked)
+        list.Add(second)
+        first.Code = Nothing
+        list.ResetItem(0)
+        Assert.False(codes.IsDuplicate(first))
+        Assert.False(codes.IsDuplicate(second))
     End Sub
 
     <Fact>
