@@ -400,10 +400,10 @@ Namespace JobCosting
                 End Select
 
                 ' A base currency locks the rate. An unknown currency resets it to 1 and unlocks
-                ' it. A valid foreign currency keeps its current fixed flag.
+                ' it.
                 If target.CurrencyDetails.IsValid Then
                     target.LoadProperty(JobEstimateTemplateLine._ExchangeRateProperty, target.CurrencyDetails.SellRate)
-                    If target.CurrencyDetails.IsBaseCurrency Then target.LoadProperty(JobEstimateTemplateLine._ExchangeRateIsFixedProperty, True)
+                    target.LoadProperty(JobEstimateTemplateLine._ExchangeRateIsFixedProperty, target.CurrencyDetails.IsBaseCurrency)
                 Else
                     target.LoadProperty(JobEstimateTemplateLine._ExchangeRateProperty, 1D)
                     target.LoadProperty(JobEstimateTemplateLine._ExchangeRateIsFixedProperty, False)

@@ -532,11 +532,8 @@ Namespace JobCosting.Transaction
                     'Set the exchange rate to the selling rate for the supplier.
                     target.LoadProperty(_ExchangeRateProperty, target.CurrencyDetails.SellRate)
 
-                    ' A base currency rate is always fixed. A foreign currency keeps its existing
-                    ' fixed flag.
-                    If target.CurrencyDetails.IsBaseCurrency Then
-                        target.LoadProperty(_ExchangeRateIsFixedProperty, True)
-                    End If
+                    ' A base currency rate is always fixed; a foreign one is not.
+                    target.LoadProperty(_ExchangeRateIsFixedProperty, target.CurrencyDetails.IsBaseCurrency)
                 Else
                     'If a currency is invalid, set the exchange rate to one.
                     target.LoadProperty(_ExchangeRateProperty, 1D)

@@ -182,12 +182,10 @@ Namespace JobCosting.Transaction
         End Select
 
         ' A base-currency supplier gets a fixed rate. An unknown currency falls back to rate 1,
-        ' unfixed. A valid foreign currency keeps its fixed flag.
+        ' unfixed.
         If target.CurrencyDetails.IsValid Then
           target.LoadProperty(_ExchangeRateProperty, target.CurrencyDetails.SellRate)
-          If target.CurrencyDetails.IsBaseCurrency Then
-            target.LoadProperty(_ExchangeRateIsFixedProperty, True)
-          End If
+          target.LoadProperty(_ExchangeRateIsFixedProperty, target.CurrencyDetails.IsBaseCurrency)
         Else
           target.LoadProperty(_ExchangeRateProperty, 1D)
           target.LoadProperty(_ExchangeRateIsFixedProperty, False)
