@@ -217,11 +217,10 @@ Namespace Reporting.ContactManagement
 		Private Shared ReadOnly _ProjectIdProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.ProjectId)
 
 		''' <summary>
-		''' Unlike the other filters, this query matches one id with = and returns "Code (Name)"
-		''' rather than a joined list. It is Required, and the constructor loads "-2", so it starts
-		''' non-empty.
+		''' The query joins "Code (Name)" of every chosen project. It is Required, and the
+		''' constructor loads "-2", so it starts non-empty.
 		''' </summary>
-		<ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.ProjectCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8, "DECLARE @Output NVARCHAR(255) SELECT @Output = [Code] + ' (' + [Name] + ')' FROM [gl].[Project] WHERE [ProjectId] = {0}; SELECT @Output")>
+		<ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.ProjectCheckedComboBoxEdit", ParameterControlCategory.Filtering, 8, "DECLARE @Output NVARCHAR(255) SELECT @Output = COALESCE(@Output +',', '') + [Code] + ' (' + [Name] + ')' FROM [gl].[Project] WHERE [ProjectId] IN ({0}); SELECT @Output")>
 		<Required>
 		Public Property ProjectId() As String
 			Get
