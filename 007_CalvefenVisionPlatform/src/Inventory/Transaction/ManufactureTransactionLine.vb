@@ -554,7 +554,7 @@ Namespace Inventory.Transaction
                         ' The assembly's total setup and teardown cost is spread over the source
                         ' line quantity. For example, a total of 50 on a quantity of 10 gives 5
                         ' per unit.
-                        Me.SetupAndTeardownUnitCost = Me.AssemblyDetails.SetupAndTeardownCostTotal / If(line.Quantity <> 0, line.Quantity, 1)
+                        Me.SetupAndTeardownUnitCost = Platform.Extensions.DecimalExtensions.SafeDivide(Me.AssemblyDetails.SetupAndTeardownCostTotal, line.Quantity)
                         Me.SetupAndTeardownCost = Me.SetupAndTeardownUnitCost * Me.Quantity
                     End If
 
