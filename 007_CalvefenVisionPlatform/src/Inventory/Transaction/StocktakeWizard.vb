@@ -204,9 +204,7 @@ Namespace Inventory.Transaction
         ''' </summary>
         Public Function StocktakeObjectIsValid() As Boolean
 
-            If ProductLines Is Nothing Then Return False
-            If (From obj As StocktakeWizardLine In ProductLines _
-                Where obj.Include = True).Count < 1 Then
+            If ProductLinesTicked < 1 Then
                 Return False
 
             End If
