@@ -180,39 +180,7 @@ Namespace Inventory
 
     Private Overloads Sub DataPortal_Fetch(ByVal criteria As Csla.SingleCriteria(Of StocktakeLookupinfoList, Date))
 
-      IsReadOnly = False
-      RaiseListChangedEvents = False
-
-      Using CM = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-
-        Using cmd = CM.Connection.CreateCommand
-          cmd.CommandType = CommandType.Text
-          cmd.CommandText = String.Format("SELECT ST.{0}, ST.{1}, ST.{2}, ST.{3}, L.{8}  AS Location " &
-                                          " FROM {4} ST " &
-                                          " INNER JOIN {5} L  " &
-                                          "   ON ST.{6} = L.{7} ",
-                                           "StocktakeId",
-                                           "StocktakeNumber",
-                                           "Description",
-                                           "IsPosted",
-                                           "[ic].[Stocktake]",
-                                           "[ic].[Location]",
-                                           "LocationId",
-                                           "LocationId",
-                                           "Description")
-          cmd.CommandText += String.Format(" WHERE ST.{0} >= @LastRetrievalDate", "LastModifiedOn")
-          cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
-          Using dr As New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
-            While dr.Read()
-              Me.Add(StocktakeLookupInfo.GetObject(dr))
-            End While
-          End Using
-        End Using
-
-      End Using
-
-      IsReadOnly = True
-      RaiseListChangedEvents = True
+      DataPortal_Fetch(New SingleCriteria(Of StocktakeLookupinfoList, Date?)(criteria.Value))
 
     End Sub
 
