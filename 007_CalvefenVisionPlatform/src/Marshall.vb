@@ -16,22 +16,21 @@ Public Module Marshall
       Return Activator.CreateInstance(Of T)()
 
     Else
+      ' Serialises the URL cache, starting the helper and each request/reply pair so replies are not
+      ' interleaved.
       SyncLock Marshall.MarshallProcess
-      ' URLs belong to the helper process, so they are forgotten when it exits.
-      If remoteProc IsNot Nothing AndAlso remoteProc.HasExited Then
-        remoteProc = Nothing
-        urls.Clear()
-      End If
+        ' URLs belong to the helper process, so they are forgotten when it exits.
+        If remoteProc IsNot Nothing AndAlso remoteProc.HasExited Then
+          remoteProc = Nothing
+          urls.Clear()
+        End If
 
-      Dim T_type As Type = GetType(T)
+        Dim T_type As Type = GetType(T)
 
-      Dim url As String
-      If urls.ContainsKey(T_type.FullName) Then
-        url = urls(T_type.FullName)
-      Else
-        ' Serialises starting the helper and each request/reply pair so replies are not
-        ' interleaved.
-        SyncLock Marshall.MarshallProcess
+        Dim url As String
+        If urls.ContainsKey(T_type.FullName) Then
+          url = urls(T_type.FullName)
+        Else
           If remoteProc Is Nothing Then
             Dim info As New ProcessStartInfo With {.WorkingDirectory = WorkingDirectory, .FileName = MarshallProcess, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardInput = True, .RedirectStandardError = True}
             remoteProc = System.Diagnostics.Process.Start(info)
@@ -53,10 +52,9 @@ Public Module Marshall
             Throw New InvalidProgramException(msg)
           End If
           urls.Add(T_type.FullName, url)
-        End SyncLock
-      End If
+        End If
 
-      Return DirectCast(Activator.GetObject(T_type, url), T)
+        Return DirectCast(Activator.GetObject(T_type, url), T)
       End SyncLock
     End If
   End Function
