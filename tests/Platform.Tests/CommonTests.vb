@@ -1,11 +1,9 @@
-Imports System.Data
 Imports System.Reflection
 Imports System.Xml.Linq
 Imports Calvefen.Vision.Platform.Admin.Breakpoints
 Imports Calvefen.Vision.Platform.Commands
 Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Common.Enquiry
-Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.RENBEVIK
 
@@ -99,14 +97,8 @@ Public Class CommonTests
 
     <Fact>
     Public Sub ContractPriceRateRefusesANegativeCharge()
-        Dim table As New DataTable
-        For Each name In {"ContractProductChargeRateId", "ContractProductTypeId", "ProductId", "ContractChargeTypeId", "PriceScaleId", "ChargeRate"}
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add(3, 1, 7, 2, 0, 10D)
-        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
-        reader.Read()
-        Dim rate = Csla.DataPortal.FetchChild(Of ContractProductChargeRate)(reader)
+        Dim rate = Csla.DataPortal.FetchChild(Of ContractProductChargeRate)(JobCostingTests.Row("ContractProductChargeRateId ContractProductTypeId ProductId ContractChargeTypeId PriceScaleId ChargeRate",
+            "ContractProductChargeRateId", 3, "ContractProductTypeId", 1, "ProductId", 7, "ContractChargeTypeId", 2, "PriceScaleId", 0, "ChargeRate", 10D))
         rate.ChargeRate = -5D
         Assert.Equal("Charge entered cannot be negative", rate.BrokenRulesCollection.GetFirstBrokenRule("ChargeRate").Description)
         rate.ChargeRate = 5D

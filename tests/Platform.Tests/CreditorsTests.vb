@@ -84,29 +84,16 @@ Public Class CreditorsTests
 
     <Fact>
     Public Sub SavedPurchaseLineWithoutDeliveryDateHasNoDeliveryDate()
-        Dim table As New DataTable
-        For Each name In {"TransactionNumber", "HeaderId", "CreatedOn", "CreatedBy", "LastModifiedOn", "LastModifiedBy", "Reference", "TransactionDate",
-                          "TransactionType", "LineId", "LineNo", "AccountId", "AccountCode", "AccountDescription", "Description", "AnalysisCodeId",
-                          "AnalysisCodeCode", "AnalysisCodeDescription", "ProjectId", "ProjectCode", "ProjectDescription", "Quantity", "UnitCostExclusive",
-                          "Cost", "Total", "UnitCostInclusive", "DiscountPercentage", "DiscountAmount", "TaxCodeId", "TaxCodeCode", "TaxCodeDescription",
-                          "Tax", "DeliveryDate", "Notes", "SourceDocumentId", "SourceDocumentType", "SourceDocumentNumber", "SourceLineId",
-                          "LocationCode", "LocationDescription", "SourceOrderId", "SourceOrderLineId"}
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add(table.NewRow())
-        table.Rows.Add(table.NewRow())
-        For Each row As DataRow In table.Rows
-            row("TransactionType") = CInt(TransactionType.Cashbook)
-        Next
-        table.Rows(1)("DeliveryDate") = #3/1/2024#
-        Dim lines As New List(Of PurchaseSavedTransactionLineInfo)
-        Using reader As New ExtendedSafeDataReader(table.CreateDataReader())
-            While reader.Read()
-                lines.Add(Csla.DataPortal.FetchChild(Of PurchaseSavedTransactionLineInfo)(reader))
-            End While
-        End Using
-        Assert.Null(lines(0).DeliveryDate)
-        Assert.Equal(#3/1/2024#, lines(1).DeliveryDate.Value)
+        Dim columns = "TransactionNumber HeaderId CreatedOn CreatedBy LastModifiedOn LastModifiedBy Reference TransactionDate TransactionType LineId LineNo " &
+            "AccountId AccountCode AccountDescription Description AnalysisCodeId AnalysisCodeCode AnalysisCodeDescription ProjectId ProjectCode " &
+            "ProjectDescription Quantity UnitCostExclusive Cost Total UnitCostInclusive DiscountPercentage DiscountAmount TaxCodeId TaxCodeCode " &
+            "TaxCodeDescription Tax DeliveryDate Notes SourceDocumentId SourceDocumentType SourceDocumentNumber SourceLineId LocationCode " &
+            "LocationDescription SourceOrderId SourceOrderLineId"
+        Dim undated = Csla.DataPortal.FetchChild(Of PurchaseSavedTransactionLineInfo)(JobCostingTests.Row(columns, "TransactionType", CInt(TransactionType.Cashbook)))
+        Dim dated = Csla.DataPortal.FetchChild(Of PurchaseSavedTransactionLineInfo)(JobCostingTests.Row(columns, "TransactionType", CInt(TransactionType.Cashbook),
+                                                                                                        "DeliveryDate", #3/1/2024#))
+        Assert.Null(undated.DeliveryDate)
+        Assert.Equal(#3/1/2024#, dated.DeliveryDate.Value)
     End Sub
 
 End Class

@@ -1,4 +1,3 @@
-Imports System.Data
 Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.ContactManagement.Transaction
@@ -62,19 +61,14 @@ Public Class DebtorsTests
 
     ' One lead or opportunity history row, its columns named as in [crm].[SaleExpanded].
     Private Shared Function SaleRow() As ExtendedSafeDataReader
-        Dim table As New DataTable
-        For Each name In ("SaleId Code Description TerritoryId IndustryId CampaignId SalesCategoryId SalesProcessId SalesSourceId LeadStageId " &
+        Return JobCostingTests.Row("SaleId Code Description TerritoryId IndustryId CampaignId SalesCategoryId SalesProcessId SalesSourceId LeadStageId " &
                           "OpportunityStageId SalesRepresentativeId CampaignCode CampaignDescription SalesProcessCode SalesProcessDescription LeadStageCode " &
                           "LeadStageDescription OpportunityStageCode OpportunityStageDescription SalesRepresentativeCode SalesRepresentativeName OwnerName " &
                           "AssignedToName SalesSourceCode SalesSourceDescription TerritoryCode TerritoryDescription IndustryCode IndustryDescription Name " &
                           "NumberOfEmployees ForeignBudgetValue ForeignEstimatedValue ForeignActualValue LeadProbability OpportunityProbability " &
-                          "EstimatedCompletion ClosedOn ConvertedOn WonOn LostOn CreatedOn HasDocument").Split(" "c)
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add(5, "L005", "Fit-out", 11, 12, 13, 14, 15, 16, 17, 18, 19)
-        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
-        reader.Read()
-        Return reader
+                          "EstimatedCompletion ClosedOn ConvertedOn WonOn LostOn CreatedOn HasDocument",
+            "SaleId", 5, "Code", "L005", "Description", "Fit-out", "TerritoryId", 11, "IndustryId", 12, "CampaignId", 13, "SalesCategoryId", 14,
+            "SalesProcessId", 15, "SalesSourceId", 16, "LeadStageId", 17, "OpportunityStageId", 18, "SalesRepresentativeId", 19)
     End Function
 
     <Fact>

@@ -1,5 +1,3 @@
-Imports System.Data
-Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.Core.Enumerations
 Imports Calvefen.Vision.Platform.Inventory
 Imports Calvefen.Vision.Platform.Inventory.Transaction
@@ -47,18 +45,12 @@ Public Class InventoryTests
 
     <Fact>
     Public Sub SupplierTakingAnotherRowsPriorityShiftsThatRowAndStaysValid()
-        Dim table As New DataTable
-        For Each name In {"StructuredProductSupplierId", "SupplierId", "Code", "Notes", "IsBackToBackSupplier", "SupplierPriority"}
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add(1, 10, "", "", False, 1)
-        table.Rows.Add(2, 11, "", "", False, 2)
+        Dim columns = "StructuredProductSupplierId SupplierId Code Notes IsBackToBackSupplier SupplierPriority"
         Dim suppliers = Csla.DataPortal.CreateChild(Of StructuredProductSupplierList)()
-        Using reader As New ExtendedSafeDataReader(table.CreateDataReader())
-            While reader.Read()
-                suppliers.Add(Csla.DataPortal.FetchChild(Of StructuredProductSupplier)(reader))
-            End While
-        End Using
+        suppliers.Add(Csla.DataPortal.FetchChild(Of StructuredProductSupplier)(JobCostingTests.Row(columns, "StructuredProductSupplierId", 1, "SupplierId", 10,
+            "Code", "", "Notes", "", "IsBackToBackSupplier", False, "SupplierPriority", 1)))
+        suppliers.Add(Csla.DataPortal.FetchChild(Of StructuredProductSupplier)(JobCostingTests.Row(columns, "StructuredProductSupplierId", 2, "SupplierId", 11,
+            "Code", "", "Notes", "", "IsBackToBackSupplier", False, "SupplierPriority", 2)))
 
         suppliers(1).SupplierPriority = 1
         Assert.Equal({2, 1}, suppliers.Select(Function(s) s.SupplierPriority))

@@ -1,6 +1,4 @@
 Imports System.ComponentModel
-Imports System.Data
-Imports Calvefen.Vision.Platform.Core.Data
 Imports Calvefen.Vision.Platform.GeneralLedger
 
 Public Class LedgerTests
@@ -45,51 +43,34 @@ Public Class LedgerTests
 
     <Fact>
     Public Sub TaxRowsLoadTheirCalculatedValueAndAccountType()
-        Dim boxes As New DataTable
-        For Each name In {"TaxBoxId", "Code", "Description", "IsCalculationSheet", "Expression", "IsEditable", "ShowDecimal", "IsComparable", "TaxCodeActive", "AccountActive", "IsCalculatable", "CalculatedValue", "Value", "TaxPeriodId"}
-            boxes.Columns.Add(name, GetType(Object))
-        Next
-        boxes.Rows.Add(1, "G1", "Sales", False, "", False, True, False, True, False, False, 150.25D, 150.25D, 3)
-        Dim reader As New ExtendedSafeDataReader(boxes.CreateDataReader())
-        reader.Read()
-        Dim box = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.Enquiry.TaxBox)(reader)
+        Dim box = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.Enquiry.TaxBox)(JobCostingTests.Row(
+            "TaxBoxId Code Description IsCalculationSheet Expression IsEditable ShowDecimal IsComparable TaxCodeActive AccountActive IsCalculatable CalculatedValue Value TaxPeriodId",
+            "TaxBoxId", 1, "Code", "G1", "Description", "Sales", "IsCalculationSheet", False, "Expression", "", "IsEditable", False, "ShowDecimal", True,
+            "IsComparable", False, "TaxCodeActive", True, "AccountActive", False, "IsCalculatable", False, "CalculatedValue", 150.25D, "Value", 150.25D, "TaxPeriodId", 3))
         Assert.Equal(150.25D, box.CalculatedAmount)
 
-        Dim assignments As New DataTable
-        For Each name In {"TaxBoxAssignmentId", "AccountId", "TaxCodeId", "TaxBoxId", "TaxBoxAssignmentTypeId"}
-            assignments.Columns.Add(name, GetType(Integer))
-        Next
-        assignments.Rows.Add(5, 12, 0, 2, 5)
-        reader = New ExtendedSafeDataReader(assignments.CreateDataReader())
-        reader.Read()
-        Dim assignment = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.TaxBoxAssignmentInfo)(reader)
+        Dim assignment = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.TaxBoxAssignmentInfo)(JobCostingTests.Row(
+            "TaxBoxAssignmentId AccountId TaxCodeId TaxBoxId TaxBoxAssignmentTypeId",
+            "TaxBoxAssignmentId", 5, "AccountId", 12, "TaxCodeId", 0, "TaxBoxId", 2, "TaxBoxAssignmentTypeId", 5))
         Assert.Equal(12, assignment.GLAccount)
         Assert.Equal(0, assignment.TaxCode)
     End Sub
 
     <Fact>
     Public Sub UnbatchedReconciliationLineHasNoBatchNumber()
-        Dim table As New DataTable
-        For Each name In {"TransactionId", "TransactionDate", "BankAccountId", "GroupReference", "Reference", "Description", "Debit", "Credit", "TransactionTypeId", "BatchNo", "TempPresented", "Presented", "ChequeNumber"}
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add(7, #3/1/2024#, 1, "", "R1", "Deposit", 10D, 0D, 1, DBNull.Value, False, False, "")
-        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
-        reader.Read()
-        Dim line = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Cashbook.Transaction.BankReconciliationDetailLine)(reader)
+        Dim line = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Cashbook.Transaction.BankReconciliationDetailLine)(JobCostingTests.Row(
+            "TransactionId TransactionDate BankAccountId GroupReference Reference Description Debit Credit TransactionTypeId BatchNo TempPresented Presented ChequeNumber",
+            "TransactionId", 7, "TransactionDate", #3/1/2024#, "BankAccountId", 1, "GroupReference", "", "Reference", "R1", "Description", "Deposit",
+            "Debit", 10D, "Credit", 0D, "TransactionTypeId", 1, "TempPresented", False, "Presented", False, "ChequeNumber", ""))
         Assert.Null(line.BatchNumber)
     End Sub
 
     <Fact>
     Public Sub FinancialExportLinesDoubleTheQuotesInQuotedText()
-        Dim table As New DataTable
-        For Each name In {"Reference", "ExternalReference", "TransactionType", "AccountCode", "AlternativeCode", "TransactionDate", "Description", "Debit", "Credit"}
-            table.Columns.Add(name, GetType(Object))
-        Next
-        table.Rows.Add("R""1", "", "", "100", "", #3/1/2024#, "12"" pipe", 5D, 0D)
-        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
-        reader.Read()
-        Dim info = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Export.Transactions.FinancialExport.TransactionInfo)(reader)
+        Dim info = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Export.Transactions.FinancialExport.TransactionInfo)(JobCostingTests.Row(
+            "Reference ExternalReference TransactionType AccountCode AlternativeCode TransactionDate Description Debit Credit",
+            "Reference", "R""1", "ExternalReference", "", "TransactionType", "", "AccountCode", "100", "AlternativeCode", "",
+            "TransactionDate", #3/1/2024#, "Description", "12"" pipe", "Debit", 5D, "Credit", 0D))
         Dim line = New Calvefen.Vision.Platform.Export.Transactions.FinancialExport.MYOB.FinancialTransactionExportDefinition().TransactionConverter(info)
         Assert.Contains(",""R""""1"",", line)
         Assert.Contains(",""12"""" pipe"",", line)
