@@ -83,7 +83,6 @@ Namespace Common.Enquiry
             End If
 
             Dim toAdd As AnalyticState = AnalyticState.NewObject(Description, pivotLayout, chartLayout, isChartvisible)
-            tr.Close()
             Me.Add(toAdd)
             Return Me
         End Function
