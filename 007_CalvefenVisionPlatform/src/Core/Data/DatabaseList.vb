@@ -43,26 +43,21 @@ Namespace Core.Data
     ''' </summary>
     Private Sub BuildList()
 
-      Try
-        Using mgr As ConnectionManager(Of SqlConnection) = ConnectionManager.GetCommonManager()
-          Using cmd As SqlCommand = mgr.Connection.CreateCommand
-            cmd.CommandText = CONSTANTS.STORED_PROCS.FETCH
-            cmd.CommandType = CommandType.StoredProcedure
+      Using mgr As ConnectionManager(Of SqlConnection) = ConnectionManager.GetCommonManager()
+        Using cmd As SqlCommand = mgr.Connection.CreateCommand
+          cmd.CommandText = CONSTANTS.STORED_PROCS.FETCH
+          cmd.CommandType = CommandType.StoredProcedure
 
-            With cmd
-              .Parameters.AddWithValue(CONSTANTS.SP_PARAMS.WINDOW_USER, Environment.UserName)
-            End With
-            Using dr As SqlDataReader = cmd.ExecuteReader
-              While dr.Read
-                Add(New Database(dr))
-              End While
-            End Using
+          With cmd
+            .Parameters.AddWithValue(CONSTANTS.SP_PARAMS.WINDOW_USER, Environment.UserName)
+          End With
+          Using dr As SqlDataReader = cmd.ExecuteReader
+            While dr.Read
+              Add(New Database(dr))
+            End While
           End Using
         End Using
-
-      Catch ex As SqlException
-        Throw
-      End Try
+      End Using
     End Sub
 
 #End Region
