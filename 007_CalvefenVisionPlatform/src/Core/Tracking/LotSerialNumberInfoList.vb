@@ -52,16 +52,10 @@ Namespace Core.Tracking
                     ' define the expected command type
                     cmd.CommandType = CommandType.Text
                     ' Every column of the row is selected, since the row loader reads more than
-                    ' the named ones; placeholder {4} is filtered on. The lot id goes in as a
+                    ' the lot's columns; LotNumberId is filtered on. The lot id goes in as a
                     ' parameter, not as text in the query.
-                    cmd.CommandText = String.Format("SELECT * FROM {7} WHERE {4} = @LotNumberId",
-                                "SerialNumberId",
-                                "SerialNumber",
-                                "SourceProductId",
-                                "SourceLocationId",
+                    cmd.CommandText = String.Format("SELECT * FROM {1} WHERE {0} = @LotNumberId",
                                 "LotNumberId",
-                                "TransactionTypeId",
-                                "TransactionLineId",
                                 "[ic].[SerialNumber]"
                     )
                     cmd.Parameters.AddWithValue("@LotNumberId", parent.Id)
