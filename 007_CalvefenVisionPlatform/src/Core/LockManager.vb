@@ -193,8 +193,7 @@ Namespace Core
 
 #Region " Locking "
 
-        Private Shared _instance As LockManager
-        Private Shared ReadOnly _instanceLock As New Object()
+        Private Shared ReadOnly _instance As New LockManager
         ''' <summary>
         ''' Holds the lock ids this instance obtained, keyed "TypeName-ObjectId". For example, a
         ''' type named Order with ObjectId 17 gives the key "Order-17". Locks taken through any
@@ -205,12 +204,6 @@ Namespace Core
 
         ''' <summary>Return the Singleton Instance of the Lock Manager</summary>
         Public Shared Function GetManager() As LockManager
-
-            SyncLock _instanceLock
-                If _instance Is Nothing Then
-                    _instance = New LockManager
-                End If
-            End SyncLock
 
             Return _instance
 
