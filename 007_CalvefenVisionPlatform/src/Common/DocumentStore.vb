@@ -170,12 +170,9 @@ Namespace Common
             If Not IconList.ContainsKey(Extension) Then
                 'generate an icon for our extension..
 
-                Dim tempFile As String = IO.Path.GetTempFileName()
-                Dim newFile As String = tempFile.Replace(".tmp", String.Format(".{0}", Extension))
-                IO.File.WriteAllText(newFile, String.Empty)
+                Dim newFile As String = Commands.CommonCommands.CreateFile(New Byte() {}, Extension)
                 IconList.Add(Extension, Drawing.Icon.ExtractAssociatedIcon(newFile))
                 IO.File.Delete(newFile)
-                IO.File.Delete(tempFile)
             End If
             Return IconList(Extension)
         End Function
