@@ -1495,9 +1495,8 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
     End Sub
 
     Protected Overridable Sub UpdatesForExchangeRateChanged()
-      ' The tax code is never skipped as not dirty, so every line's base tax is recalculated at
-      ' the new rate.
-      CalculateTax(Me, New Csla.Validation.RuleArgs(_TaxCodeProperty))
+      ' Every line's base tax is recalculated at the new rate.
+      RecalculateTax()
     End Sub
     Private Sub IPurchaseTransactionLine_UpdatesForExchangeRateChanged() Implements IPurchaseTransactionLine.UpdatesForExchangeRateChanged
       UpdatesForExchangeRateChanged()
