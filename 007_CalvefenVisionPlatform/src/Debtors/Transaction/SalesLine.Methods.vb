@@ -175,7 +175,6 @@ Namespace Debtors.Transaction
 								' delivery already covers it.
 								QuantityInvoice = line.QuantityNetDelivered
 								QuantityDeliver = 0D
-								LoadProperty(_BaseUnitCostProperty, Math.Abs(line.BaseUnitCost))
 							End If
 						Case GetType(SalesCredit)
 							If TypeOf source Is SalesInvoice Then
