@@ -224,7 +224,6 @@ Namespace GeneralLedger.Transaction
         ''' postings from an earlier one. Callers read them through AddGeneralLedgerPostings.
         ''' </summary>
         Private Sub FetchAndProcessAffectedTransactions()
-            _autoPostingList = New AutoPostingList
             Using ctx = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
                 Using cm = ctx.Connection.CreateCommand
                     With cm
