@@ -608,10 +608,7 @@ Namespace Creditors.Transaction
                 'per line default
                 If target.CurrencyDetails.IsValid Then
                     target.LoadProperty(Of Decimal)(_ExchangeRateProperty, target.CurrencyDetails.BuyRate)
-                    target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, False)
-                    If target.CurrencyDetails.IsBaseCurrency Then
-                        target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, True)
-                    End If
+                    target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, target.CurrencyDetails.IsBaseCurrency)
                 Else
                     target.LoadProperty(Of Decimal)(_ExchangeRateProperty, 1)
                     target.LoadProperty(Of Boolean)(_ExchangeRateIsFixedProperty, False)
