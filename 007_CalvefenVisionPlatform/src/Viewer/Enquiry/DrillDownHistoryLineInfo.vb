@@ -200,7 +200,7 @@ Namespace Viewer.Enquiry
                 ' The same LedgerType column is read twice: here as display text, and on the next
                 ' line as the raw enum. Format "g" gives the member name, or the number when the
                 ' stored value matches no member, so the friendly name can be plain digits.
-                LoadProperty(_LedgerTypeProperty, CType(.GetEnum(Of LedgerType)("LedgerType"), LedgerType).ToString("g").ToFriendlyName())
+                LoadProperty(_LedgerTypeProperty, .GetEnum(Of LedgerType)("LedgerType").ToString("g").ToFriendlyName())
                 LoadProperty(_LedgerTypeTypeProperty, .GetEnum(Of LedgerType)("LedgerType"))
                 LoadProperty(_AccountCodeProperty, .GetString("AccountCode"))
                 LoadProperty(_AccountNameProperty, .GetString("AccountName"))
@@ -211,7 +211,7 @@ Namespace Viewer.Enquiry
                 ' As with ledger type, TransactionTypeId is loaded twice: as display text here and
                 ' as a plain integer on the next line. The integer keeps values that have no enum
                 ' member.
-                LoadProperty(_TransactionTypeProperty, CType(.GetEnum(Of TransactionType)("TransactionTypeId"), TransactionType).ToString("g").ToFriendlyName())
+                LoadProperty(_TransactionTypeProperty, .GetEnum(Of TransactionType)("TransactionTypeId").ToString("g").ToFriendlyName())
                 LoadProperty(_TransactionTypeIdProperty, .GetInteger("TransactionTypeId"))
                 LoadProperty(_ReferenceProperty, .GetString("Reference"))
                 LoadProperty(_ExternalReferenceProperty, .GetString("ExternalReference"))
