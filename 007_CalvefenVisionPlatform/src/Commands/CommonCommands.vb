@@ -140,8 +140,7 @@ Namespace Commands
                         ElseIf Line IsNot Nothing AndAlso Not Line.CanWriteProperty(sourceColumnName) Then
                             SB.AppendLine(String.Format("{0} is read only.  Can not set value of '{1}'", sourceColumnName.ToFriendlyName, edr.ParseString(sourceColumnName)))
                         Else
-                            Dim value As Object = temp
-                            Return value
+                            Return temp
                         End If
                     ElseIf destinationType.IsEnum Then
                         Dim temp As String = edr.GetString(sourceColumnName)

@@ -77,9 +77,7 @@ Namespace Extensions
             Catch ex As ReflectionTypeLoadException
 
                 ' The filter runs lazily, each time the result is enumerated.
-                Dim validTypes = ex.Types.Where(Function(t) t IsNot Nothing)
-
-                Return validTypes
+                Return ex.Types.Where(Function(t) t IsNot Nothing)
 
             End Try
 

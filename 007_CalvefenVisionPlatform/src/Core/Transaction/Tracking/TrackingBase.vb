@@ -132,8 +132,7 @@ Namespace Core.Transaction.Tracking
         Public Function Clone() As T
             ' Property checks are bypassed while the copy is made.
             Using BypassPropertyChecks
-                Dim clonedObject = GetClone()
-                Return CType(clonedObject, T)
+                Return CType(GetClone(), T)
             End Using
         End Function
 
