@@ -186,11 +186,11 @@ Namespace Validation
             If target.TransactionType = TransactionType.StockTransfer AndAlso Not target.IncludedInStockTransfer Then Return True
 
             If DirectCast(target, IProductDetail).ProductDetails.IsTrackingRequired(target.StockIn) AndAlso target.Tracking IsNot Nothing Then
-                ' Severity 0 is RuleSeverity.Error in CSLA, so warnings and information on
+                ' Only errors count, so warnings and information on
                 ' tracking numbers do not fail the line. Or evaluates both sides, so LotNumbers
                 ' and SerialNumbers must both be set.
-                If target.Tracking.LotNumbers.SelectMany(Of BrokenRule)(Function(l) DirectCast(l.BrokenRulesCollection, IEnumerable(Of BrokenRule))).Any(Function(r) r.Severity = 0) Or
-              target.Tracking.SerialNumbers.SelectMany(Of BrokenRule)(Function(s) DirectCast(s.BrokenRulesCollection, IEnumerable(Of BrokenRule))).Any(Function(r) r.Severity = 0) Then
+                If target.Tracking.LotNumbers.SelectMany(Of BrokenRule)(Function(l) DirectCast(l.BrokenRulesCollection, IEnumerable(Of BrokenRule))).Any(Function(r) r.Severity = RuleSeverity.Error) Or
+              target.Tracking.SerialNumbers.SelectMany(Of BrokenRule)(Function(s) DirectCast(s.BrokenRulesCollection, IEnumerable(Of BrokenRule))).Any(Function(r) r.Severity = RuleSeverity.Error) Then
                     e.Description = "Tracking details are not valid"
                     Return False
                 End If
