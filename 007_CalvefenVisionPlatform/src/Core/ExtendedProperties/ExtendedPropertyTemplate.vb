@@ -160,9 +160,9 @@ Namespace Core.ExtendedProperties
                         ' the regional settings of the machine that runs the fetch.
                         Dim candidateDateValue As String = Convert.ToString(Value)
                         Dim outputValue As Date = Nothing
-                        Dim validDecimal As Boolean = Date.TryParse(candidateDateValue, outputValue)
+                        Dim validDate As Boolean = Date.TryParse(candidateDateValue, outputValue)
 
-                        If validDecimal Then
+                        If validDate Then
                             returnValue = outputValue
                         Else
                             returnValue = Nothing

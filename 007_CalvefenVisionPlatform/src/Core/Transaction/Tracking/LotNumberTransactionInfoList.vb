@@ -159,7 +159,7 @@ Namespace Core.Transaction.Tracking
         Private Overloads Sub Child_Fetch(ByVal LotNumbers As DataTable)
             ' Events are off during the load, so items added here raise no per-item ListChanged.
             Me.RaiseListChangedEvents = False
-            Dim useByDateInMissingColumns As Boolean = Me.ValidateDataTable(LotNumbers)
+            Dim hasUseByDateColumn As Boolean = Me.ValidateDataTable(LotNumbers)
             Dim columnError As DataColumn = New DataColumn("Error", GetType(String))
             ' This adds a column to the caller's table, so a table that already has an Error
             ' column makes Columns.Add throw.
@@ -176,7 +176,7 @@ Namespace Core.Transaction.Tracking
                         UseByDate = Nothing
                         ' UseByDate is only read when the column exists, and otherwise stays
                         ' Nothing for every row.
-                        If useByDateInMissingColumns AndAlso Not reader.TryParseNullableDate("UseByDate", UseByDate) Then Throw New System.Exception("UseByDate is not a valid date")
+                        If hasUseByDateColumn AndAlso Not reader.TryParseNullableDate("UseByDate", UseByDate) Then Throw New System.Exception("UseByDate is not a valid date")
                         Dim quantity As Decimal = 0D
                         If Not reader.TryParseDecimal("Quantity", quantity) Then Throw New System.Exception("Quantity is not valid")
 
