@@ -60,9 +60,7 @@ Namespace Sales.Transaction
             MyBase.DoProcess()
             ' True only for a positive quantity on the first JC line of the invoice for this job,
             ' so the job's offsets are costed on one line only.
-            Dim q = 0 < Me.Quantity AndAlso Equals(RootParent.Lines.Cast(Of ISalesTransactionLine).FirstOrDefault(Function(o) (o.AccountType = SalesLineType.JC) AndAlso o.Account = Account AndAlso 0 < o.Quantity))
-
-            If q Then
+            If 0 < Me.Quantity AndAlso Equals(RootParent.Lines.Cast(Of ISalesTransactionLine).FirstOrDefault(Function(o) (o.AccountType = SalesLineType.JC) AndAlso o.Account = Account AndAlso 0 < o.Quantity)) Then
                 LoadProperty(_OffsetsProperty, JobOffsetList.GetList(Account))
                 ' Quantity is positive here; offsets of 300 and 150 over a quantity of 3 give a
                 ' unit cost of 150.
