@@ -18,7 +18,7 @@ Namespace Core.Tracking
             SerialAndLot = Serial Or Lot
         End Enum
 
-#Region " CR10197 - duplicated code from TrackingBase class "
+#Region " Duplicated code from TrackingBase class "
 
         ' We use this to give a unique key for our newly-created Tracking records
         Private Shared newId As Integer = Integer.MinValue
