@@ -52,10 +52,9 @@ Namespace Export
 			Select TryCast(Activator.CreateInstance(t), ExportBase)
 
 			' Access is checked on every call, so a change of principal shows up here.
-			Dim filteredCollection = (From exportBase In _collection
+			Return (From exportBase In _collection
 				Where exportBase.CanAccessView
 				Order By exportBase.DisplayName).AsEnumerable
-			Return filteredCollection
 
 		End Function
 

@@ -101,8 +101,7 @@ Namespace Export
         ''' reader on itself.
         ''' </summary>
         Friend Overloads Shared Function GetObject(ByVal dr As ExtendedSafeDataReader) As ProductAlternateExportInfo
-            Dim obj As ProductAlternateExportInfo = Csla.DataPortal.FetchChild(Of ProductAlternateExportInfo)(dr)
-            Return obj
+            Return Csla.DataPortal.FetchChild(Of ProductAlternateExportInfo)(dr)
         End Function
 
         ''' <summary>

@@ -101,8 +101,7 @@ Namespace Export
         ''' reader on itself.
         ''' </summary>
         Friend Overloads Shared Function GetObject(ByVal dr As ExtendedSafeDataReader) As ProductAssociateExportInfo
-            Dim obj As ProductAssociateExportInfo = Csla.DataPortal.FetchChild(Of ProductAssociateExportInfo)(dr)
-            Return obj
+            Return Csla.DataPortal.FetchChild(Of ProductAssociateExportInfo)(dr)
         End Function
 
         ''' <summary>

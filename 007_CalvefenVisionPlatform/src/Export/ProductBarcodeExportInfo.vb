@@ -107,8 +107,7 @@ Namespace Export
         ''' reader on itself.
         ''' </summary>
         Friend Overloads Shared Function GetObject(ByVal dr As ExtendedSafeDataReader) As ProductBarcodeExportInfo
-            Dim obj As ProductBarcodeExportInfo = Csla.DataPortal.FetchChild(Of ProductBarcodeExportInfo)(dr)
-            Return obj
+            Return Csla.DataPortal.FetchChild(Of ProductBarcodeExportInfo)(dr)
         End Function
 
         Private Overloads Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader)
