@@ -1711,7 +1711,7 @@ Namespace Import
             LoadProperty(_StopServiceProperty, False)
             ' Taxable with a TaxCode of 0 leaves TaxStatus editable under CanWriteProperty.
             LoadProperty(_TaxStatusProperty, CustomerTaxStatus.Taxable)
-            LoadProperty(_TaxCodeProperty, CInt(0))
+            LoadProperty(_TaxCodeProperty, 0)
 
             LoadProperty(_TradingTermProperty, Defaults.DR.TradingTerm)
             LoadProperty(_PromptPaymentDiscountProperty, Defaults.DR.PromptPaymentDiscount)

@@ -52,7 +52,7 @@ Namespace Import
                             ' silently.
                             If product Is Nothing OrElse supplier Is Nothing Then Return
 
-                            Dim newItem = ProductSupplierImport.GetSupplier(CInt(product.Id), CInt(supplier.Id), Not criteria.UpdateOnly)
+                            Dim newItem = ProductSupplierImport.GetSupplier(product.Id, supplier.Id, Not criteria.UpdateOnly)
 
                             ' In update-only mode a link that does not already exist never reaches
                             ' the list.

@@ -323,10 +323,10 @@ Public Class TransactionHistoryReportPlatform
         ' CurrentPeriod leaves StartDate and EndDate locked until Custom is chosen.
         Me.LoadProperty(_PeriodChoiceProperty, FinancialPeriodAndDateChoice.CurrentPeriod)
 
-        Me.LoadProperty(_IncludeCompleteServiceRequestsProperty, CType(False, Boolean))
+        Me.LoadProperty(_IncludeCompleteServiceRequestsProperty, False)
         ' Only requests with transactions are included by default. Completed requests are
         ' excluded.
-        Me.LoadProperty(_IncludeOnlyWithTransactionsProperty, CType(True, Boolean))
+        Me.LoadProperty(_IncludeOnlyWithTransactionsProperty, True)
 
         ValidationRules.CheckRules()
     End Sub
