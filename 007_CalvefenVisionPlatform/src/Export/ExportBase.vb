@@ -31,8 +31,8 @@ Namespace Export
             Select TryCast(Activator.CreateInstance(t), ExportBase)
 
             Dim anyAccessible As IEnumerable(Of ExportBase) =
-                From importBase In _collection
-                Where importBase.CanAccessView
+                From exportBase In _collection
+                Where exportBase.CanAccessView
 
             ' True as soon as one export grants view access; False when none is found.
             Return anyAccessible.Any

@@ -25,7 +25,7 @@ Namespace Import
       Dim scripts As New List(Of String)
       ' "|COLUMNS|" is a placeholder that each row fills with its own parameter list further down.
       Dim ProductScript As String = String.Format("EXEC {0} |COLUMNS| ", "[ic].[importProductPriceScale]")
-      Dim UpdateBeverageCache As String = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
+      Dim updateCacheScript As String = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
       Dim changeLogUpdate As String = String.Format("EXEC {0} 'ic', 'Product', @ProductId, @ProductId, 'U'", "[admin].[changeLogMassUpdate]")
       ' Several price-scale rows can share one product; this records which products already have a
       ' change-log entry.
@@ -57,7 +57,7 @@ Namespace Import
         End If
       Next
       ' Added after all row scripts, so the cache refresh runs once and runs last.
-      scripts.Add(UpdateBeverageCache)
+      scripts.Add(updateCacheScript)
       Return scripts
     End Function
 

@@ -32,11 +32,11 @@ Namespace Import
         Public Function ParentProjectValid(Id As Integer) As Boolean
             If Id <= 0 Then Return True
             Dim proj = _ProjectTree.FirstOrDefault(Function(c) c.ProjectId = Id)
-            Dim tharray As New List(Of Integer)
+            Dim visitedIds As New List(Of Integer)
             ' A parent of 0 ends the chain.
             While proj.ProjectParent <> 0
-                tharray.Add(proj.ProjectId)
-                If tharray.Contains(proj.ProjectParent) Then
+                visitedIds.Add(proj.ProjectId)
+                If visitedIds.Contains(proj.ProjectParent) Then
                     Return False
                 End If
                 proj = _ProjectTree.FirstOrDefault(Function(c) c.ProjectId = proj.ProjectParent)

@@ -144,7 +144,7 @@ Namespace Reporting
         Public Overridable Function GetParameters() As Dictionary(Of String, Object) Implements IReportingBusinessBase.GetParameters
             Dim parameters As New Dictionary(Of String, Object)
             Dim viewParameters As New SortedDictionary(Of String, String)
-            Dim foo As New Text.StringBuilder
+            Dim parameterText As New Text.StringBuilder
 
             For Each prop As PropertyInfo In Me.GetType().GetPropertiesInReportAttributeOrder()
 
@@ -158,11 +158,11 @@ Namespace Reporting
                                 objValue = strQuery
                                 parameters.Add(p.FriendlyName.ToFieldName, objValue)
                             Else
-                                Dim efe As Integer = 0
-                                If prop.PropertyType.IsEnum AndAlso Int32.TryParse(CType(objValue, [Enum]).ToString("d"), efe) Then
-                                    parameters.Add(p.FriendlyName.ToFieldName, efe)
-                                ElseIf Int32.TryParse(Convert.ToString(objValue), efe) Then
-                                    parameters.Add(p.FriendlyName.ToFieldName, efe)
+                                Dim intValue As Integer = 0
+                                If prop.PropertyType.IsEnum AndAlso Int32.TryParse(CType(objValue, [Enum]).ToString("d"), intValue) Then
+                                    parameters.Add(p.FriendlyName.ToFieldName, intValue)
+                                ElseIf Int32.TryParse(Convert.ToString(objValue), intValue) Then
+                                    parameters.Add(p.FriendlyName.ToFieldName, intValue)
                                 Else
                                     parameters.Add(p.FriendlyName.ToFieldName, objValue)
                                 End If
@@ -261,15 +261,15 @@ Namespace Reporting
             For Each item As KeyValuePair(Of String, String) In viewParameters.OrderBy(Function(obj) obj.Key).ThenBy(Function(s) Convert.ToInt32(Convert.ToDecimal(s.Key) - Decimal.Truncate(Convert.ToDecimal(s.Key))))
                 If currentSort <> Convert.ToInt32(Math.Truncate(Convert.ToDecimal(item.Key))) Then
                     currentSort = Convert.ToInt32(Math.Truncate(Convert.ToDecimal(item.Key)))
-                    foo.AppendLine()
+                    parameterText.AppendLine()
                 End If
-                foo.AppendLine(item.Value)
+                parameterText.AppendLine(item.Value)
             Next
 
             parameters.Add("NewLine", Environment.NewLine)
             parameters.Add("SystemDate", Platform.Common.UserDefaultManager.GetManager.CM.SystemDate)
             parameters.Add("FooterLogo", "Created by Calvefen Vision")
-            parameters.Add("ParameterText", foo.ToString)
+            parameters.Add("ParameterText", parameterText.ToString)
             parameters.Add("FooterText", String.Format("Printed by {0} on {1:f}", Security.Principal.CurrentPrincipal().UserName, DateTime.Now))
             parameters.Add("UserName", Security.Principal.CurrentPrincipal().UserName)
             Return parameters
