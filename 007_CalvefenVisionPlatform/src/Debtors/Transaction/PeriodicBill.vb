@@ -539,7 +539,7 @@ Namespace Debtors.Transaction
 
         Protected Overrides Sub OnCreate()
             LoadProperty(_LinesProperty, PeriodicBillLineList.NewList())
-            'CM-1301 - Fields should have default values set in OnCreate.
+            'Fields should have default values set in OnCreate.
             LoadProperty(_ScheduleProperty, 0)
             LoadProperty(_StartDateProperty, UserDefaultManager.GetManager.CM.SystemDate)
             LoadProperty(_NextDueOnProperty, UserDefaultManager.GetManager.CM.SystemDate)

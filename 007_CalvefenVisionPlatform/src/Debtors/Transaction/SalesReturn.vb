@@ -82,7 +82,7 @@ Namespace Debtors.Transaction
                                    If(ln.AccountType = SalesLineType.SP, ln.Account2, 0))).ToList.Distinct.ToList
           prodids.Add(pId)
         Next
-        'SD-4041 locking products
+        'Locking products
         For Each p In (From mat In Materials
                        Select mat.Product).ToList.Distinct.ToList
           prodids.Add(p)

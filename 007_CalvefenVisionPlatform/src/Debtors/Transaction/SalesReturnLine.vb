@@ -292,7 +292,7 @@ Namespace Debtors.Transaction
 
             '  manufacturing also does not save through here...
 
-            ' #4743 - bug caused by product
+            ' A line with no account is not saved
             If Me.Account = 0 Then
                 Return
             End If

@@ -244,7 +244,7 @@ Namespace Debtors.Transaction
         ''' Returns true if there are existing items in the deleted list
         ''' </summary>
         ''' <returns></returns>
-        ''' <remarks>Used from #3065</remarks>
+        ''' <remarks></remarks>
         Friend Function ContainsDeleted() As Boolean
             ' Lines that were new when deleted were never stored, so only a deleted stored line
             ' makes this True.

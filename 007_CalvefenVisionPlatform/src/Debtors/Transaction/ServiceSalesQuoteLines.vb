@@ -177,7 +177,7 @@ Namespace Debtors.Transaction
         End Property
 
         ''' <summary>
-        ''' Overridden. Allow to override negative values for Sales Product Groups LP-10047
+        ''' Overridden. Allow to override negative values for Sales Product Groups
         ''' </summary>
         ''' <value>Returns true if the product is not an assembly, serial tracked or lot tracked.</value>
         Protected Overrides ReadOnly Property AllowNegativeLines() As Boolean
