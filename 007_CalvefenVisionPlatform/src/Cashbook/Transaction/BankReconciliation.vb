@@ -486,8 +486,7 @@ Namespace Cashbook.Transaction
         Public Shared Function GetObject(ByVal BankId As Integer, Optional StartDate? As Date = Nothing, Optional EndDate? As Date = Nothing) As BankReconciliation
             ' Returns the account's open reconciliation, or a new one seeded from the last
             ' processed one. StartDate and EndDate only filter the lines that are loaded.
-            Dim Transaction As BankReconciliation = Csla.DataPortal.Fetch(Of BankReconciliation)(New Criteria(BankId, StartDate, EndDate))
-            Return Transaction
+            Return Csla.DataPortal.Fetch(Of BankReconciliation)(New Criteria(BankId, StartDate, EndDate))
         End Function
 
         Public Shared Sub GetObjectAsync(callbackHandler As EventHandler(Of DataPortalResult(Of BankReconciliation)), BankId As Integer, Optional StartDate? As Date = Nothing, Optional EndDate? As Date = Nothing)

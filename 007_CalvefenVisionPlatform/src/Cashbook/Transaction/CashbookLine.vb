@@ -633,8 +633,7 @@ Namespace Cashbook.Transaction
 
     Public ReadOnly Property RealTotal() As Decimal Implements ICashbookLine.RealTotal
       Get
-        Dim net As Decimal = RealPayment + RealDeposit + RealDiscountAmount + RealWithHoldingAmount + RealVoluntaryAmount
-        Return net
+        Return RealPayment + RealDeposit + RealDiscountAmount + RealWithHoldingAmount + RealVoluntaryAmount
       End Get
     End Property
 
