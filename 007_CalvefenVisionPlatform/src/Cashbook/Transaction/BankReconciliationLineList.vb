@@ -142,12 +142,12 @@ Public Class BankReconciliationLineList
                             ' The type test looks at the current row only, so a 501 or 502 row can
                             ' still join a group begun by another type with the same date and
                             ' reference.
-                            If (groupByOption = 0 AndAlso Not TransactionTypeId.Equals(LastTransactionTypeId)) OrElse _
+                            If (groupByOption = Core.Enumerations.BankReconciliationGroupBy.Deposits AndAlso Not TransactionTypeId.Equals(LastTransactionTypeId)) OrElse _
                                Not GroupReference.Equals(LastGroupReference) OrElse _
                                Not TransactionDate.Equals(LastTransactionDate) OrElse _
-                               (groupByOption = 0 AndAlso TransactionTypeId <> 502) OrElse _
-                               (groupByOption = 1 AndAlso TransactionTypeId <> 502 _
-                                                     AndAlso TransactionTypeId <> 501) OrElse _
+                               (groupByOption = Core.Enumerations.BankReconciliationGroupBy.Deposits AndAlso TransactionTypeId <> Core.Enumerations.TransactionType.Receipt) OrElse _
+                               (groupByOption = Core.Enumerations.BankReconciliationGroupBy.DepositsAndPayments AndAlso TransactionTypeId <> Core.Enumerations.TransactionType.Receipt _
+                                                     AndAlso TransactionTypeId <> Core.Enumerations.TransactionType.Payment) OrElse _
                                GroupReference.Equals(String.Empty) Then
 
                                 NewLine = True

@@ -381,7 +381,7 @@ Namespace Debtors.Transaction
                 ' Only account types 2 and 5 carry a product id, in Account and Account2
                 ' respectively. Every other line yields 0, and zeros are dropped below.
                 For Each productId As Integer In (From ln As ISalesTransactionLine In Lines
-                                                  Select If(ln.AccountType = 2, ln.Account, If(ln.AccountType = 5, ln.Account2, 0))).ToList.Distinct().ToList
+                                                  Select If(ln.AccountType = SalesLineType.IC, ln.Account, If(ln.AccountType = SalesLineType.SP, ln.Account2, 0))).ToList.Distinct().ToList
 
                     products.Add(productId)
 

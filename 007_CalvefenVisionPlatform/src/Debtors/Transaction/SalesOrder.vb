@@ -295,7 +295,7 @@ Namespace Debtors.Transaction
 
                 ' Distinct makes each product id appear once in the table, even when several lines
                 ' share it.
-                For Each productId As Integer In Lines.Cast(Of ISalesTransactionLine).Where(Function(obj) obj.AccountType = 2).Select(Function(obj) obj.Account).Distinct()
+                For Each productId As Integer In Lines.Cast(Of ISalesTransactionLine).Where(Function(obj) obj.AccountType = SalesLineType.IC).Select(Function(obj) obj.Account).Distinct()
                     products.Rows.Add(productId)
                 Next
 

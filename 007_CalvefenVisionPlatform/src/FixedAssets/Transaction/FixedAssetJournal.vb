@@ -201,10 +201,10 @@ Namespace FixedAssets.Transaction
                 For Each line As FixedAssetJournalLine In Lines
                     If line.GeneralLedgerTakeUp Then
 
-                        ' Only plain lines, appreciation and write-down move money through a bank
+                        ' Only acquisition, appreciation and write-down lines move money through a bank
                         ' or credit-card account. Every other posting method produces no bank
                         ' posting.
-                        If (line.PostingMethod = 0 OrElse line.PostingMethod = FixedAssetPostingMethod.Appreciation OrElse line.PostingMethod = FixedAssetPostingMethod.WriteDown) Then
+                        If (line.PostingMethod = FixedAssetPostingMethod.Acquisition OrElse line.PostingMethod = FixedAssetPostingMethod.Appreciation OrElse line.PostingMethod = FixedAssetPostingMethod.WriteDown) Then
 
                             If line.AccountDetails.AccountType.IsBank OrElse line.AccountDetails.AccountType.IsCreditCard Then
 
