@@ -423,7 +423,7 @@ Namespace Debtors.Transaction
             LoadProperty(_TaxCodeProperty, source.TaxCode)
          End If
 
-         MyBase.Child_Create(CType(source, ISalesTransactionLine))
+         MyBase.Child_Create(source)
       End Sub
 
       Private Overloads Sub Child_Fetch(ByVal edr As ExtendedSafeDataReader,
@@ -433,15 +433,15 @@ Namespace Debtors.Transaction
       End Sub
 
       Private Overloads Sub Child_Insert(ByVal parent As SalesCredit, ByVal IsPosted As Boolean)
-         OnInsertUpdate(DirectCast(parent, SalesCredit), IsPosted)
+         OnInsertUpdate(parent, IsPosted)
       End Sub
 
       Private Overloads Sub Child_Update(ByVal parent As SalesCredit, ByVal IsPosted As Boolean)
-         OnInsertUpdate(DirectCast(parent, SalesCredit), IsPosted)
+         OnInsertUpdate(parent, IsPosted)
       End Sub
 
       Private Overloads Sub Child_DeleteSelf(ByVal parent As SalesCredit, ByVal IsPosted As Boolean)
-         OnDeleteSelf(DirectCast(parent, SalesCredit))
+         OnDeleteSelf(parent)
       End Sub
 
 #End Region

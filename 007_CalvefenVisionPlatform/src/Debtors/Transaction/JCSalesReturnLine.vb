@@ -138,8 +138,8 @@ Namespace Debtors.Transaction
         LoadProperty(SalesLine(Of SalesReturnLine)._AccountTypeProperty, SalesLineType.JC)
         ' The return and back-order quantities are copied from the source before the base create
         ' runs.
-        LoadProperty(SalesLine(Of SalesReturnLine)._QuantityReturnProperty, CType(source, ISalesTransactionLine).QuantityReturn)
-        LoadProperty(SalesLine(Of SalesReturnLine)._QuantityBackOrderProperty, CType(source, ISalesTransactionLine).QuantityBackOrder)
+        LoadProperty(SalesLine(Of SalesReturnLine)._QuantityReturnProperty, source.QuantityReturn)
+        LoadProperty(SalesLine(Of SalesReturnLine)._QuantityBackOrderProperty, source.QuantityBackOrder)
         MyBase.Child_Create(source)
 
     End Sub

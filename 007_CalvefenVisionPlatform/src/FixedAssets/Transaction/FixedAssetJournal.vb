@@ -635,18 +635,18 @@ Namespace FixedAssets.Transaction
                     Using sdr As New ExtendedSafeDataReader(cm.ExecuteReader)
                         If sdr.Read Then
                             With sdr
-                                LoadProperty(_IdProperty, CInt(.GetInteger("FixedAssetJournalId")))
-                                LoadProperty(_TransactionNumberProperty, CStr(.GetString("FixedAssetJournalNumber")))
+                                LoadProperty(_IdProperty, .GetInteger("FixedAssetJournalId"))
+                                LoadProperty(_TransactionNumberProperty, .GetString("FixedAssetJournalNumber"))
                                 ' The automatic flag is set only when automatic numbering is on.
                                 ' The stored number is kept either way.
                                 If UseAutomaticNumbering Then
                                     LoadProperty(_IsAutomaticProperty, True)
                                 End If
-                                LoadProperty(_DescriptionProperty, CStr(.GetString("Description")))
-                                LoadProperty(_CopyPreviousLinesDescriptionProperty, CBool(.GetBoolean("CopyPreviousLinesDescription")))
-                                LoadProperty(_CopyPreviousLinesReferenceProperty, CBool(.GetBoolean("CopyPreviousLinesReference")))
-                                LoadProperty(_CopyPreviousLinesDateProperty, CBool(.GetBoolean("CopyPreviousLinesDate")))
-                                LoadProperty(_IncrementReferenceProperty, CBool(.GetBoolean("IncrementReference")))
+                                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                                LoadProperty(_CopyPreviousLinesDescriptionProperty, .GetBoolean("CopyPreviousLinesDescription"))
+                                LoadProperty(_CopyPreviousLinesReferenceProperty, .GetBoolean("CopyPreviousLinesReference"))
+                                LoadProperty(_CopyPreviousLinesDateProperty, .GetBoolean("CopyPreviousLinesDate"))
+                                LoadProperty(_IncrementReferenceProperty, .GetBoolean("IncrementReference"))
                                 ' A posted journal is loaded as processed.
                                 If .GetBoolean("IsPosted") Then
                                     MarkProcessed()
