@@ -462,13 +462,13 @@ Namespace Cashbook
 
     Private ReadOnly Property LockDescription() As String Implements ILockableObject.Description
       Get
-        Return CType(Me, CashbookTemplate).Description
+        Return Me.Description
       End Get
     End Property
 
     Private ReadOnly Property LockId() As Integer Implements ILockableObject.Id
       Get
-        Return CType(Me, CashbookTemplate).Id
+        Return Me.Id
       End Get
     End Property
 

@@ -381,7 +381,7 @@ Namespace Debtors.Transaction
                     tCommand.CommandType = CommandType.StoredProcedure
                     tCommand.CommandText = "[dr].[updateSalesCreditLine]"
                     With tCommand
-                        .Parameters.AddWithValue("@SalesCreditLineId", CType(Me, SalesLine(Of SalesCreditLine)).Id)
+                        .Parameters.AddWithValue("@SalesCreditLineId", Me.Id)
                         .Parameters.AddWithValue("@QuantityReturned", Me.HistoricalQuantityReturned)
                         .Parameters.AddWithValue("@CreditedCost", Me.BaseCost)
                         ' Returned cost is rounded to the decimals of the customer group's
