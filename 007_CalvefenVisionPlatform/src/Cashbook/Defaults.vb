@@ -409,9 +409,9 @@ Namespace Cashbook
 
             ' Forcing is locked while the related level is 0. This is why the validation rules
             ' below use BypassPropertyChecks to clear it.
-            If propertyName = _ForceProjectProperty.Name AndAlso ProjectLevel = 0 Then
+            If propertyName = _ForceProjectProperty.Name AndAlso ProjectLevel = TransactionLevelMethod.None Then
                 Return False
-            ElseIf propertyName = _ForceAnalysisCodeProperty.Name AndAlso AnalysisCodeLevel = 0 Then
+            ElseIf propertyName = _ForceAnalysisCodeProperty.Name AndAlso AnalysisCodeLevel = TransactionLevelMethod.None Then
                 Return False
             Else
                 Return MyBase.CanWriteProperty(propertyName)
@@ -443,7 +443,7 @@ Namespace Cashbook
                 Return False
             End If
 
-            If target.ProjectLevel = 0 Then
+            If target.ProjectLevel = TransactionLevelMethod.None Then
                 ' The normal setter would be refused here, because CanWriteProperty locks
                 ' ForceProject while the level is 0.
                 Using target.BypassPropertyChecks
@@ -461,7 +461,7 @@ Namespace Cashbook
 
             ' This matches the project rule: an analysis level of 0 always clears
             ' ForceAnalysisCode.
-            If target.AnalysisCodeLevel = 0 Then
+            If target.AnalysisCodeLevel = TransactionLevelMethod.None Then
                 Using target.BypassPropertyChecks
                     target.ForceAnalysisCode = False
                 End Using
