@@ -114,7 +114,7 @@ Namespace Inventory
             Get
                 ' Runs a database query on every read. Version is never loaded by the not-found
                 ' branches of either fetch, so there it stays 0.
-                Return CDec(Version) = GetCurrentVersion()
+                Return Version = GetCurrentVersion()
             End Get
         End Property
 

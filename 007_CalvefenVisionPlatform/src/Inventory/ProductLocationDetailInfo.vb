@@ -450,8 +450,8 @@ Public NotInheritable Class ProductLocationDetailInfo
         ' The "Elsewhere" entry uses location id 0 and product id 0. With DiminishingStock off
         ' every quantity reads 0, and QuantityManufacturable never queries. Factor 1 keeps any
         ' division defined, and all uses are allowed.
-        LoadProperty(_IdProperty, CType(0, Integer))
-        LoadProperty(_ProductIdProperty, CType(0, Integer))
+        LoadProperty(_IdProperty, 0)
+        LoadProperty(_ProductIdProperty, 0)
         LoadProperty(_CodeProperty, "0")
         LoadProperty(_DescriptionProperty, "Elsewhere")
         LoadProperty(_BinNoProperty, "")

@@ -1690,7 +1690,7 @@ Namespace Inventory
 
                 ' IsNew is still True for an insert at this point, so the entry is logged as
                 ' Create rather than Update.
-                ApplicationLog.WriteEntry(Id, Me.GetType, CType(If(IsNew = True, Enumerations.ApplicationLogAction.Create, Enumerations.ApplicationLogAction.Update), Enumerations.ApplicationLogAction))
+                ApplicationLog.WriteEntry(Id, Me.GetType, If(IsNew = True, Enumerations.ApplicationLogAction.Create, Enumerations.ApplicationLogAction.Update))
 
             End Using
 

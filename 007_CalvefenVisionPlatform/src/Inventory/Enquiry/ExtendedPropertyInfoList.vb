@@ -13,7 +13,7 @@ Namespace Inventory.Enquiry
         ''' products are returned.
         ''' </summary>
         Friend Overloads Shared Function GetList(ByVal ObjectId As Integer) As ExtendedPropertyInfoList
-            Return DirectCast(DataPortal.Fetch(Of ExtendedPropertyInfoList)(New ExtendedPropertyInfoCriteria(GetType(Product).Name, ObjectId)), ExtendedPropertyInfoList)
+            Return DataPortal.Fetch(Of ExtendedPropertyInfoList)(New ExtendedPropertyInfoCriteria(GetType(Product).Name, ObjectId))
         End Function
 
 

@@ -289,10 +289,10 @@ Namespace Inventory.Enquiry
 
             With dr
 
-                LoadProperty(_IdProperty, CType(.GetInteger("ProductId"), Integer))
-                LoadProperty(_CodeProperty, CType(.GetString("Code"), String))
-                LoadProperty(_DescriptionProperty, CType(.GetString("Description"), String))
-                LoadProperty(_ExtendedDescriptionProperty, CType(.GetString("ExtendedDescription"), String))
+                LoadProperty(_IdProperty, .GetInteger("ProductId"))
+                LoadProperty(_CodeProperty, .GetString("Code"))
+                LoadProperty(_DescriptionProperty, .GetString("Description"))
+                LoadProperty(_ExtendedDescriptionProperty, .GetString("ExtendedDescription"))
                 LoadProperty(_ActiveProperty, .GetBoolean("IsActive"))
                 LoadProperty(_EnforceCodeStructureProperty, .GetBoolean("EnforceCodeStructure"))
                 LoadProperty(_EnforceDescriptionStructureProperty, .GetBoolean("EnforceDescriptionStructure"))

@@ -200,19 +200,19 @@ Namespace Inventory.Enquiry
 
             With dr
 
-                LoadProperty(_IdProperty, CType(.GetInteger("SupplierId"), Integer))
-                LoadProperty(_ProductCodeProperty, CType(.GetString("Code"), String))
-                LoadProperty(_NotesProperty, CType(.GetString("Notes"), String))
-                LoadProperty(_SupplierCodeProperty, CType(.GetString("SupplierCode"), String))
-                LoadProperty(_SupplierNameProperty, CType(.GetString("SupplierName"), String))
-                LoadProperty(_IsBackToBackSupplierProperty, CType(.GetBoolean("IsBackToBackSupplier"), Boolean))
-                LoadProperty(_SupplierPriorityProperty, CType(.GetInteger("SupplierPriority"), Integer))
-                LoadProperty(_UnitOfMeasureCodeProperty, CType(.GetString("UnitOfMeasureCode"), String))
-                LoadProperty(_DaysToDeliverProperty, CType(.GetNullableDecimal("DaysToDeliver"), Nullable(Of Decimal)))
-                LoadProperty(_UnitOfMeasureMinimumQuantityProperty, CType(.GetNullableDecimal("UnitOfMeasureMinimumQuantity"), Nullable(Of Decimal)))
+                LoadProperty(_IdProperty, .GetInteger("SupplierId"))
+                LoadProperty(_ProductCodeProperty, .GetString("Code"))
+                LoadProperty(_NotesProperty, .GetString("Notes"))
+                LoadProperty(_SupplierCodeProperty, .GetString("SupplierCode"))
+                LoadProperty(_SupplierNameProperty, .GetString("SupplierName"))
+                LoadProperty(_IsBackToBackSupplierProperty, .GetBoolean("IsBackToBackSupplier"))
+                LoadProperty(_SupplierPriorityProperty, .GetInteger("SupplierPriority"))
+                LoadProperty(_UnitOfMeasureCodeProperty, .GetString("UnitOfMeasureCode"))
+                LoadProperty(_DaysToDeliverProperty, .GetNullableDecimal("DaysToDeliver"))
+                LoadProperty(_UnitOfMeasureMinimumQuantityProperty, .GetNullableDecimal("UnitOfMeasureMinimumQuantity"))
                 ' This property reads the UnitOfMeasureQuantity column, not a column called
                 ' UnitOfMeasureQuantityBreak.
-                LoadProperty(_UnitOfMeasureQuantityBreakProperty, CType(.GetNullableDecimal("UnitOfMeasureQuantity"), Nullable(Of Decimal)))
+                LoadProperty(_UnitOfMeasureQuantityBreakProperty, .GetNullableDecimal("UnitOfMeasureQuantity"))
 
             End With
 

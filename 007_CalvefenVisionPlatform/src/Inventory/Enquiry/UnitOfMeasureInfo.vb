@@ -52,9 +52,9 @@ Namespace Inventory.Enquiry
         Private Sub Child_Fetch(ByVal edr As Calvefen.Vision.Platform.Core.Data.ExtendedSafeDataReader)
             With edr
                 ' The query must return columns named UnitOfMeasureId, CanSell and CanPurchase.
-                LoadProperty(_IdProperty, CType(.GetInteger("UnitOfMeasureId"), Integer))
-                LoadProperty(_CanSellProperty, CType(.GetBoolean("CanSell"), Boolean))
-                LoadProperty(_CanPurchaseProperty, CType(.GetBoolean("CanPurchase"), Boolean))
+                LoadProperty(_IdProperty, .GetInteger("UnitOfMeasureId"))
+                LoadProperty(_CanSellProperty, .GetBoolean("CanSell"))
+                LoadProperty(_CanPurchaseProperty, .GetBoolean("CanPurchase"))
             End With
         End Sub
 #End Region

@@ -509,7 +509,7 @@ Namespace Inventory.Transaction
                     ' never covers less than what is needed. For example, 10 base units needed
                     ' with a factor of 4 gives Ceiling(2.5) = 3 units ordered, which is 12 base
                     ' units. A factor of 1 passes the quantity through unchanged.
-                    .QuantityOrder = If(.UnitOfMeasureFactor = 1, line.QuantityToOrder, CType(System.Math.Ceiling(line.QuantityToOrder / .UnitOfMeasureFactor), Decimal))
+                    .QuantityOrder = If(.UnitOfMeasureFactor = 1, line.QuantityToOrder, System.Math.Ceiling(line.QuantityToOrder / .UnitOfMeasureFactor))
                     ' Project and analysis code are copied to the line only when the stock line
                     ' allows writing them.
                     If line.CanWriteProperty("Project") Then .Project = ProjectId

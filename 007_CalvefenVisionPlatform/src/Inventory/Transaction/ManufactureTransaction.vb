@@ -595,7 +595,7 @@ Namespace Inventory.Transaction
 
             ' This is registered against "Lines" with priority 50, a higher number than the rules
             ' added above, which use the default.
-            ValidationRules.AddRule(Of T)(AddressOf DuplicateSerialNumbersExist, "Lines", CInt(50))
+            ValidationRules.AddRule(Of T)(AddressOf DuplicateSerialNumbersExist, "Lines", 50)
 
         End Sub
 
