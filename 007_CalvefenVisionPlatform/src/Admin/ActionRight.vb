@@ -158,13 +158,13 @@ Namespace Admin
     Private Shared Function CheckAccessView(target As ActionRight, e As Csla.Validation.RuleArgs) As Boolean
       If e.PropertyName = _canAccessViewActionProperty.Name Then
         If target.CanAccessAction Then
-          If Not CBool(target.AccessActionAllowed) Then
+          If Not target.AccessActionAllowed Then
             ' This set runs the rule again. With access now off, that pass changes nothing.
             target.CanAccessAction = False
           End If
         Else
           'Disabling appropriate dependency regarding Access property desabling.
-          If CBool(target.AccessActionAllowed) Then
+          If target.AccessActionAllowed Then
             If target.Group <> "Transaction" Then
               If target.CanAddAction Then
                 ' Each of these sets runs CheckAccess, which does nothing for a cleared right.
@@ -190,9 +190,9 @@ Namespace Admin
     ''' Revoking needs no action.
     ''' </summary>
     Private Shared Function CheckAccess(target As ActionRight, e As Csla.Validation.RuleArgs) As Boolean
-      If (e.PropertyName = _canAddActionProperty.Name AndAlso target.CanAddAction AndAlso Not CBool(target.AddActionAllowed)) OrElse
-       (e.PropertyName = _canEditActionProperty.Name AndAlso target.CanEditAction AndAlso Not CBool(target.EditActionAllowed)) OrElse
-       (e.PropertyName = _canDeleteActionProperty.Name AndAlso target.CanDeleteAction AndAlso Not CBool(target.DeleteActionAllowed)) Then
+      If (e.PropertyName = _canAddActionProperty.Name AndAlso target.CanAddAction AndAlso Not target.AddActionAllowed) OrElse
+       (e.PropertyName = _canEditActionProperty.Name AndAlso target.CanEditAction AndAlso Not target.EditActionAllowed) OrElse
+       (e.PropertyName = _canDeleteActionProperty.Name AndAlso target.CanDeleteAction AndAlso Not target.DeleteActionAllowed) Then
 
         ' Resets the property named in e.PropertyName. This depends on the registered names
         ' matching the public property names.
@@ -207,8 +207,8 @@ Namespace Admin
 
         ' Reached only when the changed right was just granted. AndAlso binds tighter than OrElse,
         ' so each property name pairs with its own value.
-        If Not CBool(target.CanAccessAction) AndAlso target.Group <> "Transaction" Then
-          If Not CBool(target.CanAccessAction) AndAlso CBool(target.AccessActionAllowed) Then
+        If Not target.CanAccessAction AndAlso target.Group <> "Transaction" Then
+          If Not target.CanAccessAction AndAlso target.AccessActionAllowed Then
             ' Runs CheckAccessView, which keeps the value because access is allowed.
             target.CanAccessAction = True
           End If

@@ -87,7 +87,7 @@ Public Class ChangeLog
             If MyBase.IsSavable Then
                 ' Saving needs at least one type marked for deletion. Any on an empty list gives
                 ' False.
-                If DirectCast(ChangeLogs, ChangeLogList).Any(Function(o) o.DeleteAction) Then
+                If ChangeLogs.Any(Function(o) o.DeleteAction) Then
                     Return True
                 Else
                     Return False

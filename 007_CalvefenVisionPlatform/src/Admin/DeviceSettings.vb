@@ -324,7 +324,7 @@ Namespace Admin
       ' reported as corrupt settings. A key that simply isn't present returns Nothing.
       Try
 
-        Return (From result In document.Root.Element(element).Elements("Add") Where CStr(result.Attribute("Key").Value) = key).FirstOrDefault
+        Return (From result In document.Root.Element(element).Elements("Add") Where result.Attribute("Key").Value = key).FirstOrDefault
 
       Catch ex As Exception
 

@@ -113,7 +113,7 @@ Namespace Admin.Customisation
     ''' must match it.
     ''' </summary>
     Friend Shared Function GetList(ByVal CustomSchedulerId As Integer, ByVal ServiceRequestType As ServiceRequestAppointmentType) As CustomSchedulerServiceRequestAppointmentTypeRecordList
-      Return CType(DataPortal.FetchChild(Of CustomSchedulerServiceRequestAppointmentTypeRecordList)(CustomSchedulerId, ServiceRequestType), CustomSchedulerServiceRequestAppointmentTypeRecordList)
+      Return DataPortal.FetchChild(Of CustomSchedulerServiceRequestAppointmentTypeRecordList)(CustomSchedulerId, ServiceRequestType)
     End Function
 
     Private Sub Child_Fetch(ByVal CustomSchedulerId As Integer, ByVal ServiceRequestType As ServiceRequestAppointmentType)
@@ -166,7 +166,7 @@ Namespace Admin.Customisation
     End Sub
 
     Friend Shared Function GetList(ByVal CustomSchedulerId As Integer, ByVal StaffType As StaffResourceType) As CustomSchedulerStaffResourceTypeRecordList
-      Return CType(DataPortal.FetchChild(Of CustomSchedulerStaffResourceTypeRecordList)(CustomSchedulerId, StaffType), CustomSchedulerStaffResourceTypeRecordList)
+      Return DataPortal.FetchChild(Of CustomSchedulerStaffResourceTypeRecordList)(CustomSchedulerId, StaffType)
     End Function
 
     Private Sub Child_Fetch(ByVal CustomSchedulerId As Integer, ByVal StaffType As StaffResourceType)
