@@ -399,8 +399,7 @@ Namespace Admin.Customisation
                     LoadProperty(_IdProperty, Convert.ToInt32(outputIdParam.Value))
 
                     'log the activity
-                    ApplicationLog.WriteEntry(Id, Me.GetType(), CType(If(IsNew, 1, 2), 
-                                                                                ApplicationLogAction))
+                    ApplicationLog.WriteEntry(Id, Me.GetType(), If(IsNew, ApplicationLogAction.Insert, ApplicationLogAction.Update))
                 End Using
             End Using
         End Sub
