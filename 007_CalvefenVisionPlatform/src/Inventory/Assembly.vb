@@ -388,8 +388,7 @@ vernoChange:
 
             ' The text is hashed as UTF-16, then SHA-256, then Base64, which always gives a
             ' 44-character string.
-            Dim newHash As String = Convert.ToBase64String(SHA256.Create().ComputeHash(Text.Encoding.Unicode.GetBytes(vars.ToString())))
-            Return newHash
+            Return Convert.ToBase64String(SHA256.Create().ComputeHash(Text.Encoding.Unicode.GetBytes(vars.ToString())))
         End Function
 
         Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean

@@ -99,8 +99,7 @@ Namespace Inventory
         Public ReadOnly Property PercentageChanged As Decimal
             Get
                 ' For example, an original price of 10.00 changed to 12.00 gives 20.
-                Dim change As Decimal = (Me.ExclusivePrice - Me.ExclusiveOriginalPrice).SafeDivide(Me.ExclusiveOriginalPrice, 1D) * 100
-                Return change
+                Return (Me.ExclusivePrice - Me.ExclusiveOriginalPrice).SafeDivide(Me.ExclusiveOriginalPrice, 1D) * 100
             End Get
         End Property
 

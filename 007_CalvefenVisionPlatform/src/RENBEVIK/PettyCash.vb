@@ -15,8 +15,7 @@ Namespace RENBEVIK
 #Region " Permissions "
 
     Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
-      Dim r = MyBase.CanWriteProperty(propertyName)
-      Return r
+      Return MyBase.CanWriteProperty(propertyName)
     End Function
 
 #End Region

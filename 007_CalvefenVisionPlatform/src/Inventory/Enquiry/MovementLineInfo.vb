@@ -256,9 +256,7 @@ Namespace Inventory.Enquiry
         ''' </summary>
         Public ReadOnly Property TransactionId As Integer Implements IEnquiryDetail.TransactionId
             Get
-                Dim tranId As Integer = CommonCommands.GetIdFromAuditNo(TransactionTypeId, AuditNumber, True, String.Empty)
-
-                Return tranId
+                Return CommonCommands.GetIdFromAuditNo(TransactionTypeId, AuditNumber, True, String.Empty)
 
             End Get
         End Property

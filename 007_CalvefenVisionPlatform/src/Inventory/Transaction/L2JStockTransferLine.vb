@@ -684,9 +684,7 @@ Namespace Inventory.Transaction
     ''' <returns>A reference to the newly created object.</returns>
     Protected Friend Overloads Shared Function NewObject(ByVal source As IStockTransferLine) As L2JStockTransferLine
 
-      Dim newStockTransferLine = DataPortal.CreateChild(Of L2JStockTransferLine)(source)
-
-      Return newStockTransferLine
+      Return DataPortal.CreateChild(Of L2JStockTransferLine)(source)
 
     End Function
 #End Region
