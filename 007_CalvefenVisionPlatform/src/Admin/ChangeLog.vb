@@ -199,7 +199,7 @@ Public Class ChangeLogList
 
     Private Sub Child_Update()
         Dim ObjectTypeList As New List(Of String)
-        Dim newDeleteForX As Date
+        Dim cutoffDate As Date
         Using com As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
             Using cmd As SqlClient.SqlCommand = com.Connection.CreateCommand
                 For Each ChangeLogs As ChangeLogs In Me.Where(Function(o) o.DeleteAction)
@@ -208,7 +208,7 @@ Public Class ChangeLogList
                     ApplicationLog.WriteClearChangeLogEntry(ChangeLogs.Name, ChangeLogs.DeleteUpTo)
                     ' The rule on ChangeLog copies the parent's date to every item, so the last
                     ' selected item's date is the one sent.
-                    newDeleteForX = ChangeLogs.DeleteUpTo
+                    cutoffDate = ChangeLogs.DeleteUpTo
 
                 Next
 
@@ -219,7 +219,7 @@ Public Class ChangeLogList
                 'so it deletes only records for the selected types
                 cmd.Parameters.AddTableParameter("@ObjectType", ObjectTypeList)
                 ' One cutoff applies to all selected types.
-                cmd.Parameters.AddWithValue("@DeleteUpdateTime", newDeleteForX)
+                cmd.Parameters.AddWithValue("@DeleteUpdateTime", cutoffDate)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
