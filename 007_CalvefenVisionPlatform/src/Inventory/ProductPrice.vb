@@ -734,7 +734,7 @@ Public Class ProductPrice
 
             Dim originalInclusive As Decimal = target.InclusivePrice
 
-            target.LoadProperty(_InclusivePriceProperty, Decimal.Round(target.ExclusivePrice + TaxEngine.CalculateExclusiveTax(target.ExclusivePrice, taxCode, 28).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+            target.LoadProperty(_InclusivePriceProperty, Decimal.Round(target.ExclusivePrice + TaxEngine.CalculateExclusiveTax(target.ExclusivePrice, taxCode, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
 
 
             ' Rules re-run only when the value actually moved. Exclusive and inclusive each
@@ -754,7 +754,7 @@ Public Class ProductPrice
             ' rounded to 5 places, not to SalesPricePrecision, because LoadProperty skips the
             ' ExclusivePrice setter. With a 10% tax code, an inclusive price of 11 gives an
             ' exclusive price of 10.
-            target.LoadProperty(_ExclusivePriceProperty, Decimal.Round(target.InclusivePrice - TaxEngine.CalculateInclusiveTax(target.InclusivePrice, taxCode, 28).TotalTax, 5, MidpointRounding.AwayFromZero))
+            target.LoadProperty(_ExclusivePriceProperty, Decimal.Round(target.InclusivePrice - TaxEngine.CalculateInclusiveTax(target.InclusivePrice, taxCode, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, 5, MidpointRounding.AwayFromZero))
 
             If originalExclusive <> target.ExclusivePrice Then
                 target.CheckRules(_ExclusivePriceProperty)
@@ -823,7 +823,7 @@ Public Class ProductPrice
 
             ' LoadProperty fires no rules, so the inclusive price is derived here directly from
             ' the stored exclusive price.
-            LoadProperty(_InclusivePriceProperty, Decimal.Round(ExclusivePrice + TaxEngine.CalculateExclusiveTax(ExclusivePrice, ProductTaxCode, 28).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+            LoadProperty(_InclusivePriceProperty, Decimal.Round(ExclusivePrice + TaxEngine.CalculateExclusiveTax(ExclusivePrice, ProductTaxCode, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
 
         End With
     End Sub

@@ -148,7 +148,7 @@ Namespace Inventory
                 ' and rounded once. For example, if the tax on 10.00 is 1.50 and the factor is 2,
                 ' the result is 23.00. A TaxCodeId of 0 falls back to the default taxable tax
                 ' code. Convert.ToInt32 is needed because IIf returns Object.
-                Me.LoadProperty(_InclusiveChargeProperty, Math.Round((.GetDecimal("Price") + Core.Transaction.TaxEngine.CalculateExclusiveTax(.GetDecimal("Price"), Convert.ToInt32(IIf(TaxCodeId = 0, DefaultManager.GetManager.DR.TaxableTaxCode, TaxCodeId)), 28).TotalTax) * UnitOfMeasureFactor, DefaultManager.GetManager.IC.SalesPricePrecision))
+                Me.LoadProperty(_InclusiveChargeProperty, Math.Round((.GetDecimal("Price") + Core.Transaction.TaxEngine.CalculateExclusiveTax(.GetDecimal("Price"), Convert.ToInt32(IIf(TaxCodeId = 0, DefaultManager.GetManager.DR.TaxableTaxCode, TaxCodeId)), Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax) * UnitOfMeasureFactor, DefaultManager.GetManager.IC.SalesPricePrecision))
                 ' TaxCode reports the row's own TaxCodeId, which need not be the code used above
                 ' for the inclusive amount.
                 Me.LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))

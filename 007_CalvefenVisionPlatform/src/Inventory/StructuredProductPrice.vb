@@ -683,7 +683,7 @@ Namespace Inventory
 
                 Dim decOriginalPrice As Decimal = target.InclusivePrice
 
-                target.LoadProperty(_InclusivePriceProperty, Decimal.Round(target.ExclusivePrice + TaxEngine.CalculateExclusiveTax(target.ExclusivePrice, intTaxCode, 28).TotalTax, DefaultManager.GetManager().IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+                target.LoadProperty(_InclusivePriceProperty, Decimal.Round(target.ExclusivePrice + TaxEngine.CalculateExclusiveTax(target.ExclusivePrice, intTaxCode, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager().IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
 
                 If decOriginalPrice <> target.InclusivePrice Then
                     target.CheckRules(_InclusivePriceProperty)
@@ -696,7 +696,7 @@ Namespace Inventory
                 ' The exclusive price is rounded to 5 places here, the same as on fetch, and not
                 ' to the sales price precision. This keeps more detail when it is derived back
                 ' from an inclusive price.
-                target.LoadProperty(_ExclusivePriceProperty, Decimal.Round(target.InclusivePrice - TaxEngine.CalculateInclusiveTax(target.InclusivePrice, intTaxCode, 28).TotalTax, 5, MidpointRounding.AwayFromZero))
+                target.LoadProperty(_ExclusivePriceProperty, Decimal.Round(target.InclusivePrice - TaxEngine.CalculateInclusiveTax(target.InclusivePrice, intTaxCode, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, 5, MidpointRounding.AwayFromZero))
 
                 If decOriginalPrice <> target.ExclusivePrice Then
                     target.CheckRules(_ExclusivePriceProperty)
@@ -770,7 +770,7 @@ Namespace Inventory
 
                 ' The inclusive price is not read from the data. It is derived from the stored
                 ' exclusive price and the resolved tax code, using LoadProperty so no rules run.
-                LoadProperty(_InclusivePriceProperty, Decimal.Round(ExclusivePrice + TaxEngine.CalculateExclusiveTax(ExclusivePrice, ProductTaxCode, 28).TotalTax, DefaultManager.GetManager().IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+                LoadProperty(_InclusivePriceProperty, Decimal.Round(ExclusivePrice + TaxEngine.CalculateExclusiveTax(ExclusivePrice, ProductTaxCode, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager().IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
 
             End With
 

@@ -153,7 +153,7 @@ Namespace Inventory
                 ' and rounded. For example, a price of 10.00 with 1.50 tax and a factor of 12
                 ' gives 11.50 x 12 = 138.00. The tax code used here is the caller's, or the
                 ' default taxable code when the caller passes 0, and never this row's TaxCodeId.
-                LoadProperty(_InclusiveChargeProperty, Decimal.Round((.GetDecimal("Price") + Core.Transaction.TaxEngine.CalculateExclusiveTax(.GetDecimal("Price"), Convert.ToInt32(IIf(TaxCodeId = 0, DefaultManager.GetManager.DR.TaxableTaxCode, TaxCodeId)), 28).TotalTax) * UnitOfMeasureFactor, DefaultManager.GetManager.IC.SalesPricePrecision))
+                LoadProperty(_InclusiveChargeProperty, Decimal.Round((.GetDecimal("Price") + Core.Transaction.TaxEngine.CalculateExclusiveTax(.GetDecimal("Price"), Convert.ToInt32(IIf(TaxCodeId = 0, DefaultManager.GetManager.DR.TaxableTaxCode, TaxCodeId)), Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax) * UnitOfMeasureFactor, DefaultManager.GetManager.IC.SalesPricePrecision))
                 ' This is the row's own tax code. It is independent of the code used for the
                 ' inclusive charge above.
                 LoadProperty(_TaxCodeProperty, .GetInteger("TaxCodeId"))

@@ -732,14 +732,14 @@ Namespace Inventory
             End If
 
             If e.PropertyName.Equals(_ExclusivePriceProperty.Name) Then
-                target.LoadProperty(_InclusivePriceProperty, Decimal.Round(target.ExclusivePrice + TaxEngine.CalculateExclusiveTax(target.ExclusivePrice, taxCodeId, 28).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+                target.LoadProperty(_InclusivePriceProperty, Decimal.Round(target.ExclusivePrice + TaxEngine.CalculateExclusiveTax(target.ExclusivePrice, taxCodeId, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
             ElseIf e.PropertyName.Equals(_InclusivePriceProperty.Name) Then
                 Dim currentValue As Decimal = target.ExclusivePrice
                 ' Backs the tax out of the inclusive price and keeps 5 decimal places, more than
                 ' the sales precision, so the inclusive price rebuilt from it comes back to what
                 ' was typed. For example, at 10% tax an inclusive 11.00 gives an exclusive
                 ' 10.00000.
-                target.LoadProperty(_ExclusivePriceProperty, Decimal.Round(target.InclusivePrice - TaxEngine.CalculateInclusiveTax(target.InclusivePrice, taxCodeId, 28).TotalTax, 5, MidpointRounding.AwayFromZero))
+                target.LoadProperty(_ExclusivePriceProperty, Decimal.Round(target.InclusivePrice - TaxEngine.CalculateInclusiveTax(target.InclusivePrice, taxCodeId, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, 5, MidpointRounding.AwayFromZero))
                 ' Reruns the exclusive price rules only when the value moved, because LoadProperty
                 ' runs no rules. This does not loop: the exclusive branch above loads the
                 ' inclusive price without calling CheckRules.
@@ -809,7 +809,7 @@ Namespace Inventory
                     End If
                 End If
 
-                LoadProperty(Of Decimal)(_InclusivePriceProperty, Decimal.Round(Me.ExclusivePrice + TaxEngine.CalculateExclusiveTax(Me.ExclusivePrice, taxCodeId, 28).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+                LoadProperty(Of Decimal)(_InclusivePriceProperty, Decimal.Round(Me.ExclusivePrice + TaxEngine.CalculateExclusiveTax(Me.ExclusivePrice, taxCodeId, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
                 LoadProperty(Of String)(_PriceScaleCurrencyProperty, Commands.CommonCommands.FormatCodeAndDescription(.GetString("CurrencyCode"), .GetString("CurrencyDescription")))
                 LoadProperty(Of String)(_CodeProperty, .GetString("Code"))
                 LoadProperty(Of String)(_DescriptionProperty, .GetString("Description"))
@@ -848,7 +848,7 @@ Namespace Inventory
                 Else
                     taxCodeId = .GetInteger("StructuredProductPriceTaxCodeId")
                 End If
-                LoadProperty(Of Decimal)(_InclusiveStructuredProductPriceProperty, Decimal.Round(Me.ExclusiveStructuredProductPrice + TaxEngine.CalculateExclusiveTax(Me.ExclusiveStructuredProductPrice, taxCodeId, 28).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
+                LoadProperty(Of Decimal)(_InclusiveStructuredProductPriceProperty, Decimal.Round(Me.ExclusiveStructuredProductPrice + TaxEngine.CalculateExclusiveTax(Me.ExclusiveStructuredProductPrice, taxCodeId, Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax, DefaultManager.GetManager.IC.SalesPricePrecision, MidpointRounding.AwayFromZero))
             End With
         End Sub
 

@@ -100,7 +100,7 @@ Namespace Inventory.Enquiry
                 ' for that code, rounded to the sales price precision with halves away from zero.
                 ' For example, 10.00 plus tax of 1.755 at precision 2 gives 11.755, which rounds
                 ' to 11.76.
-                _InclusivePrice = Math.Round(_ExclusivePrice + TaxEngine.CalculateExclusiveTax(_ExclusivePrice, .GetInteger("TaxCodeId"), 28).TotalTax(), DefaultManager.GetManager.IC.SalesPricePrecision(), MidpointRounding.AwayFromZero)
+                _InclusivePrice = Math.Round(_ExclusivePrice + TaxEngine.CalculateExclusiveTax(_ExclusivePrice, .GetInteger("TaxCodeId"), Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax(), DefaultManager.GetManager.IC.SalesPricePrecision(), MidpointRounding.AwayFromZero)
 
             End With
         End Sub
