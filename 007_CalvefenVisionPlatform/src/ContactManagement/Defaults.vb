@@ -652,7 +652,7 @@ Public Class Defaults
     ''' <summary>
     ''' Satisfies ILockableObject.Id by returning the same value as the public Id property.
     ''' </summary>
-    Private ReadOnly Property DoesId As Integer Implements Core.ILockableObject.Id
+    Private ReadOnly Property LockableId As Integer Implements Core.ILockableObject.Id
         Get
             Return Id
         End Get

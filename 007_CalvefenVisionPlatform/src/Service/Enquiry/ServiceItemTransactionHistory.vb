@@ -624,7 +624,7 @@ Namespace Service.Enquiry
             End Get
         End Property
 
-        Private ReadOnly Property MemorableNoImpl As String Implements Core.IEnquiryDetail.AuditNo
+        Private ReadOnly Property AuditNoImpl As String Implements Core.IEnquiryDetail.AuditNo
             Get
                 Return AuditNo
             End Get

@@ -249,20 +249,20 @@ Public NotInheritable Class MeterReading
         ' Builds a list of missing required columns, each followed by a comma. The Substring call
         ' drops the last comma. With both columns missing, "ServiceItem,Meter," becomes
         ' "ServiceItem,Meter".
-        Dim whomp As String = ""
+        Dim missingColumns As String = ""
 
         ' Only ServiceItem and Meter are checked here.
         If Not columns.Contains("ServiceItem") Then
-            whomp = String.Format("{0}{1},", whomp, "ServiceItem".ToString)
+            missingColumns = String.Format("{0}{1},", missingColumns, "ServiceItem".ToString)
         End If
         If Not columns.Contains("Meter") Then
-            whomp = String.Format("{0}{1},", whomp, "Meter".ToString)
+            missingColumns = String.Format("{0}{1},", missingColumns, "Meter".ToString)
         End If
-        If Not String.IsNullOrWhiteSpace(whomp) Then
+        If Not String.IsNullOrWhiteSpace(missingColumns) Then
             Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}",
                                                Environment.NewLine,
-                                               whomp.Substring(0,
-                                                               whomp.Length - 1)))
+                                               missingColumns.Substring(0,
+                                                               missingColumns.Length - 1)))
         End If
     End Sub
 

@@ -22,12 +22,12 @@ Namespace Service.Transaction
 
         Protected Overrides Sub RemoveItem(ByVal index As Integer)
 
-            Dim SInstance As Common.Transaction.IMaterials = CType(Me.RootParent, Common.Transaction.IMaterials)
+            Dim materialsParent As Common.Transaction.IMaterials = CType(Me.RootParent, Common.Transaction.IMaterials)
 
-            If SInstance IsNot Nothing Then
+            If materialsParent IsNot Nothing Then
                 ' Clear materials before removing, because afterwards Me(index) is the next line.
                 ' This is skipped when the parent is not a ServiceAction.
-                SInstance.Materials.ClearMaterials(Me(index).Id)
+                materialsParent.Materials.ClearMaterials(Me(index).Id)
             End If
 
             MyBase.RemoveItem(index)
