@@ -168,7 +168,7 @@ Public Class ServiceGroup
 
         ' Reads the property named by the rule through late binding, so one rule serves all four
         ' accounts. A value of 0 fails here, before the ledger lookup.
-        If System.Convert.ToInt32(System.Convert.ToInt32(CallByName(target, e.PropertyName, CallType.Get))) = 0 Then
+        If System.Convert.ToInt32(CallByName(target, e.PropertyName, CallType.Get)) = 0 Then
             e.Description = "Account is required"
             Return False
         End If

@@ -91,18 +91,18 @@ Namespace Service
     ''' end date reports only "inactive".
     ''' </summary>
     Private Shared Function ValidContract(target As ServiceModelContract, e As Csla.Validation.RuleArgs) As Boolean
-      If Not CType(target, ServiceModelContract).ContractDetails.IsValid Then
+      If Not target.ContractDetails.IsValid Then
         e.Description = "Contract is invalid."
         Return False
-      ElseIf Not CType(target, ServiceModelContract).ContractDetails.Active Then
+      ElseIf Not target.ContractDetails.Active Then
         e.Severity = Csla.Validation.RuleSeverity.Warning
         e.Description = "Contract is inactive."
         Return False
       Else
-        If CType(target, ServiceModelContract).ContractDetails.EndDate.HasValue Then
+        If target.ContractDetails.EndDate.HasValue Then
           ' The comparison is strict. For example, with EndDate 31 March, a system date of 31
           ' March passes and 1 April fails. The end date is tested before the start date.
-          If UserDefaultManager.GetManager.CM.SystemDate > CType(target, ServiceModelContract).ContractDetails.EndDate.Value Then
+          If UserDefaultManager.GetManager.CM.SystemDate > target.ContractDetails.EndDate.Value Then
             e.Severity = Csla.Validation.RuleSeverity.Information
             e.Description = "The current system date is greater than the contract end date."
             Return False
@@ -111,8 +111,8 @@ Namespace Service
 
         ' A contract with no StartDate or no EndDate skips that bound. A contract with neither
         ' date passes once valid and active.
-        If CType(target, ServiceModelContract).ContractDetails.StartDate.HasValue Then
-          If UserDefaultManager.GetManager.CM.SystemDate < CType(target, ServiceModelContract).ContractDetails.StartDate.Value Then
+        If target.ContractDetails.StartDate.HasValue Then
+          If UserDefaultManager.GetManager.CM.SystemDate < target.ContractDetails.StartDate.Value Then
             e.Severity = Csla.Validation.RuleSeverity.Information
             e.Description = "The current system date is less than the contract start date."
             Return False

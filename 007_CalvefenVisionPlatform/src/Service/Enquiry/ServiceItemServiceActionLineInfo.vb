@@ -489,7 +489,7 @@ Namespace Service.Enquiry
             Get
                 ' The "g" format gives the enum member name, or the number if the value has no
                 ' defined member. That text is then turned into the friendly form.
-                Return CStr(CStr(String.Format("{0:g}", Linetype))).ToFriendlyName
+                Return String.Format("{0:g}", Linetype).ToFriendlyName
             End Get
         End Property
 
@@ -689,7 +689,7 @@ Namespace Service.Enquiry
                     ' example, 08:00 to 10:30 the next day gives a span of 1 day, 2 hours and 30
                     ' minutes, shown as "26:30". Minutes are padded to two digits, so 1 hour 5
                     ' minutes shows as "1:05".
-                    LoadProperty(_QuantityHoursMinutesProperty, CStr(String.Format("{0:0}:{1:00}", ts.Days * 24 + ts.Hours, ts.Minutes)))
+                    LoadProperty(_QuantityHoursMinutesProperty, String.Format("{0:0}:{1:00}", ts.Days * 24 + ts.Hours, ts.Minutes))
                 End If
             End If
             LoadProperty(_QuantityProperty, edr.GetDecimal("Quantity"))

@@ -38,7 +38,7 @@ Namespace Service.Transaction
 
         Public ReadOnly Property ProductDetails As ProductDetailInfo Implements IProductDetail.ProductDetails
             Get
-                Return DetailInfoCache.GetCache().GetObject(Of ProductDetailInfo)(CType(Me, ICServiceActionLine).Account)
+                Return DetailInfoCache.GetCache().GetObject(Of ProductDetailInfo)(Me.Account)
             End Get
         End Property
 

@@ -149,7 +149,7 @@ Namespace Service.Transaction
                 ' Lines outside a list report Integer.MaxValue; otherwise this is the 1-based
                 ' position in the parent list. The value is saved as @LineNo and quoted in the
                 ' service request error, so reordering the list changes the stored line number.
-                Return If(Parent Is Nothing, Integer.MaxValue, CType(CType(Parent, Object), IList).IndexOf(Me) + 1)
+                Return If(Parent Is Nothing, Integer.MaxValue, CType(Parent, IList).IndexOf(Me) + 1)
             End Get
         End Property
 

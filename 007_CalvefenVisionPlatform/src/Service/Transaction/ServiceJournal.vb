@@ -472,7 +472,7 @@ Namespace Service.Transaction
                         If IsPosted Then
                             ApplicationLog.WriteEntry(Id, Me.GetType(), ApplicationLogAction.Process)
                         Else
-                            ApplicationLog.WriteEntry(Id, Me.GetType(), CType(If(IsNew, ApplicationLogAction.Insert, ApplicationLogAction.Update), ApplicationLogAction))
+                            ApplicationLog.WriteEntry(Id, Me.GetType(), If(IsNew, ApplicationLogAction.Insert, ApplicationLogAction.Update))
                         End If
 
                         ' Children are saved only after the header row is written and its id is
