@@ -238,8 +238,7 @@ Namespace Service.Transaction
             Get
                 If Parent IsNot Nothing Then
                     ' DirectCast throws if the line's parent is not a MeterReadingLineList.
-                    Dim testParent = DirectCast(Parent, MeterReadingLineList).RootParent
-                    Return testParent
+                    Return DirectCast(Parent, MeterReadingLineList).RootParent
                 End If
                 Return Nothing
             End Get
