@@ -1243,10 +1243,10 @@ Namespace Service
         Private Shared Function ValidateOccurences(ByVal target As ServiceModelMeter, ByVal e As RuleArgs) As Boolean
 
             If (target.RuleState = ValidationRuleState.OnFetch OrElse target.RuleState = ValidationRuleState.DoNotValidate) Then
-                ' Checked only when the expiry method's numeric value is 2, which uses the same
+                ' Checked only when the expiry method is Occurrences, which uses the same
                 ' test for service and billing.
-                If (e.PropertyName.Equals(_ServiceOccurencesProperty.Name) AndAlso target.MeterDetails.Usage <> MeterUsage.Billing AndAlso target.ServiceSchedule > 0 AndAlso CType(target.ServiceExpiryMethod, Integer?) = 2) OrElse _
-                   (e.PropertyName.Equals(_BillingOccurencesProperty.Name) AndAlso target.MeterDetails.Usage <> MeterUsage.Service AndAlso target.BillingSchedule > 0 AndAlso CType(target.BillingExpiryMethod, Integer?) = 2) Then
+                If (e.PropertyName.Equals(_ServiceOccurencesProperty.Name) AndAlso target.MeterDetails.Usage <> MeterUsage.Billing AndAlso target.ServiceSchedule > 0 AndAlso target.ServiceExpiryMethod = ExpiryMethod.Occurrences) OrElse _
+                   (e.PropertyName.Equals(_BillingOccurencesProperty.Name) AndAlso target.MeterDetails.Usage <> MeterUsage.Service AndAlso target.BillingSchedule > 0 AndAlso target.BillingExpiryMethod = ExpiryMethod.Occurrences) Then
                     Dim months As Decimal
                     ' A null value converts to an empty string. That string fails TryParse and
                     ' gives the "Invalid Argument" message.
