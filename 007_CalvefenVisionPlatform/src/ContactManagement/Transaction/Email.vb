@@ -66,9 +66,9 @@ Namespace ContactManagement.Transaction
 
 
             ' Add contact based on the email address
-            Dim imap As List(Of String) = New List(Of String)
-            If emailFrom IsNot Nothing Then imap.Add(emailFrom)
-            If imap.Count > 0 Then result.AddContacts(imap, ActivityContact.EmailRecipientType.FROM)
+            Dim fromAddresses As List(Of String) = New List(Of String)
+            If emailFrom IsNot Nothing Then fromAddresses.Add(emailFrom)
+            If fromAddresses.Count > 0 Then result.AddContacts(fromAddresses, ActivityContact.EmailRecipientType.FROM)
             If emailTo.Count > 0 Then result.AddContacts(emailTo, ActivityContact.EmailRecipientType.TO)
             If emailCC.Count > 0 Then result.AddContacts(emailCC, ActivityContact.EmailRecipientType.CC)
             If emailBCC.Count > 0 Then result.AddContacts(emailBCC, ActivityContact.EmailRecipientType.BCC)
