@@ -253,10 +253,10 @@ Public NotInheritable Class MeterReading
 
         ' Only ServiceItem and Meter are checked here.
         If Not columns.Contains("ServiceItem") Then
-            missingColumns = String.Format("{0}{1},", missingColumns, "ServiceItem".ToString)
+            missingColumns = String.Format("{0}{1},", missingColumns, "ServiceItem")
         End If
         If Not columns.Contains("Meter") Then
-            missingColumns = String.Format("{0}{1},", missingColumns, "Meter".ToString)
+            missingColumns = String.Format("{0}{1},", missingColumns, "Meter")
         End If
         If Not String.IsNullOrWhiteSpace(missingColumns) Then
             Throw New System.Exception(String.Format("Error in import file.{0} The following required column(s) could not be found : {1}",
