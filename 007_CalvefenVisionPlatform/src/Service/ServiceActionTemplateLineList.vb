@@ -151,10 +151,10 @@ Public NotInheritable Class ServiceActionTemplateLineList
         ' marked dirty.
         RaiseListChangedEvents = False
         While edr.Read
-            Dim make = edr.GetEnum(Of ServiceLineType)("ServiceActionLineTypeId")
+            Dim lineType = edr.GetEnum(Of ServiceLineType)("ServiceActionLineTypeId")
 
             ' A row whose type is not IC, LB or GL is skipped.
-            Select Case make
+            Select Case lineType
                 Case ServiceLineType.IC
                     Add(ICServiceActionTemplateLine.GetObject(edr))
 
