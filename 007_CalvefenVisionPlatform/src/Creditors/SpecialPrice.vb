@@ -163,7 +163,7 @@ Namespace Creditors
         ''' </summary>
         Public Function GetExportData() As DataTable
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = CType(ctx.Connection.CreateCommand(), SqlCommand)
+                Using cmd = ctx.Connection.CreateCommand()
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[cr].[ExportSpecialPrice]"
                     cmd.Parameters.AddWithValue("@SpecialPriceId", Id)
@@ -396,7 +396,7 @@ Namespace Creditors
 
         Private Overloads Sub DataPortal_Fetch(criteria As SingleCriteria(Of SpecialPrice, Integer))
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = CType(ctx.Connection.CreateCommand(), SqlCommand)
+                Using cmd = ctx.Connection.CreateCommand()
                     cmd.CommandType = CommandType.Text
                     cmd.CommandText = String.Format("SELECT * FROM {0} WHERE {1} = @SpecialPriceId", "[cr].[SpecialPrice]", "SpecialPriceId")
                     cmd.Parameters.AddWithValue("@SpecialPriceId", criteria.Value)
@@ -450,7 +450,7 @@ Namespace Creditors
                 'log to audit trail before deleting!
                 ApplicationLog.WriteEntry(Convert.ToInt32(criteria.Value), Me.GetType(), "CreditorSpecialPrice", ApplicationLogAction.Delete)
 
-                Using cmd = CType(ctx.Connection.CreateCommand(), SqlCommand)
+                Using cmd = ctx.Connection.CreateCommand()
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[cr].[deleteSpecialPrice]"
                     cmd.Parameters.AddWithValue("@SpecialPriceId", criteria.Value)
@@ -461,7 +461,7 @@ Namespace Creditors
 
         Private Sub DoInsertUpdate()
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using cmd = CType(ctx.Connection.CreateCommand(), SqlCommand)
+                Using cmd = ctx.Connection.CreateCommand()
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[cr].[mergeSpecialPrice]"
                     ' These are InputOutput, so the merge procedure can return the assigned Id and

@@ -77,7 +77,7 @@ Namespace Creditors.Enquiry
                     LoadProperty(_TransactionDateProperty, .GetDateTime("TransactionDate"))
                     ' Return totals are negated, so a stored 120.50 shows as -120.50. Adding all
                     ' totals in the list then gives the net of deliveries less returns.
-                    LoadProperty(_TotalProperty, CDec(.GetDecimal("ForeignTotal") * -1))
+                    LoadProperty(_TotalProperty, .GetDecimal("ForeignTotal") * -1)
                     LoadProperty(_NoteProperty, .GetString("Notes"))
                     LoadProperty(_AnalysisProperty, .GetInteger("AnalysisCodeId"))
                     LoadProperty(_AnalysisCodeProperty, .GetString("AnalysisCodeCode"))

@@ -104,8 +104,8 @@ Public NotInheritable Class FAPurchaseReturnLine
         LoadProperty(_AccountTypeProperty, PurchaseLineType.FA)
         ' Quantities are capped at 1 per fixed asset line. For example, a source quantity of 3
         ' becomes 1, while 0.5 stays 0.5.
-        LoadProperty(_QuantityReturnProperty, IIf((CType(source.QuantityReturn, Decimal) > 1), CType(1, Decimal), source.QuantityReturn))
-        LoadProperty(_QuantityBackOrderProperty, IIf((CType(source.QuantityBackOrder, Decimal) > 1), CType(1, Decimal), source.QuantityBackOrder))
+        LoadProperty(_QuantityReturnProperty, IIf((source.QuantityReturn > 1), CType(1, Decimal), source.QuantityReturn))
+        LoadProperty(_QuantityBackOrderProperty, IIf((source.QuantityBackOrder > 1), CType(1, Decimal), source.QuantityBackOrder))
         MyBase.Child_Create(source)
     End Sub
 

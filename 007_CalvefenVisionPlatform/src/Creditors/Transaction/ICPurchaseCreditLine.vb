@@ -489,7 +489,7 @@ Namespace Creditors.Transaction
                     With cmd
                         ' The line id comes through the generic base, the same way as
                         ' TransactionLineId.
-                        .Parameters.AddWithValue("@PurchaseCreditLineId", CType(Me, PurchaseLine(Of PurchaseCreditLine)).Id)
+                        .Parameters.AddWithValue("@PurchaseCreditLineId", Me.Id)
                         .Parameters.AddWithValue("@QuantityReturned", Me.HistoricalQuantityReturned)
                         ' The base-currency stock value is stored alongside the foreign stock
                         ' value.
@@ -635,7 +635,7 @@ Namespace Creditors.Transaction
 
         Private ReadOnly Property TransactionLineId() As Integer Implements Core.Transaction.ITrackingTransactionLine.TransactionLineId
             Get
-                Return CType(Me, PurchaseLine(Of PurchaseCreditLine)).Id
+                Return Me.Id
             End Get
         End Property
 

@@ -696,7 +696,7 @@ Namespace Creditors.Transaction
                     cmd.CommandText = "[cr].[mergePurchaseRequisition]"
 
                     With cmd.Parameters
-                        Dim Id = .AddWithValue("@PurchaseRequisitionId", CType(Me, PurchaseRequisition).Id)
+                        Dim Id = .AddWithValue("@PurchaseRequisitionId", Me.Id)
                         ' InputOutput returns the new Id for inserts, and the @LastModifiedOn
                         ' value is read back after the call.
                         Id.Direction = ParameterDirection.InputOutput
@@ -787,7 +787,7 @@ Namespace Creditors.Transaction
                             ' requisition back from the database. The command marks it complete
                             ' there, and the status is loaded to match.
                             If Status = Core.Enumerations.PurchaseRequisitionStatus.Approved AndAlso Defaults.CR.AutoCreateOrderFromRequisition Then
-                                Dim order = CreatePurchaseOrder(CType(Me, PurchaseRequisition).Id, CType(Me, PurchaseRequisition).Supplier)
+                                Dim order = CreatePurchaseOrder(Me.Id, Me.Supplier)
                                 order.Process()
 
                                 LoadProperty(_StatusProperty, Core.Enumerations.PurchaseRequisitionStatus.Completed)

@@ -104,10 +104,10 @@ Namespace Creditors.Transaction
                 LoadProperty(_ReferenceProperty, .GetString("ExternalReference"))
                 ' Total is signed credit minus debit. For example, credit 150 and debit 0 gives
                 ' 150; credit 0 and debit 40 gives -40.
-                LoadProperty(_TotalProperty, CDec(.GetDecimal("ForeignCredit") - .GetDecimal("ForeignDebit")))
+                LoadProperty(_TotalProperty, .GetDecimal("ForeignCredit") - .GetDecimal("ForeignDebit"))
                 LoadProperty(_OutstandingProperty, .GetDecimal("ForeignOutstanding"))
                 LoadProperty(_SettlementDiscountProperty, 0D)
-                LoadProperty(_AmountProperty, CDec(.GetDecimal("Amount")))
+                LoadProperty(_AmountProperty, .GetDecimal("Amount"))
 
                 LoadProperty(_ExchangeRateIsFixedProperty, .GetBoolean("ExchangeRateIsFixed"))
                 LoadProperty(_ExchangeRateProperty, .GetDecimal("ExchangeRate"))
@@ -151,7 +151,7 @@ Namespace Creditors.Transaction
                     With cmd.Parameters
                         ' The Id is an input/output parameter. The procedure receives the current
                         ' Id and returns the saved one.
-                        Dim savedIdParam As SqlClient.SqlParameter = .AddWithValue("@SupplierJournalLineOffsetId", CType(Id, Object))
+                        Dim savedIdParam As SqlClient.SqlParameter = .AddWithValue("@SupplierJournalLineOffsetId", Id)
                         savedIdParam.Direction = ParameterDirection.InputOutput
 
                         .AddWithValue("@SupplierJournalLineId", parent.Id)

@@ -445,7 +445,7 @@ Namespace GeneralLedger.Enquiry
                 ' The "Reference" column feeds TransactionNumber, and "ExternalReference" feeds
                 ' Reference.
                 LoadProperty(_TransactionNumberProperty, .GetString("Reference"))
-                LoadProperty(_TransactionTypeIdProperty, CInt(.GetInteger("TransactionTypeId")))
+                LoadProperty(_TransactionTypeIdProperty, .GetInteger("TransactionTypeId"))
                 LoadProperty(_TransactionTypeProperty, .GetString("TransactionType"))
                 LoadProperty(_ReferenceProperty, .GetString("ExternalReference"))
                 LoadProperty(_DescriptionProperty, .GetString("Description"))
