@@ -82,8 +82,7 @@ Namespace Creditors.Enquiry
     ''' parameters, so keep that order when editing.
     ''' </summary>
     Friend Shared Function GetList(supplierId As Integer, startDate As Date, endDate As Date) As PurchaseSavedTransactionHeaderInfoList
-      Dim result = DataPortal.Fetch(Of PurchaseSavedTransactionHeaderInfoList)(New SupplierTransactionViewCriteria(startDate, endDate, supplierId))
-      Return result
+      Return DataPortal.Fetch(Of PurchaseSavedTransactionHeaderInfoList)(New SupplierTransactionViewCriteria(startDate, endDate, supplierId))
     End Function
 #End Region
 

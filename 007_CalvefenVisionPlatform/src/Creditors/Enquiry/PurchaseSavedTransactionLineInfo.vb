@@ -150,8 +150,7 @@ Namespace Creditors.Enquiry
     ''' The criteria take the dates first and the supplier last, unlike this method's parameters.
     ''' </summary>
     Friend Shared Function GetList(supplierId As Integer, startDate As Date, endDate As Date) As PurchaseSavedTransactionLineInfoList
-      Dim result = DataPortal.Fetch(Of PurchaseSavedTransactionLineInfoList)(New SupplierTransactionViewCriteria(startDate, endDate, supplierId))
-      Return result
+      Return DataPortal.Fetch(Of PurchaseSavedTransactionLineInfoList)(New SupplierTransactionViewCriteria(startDate, endDate, supplierId))
     End Function
 #End Region
 

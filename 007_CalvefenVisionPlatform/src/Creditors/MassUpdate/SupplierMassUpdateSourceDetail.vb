@@ -343,8 +343,7 @@ Public Class SupplierSourceDetail
     Friend Shared Function GetObject(propertyToChange As String, edr As ExtendedSafeDataReader, targetValueToChangeTo As Object) As SupplierSourceDetail
         ' FetchChild calls Child_Fetch with the reader positioned on the current row. The caller
         ' owns the reader and advances it.
-        Dim returnValue As SupplierSourceDetail = DataPortal.FetchChild(Of SupplierSourceDetail)(edr, propertyToChange, targetValueToChangeTo)
-        Return returnValue
+        Return DataPortal.FetchChild(Of SupplierSourceDetail)(edr, propertyToChange, targetValueToChangeTo)
     End Function
 
     ''' <summary>
@@ -420,8 +419,7 @@ Public Class SupplierSourceDetailList
     Public Shared Function GetList(propertyToChange As String, groups As String, sortCodes As String, accountingMethods As String, tradingTerms As String, withholdingMethod As String, AnalysisCodesFilter As String, taxStatus As String, targetValueToChangeTo As Object) As SupplierSourceDetailList
         ' The same propertyToChange and target value are applied to every row. All rows are judged
         ' against one bulk change.
-        Dim list As SupplierSourceDetailList = DataPortal.FetchChild(Of SupplierSourceDetailList)(propertyToChange, groups, sortCodes, accountingMethods, tradingTerms, withholdingMethod, AnalysisCodesFilter, taxStatus, targetValueToChangeTo)
-        Return list
+        Return DataPortal.FetchChild(Of SupplierSourceDetailList)(propertyToChange, groups, sortCodes, accountingMethods, tradingTerms, withholdingMethod, AnalysisCodesFilter, taxStatus, targetValueToChangeTo)
     End Function
 
 #End Region

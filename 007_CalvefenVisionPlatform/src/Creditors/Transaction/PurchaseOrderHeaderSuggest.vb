@@ -347,10 +347,7 @@ Namespace Creditors.Transaction
 
     Public Function SearchTextRecord(ByVal searchText As String) As PurchaseOrderLineSuggest
 
-      Dim rtn As PurchaseOrderLineSuggest
-
-      rtn = SuggestedOrderLines.SearchTextRecord(searchText)
-      Return rtn
+      Return SuggestedOrderLines.SearchTextRecord(searchText)
 
     End Function
 

@@ -247,8 +247,7 @@ Public NotInheritable Class PurchaseOrderProcessingInfo
 
         ' The argument array must match Child_Fetch's parameters in count, order and type, or the
         ' data portal cannot find the method.
-        Dim obj As PurchaseOrderProcessingInfo = DataPortal.FetchChild(Of PurchaseOrderProcessingInfo)(New Object() {dr, saved})
-        Return obj
+        Return DataPortal.FetchChild(Of PurchaseOrderProcessingInfo)(New Object() {dr, saved})
 
     End Function
 

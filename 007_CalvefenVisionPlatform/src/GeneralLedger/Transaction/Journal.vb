@@ -755,8 +755,7 @@ Namespace GeneralLedger.Transaction
 
             ' The loaded journal is cloned as new, which goes through CloneAsNew to get a fresh
             ' id, number and date.
-            Dim clonedJournal = Core.ObjectCloner.CloneAsNew(Of Journal)(originalJournal)
-            Return clonedJournal
+            Return Core.ObjectCloner.CloneAsNew(Of Journal)(originalJournal)
         End Function
 
 #End Region
