@@ -709,7 +709,7 @@ Namespace Creditors.Transaction
         Public Sub UpdateTrackingDetails(target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
             '* Only update when dumb UI objects are being manipulated
             If RuleState = Validation.ValidationRuleState.OnFetch OrElse
-                RuleState = 0 Then
+                RuleState = Validation.ValidationRuleState.PropertyHasChanged Then
                 ' Replaces Tracking without property checks. The new object is built from the
                 ' target line.
                 Using BypassPropertyChecks

@@ -318,7 +318,7 @@ Namespace Creditors.Transaction
 
         Public Sub UpdateTrackingDetails(ByVal target As ITrackingTransactionLine) Implements ITrackingTransactionLine.UpdateTrackingDetails
 
-            If RuleState = ValidationRuleState.OnFetch OrElse CInt(RuleState) = 0 Then
+            If RuleState = ValidationRuleState.OnFetch OrElse RuleState = ValidationRuleState.PropertyHasChanged Then
 
                 Using BypassPropertyChecks
 

@@ -577,7 +577,7 @@ Namespace Creditors.Transaction
       ' Tracking is only replaced while fetching or with no rule state set. BypassPropertyChecks
       ' skips the write check and rules, so the CanWriteProperty result for Tracking does not
       ' apply here.
-      If Me.RuleState = ValidationRuleState.OnFetch OrElse Me.RuleState = 0 Then
+      If Me.RuleState = ValidationRuleState.OnFetch OrElse Me.RuleState = ValidationRuleState.PropertyHasChanged Then
         Using BypassPropertyChecks
           Me.Tracking = TransactionLineTracking.GetObject(target)
         End Using
