@@ -100,14 +100,14 @@ Namespace Creditors.Transaction
                         ' the requisition's supplier is not forced onto it.
                         If SupplierId <> 0 Then _Order.Supplier = SupplierId
 
-                        Dim ptOrder = PurchaseRequisition.ReadObject(PurchaseRequisitionId)
-                        _Order.AddSourceDocument(ptOrder)
-                        _Order.Reference = ptOrder.Reference
+                        Dim requisition = PurchaseRequisition.ReadObject(PurchaseRequisitionId)
+                        _Order.AddSourceDocument(requisition)
+                        _Order.Reference = requisition.Reference
 
                         ' The requisition number is reused only when the order is numbered by
                         ' hand. That is why PreventDuplicateTransactionNumber checks new
                         ' requisition numbers against the Purchase Order table.
-                        If Not Order.IsAutomatic Then _Order.TransactionNumber = ptOrder.TransactionNumber
+                        If Not Order.IsAutomatic Then _Order.TransactionNumber = requisition.TransactionNumber
 
                         _Order = _Order.Save
                     End If
