@@ -220,28 +220,28 @@ Namespace Creditors.Transaction
             ' Re-read from TotalOrderValue for every line, so it takes in top-up values already
             ' present.
             Dim remaining = Me.MinimumOrderValueShortfall
-            Dim budgieIncrement = 0
+            Dim monthsOfStock = 0
 
             If remaining > 0 AndAlso
                 Not line.Selected AndAlso
                 line.StockFactor <= 3 Then
 
                 ' StockFactor 0 gives 3, above 0 up to 1 gives 2, and above 1 up to 3 gives 1.
-                budgieIncrement = If(
+                monthsOfStock = If(
                     line.StockFactor = 0, 3, _
                     If(line.StockFactor <= 1, 2, 1))
                 ' Value of that many months of stock. For example, StockPerMonth 10, unit cost 12,
                 ' factor 1 and increment 2 gives floor(120) * 2 = 240.
-                Dim fieldCoveredDollar = Math.Floor((line.StockPerMonth * line.UnitCostExclusive) / (line.UnitOfMeasureFactor)) * budgieIncrement
+                Dim monthsOfStockValue = Math.Floor((line.StockPerMonth * line.UnitCostExclusive) / (line.UnitOfMeasureFactor)) * monthsOfStock
 
                 ' When it fits, the full increment is ordered and False lets the next line add
                 ' more. The quantity rounds each month up to whole units before multiplying.
-                If fieldCoveredDollar <= remaining Then
+                If monthsOfStockValue <= remaining Then
 
-                    line.QuantityToOrder = Math.Ceiling(line.StockPerMonth / line.UnitOfMeasureFactor) * budgieIncrement
+                    line.QuantityToOrder = Math.Ceiling(line.StockPerMonth / line.UnitOfMeasureFactor) * monthsOfStock
                     Return False
 
-                ElseIf fieldCoveredDollar > remaining Then
+                ElseIf monthsOfStockValue > remaining Then
 
                     ' Orders just enough units to cover what remains. For example, remaining 100
                     ' at 12 per unit gives ceiling(8.33) = 9.
@@ -280,23 +280,23 @@ Namespace Creditors.Transaction
         Private Function GenerateFreeFreightValue(ByVal line As PurchaseOrderLineSuggest) As Boolean
 
             Dim remaining = Me.MinimumFreeFreightOrderValueShortfall
-            Dim budgieIncrement = 0
+            Dim monthsOfStock = 0
 
             If remaining > 0 AndAlso
                 Not line.Selected AndAlso
                 line.StockFactor <= 3 Then
 
-                budgieIncrement = If(
+                monthsOfStock = If(
                     line.StockFactor = 0, 3, _
                     If(line.StockFactor <= 1, 2, 1))
-                Dim fieldCoveredDollar = Math.Floor((line.StockPerMonth * line.UnitCostExclusive) / (line.UnitOfMeasureFactor)) * budgieIncrement
+                Dim monthsOfStockValue = Math.Floor((line.StockPerMonth * line.UnitCostExclusive) / (line.UnitOfMeasureFactor)) * monthsOfStock
 
-                If fieldCoveredDollar <= remaining Then
+                If monthsOfStockValue <= remaining Then
 
-                    line.QuantityToOrder = Math.Ceiling(line.StockPerMonth / line.UnitOfMeasureFactor) * budgieIncrement
+                    line.QuantityToOrder = Math.Ceiling(line.StockPerMonth / line.UnitOfMeasureFactor) * monthsOfStock
                     Return False
 
-                ElseIf fieldCoveredDollar > remaining Then
+                ElseIf monthsOfStockValue > remaining Then
 
                     line.QuantityToOrder = Math.Ceiling(remaining / (line.UnitCostExclusive / line.UnitOfMeasureFactor))
                     Return True
