@@ -489,7 +489,7 @@ Namespace Common
 
                             LoadProperty(_IdProperty, DirectCast(pId.Value, Integer))
                             _LastModifiedDateTime = DirectCast(pLastModifiedOn.Value, Date)
-                            _LastModifiedBy = CStr(Security.Principal.CurrentPrincipal.UserName)
+                            _LastModifiedBy = Security.Principal.CurrentPrincipal.UserName
 
                             ' IsNew is still true at this point, so the creation fields are set
                             ' only on the first save.

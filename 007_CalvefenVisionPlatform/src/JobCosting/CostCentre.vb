@@ -233,10 +233,10 @@ Namespace JobCosting
             LoadProperty(_ActiveProperty, True)
             ' A new cost centre starts with the job costing stage default accounts. Users can
             ' change them only when posting by cost centre is enabled.
-            LoadProperty(_WorkInProgressControlProperty, CInt(Defaults.JC.StageDefaultBalanceSheetWIPAccount))
-            LoadProperty(_ClosingWorkInProgressControlProperty, CInt(Defaults.JC.StageDefaultClosingWIPAccount))
-            LoadProperty(_SalesControlProperty, CInt(Defaults.JC.StageDefaultSalesAccount))
-            LoadProperty(_PurchasesControlProperty, CInt(Defaults.JC.StageDefaultPurchasesAccount))
+            LoadProperty(_WorkInProgressControlProperty, Defaults.JC.StageDefaultBalanceSheetWIPAccount)
+            LoadProperty(_ClosingWorkInProgressControlProperty, Defaults.JC.StageDefaultClosingWIPAccount)
+            LoadProperty(_SalesControlProperty, Defaults.JC.StageDefaultSalesAccount)
+            LoadProperty(_PurchasesControlProperty, Defaults.JC.StageDefaultPurchasesAccount)
             MyBase.DataPortal_Create()
 
         End Sub

@@ -673,10 +673,10 @@ Namespace Common.Enquiry
 
                     ' These names must match the stored procedure's parameters. The procedure has
                     ' no default for them in this call, so every one is always sent.
-                    cmd.Parameters.AddWithValue("@Id", CType(criteria.AccountId, Integer))
-                    cmd.Parameters.AddWithValue("@StartDate", CType(criteria.StartDate, Date))
-                    cmd.Parameters.AddWithValue("@EndDate", CType(criteria.EndDate, Date))
-                    cmd.Parameters.AddWithValue("@ObjectType", CType(criteria.ObjectTypeId, Enumerations.ObjectType))
+                    cmd.Parameters.AddWithValue("@Id", criteria.AccountId)
+                    cmd.Parameters.AddWithValue("@StartDate", criteria.StartDate)
+                    cmd.Parameters.AddWithValue("@EndDate", criteria.EndDate)
+                    cmd.Parameters.AddWithValue("@ObjectType", criteria.ObjectTypeId)
 
                     Using sdr As New ExtendedSafeDataReader(cmd.ExecuteReader)
 

@@ -257,7 +257,7 @@ Namespace JobCosting.Enquiry
 
         Public ReadOnly Property TransactionTypeName As String Implements ITransactionLineViewerInfo.TransactionTypeName
             Get
-                Return CStr(Me.TransactionType.ToString()).ToFriendlyName()
+                Return Me.TransactionType.ToString().ToFriendlyName()
             End Get
         End Property
 
@@ -473,7 +473,7 @@ Namespace JobCosting.Enquiry
 
         Public ReadOnly Property PartyTypeName As String
             Get
-                Return CStr(Me.PartyType.ToString()).ToFriendlyName()
+                Return Me.PartyType.ToString().ToFriendlyName()
             End Get
         End Property
 

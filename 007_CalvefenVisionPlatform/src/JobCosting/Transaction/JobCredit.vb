@@ -1519,7 +1519,7 @@ Namespace JobCosting.Transaction
             .Parameters.AddWithValue("@PostCode", PostCode)
             .Parameters.AddWithValue("@Country", Country)
             .Parameters.AddWithValue("@TaxNumber", TaxNumber)
-            .Parameters.AddWithValue("@LastModifiedBy", CStr(Principal.CurrentPrincipal.UserName))
+            .Parameters.AddWithValue("@LastModifiedBy", Principal.CurrentPrincipal.UserName)
             .Parameters.AddWithValue("@ApplicationKey", "<APPLICATION_KEY>")
             ' Batch, sequence and committed retention are sent only when posting.
             If IsPosted Then
@@ -1528,7 +1528,7 @@ Namespace JobCosting.Transaction
               .Parameters.AddWithValue("@RetentionCommittedAmount", BaseRetentionToBeCommitted)
             End If
             .ExecuteNonQuery()
-            _LastModifiedBy = CStr(Principal.CurrentPrincipal.UserName)
+            _LastModifiedBy = Principal.CurrentPrincipal.UserName
             _LastModifiedDateTime = Convert.ToDateTime(lastModifiedOn.Value)
             If IsNew Then
               LoadProperty(_IdProperty, Convert.ToInt32(id.Value))

@@ -662,7 +662,7 @@ Namespace JobCosting.Transaction
         Public ReadOnly Property Tax As Decimal
             Get
                 Return (From ln In Me.Lines
-                        Select lineTax = CType(ln, JobPreInvoiceLine).Tax).Sum
+                        Select lineTax = ln.Tax).Sum
             End Get
         End Property
 
@@ -679,7 +679,7 @@ Namespace JobCosting.Transaction
         Public ReadOnly Property Total As Decimal
             Get
                 Return (From ln In Me.Lines
-                        Select lineTotal = CType(ln, JobPreInvoiceLine).Total).Sum
+                        Select lineTotal = ln.Total).Sum
             End Get
         End Property
 
@@ -702,7 +702,7 @@ Namespace JobCosting.Transaction
         Public ReadOnly Property BaseCost As Decimal
             Get
                 Return (From ln In Me.Lines
-                        Select CType(ln, JobPreInvoiceLine).Cost).Sum
+                        Select ln.Cost).Sum
             End Get
         End Property
 
@@ -713,7 +713,7 @@ Namespace JobCosting.Transaction
         Public ReadOnly Property Charge As Decimal
             Get
                 Return (From ln In Me.Lines
-                        Select lineCharge = CType(ln, JobPreInvoiceLine).Charge).Sum
+                        Select lineCharge = ln.Charge).Sum
             End Get
         End Property
 

@@ -685,7 +685,7 @@ Namespace JobCosting.Transaction
 			LoadProperty(Of Boolean)(_CopyPreviousLinesDateProperty, True)
 			' LoadProperty bypasses the setter, so StartDate is not truncated here and keeps any
 			' time part of SystemDate.
-			LoadProperty(_DateFromProperty, CDate(currentDate))
+			LoadProperty(_DateFromProperty, currentDate)
 			LoadProperty(_DateToProperty, New Date(currentDate.Year, currentDate.Month, currentDate.Day, 23, 59, 59))
 
 			'load business objects defaults
