@@ -20,9 +20,7 @@ Namespace Common.Transaction.Printing
         ''' </summary>
         Public Overrides ReadOnly Property Id() As Integer
             Get
-                Dim intResult As Integer
-                intResult = Convert.ToInt32(_transactionType)
-                Return intResult
+                Return Convert.ToInt32(_transactionType)
             End Get
         End Property
 
