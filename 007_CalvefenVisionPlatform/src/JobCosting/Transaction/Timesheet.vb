@@ -379,11 +379,11 @@ Namespace JobCosting.Transaction
 				' every lookup below.
 				Dim dicJC As Dictionary(Of String, Integer) = acc.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
 
-				Dim cmd As Service.ServiceRequestLookupInfoList = Service.ServiceRequestLookupInfoList.GetList
-				Dim dicSV As Dictionary(Of String, Integer) = cmd.ToDictionary(Of String, Integer)(Function(obj) obj.ServiceRequestNumber.ToUpper, Function(obj) obj.Id)
+				Dim serviceRequestList As Service.ServiceRequestLookupInfoList = Service.ServiceRequestLookupInfoList.GetList
+				Dim dicSV As Dictionary(Of String, Integer) = serviceRequestList.ToDictionary(Of String, Integer)(Function(obj) obj.ServiceRequestNumber.ToUpper, Function(obj) obj.Id)
 
-				Dim edr As StaffLookupInfoList = StaffLookupInfoList.GetList
-				Dim dicS As Dictionary(Of String, Integer) = edr.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
+				Dim staffList As StaffLookupInfoList = StaffLookupInfoList.GetList
+				Dim dicS As Dictionary(Of String, Integer) = staffList.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
 
 				Dim lrt As LabourRateLookupInfoList = LabourRateLookupInfoList.GetList
 				Dim dicLR As Dictionary(Of String, Integer) = lrt.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
@@ -391,8 +391,8 @@ Namespace JobCosting.Transaction
 				Dim lrty As LabourTypeLookupInfoList = LabourTypeLookupInfoList.GetList
 				Dim dicLT As Dictionary(Of String, Integer) = lrty.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
 
-				Dim stig As StageLookupInfoList = StageLookupInfoList.GetList
-				Dim dicST As Dictionary(Of String, Integer) = stig.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
+				Dim stageList As StageLookupInfoList = StageLookupInfoList.GetList
+				Dim dicST As Dictionary(Of String, Integer) = stageList.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
 
 				Dim ccr As CostCentreLookupInfoList = CostCentreLookupInfoList.GetList
 				Dim dicCC As Dictionary(Of String, Integer) = ccr.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
