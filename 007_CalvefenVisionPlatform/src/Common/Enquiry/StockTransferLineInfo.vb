@@ -385,8 +385,8 @@ Namespace Common.Enquiry
             Get
                 Select Case EnquiryType
                     Case ObjectType.Job : Return ProductId
-                    Case ObjectType.Product : Return If(TransferTypeId = 0, 0, JobId)
-                    Case ObjectType.StructuredProduct : Return If(TransferTypeId = 0, ProductId, JobId)
+                    Case ObjectType.Product : Return If(TransferTypeId = Enumerations.TransferType.LocationToLocation, 0, JobId)
+                    Case ObjectType.StructuredProduct : Return If(TransferTypeId = Enumerations.TransferType.LocationToLocation, ProductId, JobId)
                 End Select
                 Return 0
             End Get
@@ -399,8 +399,8 @@ Namespace Common.Enquiry
             Get
                 Select Case EnquiryType
                     Case ObjectType.Job : Return ObjectType.Product
-                    Case ObjectType.Product : Return If(TransferTypeId = 0, ObjectType.Product, ObjectType.Job)
-                    Case ObjectType.StructuredProduct : Return If(TransferTypeId = 0, ObjectType.StructuredProduct, ObjectType.Job)
+                    Case ObjectType.Product : Return If(TransferTypeId = Enumerations.TransferType.LocationToLocation, ObjectType.Product, ObjectType.Job)
+                    Case ObjectType.StructuredProduct : Return If(TransferTypeId = Enumerations.TransferType.LocationToLocation, ObjectType.StructuredProduct, ObjectType.Job)
                 End Select
                 Return ObjectType.None
             End Get
