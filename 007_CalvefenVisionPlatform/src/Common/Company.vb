@@ -582,7 +582,7 @@ Namespace Common
 
         'This rule resets all the email properties to be null or cleared and sets the common defaults for the selected email type.
         Public Shared Function ChangeEmailType(target As Company, e As RuleArgs) As Boolean
-            If (target.RuleState <> 0) Then Return True
+            If (target.RuleState <> ValidationRuleState.PropertyHasChanged) Then Return True
 
             Using (target.BypassPropertyChecks)
                 If target.EmailType = Enumerations.EmailType.Outlook OrElse target.EmailType = Enumerations.EmailType.Exchange Then
@@ -623,7 +623,7 @@ Namespace Common
         End Function
 
         Public Shared Function CopyCompanyNumberToTaxNumber(target As Company, e As RuleArgs) As Boolean
-            If (target.RuleState <> 0) Then Return True
+            If (target.RuleState <> ValidationRuleState.PropertyHasChanged) Then Return True
 
             If target.FieldManager.IsFieldDirty(_CompanyNumberProperty) Then
                 If UserDefaultManager.GetManager.CM.DatabaseCountry <> CountryInfo.MLS.Code AndAlso UserDefaultManager.GetManager.CM.DatabaseCountry <> CountryInfo.SGP.Code Then
@@ -669,7 +669,7 @@ Namespace Common
         End Function
 
         Private Shared Function ChangeSSLPort(target As Company, e As RuleArgs) As Boolean
-            If (target.RuleState <> 0) Then Return True
+            If (target.RuleState <> ValidationRuleState.PropertyHasChanged) Then Return True
 
             If target.FieldManager.IsFieldDirty(_UseSSLProperty) Then
                 Using (target.BypassPropertyChecks)

@@ -158,7 +158,7 @@ Public Class CompanyAddress
     ''' </summary>
     Private Shared Function SetDefaultCountry(target As CompanyAddress, e As Csla.Validation.RuleArgs) As Boolean
 
-        If target.RuleState <> 0 Then
+        If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then
             Return True
         End If
 

@@ -122,7 +122,7 @@ Public Class Address
     ''' compares equal to "" in VB, so it also passes without setting a country.
     ''' </summary>
     Private Shared Function SetDefaultCountry(ByVal target As Address, ByVal e As RuleArgs) As Boolean
-        If target.RuleState <> 0 Then Return True
+        If target.RuleState <> ValidationRuleState.PropertyHasChanged Then Return True
         If target.Street <> "" Then
             Return CommonRules.SetDefaultCountry(target, e)
         Else

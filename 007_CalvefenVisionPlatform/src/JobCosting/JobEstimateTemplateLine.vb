@@ -849,7 +849,7 @@ Namespace JobCosting
             ' Recalculates only when RuleState is 0, which is the user-edit state. Charge and Cost
             ' are both rebuilt from the unit prices at base currency decimals. For example,
             ' UnitCharge 12.3456 x Quantity 3 = 37.0368, which is stored as 37.04.
-            If target.RuleState = 0 Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 target.LoadProperty(_ChargeProperty, Decimal.Round(target.UnitCharge * target.Quantity, target.BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
                 target.LoadProperty(_CostProperty, Decimal.Round(target.UnitCost * target.Quantity, target.BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
 
@@ -870,7 +870,7 @@ Namespace JobCosting
         ''' </summary>
         Protected Shared Function LabourRateOrTypeChanged(target As JobEstimateTemplateLine, e As RuleArgs) As Boolean
 
-            If target.RuleState <> 0 OrElse target.RootParent Is Nothing Then Return True
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged OrElse target.RootParent Is Nothing Then Return True
             If target.AccountType = JobLineType.LB Then
 
                 Dim contractPriceApplied As Boolean
@@ -925,7 +925,7 @@ Namespace JobCosting
             ' Unit cost is derived from the new total to 4 places: Cost 100 over Quantity 3 gives
             ' 33.3333. Charge then follows the markup, unless RefreshOrMarkupUpdated treats the
             ' charge as fixed.
-            If target.RuleState = 0 Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 'user changed cost, so change the units accordingly
                 target.LoadProperty(_UnitCostProperty, Decimal.Round(target.Cost.SafeDivide(target.Quantity), 4, MidpointRounding.AwayFromZero))
 
@@ -936,7 +936,7 @@ Namespace JobCosting
         End Function
 
         Private Shared Function UnitCostUpdated(target As JobEstimateTemplateLine, e As RuleArgs) As Boolean
-            If target.RuleState = 0 Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
                 ' LoadProperty skips the Cost setter, so the total here keeps 4 decimal places
                 ' rather than the currency's: UnitCost 33.3333 x Quantity 3 = 99.9999.
                 target.LoadProperty(_CostProperty, Decimal.Round(target.UnitCost * target.Quantity, 4, MidpointRounding.AwayFromZero))
@@ -952,7 +952,7 @@ Namespace JobCosting
 
         Private Shared Function MarkupUpdated(target As JobEstimateTemplateLine, e As RuleArgs) As Boolean
             'Do not recalc in OnFetch state
-            If target.RuleState = 0 Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
 
                 ' Charge = Cost x (1 + Markup / 100). Cost 200 with Markup 25 gives 250.00.
                 target.LoadProperty(_ChargeProperty, Decimal.Round(target.Cost * (1 + (target.Markup / 100)), target.BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
@@ -970,7 +970,7 @@ Namespace JobCosting
 
         Private Shared Function ChargeUpdated(target As JobEstimateTemplateLine, e As RuleArgs) As Boolean
             'Do not recalc in OnFetch state
-            If target.RuleState = 0 Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
 
                 target.LoadProperty(_UnitChargeProperty, Decimal.Round(target.Charge.SafeDivide(target.Quantity), 4, MidpointRounding.AwayFromZero))
                 ' Markup = (Charge / Cost - 1) x 100, or 0 when Cost is 0 so there is no division
@@ -984,7 +984,7 @@ Namespace JobCosting
 
         Private Shared Function UnitChargeUpdated(target As JobEstimateTemplateLine, e As RuleArgs) As Boolean
             'Do not recalc in OnFetch state
-            If target.RuleState = 0 Then
+            If target.RuleState = ValidationRuleState.PropertyHasChanged Then
 
                 target.LoadProperty(_ChargeProperty, Decimal.Round(target.UnitCharge * target.Quantity, target.BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
 
@@ -1072,7 +1072,7 @@ Namespace JobCosting
 
             ' Does nothing outside user edits or without a parent template, since pricing needs
             ' the job details.
-            If target.RuleState <> 0 OrElse target.RootParent Is Nothing Then Return True
+            If target.RuleState <> ValidationRuleState.PropertyHasChanged OrElse target.RootParent Is Nothing Then Return True
 
             Dim _product As IProductDetail = TryCast(target, IProductDetail)
             Dim productDetail As ProductDetailInfo = Nothing

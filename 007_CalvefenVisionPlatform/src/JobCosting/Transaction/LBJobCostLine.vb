@@ -88,7 +88,7 @@ Namespace JobCosting.Transaction
         Public Shared Function UpdateStaffRelatedProperties(ByVal target As LBJobCostLine,
                                                             ByVal e As Csla.Validation.RuleArgs) As Boolean
 
-            If target.RuleState <> 0 Then Return True
+            If target.RuleState <> Validation.ValidationRuleState.PropertyHasChanged Then Return True
 
             If target.FieldManager.IsFieldDirty(_AccountProperty) Then
                 target.Description = String.Format("{0} {1}", target.StaffDetails.FirstName, target.StaffDetails.LastName)
