@@ -190,7 +190,7 @@ Public NotInheritable Class ContractProductChargeRateList
 
     ' List change events are switched off during the bulk import. The Finally block restores the
     ' earlier setting, even when the import throws.
-    Dim ll = Me.RaiseListChangedEvents
+    Dim oldRaiseListChangedEvents = Me.RaiseListChangedEvents
     Try
       Me.RaiseListChangedEvents = False
       Dim o As ContractProductChargeRate = Nothing
@@ -298,7 +298,7 @@ Public NotInheritable Class ContractProductChargeRateList
       End Using
 
     Finally
-      Me.RaiseListChangedEvents = ll
+      Me.RaiseListChangedEvents = oldRaiseListChangedEvents
     End Try
 
     ' This needs the list to belong to a Contract. Otherwise RootParent is Nothing.
