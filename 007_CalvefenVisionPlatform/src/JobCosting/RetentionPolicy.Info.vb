@@ -146,8 +146,7 @@ RegisterProperty(Of Boolean)(Function(c) c.IsVariableCeiling)
                 ' Here the ceiling figure is a percentage of the job's total estimate. For
                 ' example, an estimate of 10005 at 2.5% gives 250.125, which rounds to 250.13 with
                 ' two decimals.
-                Dim _rc As Decimal = Decimal.Round((Job.TotalEstimateCharge * If(IsVariableCeiling, Job.RetentionCeiling, Ceiling)) / 100, UserDefaultManager.GetManager().CM.Currency.Decimals, MidpointRounding.AwayFromZero)
-                GetActualRetentionCeiling = _rc
+                GetActualRetentionCeiling = Decimal.Round((Job.TotalEstimateCharge * If(IsVariableCeiling, Job.RetentionCeiling, Ceiling)) / 100, UserDefaultManager.GetManager().CM.Currency.Decimals, MidpointRounding.AwayFromZero)
 
             ElseIf CeilingType = Enumerations.CeilingType.Value Then
                 ' Here the ceiling figure is already a money amount and is only rounded.
