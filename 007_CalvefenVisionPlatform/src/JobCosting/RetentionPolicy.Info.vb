@@ -117,18 +117,18 @@ RegisterProperty(Of Boolean)(Function(c) c.IsVariableCeiling)
             If IsValid Then
                 ' Only the ceiling is rounded to currency decimals, so this uncapped amount keeps
                 ' full decimal precision.
-                Dim _rr As Decimal = (Charge + Job.ChargeToDate) * Rate / 100
+                Dim retention As Decimal = (Charge + Job.ChargeToDate) * Rate / 100
                 ' Both ceiling types cap the same way. Any other ceiling type leaves the amount
                 ' uncapped, even though the ceiling method would return 0 for it.
-                If CeilingType = Enumerations.CeilingType.Percentage AndAlso _rr > GetActualRetentionCeiling(Job) Then
-                    _rr = GetActualRetentionCeiling(Job)
-                ElseIf CeilingType = Enumerations.CeilingType.Value AndAlso _rr > GetActualRetentionCeiling(Job) Then
-                    _rr = GetActualRetentionCeiling(Job)
+                If CeilingType = Enumerations.CeilingType.Percentage AndAlso retention > GetActualRetentionCeiling(Job) Then
+                    retention = GetActualRetentionCeiling(Job)
+                ElseIf CeilingType = Enumerations.CeilingType.Value AndAlso retention > GetActualRetentionCeiling(Job) Then
+                    retention = GetActualRetentionCeiling(Job)
                 End If
 
                 ' This is negative when more has already been withheld than the capped total
                 ' allows, for example after the ceiling or rate is lowered.
-                Return _rr - Job.RetentionToDate
+                Return retention - Job.RetentionToDate
             Else
 
                 ' A policy whose row was not found yields no retention rather than an error.
@@ -150,8 +150,8 @@ RegisterProperty(Of Boolean)(Function(c) c.IsVariableCeiling)
 
             ElseIf CeilingType = Enumerations.CeilingType.Value Then
                 ' Here the ceiling figure is already a money amount and is only rounded.
-                Dim _rc As Decimal = If(IsVariableCeiling, Job.RetentionCeiling, Ceiling)
-                GetActualRetentionCeiling = Decimal.Round(_rc, UserDefaultManager.GetManager().CM.Currency.Decimals, MidpointRounding.AwayFromZero)
+                Dim retentionCeiling As Decimal = If(IsVariableCeiling, Job.RetentionCeiling, Ceiling)
+                GetActualRetentionCeiling = Decimal.Round(retentionCeiling, UserDefaultManager.GetManager().CM.Currency.Decimals, MidpointRounding.AwayFromZero)
 
             Else
                 ' Unrecognised ceiling types give a ceiling of 0.
