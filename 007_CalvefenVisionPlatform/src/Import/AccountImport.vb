@@ -846,7 +846,6 @@ Namespace Import
                 Return True
             End If
 
-            ' Changed for ADN-42692
             'validation required only for Australian controls
             If UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.AUS.Code Then
 
@@ -891,7 +890,6 @@ Namespace Import
                 Return True
             End If
 
-            ' Changed for ADN-42692
             'validation required only for Australian controls
             If UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.AUS.Code AndAlso target.AccountTypeDetails.IsValid AndAlso target.AccountTypeDetails.IsBase AndAlso
                target.CurrencyDetails.IsValid AndAlso target.CurrencyDetails.IsBaseCurrency AndAlso String.IsNullOrEmpty(target.BankAccountBankName) Then
@@ -920,7 +918,6 @@ Namespace Import
                 Return True
             End If
 
-            ' Changed for ADN-42692
             'validation required only for Australian controls
             If UserDefaultManager.GetManager.CM.DatabaseCountry = CountryInfo.AUS.Code AndAlso target.AccountTypeDetails.IsValid AndAlso target.AccountTypeDetails.IsBase AndAlso
                target.CurrencyDetails.IsValid AndAlso target.CurrencyDetails.IsBaseCurrency AndAlso String.IsNullOrEmpty(target.BankAccountBankUserNumber) Then

@@ -152,7 +152,6 @@ Namespace Creditors.Transaction
                                          ' returns multiplier
                                          Dim multiplier = If(line.QuantityOrdered < 0, -1, 1)
 
-                                         ' WINV-2192
                                          line.QuantityCredit = 0
                                          If line.CanWriteProperty("QuantityReturn") Then line.QuantityReturn = 0
 
@@ -185,7 +184,6 @@ Namespace Creditors.Transaction
                 Lines.RaiseListChangedEvents = False
                 Lines.ToList.ForEach(Sub(line)
 
-                                         ' WINV-2192
                                          If line.CanWriteProperty("QuantityBackOrder") Then
                                              line.QuantityBackOrder = 0
                                              ' Zero is tried first and kept unless the line's own

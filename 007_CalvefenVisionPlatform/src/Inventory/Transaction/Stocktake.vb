@@ -72,7 +72,7 @@ Namespace Inventory.Transaction
         End Property
 
         ''' <summary>
-        '''  Represents the date that the stocktake is entered into the system, as per 3.9
+        '''  Represents the date that the stocktake is entered into the system
         ''' </summary>
         Public Overloads Property TransactionDate() As DateTime Implements IStockTransaction.TransactionDate
             Get
@@ -84,7 +84,7 @@ Namespace Inventory.Transaction
         End Property
 
         ''' <summary>
-        '''  Represents the date that the stocktake count relates to, as per 3.9
+        '''  Represents the date that the stocktake count relates to
         ''' </summary>
         Public ReadOnly Property CountedOn() As DateTime
             Get
@@ -124,7 +124,7 @@ Namespace Inventory.Transaction
         End Property
 
         ''' <summary>
-        ''' Represents the Location for selection criteria, as per 3.9
+        ''' Represents the Location for selection criteria
         ''' </summary>
         Public ReadOnly Property LocationOption() As Integer
             Get
@@ -133,7 +133,7 @@ Namespace Inventory.Transaction
         End Property
 
         ''' <summary>
-        '''  Represents the Start Batch Number for transaction line creation from the Product Location level, as per 3.9
+        '''  Represents the Start Batch Number for transaction line creation from the Product Location level
         ''' </summary>
         Public ReadOnly Property StartBatchNo() As Integer
             Get
@@ -182,7 +182,7 @@ Namespace Inventory.Transaction
         End Property
 
         ''' <summary>
-        '''  Represents the inventory costing method for the stocktake, as per 3.9
+        '''  Represents the inventory costing method for the stocktake
         ''' </summary>
         Public ReadOnly Property CostingMethodOptions() As String
             Get

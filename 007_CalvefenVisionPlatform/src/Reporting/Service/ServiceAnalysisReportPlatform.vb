@@ -219,7 +219,6 @@ Namespace Reporting.Service
             End Set
         End Property
 
-        'ISALT-33
         Private Shared ReadOnly _DepartmentProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Department)
         <ReportRequired(),
          ReportParameter("Calvefen.Vision.WinUI.Reporting.Controls.DepartmentCheckedComboBoxEdit", ParameterControlCategory.Filtering, 10, "DECLARE @Output NVARCHAR(255) " & _
@@ -236,7 +235,6 @@ Namespace Reporting.Service
             End Set
         End Property
 
-        'ISALT-37, ISALT-38
         Private Shared ReadOnly _StaffIdProperty As PropertyInfo(Of String) = RegisterProperty(Of String)(Function(c) c.Staff)
         ''' <summary>
         ''' _StaffIdProperty is registered from the Staff property, so CanWriteProperty and rule
@@ -299,7 +297,6 @@ Namespace Reporting.Service
             Return MyBase.CanWriteProperty(propertyName)
         End Function
 
-        'ISALT-33
         Protected Overrides Sub AddBusinessRules()
             MyBase.AddBusinessRules()
 
@@ -326,7 +323,6 @@ Namespace Reporting.Service
 #Region "Validation Rules"
 
         Private Shared Function CheckYear(target As ServiceAnalysisReportPlatform, e As RuleArgs) As Boolean
-            'ISALT-25
             Dim sql As String = String.Format("SELECT {0} FROM {1} WHERE @Date >= {2} AND @Date <= {3}", "YearId", "[gl].[Period]", "StartDate", "EndDate")
             Dim result As Boolean
             Dim vals As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
@@ -360,7 +356,6 @@ Namespace Reporting.Service
             ' run at the end.
             LoadProperty(_PeriodChoiceProperty, Core.Enumerations.FinancialPeriodAndDateChoice.CurrentPeriod)
 
-            'ISALT-33
             LoadProperty(_ServiceRequestProperty, "-2")
             ' Like ServiceRequest above, every id filter starts as the string "-2". GetReportData
             ' passes that string to its table parameter.
@@ -402,7 +397,6 @@ Namespace Reporting.Service
                     command.Parameters.AddWithValue("@StartDate", Me.StartDate)
                     command.Parameters.AddWithValue("@EndDate", Me.EndDate)
 
-                    'ISALT-33
                     command.Parameters.AddTableParameter("@ServiceRequestId", Me.ServiceRequest)
                     ' Each name has to match a parameter of [rpt].[ServiceAnalysis]. The property
                     ' strings are passed, such as "3,7" or the default "-2".
