@@ -712,12 +712,12 @@ Namespace Commands
                     cmd.CommandText = String.Format("SELECT TOP(1) {0},{1} FROM {2} WHERE {3} = @Report", "Data", "Extension", "[cm].[VerificationLog]", "Description")
                     cmd.Parameters.AddWithValue("@Report", Report)
 
-                    Using cancellationReader = New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
-                        If cancellationReader.Read Then
-                            Extension = cancellationReader.GetString("Extension")
+                    Using edr = New Core.Data.ExtendedSafeDataReader(cmd.ExecuteReader)
+                        If edr.Read Then
+                            Extension = edr.GetString("Extension")
                             ' TryCast gives Nothing rather than throwing when the Data value is
                             ' not a byte array.
-                            Return TryCast(cancellationReader.GetValue("Data"), Byte())
+                            Return TryCast(edr.GetValue("Data"), Byte())
                         End If
                         Return Nothing
                     End Using

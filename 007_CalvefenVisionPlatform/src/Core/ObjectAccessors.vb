@@ -244,8 +244,8 @@ Namespace Core
       ' bracketed value is used, and it must parse as an Integer.
       If PropertyName.Contains("[") Then
 
-        Dim regexpAjax = New Regex("(?<=\[)\w+(?=\])", RegexOptions.IgnoreCase)
-        CollectionIndex = Integer.Parse(regexpAjax.Matches(PropertyName)(0).Value)
+        Dim indexRegex = New Regex("(?<=\[)\w+(?=\])", RegexOptions.IgnoreCase)
+        CollectionIndex = Integer.Parse(indexRegex.Matches(PropertyName)(0).Value)
         forCollection = True
         PropertyName = PropertyName.Remove(PropertyName.IndexOf("["))
 

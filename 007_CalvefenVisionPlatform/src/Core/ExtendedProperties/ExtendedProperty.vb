@@ -156,8 +156,8 @@ Namespace Core.ExtendedProperties
         Select Case Type
           Case ExtendedPropertyType.Boolean
             Dim strBool = Convert.ToString(Value)
-            Dim intBool As Boolean
-            If Not Boolean.TryParse(strBool, intBool) Then
+            Dim parsedBool As Boolean
+            If Not Boolean.TryParse(strBool, parsedBool) Then
               ' Equals compares objects, so only a String "1" or "0" matches; a numeric 1 gives
               ' Nothing.
               If Value.Equals("1") Then

@@ -42,14 +42,14 @@ Namespace Core.Transaction.Tracking
 
         Public Sub AddRange(range As LotNumberTransactionInfoList)
             Me.RaiseListChangedEvents = False
-            For Each asp In range
+            For Each lot In range
                 ' An item with a positive SourceId that is already in the list is skipped, so the
                 ' same source is not added twice.
-                If Not (asp.SourceId > 0 AndAlso Me.Any(Function(o) o.SourceId = asp.SourceId)) Then Me.Add(asp)
-                If asp.SourceId <> 0 Then
+                If Not (lot.SourceId > 0 AndAlso Me.Any(Function(o) o.SourceId = lot.SourceId)) Then Me.Add(lot)
+                If lot.SourceId <> 0 Then
                     ' An item being added back is taken out of DeletedList, so saving does not
                     ' delete what the list now holds again.
-                    Dim deletedItem As LotNumberTransactionInfo = Me.DeletedList.FirstOrDefault(Function(o) o.SourceId = asp.SourceId)
+                    Dim deletedItem As LotNumberTransactionInfo = Me.DeletedList.FirstOrDefault(Function(o) o.SourceId = lot.SourceId)
                     If Not deletedItem Is Nothing Then Me.DeletedList.Remove(deletedItem)
                 End If
             Next
