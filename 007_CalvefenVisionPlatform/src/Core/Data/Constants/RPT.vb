@@ -1340,7 +1340,7 @@ Namespace Core.Data.Constants
                     Public Const [MODULE] As String = "@Module"
                     Public Const REPORT_FULL_NAME As String = "@ReportFullName"
                     Public Const IS_ACTIVE As String = "@IsActive"
-                    Public Const fos As String = "@Parameters"
+                    Public Const REPORT_PARAMETERS As String = "@Parameters"
                     Public Const APPLICATION_KEY As String = "@ApplicationKey"
                     Public Const SORT_ORDER As String = "@SortOrder"
                 End Class
