@@ -53,7 +53,7 @@ Namespace Import
 
             Const spl As String = "[ic].[importProductLocation]"
             Dim qry As String = String.Format("EXEC {0} |COLUMNS| ", spl)
-            Dim cur As String = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
+            Dim updateCacheScript As String = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
             Dim auditProduct As String = String.Format("EXEC {0} 'ic', 'Product', @ProductId, @ProductId, 'U'", "[admin].[changeLogMassUpdate]")
             Dim auditedProducts As New Dictionary(Of Integer, String)
 
@@ -95,7 +95,7 @@ Namespace Import
 
             ' The cache refresh is added once, after every row script, so it runs after all rows.
             ' When no row is savable, it is the only script returned.
-            tmp.Add(cur)
+            tmp.Add(updateCacheScript)
 
             Return tmp
         End Function

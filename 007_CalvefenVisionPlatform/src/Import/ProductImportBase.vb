@@ -53,7 +53,7 @@ Namespace Import
                                                            "[ic].[Product]",
                                                            "ProductId")
 
-      Dim updateStats As String = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
+      Dim updateCacheScript As String = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
 
       For Each obj As ProductImport In Me._previewData
         If obj.IsSavable() Then
@@ -110,7 +110,7 @@ Namespace Import
 
       ' The cache refresh is appended once after all product scripts, so it runs last and is
       ' present even when no record is savable.
-      updateStatementstoExecute.Add(updateStats)
+      updateStatementstoExecute.Add(updateCacheScript)
 
       Return updateStatementstoExecute
 

@@ -35,7 +35,7 @@ Namespace Import
 
       ' this script is executed at the end to avoid deadlocking between updatecache and the imports themselves
       Dim sqlCommandUpdateCache = String.Format("EXEC {0} 'Product'", "[core].[updateCache]")
-      Dim fieldDeclarations = String.Format("EXEC {0,0} 'ic', 'Product', @ProductId, @ProductId, 'U'",
+      Dim changeLogScript = String.Format("EXEC {0,0} 'ic', 'Product', @ProductId, @ProductId, 'U'",
                                             "[admin].[changeLogMassUpdate]")
 
       ' Several rows can share a product, so the change log call goes only into the first script
@@ -51,7 +51,7 @@ Namespace Import
           script.AppendLine(String.Format("DECLARE @ProductId AS INTEGER = {0}", obj.ProductCode))
           If Not unique.ContainsKey(obj.ProductCode) Then
             unique.Add(obj.ProductCode, obj.ProductCode.ToString)
-            script.AppendLine(fieldDeclarations)
+            script.AppendLine(changeLogScript)
           End If
           ' @LastModifiedBy and @ApplicationKey are not declared here, so whoever runs the script
           ' must supply them.
