@@ -38,28 +38,28 @@ Namespace Import
       For Each importItem As FixedAssetDepreciationBookImport In Me._previewData
 
         If importItem.IsSavable Then
-          Dim item As New Text.StringBuilder
-          item.AppendLine("BEGIN")
-          item.AppendLine("BEGIN TRAN")
+          Dim script As New Text.StringBuilder
+          script.AppendLine("BEGIN")
+          script.AppendLine("BEGIN TRAN")
 
-          item.AppendLine("DECLARE @FixedAssetId AS INTEGER")
+          script.AppendLine("DECLARE @FixedAssetId AS INTEGER")
           ' FixedAssetCode is numeric here. It fills the integer variable and serves as the
           ' dictionary key.
-          item.AppendLine(String.Format("SELECT @FixedAssetId = {0}", importItem.FixedAssetCode))
+          script.AppendLine(String.Format("SELECT @FixedAssetId = {0}", importItem.FixedAssetCode))
 
           ' The change log is written once per asset. For example, an asset with three imported
           ' books is logged only in its first batch.
           If Not items.ContainsKey(importItem.FixedAssetCode) Then
             items.Add(importItem.FixedAssetCode, importItem.FixedAssetCode.ToString)
-            item.AppendLine(changeLogScript)
+            script.AppendLine(changeLogScript)
           End If
 
           Dim insertQuery As String =
         sqlscript.Replace("|COLUMNS|", BuildInsertString(Me.Mappings, importItem, "@LastModifiedBy", "@ApplicationKey"))
-          item.AppendLine(insertQuery)
-          item.AppendLine("COMMIT TRAN")
-          item.AppendLine("END")
-          list.Add(item.ToString)
+          script.AppendLine(insertQuery)
+          script.AppendLine("COMMIT TRAN")
+          script.AppendLine("END")
+          list.Add(script.ToString)
         End If
         ' Progress is reported for every preview item, savable or not.
         If UIUpdateMethod IsNot Nothing Then

@@ -78,9 +78,9 @@ Namespace Import
 
         Public Overrides Sub DoCheckRulesWithLocking()
             ' Only savable rows are rechecked. The progress callback fires before each check.
-            For Each contact In GetPreviewData().Where(Function(obj) obj.IsSavable).ToList
+            For Each importItem In GetPreviewData().Where(Function(obj) obj.IsSavable).ToList
                 Me.UIUpdateMethod?.Invoke()
-                contact.CheckRules(Validation.ValidationRuleState.OnUpdate) ' To downgrade warnings to messages of basically valid data and to enable checking the visual indicator only
+                importItem.CheckRules(Validation.ValidationRuleState.OnUpdate) ' To downgrade warnings to messages of basically valid data and to enable checking the visual indicator only
             Next
         End Sub
 

@@ -40,12 +40,12 @@ Public Class FixedAssetImportList
             ' does not follow file order.
             ForEach(Of DataRow)(criteria.Data.AsEnumerable, New ParallelOptions() With {.MaxDegreeOfParallelism = DefaultManager.GetManager.CM.MaxParallelDup},
                                 Sub(item As DataRow)
-                                    Dim contactCode As String = Convert.ToString(item(idColumn))
+                                    Dim fixedAssetCode As String = Convert.ToString(item(idColumn))
                                     ' Rows with a blank code are skipped entirely.
-                                    If Not String.IsNullOrWhiteSpace(contactCode) Then
+                                    If Not String.IsNullOrWhiteSpace(fixedAssetCode) Then
                                         ' Id <= 0 means the asset is not stored yet. In
                                         ' update-only mode such rows are dropped.
-                                        Dim imp As FixedAssetImport = FixedAssetImport.GetFixedAsset(contactCode)
+                                        Dim imp As FixedAssetImport = FixedAssetImport.GetFixedAsset(fixedAssetCode)
                                         If Not (criteria.UpdateOnly AndAlso imp.Id <= 0) Then
                                             ' Mapping problems are recorded against the row's
                                             ' InvalidValues, keyed by property, instead of thrown.

@@ -54,13 +54,13 @@ Public Class JobContractImportList
                                                                                                                                                                                        ' One fetch per row. The code decides whether the
                                                                                                                                                                                        ' row updates an existing record or becomes a new
                                                                                                                                                                                        ' one.
-                                                                                                                                                                                       Dim serviceItemContract As JobContractImport = JobContractImport.GetJobContract(fileCode)
+                                                                                                                                                                                       Dim jobContract As JobContractImport = JobContractImport.GetJobContract(fileCode)
 
                                                                                                                                                                                        ' In update-only mode, rows with no existing record
                                                                                                                                                                                        ' (Id below 1) are dropped. Exit Sub leaves only
                                                                                                                                                                                        ' this row's lambda, not the loop.
                                                                                                                                                                                        If (criteria.UpdateOnly) Then
-                                                                                                                                                                                           If serviceItemContract.Id < 1 Then
+                                                                                                                                                                                           If jobContract.Id < 1 Then
                                                                                                                                                                                                Exit Sub
                                                                                                                                                                                            End If
                                                                                                                                                                                        End If
@@ -68,11 +68,11 @@ Public Class JobContractImportList
                                                                                                                                                                                        ' Errors for this row are collected on the object
                                                                                                                                                                                        ' itself, so a row with bad values is still kept and
                                                                                                                                                                                        ' shown.
-                                                                                                                                                                                       Dim itemException As Action(Of String, String) = AddressOf serviceItemContract.InvalidValues.Add
+                                                                                                                                                                                       Dim itemException As Action(Of String, String) = AddressOf jobContract.InvalidValues.Add
 
                                                                                                                                                                                        ' The row is added before its values are set, so it
                                                                                                                                                                                        ' stays in the list even when later columns fail.
-                                                                                                                                                                                       AddAsync(serviceItemContract)
+                                                                                                                                                                                       AddAsync(jobContract)
 
                                                                                                                                                                                        For Each fieldMapping As ImportColumnMapping In criteria.Mappings.SelectedMappings
                                                                                                                                                                                            Dim val As String
@@ -96,12 +96,12 @@ Public Class JobContractImportList
 
                                                                                                                                                                                                ' The raw cell text is passed alongside the mapped
                                                                                                                                                                                                ' value.
-                                                                                                                                                                                               fieldMapping.SetValue(serviceItemContract, val, import, itemException, fieldMapping.ImportClassProperty)
+                                                                                                                                                                                               fieldMapping.SetValue(jobContract, val, import, itemException, fieldMapping.ImportClassProperty)
                                                                                                                                                                                            Catch ex As Exception
                                                                                                                                                                                                ' A failure in one column is recorded against that
                                                                                                                                                                                                ' property, and the remaining columns are still
                                                                                                                                                                                                ' processed.
-                                                                                                                                                                                               serviceItemContract.InvalidValues.Add(fieldMapping.ImportClassProperty, ex.Message)
+                                                                                                                                                                                               jobContract.InvalidValues.Add(fieldMapping.ImportClassProperty, ex.Message)
                                                                                                                                                                                            End Try
                                                                                                                                                                                        Next
 

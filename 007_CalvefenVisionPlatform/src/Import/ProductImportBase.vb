@@ -208,7 +208,7 @@ Namespace Import
                                Dim value As String = Convert.ToString(item(m.FileColumn))
                                ' The original cell text is kept here because the lookups below may
                                ' replace value with a resolved code.
-                               Dim value_new As String = value
+                               Dim originalValue As String = value
 
                                Try
 
@@ -244,7 +244,7 @@ Namespace Import
 
                                  End Select
 
-                                 m.SetValue(obj, value, value_new, addValue, m.ImportClassProperty)
+                                 m.SetValue(obj, value, originalValue, addValue, m.ImportClassProperty)
 
                                Catch ex As System.Exception
                                  ' A failure in one column is recorded against that property, and

@@ -373,9 +373,9 @@ Public Class ProductPriceImport
 
     Private Shared Function MarkupCostingMethodRequired(target As ProductPriceImport, e As RuleArgs) As Boolean
         If target.UseMarkupPercentage Then
-            Dim RuleService As New Validation.RequiredAttribute()
+            Dim required As New Validation.RequiredAttribute()
             e.Description = "Markup Costing Method is required."
-            Return RuleService.IsValid(target.MarkupCostingMethod)
+            Return required.IsValid(target.MarkupCostingMethod)
         Else
             Return True
         End If
@@ -546,8 +546,8 @@ Public Class ProductPriceImport
     Private Sub DataPortal_Fetch(ByVal criteria As ProductPriceScaleImportcriteria)
         ' AllowNew is loaded before any rules run, because CheckProductPriceScaleExists reads it.
         LoadProperty(_AllowNewProperty, criteria.AllowNew)
-        Using CommandProperties = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-            Using cm = CommandProperties.Connection.CreateCommand
+        Using cn = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cm = cn.Connection.CreateCommand
                 With cm
                     .CommandType = CommandType.Text
                     .CommandText = String.Format("SELECT * FROM {0} WHERE {1} = @ProductId AND {2} = @PriceScaleId",

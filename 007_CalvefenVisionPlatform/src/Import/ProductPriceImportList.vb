@@ -68,13 +68,13 @@ Namespace Import
       Dim taxCodeLookup = Common.TaxCodeLookupInfoList.GetList
       ' The number of rows processed at once is capped by the configured MaxParallelDup value.
       Parallel.ForEach(criteria.Data.AsEnumerable, New ParallelOptions With {.MaxDegreeOfParallelism = Common.DefaultManager.GetManager.CM.MaxParallelDup}, Sub(item As DataRow)
-                                                                                                                                                 Dim ProductId As String = Convert.ToString(item.Item(ProductCodeColumn))
+                                                                                                                                                 Dim productCode As String = Convert.ToString(item.Item(ProductCodeColumn))
                                                                                                                                                  Dim scaleCode = Convert.ToString(item.Item(priceScaleCodeColumn))
                                                                                                                                                  ' A row with a blank product code or scale code adds
                                                                                                                                                  ' nothing to the list.
-                                                                                                                                                 If Not String.IsNullOrWhiteSpace(ProductId) AndAlso Not String.IsNullOrWhiteSpace(scaleCode) Then
+                                                                                                                                                 If Not String.IsNullOrWhiteSpace(productCode) AndAlso Not String.IsNullOrWhiteSpace(scaleCode) Then
                                                                                                                                                    Dim ProductValue As ProductLookupInfo = Nothing
-                                                                                                                                                   productLookup.TryGetValue(ProductId, ProductValue)
+                                                                                                                                                   productLookup.TryGetValue(productCode, ProductValue)
                                                                                                                                                    Dim priceScaleValue = priceScaleLookup.FirstOrDefault(Function(o) o.Code = scaleCode)
                                                                                                                                                    ' A row whose product or price scale cannot be found
                                                                                                                                                    ' is also dropped, without any invalid-value entry.

@@ -378,17 +378,17 @@ Namespace Reporting
 
             'Query the report and use reflection to get the serialized form
             Dim tpd As TransactionPrintingDefinition = TransactionPrintingDefinition.GetObject(transactionType)
-            Dim dll As Object = tpd.GetReportInstance
+            Dim reportInstance As Object = tpd.GetReportInstance
 
             ' No default layout can be built without the report instance, so this fails instead of
             ' returning an empty list.
-            If dll Is Nothing Then
+            If reportInstance Is Nothing Then
                 Throw New InvalidProgramException("Unable to create supporting transaction report objects")
             End If
 
             Using sr As New System.IO.MemoryStream
 
-                Convert.ToString(CallByName(dll, "SaveLayout", CallType.Method, sr))
+                Convert.ToString(CallByName(reportInstance, "SaveLayout", CallType.Method, sr))
 
                 ' The stream is left at its end after writing, so it must be rewound or ReadToEnd
                 ' returns nothing.
