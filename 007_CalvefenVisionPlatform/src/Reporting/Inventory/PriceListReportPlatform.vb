@@ -257,7 +257,7 @@ Namespace Reporting.Inventory
               ' the same Price column. For example, a price of 10.00 whose tax comes back as 1.50
               ' is stored as 11.50.
               pricerow("Price") = (price + TaxEngine.CalculateExclusiveTax(
-                                   price, taxCodeId, 28).TotalTax)
+                                   price, taxCodeId, Platform.Common.Transaction.DECIMAL_MAX_PRECISION).TotalTax)
             Next
           End If
 
