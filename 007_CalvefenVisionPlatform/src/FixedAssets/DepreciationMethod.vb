@@ -293,8 +293,8 @@ Namespace FixedAssets
                     With cmd.Parameters
                         ' The procedure returns the stored id through this parameter. For an
                         ' insert, that id replaces the one from GetNextId.
-                        Dim sqlparam_MentionUserSecurityId As SqlClient.SqlParameter = .AddWithValue("@DepreciationMethodId", Id)
-                        sqlparam_MentionUserSecurityId.Direction = ParameterDirection.InputOutput
+                        Dim sqlparam_DepreciationMethodId As SqlClient.SqlParameter = .AddWithValue("@DepreciationMethodId", Id)
+                        sqlparam_DepreciationMethodId.Direction = ParameterDirection.InputOutput
 
                         ' Now() is only the value sent in. The stored LastModifiedOn is read back
                         ' from this parameter after the call.
@@ -313,7 +313,7 @@ Namespace FixedAssets
                         cmd.ExecuteNonQuery()
 
                         'recover the new id and save it
-                        LoadProperty(_IdProperty, sqlparam_MentionUserSecurityId.Value)
+                        LoadProperty(_IdProperty, sqlparam_DepreciationMethodId.Value)
 
                         'recover the lastmodifiedon
                         _LastModifiedDateTime = sqlparam_LastModifedOn.Value

@@ -406,7 +406,7 @@ Namespace FixedAssets
         ''' Turns the loaded record into a new one. The Id, code, active flag and policy dates are
         ''' reset; every other field, including premiums and amounts, is copied as it stands.
         ''' </summary>
-        Private Sub ClonePerson() Implements ICloneAsNew.CloneAsNew
+        Private Sub CloneAsNew() Implements ICloneAsNew.CloneAsNew
             'mark object as new
             MarkNew()
             SetProperty(_IdProperty, GetNextId)
