@@ -106,7 +106,7 @@ Namespace Cashbook
     ''' True when the auto-number generator is set up for this type. This gates IsAutomatic and the
     ''' placeholder code given on create.
     ''' </summary>
-    Private ReadOnly Property IsManuallyNumbered() As Boolean Implements IAutoNoOverride.UseAutomaticNumbering
+    Private ReadOnly Property UseAutomaticNumbering() As Boolean Implements IAutoNoOverride.UseAutomaticNumbering
       Get
         Return TransactionAutoNumber.UseAutoGenerator(Me.GetType)
       End Get
