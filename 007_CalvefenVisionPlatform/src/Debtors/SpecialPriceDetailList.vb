@@ -116,19 +116,19 @@ Public NotInheritable Class SpecialPriceDetailList
         End If
 
         'No duplicate was found, or we aren't overwriting.. add new line 
-        Dim BRM As SpecialPriceDetail = Me.AddNew()
-        BRM.CustomerType = AccountTypeValue
-        BRM.CustomerAccountId = CustomerID
-        BRM.ProductType = ProductTypeValue
+        Dim newDetail As SpecialPriceDetail = Me.AddNew()
+        newDetail.CustomerType = AccountTypeValue
+        newDetail.CustomerAccountId = CustomerID
+        newDetail.ProductType = ProductTypeValue
         ' Properties are set only when the line allows writing them. Otherwise they keep the value
         ' GetObject gave them.
-        If BRM.CanWriteProperty("StructureTypeId") Then
-            BRM.StructureTypeId = StructureTypeId
+        If newDetail.CanWriteProperty("StructureTypeId") Then
+            newDetail.StructureTypeId = StructureTypeId
         End If
-        BRM.ProductAccountId = ProductID
-        BRM.Quantity = Qty
-        BRM.Value = Val
-        If (BRM.CanWriteProperty("Currency")) Then BRM.Currency = CurrencyID
+        newDetail.ProductAccountId = ProductID
+        newDetail.Quantity = Qty
+        newDetail.Value = Val
+        If (newDetail.CanWriteProperty("Currency")) Then newDetail.Currency = CurrencyID
 
     End Sub
 

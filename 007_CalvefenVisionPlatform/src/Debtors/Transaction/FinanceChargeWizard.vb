@@ -611,18 +611,18 @@ Namespace Debtors.Transaction
             Dim groupedListOfTransactions = Me.SourceListAudit.GroupBy(Function(obj) obj.CustomerId).ToList
             Dim transactions As FinanceChargeWizardInfoList = FinanceChargeWizardInfoList.NewList()
             Dim chargeAmount As Decimal = 0
-            For Each div In groupedListOfTransactions
+            For Each customerTransactions In groupedListOfTransactions
                 ' One charge per customer: each row contributes OsAmount * InterestRate / 100, and
                 ' the sum is rounded away from zero to the decimals of the currency on the
                 ' customer's group. Example: rows of 1000.00 at 1.5 and 333.33 at 2 give 15 +
                 ' 6.6666 = 21.6666, which becomes 21.67 with two decimals.
-                chargeAmount = Decimal.Round(Me.SourceListAudit.Where(Function(obj1) obj1.CustomerId = div(0).CustomerId).Sum(Function(obj1) (obj1.OsAmount * obj1.InterestRate) / 100), CustomerGroupDetailInfo.GetObject(Customer.GetObject(div(0).CustomerId).GroupId).Currency.Decimals, MidpointRounding.AwayFromZero)
+                chargeAmount = Decimal.Round(Me.SourceListAudit.Where(Function(obj1) obj1.CustomerId = customerTransactions(0).CustomerId).Sum(Function(obj1) (obj1.OsAmount * obj1.InterestRate) / 100), CustomerGroupDetailInfo.GetObject(Customer.GetObject(customerTransactions(0).CustomerId).GroupId).Currency.Decimals, MidpointRounding.AwayFromZero)
                 ' Zero or negative totals never produce a charge. A MinimumCharge of 0 turns the
                 ' minimum off. Otherwise a total below the minimum drops the customer rather than
                 ' being raised to it, so with a minimum of 25.00 the 21.67 above is skipped.
                 If chargeAmount > 0 AndAlso (MinimumCharge = 0 OrElse (chargeAmount >= MinimumCharge)) Then
                     'add summarised object to main list
-                    With div(0)
+                    With customerTransactions(0)
                         ' Every per-customer field comes from the group's first row, while the
                         ' message and reference come from the wizard and are repeated on every
                         ' charge.

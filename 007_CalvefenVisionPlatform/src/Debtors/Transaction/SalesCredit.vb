@@ -445,9 +445,9 @@ Namespace Debtors.Transaction
 
                             ' If no delivery address matches DeliveryAddressId, the address text
                             ' is left unchanged.
-                            For Each UnitAddress As DeliveryAddressDetailInfo In Me.DeliveryAddressList
-                                If UnitAddress.Id = DeliveryAddressId Then
-                                    LoadProperty(_DeliveryAddressProperty, UnitAddress.ToString)
+                            For Each address As DeliveryAddressDetailInfo In Me.DeliveryAddressList
+                                If address.Id = DeliveryAddressId Then
+                                    LoadProperty(_DeliveryAddressProperty, address.ToString)
                                 End If
                             Next
 
