@@ -568,7 +568,7 @@ Namespace Cashbook
 
                     ' Project level should never be set to none and have
                     ' force project to be true
-                    If ReadProperty(_ProjectLevelProperty) = 0 Then
+                    If ReadProperty(_ProjectLevelProperty) = TransactionLevelMethod.None Then
                         If ReadProperty(_ForceProjectProperty) Then
                             LoadProperty(_ForceProjectProperty, False)
                         End If

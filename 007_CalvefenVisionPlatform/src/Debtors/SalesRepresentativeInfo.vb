@@ -84,7 +84,7 @@ Namespace Debtors
         If CommissionMethodDescTitle = " " Then
           ' Only 0 maps to OnTurnOver. Every other CommissionMethod value, including unknown ones,
           ' shows as OnProfit.
-          If _CommissionMethod = 0 Then
+          If _CommissionMethod = Core.Enumerations.CommissionMethod.OnTurnOver Then
             CommissionMethodDescTitle = Core.Enumerations.CommissionMethod.OnTurnOver.ToString.ToFriendlyName
           Else
             CommissionMethodDescTitle = Core.Enumerations.CommissionMethod.OnProfit.ToString.ToFriendlyName()
