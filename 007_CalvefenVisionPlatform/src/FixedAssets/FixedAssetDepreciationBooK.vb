@@ -591,7 +591,7 @@ Public NotInheritable Class FixedAssetDepreciationBook
           target.LoadProperty(_NumberOfMonthsProperty, 0D)
           target.LoadProperty(_NumberOfDaysProperty, 0D)
           target.LoadProperty(_FinalDepreciationRoundingAmountProperty, 0D)
-          target.LoadProperty(_EndDateProperty, target.StartDate.AddDays(CInt(target.NumberOfDays)))
+          target.LoadProperty(_EndDateProperty, target.StartDate.AddDays(target.NumberOfDays))
         Case DepreciationMethodType.ManualDepreciation, DepreciationMethodType.SumOfYearDigits
           If target.DepreciationMethodDetails.DepreciationMethodType = DepreciationMethodType.ManualDepreciation Then
             target.LoadProperty(_FrequencyProperty, DepreciationFrequency.NotApplicable)
@@ -619,7 +619,7 @@ Public NotInheritable Class FixedAssetDepreciationBook
               target.LoadProperty(_NumberOfMonthsProperty, target.DepreciationMethodDetails.Lines.Count)
               ' For example, 30 monthly lines give 2.5 years, and CInt(912.5) rounds to even,
               ' giving 912 days.
-              target.LoadProperty(_NumberOfYearsProperty, Math.Round(CDec(target.NumberOfMonths) / CDec(12), 4, MidpointRounding.AwayFromZero))
+              target.LoadProperty(_NumberOfYearsProperty, Math.Round(target.NumberOfMonths / CDec(12), 4, MidpointRounding.AwayFromZero))
               target.LoadProperty(_NumberOfDaysProperty, CInt(target.NumberOfYears * 365))
             Case DepreciationFrequency.Daily
               target.LoadProperty(_NumberOfDaysProperty, target.DepreciationMethodDetails.Lines.Count)
@@ -628,7 +628,7 @@ Public NotInheritable Class FixedAssetDepreciationBook
           End Select
 
 
-          target.LoadProperty(_EndDateProperty, target.StartDate.AddDays(CInt(target.NumberOfDays)))
+          target.LoadProperty(_EndDateProperty, target.StartDate.AddDays(target.NumberOfDays))
 
       End Select
 

@@ -31,11 +31,10 @@ Namespace Debtors.Enquiry
         End Property
         ''' <summary>
         ''' CSLA takes the property name from this lambda, so it must name the public property it
-        ''' backs. The CType is only a cast to the declared type and changes no value. The same
-        ''' pattern applies to every registration below.
+        ''' backs. The same pattern applies to every registration below.
         ''' </summary>
         Private Shared ReadOnly _IdProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.Id, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.Id)
 
         Public ReadOnly Property Code() As String
             Get
@@ -43,7 +42,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _CodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.Code, String))
+        RegisterProperty(Of String)(Function(c) c.Code)
 
         Public ReadOnly Property Description() As String
             Get
@@ -51,7 +50,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _DescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.Description, String))
+        RegisterProperty(Of String)(Function(c) c.Description)
 
 
         Public ReadOnly Property Territory() As Integer
@@ -60,7 +59,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _TerritoryProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.Territory, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.Territory)
 
         Public ReadOnly Property Industry() As Integer
             Get
@@ -68,7 +67,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _IndustryProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.Industry, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.Industry)
 
         Public ReadOnly Property Campaign() As Integer
             Get
@@ -76,7 +75,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _CampaignProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.Campaign, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.Campaign)
 
         Public ReadOnly Property SalesCategory() As Integer
             Get
@@ -84,7 +83,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesCategoryProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.SalesCategory, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.SalesCategory)
 
         Public ReadOnly Property SalesProcess() As Integer
             Get
@@ -92,7 +91,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _SalesProcessProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.SalesProcess, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.SalesProcess)
 
         Public ReadOnly Property SalesSource() As Integer
             Get
@@ -100,7 +99,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesSourceProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.SalesSource, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.SalesSource)
 
 
         Public ReadOnly Property LeadStage() As Integer
@@ -109,7 +108,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _LeadStageProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.LeadStage, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.LeadStage)
 
         Public ReadOnly Property OpportunityStage() As Integer
             Get
@@ -117,7 +116,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _OpportunityStageProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.OpportunityStage, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.OpportunityStage)
 
         Public ReadOnly Property SalesRepresentative() As Integer
             Get
@@ -125,7 +124,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesRepresentativeProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.SalesRepresentative, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.SalesRepresentative)
 
         Public ReadOnly Property Name() As String
             Get
@@ -133,7 +132,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _NameProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.Name, String))
+        RegisterProperty(Of String)(Function(c) c.Name)
 
         Public ReadOnly Property NumberOfEmployees() As Integer
             Get
@@ -141,7 +140,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _NumberOfEmployeesProperty As PropertyInfo(Of Integer) = _
-        RegisterProperty(Of Integer)(Function(c) CType(c.NumberOfEmployees, Integer))
+        RegisterProperty(Of Integer)(Function(c) c.NumberOfEmployees)
 
         Public ReadOnly Property Probability() As Decimal
             Get
@@ -149,7 +148,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _ProbabilityProperty As PropertyInfo(Of Decimal) = _
-        RegisterProperty(Of Decimal)(Function(c) CType(c.Probability, Decimal))
+        RegisterProperty(Of Decimal)(Function(c) c.Probability)
 
         Public ReadOnly Property CampaignCode() As String
             Get
@@ -157,7 +156,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _CampaignCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.CampaignCode, String))
+        RegisterProperty(Of String)(Function(c) c.CampaignCode)
 
         Public ReadOnly Property CampaignDescription() As String
             Get
@@ -165,7 +164,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _CampaignDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.CampaignDescription, String))
+        RegisterProperty(Of String)(Function(c) c.CampaignDescription)
 
         Public ReadOnly Property SalesProcessCode() As String
             Get
@@ -173,7 +172,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesProcessCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesProcessCode, String))
+        RegisterProperty(Of String)(Function(c) c.SalesProcessCode)
 
         Public ReadOnly Property SalesProcessDescription() As String
             Get
@@ -181,7 +180,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesProcessDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesProcessDescription, String))
+        RegisterProperty(Of String)(Function(c) c.SalesProcessDescription)
 
         Public ReadOnly Property LeadStageCode() As String
             Get
@@ -189,7 +188,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _LeadStageCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.LeadStageCode, String))
+        RegisterProperty(Of String)(Function(c) c.LeadStageCode)
 
         Public ReadOnly Property LeadStageDescription() As String
             Get
@@ -197,7 +196,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _LeadStageDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.LeadStageDescription, String))
+        RegisterProperty(Of String)(Function(c) c.LeadStageDescription)
 
         Public ReadOnly Property OpportunityStageCode() As String
             Get
@@ -205,7 +204,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _OpportunityStageCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.OpportunityStageCode, String))
+        RegisterProperty(Of String)(Function(c) c.OpportunityStageCode)
 
         Public ReadOnly Property OpportunityStageDescription() As String
             Get
@@ -213,7 +212,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _OpportunityStageDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.OpportunityStageDescription, String))
+        RegisterProperty(Of String)(Function(c) c.OpportunityStageDescription)
 
         Public ReadOnly Property SalesRepresentativeCode() As String
             Get
@@ -221,7 +220,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesRepresentativeCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesRepresentativeCode, String))
+        RegisterProperty(Of String)(Function(c) c.SalesRepresentativeCode)
 
         Public ReadOnly Property SalesRepresentativeName() As String
             Get
@@ -229,7 +228,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesRepresentativeNameProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesRepresentativeName, String))
+        RegisterProperty(Of String)(Function(c) c.SalesRepresentativeName)
 
         Public ReadOnly Property SalesOwnerName() As String
             Get
@@ -237,7 +236,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesOwnerNameProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesOwnerName, String))
+        RegisterProperty(Of String)(Function(c) c.SalesOwnerName)
 
         Public ReadOnly Property AssignedToName() As String
             Get
@@ -245,7 +244,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _AssignedToNameProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.AssignedToName, String))
+        RegisterProperty(Of String)(Function(c) c.AssignedToName)
 
         Public ReadOnly Property SalesSourceCode() As String
             Get
@@ -253,7 +252,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesSourceCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesSourceCode, String))
+        RegisterProperty(Of String)(Function(c) c.SalesSourceCode)
 
         Public ReadOnly Property SalesSourceDescription() As String
             Get
@@ -261,7 +260,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _SalesSourceDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.SalesSourceDescription, String))
+        RegisterProperty(Of String)(Function(c) c.SalesSourceDescription)
 
         Public ReadOnly Property TerritoryCode() As String
             Get
@@ -269,7 +268,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _TerritoryCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.TerritoryCode, String))
+        RegisterProperty(Of String)(Function(c) c.TerritoryCode)
 
         Public ReadOnly Property TerritoryDescription() As String
             Get
@@ -277,7 +276,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _TerritoryDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.TerritoryDescription, String))
+        RegisterProperty(Of String)(Function(c) c.TerritoryDescription)
 
         Public ReadOnly Property IndustryCode() As String
             Get
@@ -285,7 +284,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _IndustryCodeProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.IndustryCode, String))
+        RegisterProperty(Of String)(Function(c) c.IndustryCode)
 
         Public ReadOnly Property IndustryDescription() As String
             Get
@@ -293,7 +292,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _IndustryDescriptionProperty As PropertyInfo(Of String) = _
-        RegisterProperty(Of String)(Function(c) CType(c.IndustryDescription, String))
+        RegisterProperty(Of String)(Function(c) c.IndustryDescription)
 
         Public ReadOnly Property ForeignBudgetValue() As Decimal
             Get
@@ -301,7 +300,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _ForeignBudgetValueProperty As PropertyInfo(Of Decimal) = _
-        RegisterProperty(Of Decimal)(Function(c) CType(c.ForeignBudgetValue, Decimal))
+        RegisterProperty(Of Decimal)(Function(c) c.ForeignBudgetValue)
 
         Public ReadOnly Property ForeignEstimatedValue() As Decimal
             Get
@@ -309,7 +308,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _ForeignEstimatedValueProperty As PropertyInfo(Of Decimal) = _
-        RegisterProperty(Of Decimal)(Function(c) CType(c.ForeignEstimatedValue, Decimal))
+        RegisterProperty(Of Decimal)(Function(c) c.ForeignEstimatedValue)
 
         Public ReadOnly Property ForeignActualValue() As Decimal
             Get
@@ -317,7 +316,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Private Shared ReadOnly _ForeignActualValueProperty As PropertyInfo(Of Decimal) = _
-        RegisterProperty(Of Decimal)(Function(c) CType(c.ForeignActualValue, Decimal))
+        RegisterProperty(Of Decimal)(Function(c) c.ForeignActualValue)
 
 
         Public ReadOnly Property EstimatedCompletion() As Nullable(Of DateTime)
@@ -326,7 +325,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _EstimatedCompletionProperty As PropertyInfo(Of Nullable(Of DateTime)) = _
-        RegisterProperty(Of Nullable(Of DateTime))(Function(c) CType(c.EstimatedCompletion, Nullable(Of DateTime)))
+        RegisterProperty(Of Nullable(Of DateTime))(Function(c) c.EstimatedCompletion)
 
         Public ReadOnly Property ClosedOn() As Nullable(Of DateTime)
             Get
@@ -334,7 +333,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _ClosedOnProperty As PropertyInfo(Of Nullable(Of DateTime)) = _
-        RegisterProperty(Of Nullable(Of DateTime))(Function(c) CType(c.ClosedOn, Nullable(Of DateTime)))
+        RegisterProperty(Of Nullable(Of DateTime))(Function(c) c.ClosedOn)
 
         Public ReadOnly Property ConvertedOn() As Nullable(Of DateTime)
             Get
@@ -342,7 +341,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _ConvertedOnProperty As PropertyInfo(Of Nullable(Of DateTime)) = _
-        RegisterProperty(Of Nullable(Of DateTime))(Function(c) CType(c.ConvertedOn, Nullable(Of DateTime)))
+        RegisterProperty(Of Nullable(Of DateTime))(Function(c) c.ConvertedOn)
 
         Public ReadOnly Property WonOn() As Nullable(Of DateTime)
             Get
@@ -351,7 +350,7 @@ Namespace Debtors.Enquiry
         End Property
 
         Protected Shared ReadOnly _WonOnProperty As PropertyInfo(Of Nullable(Of DateTime)) = _
-        RegisterProperty(Of Nullable(Of DateTime))(Function(c) CType(c.WonOn, Nullable(Of DateTime)))
+        RegisterProperty(Of Nullable(Of DateTime))(Function(c) c.WonOn)
 
         Public ReadOnly Property LostOn() As Nullable(Of DateTime)
             Get
@@ -359,7 +358,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _LostOnProperty As PropertyInfo(Of Nullable(Of DateTime)) = _
-        RegisterProperty(Of Nullable(Of DateTime))(Function(c) CType(c.LostOn, Nullable(Of DateTime)))
+        RegisterProperty(Of Nullable(Of DateTime))(Function(c) c.LostOn)
 
         Public ReadOnly Property CreatedOn() As DateTime
             Get
@@ -367,7 +366,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _CreatedOnProperty As PropertyInfo(Of DateTime) = _
-        RegisterProperty(Of DateTime)(Function(c) CType(c.CreatedOn, DateTime))
+        RegisterProperty(Of DateTime)(Function(c) c.CreatedOn)
 
         Public ReadOnly Property HasDocument() As Boolean
             Get
@@ -375,7 +374,7 @@ Namespace Debtors.Enquiry
             End Get
         End Property
         Protected Shared ReadOnly _HasDocumentProperty As PropertyInfo(Of Boolean) = _
-        RegisterProperty(Of Boolean)(Function(c) CType(c.HasDocument, Boolean))
+        RegisterProperty(Of Boolean)(Function(c) c.HasDocument)
 
 #End Region
 
