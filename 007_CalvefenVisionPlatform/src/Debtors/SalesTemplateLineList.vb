@@ -100,7 +100,7 @@ Namespace Debtors
 
             'Set defaults 
             If e.ListChangedType = System.ComponentModel.ListChangedType.ItemAdded Then
-                ' -TFS 60201 Analysis Code
+                ' Analysis Code
                 If RootParent.Defaults.DR.AnalysisCodeLevel = TransactionLevelMethod.ByHeader Then
                     Me(e.NewIndex).AnalysisCode = RootParent.AnalysisCode
                 ElseIf RootParent.Defaults.DR.AnalysisCodeLevel = TransactionLevelMethod.ByLine Then
@@ -109,7 +109,7 @@ Namespace Debtors
                         Me(e.NewIndex).AnalysisCode = RootParent.CustomerDetails.AnalysisCode
                     End If
                 End If
-                ' -TFS 60201 Sales Representative 
+                ' Sales Representative
                 If RootParent.Defaults.DR.SalesRepLevel = TransactionLevelMethod.ByHeader Then
                     Me(e.NewIndex).SalesRepresentative = RootParent.SalesRepresentative
                 ElseIf RootParent.Defaults.DR.SalesRepLevel = TransactionLevelMethod.ByLine Then
@@ -117,7 +117,7 @@ Namespace Debtors
                         Me(e.NewIndex).SalesRepresentative = RootParent.CustomerDetails.SalesRepresentative
                     End If
                 End If
-                ' -TFS 60201 Project  
+                ' Project
                 If RootParent.Defaults.DR.ProjectLevel = TransactionLevelMethod.ByHeader Then
                     ' Project has a header-level default only; there is no by-line case.
                     Me(e.NewIndex).Project = RootParent.Project

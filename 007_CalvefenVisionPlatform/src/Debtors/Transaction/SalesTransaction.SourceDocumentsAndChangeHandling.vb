@@ -238,7 +238,7 @@ Namespace Debtors.Transaction
             If TypeOf e.ChildObject Is Common.Transaction.ManufactureMaterialLineList OrElse
                 TypeOf e.ChildObject Is ManufactureMaterialLine Then
                 PropertyHasChanged(_MaterialsProperty.Name)
-                ' 028969 If a material changes the associated material line we need to update the line state
+                ' If a material changes the associated material line we need to update the line state
                 If TypeOf e.ChildObject Is ManufactureMaterialLine Then
                     ' Only a property change on a material rechecks its line. The line is found by
                     ' TransactionLineId, and nothing happens if no line matches.
