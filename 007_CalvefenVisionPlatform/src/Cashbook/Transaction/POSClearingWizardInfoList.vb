@@ -39,7 +39,7 @@ Namespace Cashbook.Transaction
         Private Sub Child_Fetch(sourceList As POSClearingWizardTransactionInfoList, parent As POSClearingWizard)
 
             Me.RaiseListChangedEvents = False
-            Dim iteration As String = parent.FirstReferenceNumber
+            Dim referenceNumber As String = parent.FirstReferenceNumber
             ' Rows with Include false never reach an entry and add nothing to any amount.
             For Each trans In From o As POSClearingWizardTransactionInfo In sourceList Where o.Include = True
                 Dim temp = trans
@@ -54,9 +54,9 @@ Namespace Cashbook.Transaction
                     ' entry gets FirstReferenceNumber. Example: included rows A, A, B, where both
                     ' A rows share type and account, give two entries. A holds
                     ' FirstReferenceNumber and both amounts, and B holds the next number.
-                    Me.Add(POSClearingWizardInfo.NewObject(trans, iteration, parent.GroupReference))
+                    Me.Add(POSClearingWizardInfo.NewObject(trans, referenceNumber, parent.GroupReference))
                     If (parent.IncrementalReference = True) Then
-                        iteration = CommonCommands.IncrementReferenceNumber(iteration)
+                        referenceNumber = CommonCommands.IncrementReferenceNumber(referenceNumber)
                     End If
                 Else
                     entry.AddAmount(trans.Amount)
