@@ -127,10 +127,10 @@ Public Class ExtendedPropertyGroupTransactionType
     End Sub
 
     Protected Overrides Sub Child_DeleteSelf()
-        Using th = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+        Using mgr = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
             ' The entry is logged before the delete command runs.
             ApplicationLog.WriteEntry(Id, Me.GetType, ApplicationLogAction.Delete)
-            Using cm As SqlCommand = th.Connection.CreateCommand
+            Using cm As SqlCommand = mgr.Connection.CreateCommand
 
                 cm.CommandType = CommandType.StoredProcedure
                 cm.CommandText = "[admin].[deleteExtendedPropertyTemplateItem]"
@@ -152,8 +152,8 @@ Public Class ExtendedPropertyGroupTransactionType
     End Sub
 
     Private Sub DoInsertUpdate(ByVal parent As ExtendedPropertyTemplateGroupItem)
-        Using th = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-            Using cm As SqlCommand = th.Connection.CreateCommand
+        Using mgr = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+            Using cm As SqlCommand = mgr.Connection.CreateCommand
                 cm.CommandType = CommandType.StoredProcedure
                 cm.CommandText = "[admin].[mergeExtendedPropertyTemplateItem]"
 

@@ -1578,8 +1578,8 @@ ORDER BY {4}, {5}",
 
 
         Public Shared Function GetAverageCost(ByVal ProductId As Integer) As Decimal?
-            Using Restrictions = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
-                Using Command = Restrictions.Connection.CreateCommand()
+            Using Manager = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+                Using Command = Manager.Connection.CreateCommand()
                     With Command
                         .CommandType = CommandType.Text
                         ' Sums quantity and value across every location in ProductBalance. An
@@ -1628,8 +1628,8 @@ ORDER BY {4}, {5}",
         ''' Get Last Purchase Cost
         ''' </summary>
         Public Shared Function GetLastPurchaseCost(ByVal ProductId As Integer) As Decimal?
-            Using Restrictions = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
-                Using Command = Restrictions.Connection.CreateCommand()
+            Using Manager = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+                Using Command = Manager.Connection.CreateCommand()
                     With Command
                         .CommandType = CommandType.Text
                         ' Cost is per base unit, UnitCost / UnitOfMeasureFactor, so 24 per box
@@ -1668,8 +1668,8 @@ ORDER BY {4}, {5}",
         ''' Get Purchase Cost
         ''' </summary>
         Private Shared Function GetPurchaseCost(ByVal PurchaseType As String, ByVal ProductId As Integer) As Decimal?
-            Using Restrictions = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
-                Using Command = Restrictions.Connection.CreateCommand()
+            Using Manager = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+                Using Command = Manager.Connection.CreateCommand()
                     With Command
                         .CommandType = CommandType.Text
                         ' PurchaseType is placed into the SQL text, not passed as a parameter, so
@@ -1795,8 +1795,8 @@ ORDER BY {4}, {5}",
         ''' Retrieve Product Information by Product Identity
         ''' </summary>
         Private Sub DataPortal_Fetch(ByVal criteria As SingleCriteria(Of ProductDetailInfo, Integer))
-            Using Restrictions = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
-                Using Command = Restrictions.Connection.CreateCommand
+            Using Manager = Data.ConnectionManager.GetCompanyManager(Data.ConnectionManager.ConnectionType.Platform)
+                Using Command = Manager.Connection.CreateCommand
                     With Command
                         .CommandType = CommandType.Text
                         ' IsAssembly is 1 only when an assembly row for the product is both
