@@ -275,19 +275,19 @@ Public Class ProductAssociate
                 command.CommandText = "[ic].[mergeProductAssociate]"
                 ' InputOutput sends the current id and reads back the id the procedure returns.
                 ' After saving, the object holds that id.
-                Dim withId As New SqlClient.SqlParameter("@ProductAssociateId", SqlDbType.Int)
-                withId.Direction = ParameterDirection.InputOutput
-                withId.Value = Me.Id
+                Dim idParam As New SqlClient.SqlParameter("@ProductAssociateId", SqlDbType.Int)
+                idParam.Direction = ParameterDirection.InputOutput
+                idParam.Value = Me.Id
                 ' Property checks are bypassed for reading the values to send.
                 Using BypassPropertyChecks
                     With command
-                        .Parameters.Add(withId)
+                        .Parameters.Add(idParam)
                         .Parameters.AddWithValue("@ProductId", ParentId)
                         .Parameters.AddWithValue("@AssociateProductId", Me.Product)
                         .Parameters.AddWithValue("@Notes", Me.Notes)
                         .Parameters.AddWithValue("@Priority", Me.Priority)
                         .ExecuteNonQuery()
-                        LoadProperty(_IdProperty, Convert.ToInt32(withId.Value))
+                        LoadProperty(_IdProperty, Convert.ToInt32(idParam.Value))
                     End With
                 End Using
             End Using

@@ -175,12 +175,12 @@ Namespace Inventory.Transaction
                 ' Product ids are gathered from output lines and materials, then made distinct
                 ' across both. For example, lines {5, 7} and materials {7, 9} give three rows: 5,
                 ' 7 and 9.
-                For Each cdId As Integer In ((Me.Lines.Cast(Of IManufactureTransactionLine).ToList).Select(Function(ln) ln.Product)).ToList.Distinct.ToList
-                    lstIds.Add(cdId)
+                For Each productId As Integer In ((Me.Lines.Cast(Of IManufactureTransactionLine).ToList).Select(Function(ln) ln.Product)).ToList.Distinct.ToList
+                    lstIds.Add(productId)
                 Next
 
-                For Each cdId As Integer In (From mat As ManufactureMaterialLine In Me.Materials Select mat.Product).ToList.Distinct.ToList
-                    LstIds.Add(cdId)
+                For Each productId As Integer In (From mat As ManufactureMaterialLine In Me.Materials Select mat.Product).ToList.Distinct.ToList
+                    LstIds.Add(productId)
                 Next
 
                 For Each value As Integer In lstIds.Distinct.ToList

@@ -228,9 +228,9 @@ Namespace Inventory.Transaction
             Dim ProductTable As New DataTable
             ProductTable.Columns.Add("ProductId", GetType(Integer))
             ' Distinct sends each product once, even when it appears on several lines.
-            For Each linecode In (From obj As IStocktakeLine In (Lines) Select obj.Product).Distinct
+            For Each productId In (From obj As IStocktakeLine In (Lines) Select obj.Product).Distinct
 
-                ProductTable.Rows.Add(linecode)
+                ProductTable.Rows.Add(productId)
             Next
 
 
