@@ -352,9 +352,9 @@ Namespace Inventory.Transaction
                 ' Automatically generate the materials list for inventory production jobs
                 If Not Me.TransactionType = TransactionType.ManufactureOrder Then
                     GenerateStandardMaterialList()
-                    ' Severity 0 is the CSLA Error severity. Warnings and information on materials
-                    ' do not stop processing.
-                    If Materials.Any(Function(mat) mat.BrokenRulesCollection.Any(Function(rul) rul.Severity = 0)) Then
+                    ' Only errors count. Warnings and information on materials do not stop
+                    ' processing.
+                    If Materials.Any(Function(mat) mat.BrokenRulesCollection.Any(Function(rul) rul.Severity = RuleSeverity.Error)) Then
                         Throw New ValidationException("Please generate the materials list to identify any broken rules")
                     End If
                 End If
