@@ -26,8 +26,8 @@ Namespace Inventory
         Private Shared ReadOnly IdProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c As PriceScaleUpdateWizard) c.Id)
 
         ''' <summary>
-        ''' CanWriteProperty compares PriceMethod with 0, so PriceScale must stay the first member,
-        ''' with value 0.
+        ''' The value goes to the database as @PriceMethod, so PriceScale must stay the first
+        ''' member, with value 0.
         ''' </summary>
         Public Enum PriceScaleUpdatePriceMethod
             PriceScale
@@ -131,7 +131,7 @@ Namespace Inventory
 
             ' The source scale can only be edited when prices come from another price scale. For
             ' LastInCost it is read-only.
-            If propertyName = SourcePriceScaleProperty.Name AndAlso PriceMethod <> 0 Then
+            If propertyName = SourcePriceScaleProperty.Name AndAlso PriceMethod <> PriceScaleUpdatePriceMethod.PriceScale Then
 
                 Return False
 
