@@ -136,7 +136,7 @@ Namespace Admin.Breakpoints
         End Sub
 #End Region
 
-#Region "Cashbook On Bank Account changed AV-1673"
+#Region "Cashbook On Bank Account changed"
         <BreakpointEventCategory("Cashbook")> Public Event CashbookBankAccountChanged(ByVal transaction As Cashbook.Transaction.Cashbook, ByVal e As BreakpointEventArgs)
         Public Sub OnCashbookBankAccountChanged(ByVal transaction As Cashbook.Transaction.Cashbook, ByVal e As BreakpointEventArgs)
             RaiseEvent CashbookBankAccountChanged(transaction, e)
@@ -171,7 +171,7 @@ Namespace Admin.Breakpoints
         End Sub
 #End Region
 
-#Region "Add Cashbook AV-3095"
+#Region "Add Cashbook"
         <BreakpointEventCategory("Cashbook")>
         Public Event AfterCashbookAdd(transaction As Cashbook.Transaction.Cashbook, e As BreakpointAddEventArgs)
         Public Sub OnAfterCashbookAdd(ByVal transaction As Cashbook.Transaction.Cashbook, ByVal e As BreakpointAddEventArgs)
