@@ -366,7 +366,7 @@ Namespace Inventory.Transaction
         e.Description = "Location must be active"
         Return False
 
-      ElseIf target.LocationDetails.Id = 0 Then
+      ElseIf target.LocationDetails.Id = ELSEWHERE_LOCATION Then
         'Location = Elsewhere.
         e.Description = "Elsewhere is not valid for this transaction type"
         Return False

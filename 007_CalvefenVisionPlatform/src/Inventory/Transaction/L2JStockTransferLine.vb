@@ -482,7 +482,7 @@ Namespace Inventory.Transaction
       ElseIf Not target.LocationDetails.Active Then
         e.Description = "Location must be active"
         Return False
-      ElseIf target.LocationDetails.Id = 0 Then
+      ElseIf target.LocationDetails.Id = ELSEWHERE_LOCATION Then
         e.Description = "Elsewhere is not valid for this transaction type"
         Return False
       ElseIf Not target.ProductDetails.ProductLocations.Any(Function(obj) obj.Id.Equals(target.LocationDetails.Id) AndAlso obj.AllowJobs) Then

@@ -48,7 +48,7 @@ Namespace Inventory.Transaction
 
                 Dim Transfer = DirectCast(DirectCast(Parent, IStockTransferLineList).RootParent, StockTransfer)
 
-                If (Not Me.Source = 0) Then
+                If (Not Me.Source = ELSEWHERE_LOCATION) Then
                     results.Add(ICPosting.NewObject(Me.Product,
                                                     Me.Source,
                                                     0,
@@ -68,7 +68,7 @@ Namespace Inventory.Transaction
                                                     0))
                 End If
 
-                If (Not Me.Destination = 0) Then
+                If (Not Me.Destination = ELSEWHERE_LOCATION) Then
                     results.Add(ICPosting.NewObject(Me.Product,
                                                     Me.Destination,
                                                     Cost,
@@ -100,11 +100,11 @@ Namespace Inventory.Transaction
         Protected Overrides ReadOnly Property StockIn As Boolean
             Get
                 If ProductDetails.AllowTrackingOnStockIn Then
-                    Return (Destination <> 0)
+                    Return (Destination <> ELSEWHERE_LOCATION)
                 Else
                     If ProductDetails.AllowTrackingOnStockOut AndAlso _
-                        Source = 0 Then
-                        Return (Destination <> 0)
+                        Source = ELSEWHERE_LOCATION Then
+                        Return (Destination <> ELSEWHERE_LOCATION)
                     Else
                         Return False
                     End If
@@ -210,12 +210,12 @@ Namespace Inventory.Transaction
                 toControlCog = DestinationLocationDetails.InventoryControl.Id
             End If
 
-            If (Not Me.Source = 0) Then
+            If (Not Me.Source = ELSEWHERE_LOCATION) Then
                 AutoPostings.Add(GLPosting.NewObject(fromControlInv, OriginalCost, 0, "AUTOPOSTING", DirectCast(RootParent, StockTransfer).TransactionNumber, "", RootParent.TransactionDate, Me.TransactionType, 0))
                 AutoPostings.Add(GLPosting.NewObject(fromControlCog, 0, OriginalCost, "AUTOPOSTING", DirectCast(RootParent, StockTransfer).TransactionNumber, "", RootParent.TransactionDate, Me.TransactionType, 0))
             End If
 
-            If (Not Me.Destination = 0) Then
+            If (Not Me.Destination = ELSEWHERE_LOCATION) Then
                 AutoPostings.Add(GLPosting.NewObject(toControlInv, 0, DestinationStockValue, "AUTOPOSTING", DirectCast(RootParent, StockTransfer).TransactionNumber, "", RootParent.TransactionDate, Me.TransactionType, 0))
                 AutoPostings.Add(GLPosting.NewObject(toControlCog, DestinationStockValue, 0, "AUTOPOSTING", DirectCast(RootParent, StockTransfer).TransactionNumber, "", RootParent.TransactionDate, Me.TransactionType, 0))
             End If
@@ -246,7 +246,7 @@ Namespace Inventory.Transaction
         Protected Overrides Sub UpdateCost(Optional propertyName As String = "")
             Dim costDecimalPoints = UserDefaultManager.GetManager.CM.Currency.Decimals
 
-            If Source = 0 Then
+            If Source = ELSEWHERE_LOCATION Then
                 LoadProperty(_DestinationUnitCostProperty,
                              ProductDetails.GetUnitCost(Destination, BaseQuantity, 0, , TrackingCommon.GetSerialNumberIds(Me)))
 
@@ -274,7 +274,7 @@ Namespace Inventory.Transaction
         ''' </summary>
         Public Overrides Function CanWriteProperty(propertyName As String) As Boolean
             If propertyName.Equals(_CostProperty.Name) Then
-                Return (Destination <> 0) AndAlso
+                Return (Destination <> ELSEWHERE_LOCATION) AndAlso
                         ProductDetails.IsValid AndAlso
                        ProductDetails.CostingMethod <> InventoryCostingMethod.Standard
             ElseIf propertyName.Equals(_TrackingProperty.Name) Then
@@ -334,20 +334,20 @@ Namespace Inventory.Transaction
             Dim IsValid As Boolean = False
             ' Zero (elsewhere) is always accepted as a location.
             If (e.PropertyName.StartsWith("Source")) Then
-                IsValid = target.LocationDetails.IsValid OrElse valueLocation = 0
+                IsValid = target.LocationDetails.IsValid OrElse valueLocation = ELSEWHERE_LOCATION
             End If
 
             If (e.PropertyName.StartsWith("Destination")) Then
-                IsValid = target.DestinationLocationDetails.IsValid OrElse valueLocation = 0
+                IsValid = target.DestinationLocationDetails.IsValid OrElse valueLocation = ELSEWHERE_LOCATION
             End If
 
             If IsValid = False Then
                 e.Description = "A valid location must be selected"
                 Return False
-            ElseIf valueLocation <> 0 AndAlso Not target.ProductDetails.ProductLocations.Any(Function(obj) obj.Id.Equals(valueLocation)) Then
+            ElseIf valueLocation <> ELSEWHERE_LOCATION AndAlso Not target.ProductDetails.ProductLocations.Any(Function(obj) obj.Id.Equals(valueLocation)) Then
                 e.Description = "A valid location used by the product must be selected"
                 Return False
-            ElseIf valueLocation <> 0 AndAlso Not target.ProductDetails.ProductLocations.Any(Function(obj) obj.Id.Equals(valueLocation)) Then
+            ElseIf valueLocation <> ELSEWHERE_LOCATION AndAlso Not target.ProductDetails.ProductLocations.Any(Function(obj) obj.Id.Equals(valueLocation)) Then
                 e.Description = "A valid location that can be stocked from by the product must be selected"
                 Return False
             End If
@@ -363,7 +363,7 @@ Namespace Inventory.Transaction
         ''' </summary>
         Private Shared Function ValidateStockOnHand(ByVal target As L2LStockTransferLine, ByVal e As Csla.Validation.RuleArgs) As Boolean
             If target.RootParent Is Nothing Then Return True
-            If target.Source = 0 Then Return True
+            If target.Source = ELSEWHERE_LOCATION Then Return True
 
             Dim stockOnHand = target.ProductDetails.GetStockOnHand(target.Source)
 
@@ -414,7 +414,7 @@ Namespace Inventory.Transaction
             If target.Product <> 0 Then
                 ' This is checked before the equality test, because two zero locations are also
                 ' equal and would otherwise get the same-location message.
-                If target.Source = 0 AndAlso target.Destination = 0 Then
+                If target.Source = ELSEWHERE_LOCATION AndAlso target.Destination = ELSEWHERE_LOCATION Then
                     e.Description = "Cannot transfer elsewhere to elsewhere"
                     Return False
                 End If
@@ -568,8 +568,8 @@ Namespace Inventory.Transaction
                     cmd.Parameters.AddWithValue("@UnitOfMeasureFactor", UnitOfMeasureFactor)
 
                     ' A zero location is left out rather than sent as a location id.
-                    If Not Me.Source = 0 Then cmd.Parameters.AddWithValue("@FromLocation", Me.Source)
-                    If Not Me.Destination = 0 Then cmd.Parameters.AddWithValue("@ToLocation", Me.Destination)
+                    If Not Me.Source = ELSEWHERE_LOCATION Then cmd.Parameters.AddWithValue("@FromLocation", Me.Source)
+                    If Not Me.Destination = ELSEWHERE_LOCATION Then cmd.Parameters.AddWithValue("@ToLocation", Me.Destination)
 
                     cmd.Parameters.AddWithValue("@Quantity", Me.Quantity)
                     cmd.Parameters.AddWithValue("@Cost", Me.Cost)

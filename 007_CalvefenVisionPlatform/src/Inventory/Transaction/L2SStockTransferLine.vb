@@ -359,7 +359,7 @@ Namespace Inventory.Transaction
                 Return False
             End If
 
-            If target.LocationDetails.Id = 0 Then
+            If target.LocationDetails.Id = ELSEWHERE_LOCATION Then
                 e.Description = "Elsewhere is not valid for this transaction type"
                 Return False
             End If

@@ -344,7 +344,7 @@ Namespace Inventory.Transaction
       End If
 
       ' Location Id 0 stands for Elsewhere and is rejected here.
-      If target.LocationDetails.Id = 0 Then
+      If target.LocationDetails.Id = ELSEWHERE_LOCATION Then
         e.Description = "Elsewhere is not valid for this transaction type"
         Return False
       End If
