@@ -407,10 +407,10 @@ Namespace ContactManagement
             Msg.Append(Activity)
             Msg.Append(" as it is referenced in the following places.")
             Msg.AppendLine()
-            For Each Referee As ReferenceRecord In Results
-                Msg.Append(String.Format("{0}{1}", "     ", Referee.PropertyType))
+            For Each Record As ReferenceRecord In Results
+                Msg.Append(String.Format("{0}{1}", "     ", Record.PropertyType))
                 Msg.Append(" in ")
-                Msg.Append(Referee.ObjectType)
+                Msg.Append(Record.ObjectType)
                 Msg.AppendLine()
             Next
             Return Msg.ToString()

@@ -44,8 +44,8 @@ Public NotInheritable Class ServiceItemMeterList
 
             'clear out existing
             If source.Any Then
-                For Each smdi In Me
-                    smdi.Active = False
+                For Each itemMeter In Me
+                    itemMeter.Active = False
                 Next
             End If
 

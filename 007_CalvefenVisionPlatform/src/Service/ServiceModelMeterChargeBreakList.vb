@@ -96,9 +96,9 @@ Namespace Service
 #Region " Methods "
 
         Protected Overrides Function AddNewCore() As Object
-            Dim content = ServiceModelMeterChargeBreak.NewObject()
-            Me.Add(content)
-            Return content
+            Dim chargeBreak = ServiceModelMeterChargeBreak.NewObject()
+            Me.Add(chargeBreak)
+            Return chargeBreak
         End Function
 
         Protected Overrides Sub InsertItem(index As Integer, item As ServiceModelMeterChargeBreak)

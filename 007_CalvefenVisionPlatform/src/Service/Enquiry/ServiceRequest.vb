@@ -520,8 +520,8 @@ Namespace Service.Enquiry
             ' Disposal order is reader, then command, then connection. All reading must finish
             ' inside these blocks, because nothing outside them can use the reader once it is
             ' disposed.
-            Using CommandExecutor = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using Command = CommandExecutor.Connection.CreateCommand
+            Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
+                Using Command = ctx.Connection.CreateCommand
                     Command.CommandType = CommandType.StoredProcedure
 
                     ' Assign the stored procedure to use.

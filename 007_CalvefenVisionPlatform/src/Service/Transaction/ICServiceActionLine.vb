@@ -437,8 +437,8 @@ Namespace Service.Transaction
             Else
                 ' Looks up the property that fired this rule so it can check whether that field
                 ' was actually edited.
-                Dim nominalQty As IPropertyInfo = target.FieldManager.GetRegisteredProperties.First(Function(prop) prop.Name = e.PropertyName)
-                If target.FieldManager.IsFieldDirty(nominalQty) OrElse target.RuleState <> ValidationRuleState.Normal Then
+                Dim ruleProperty As IPropertyInfo = target.FieldManager.GetRegisteredProperties.First(Function(prop) prop.Name = e.PropertyName)
+                If target.FieldManager.IsFieldDirty(ruleProperty) OrElse target.RuleState <> ValidationRuleState.Normal Then
                     ' Outside the Normal state, existing materials are kept unless the build count
                     ' has been reset to zero.
                     If target.RuleState = ValidationRuleState.Normal OrElse target.BaseQuantityManufacture = 0 Then

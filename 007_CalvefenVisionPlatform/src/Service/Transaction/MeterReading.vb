@@ -174,14 +174,14 @@ Public NotInheritable Class MeterReading
     Public Overrides Sub ClearNewLines()
         ' Remembers the current event setting so the Finally block restores it rather than forcing
         ' it back on.
-        Dim listChanged = Lines.RaiseListChangedEvents
+        Dim oldRaiseListChangedEvents = Lines.RaiseListChangedEvents
         Try
             Lines.RaiseListChangedEvents = False
             ' ToList takes a snapshot first, because removing lines while enumerating Lines itself
             ' would break the enumeration.
             Lines.Where(Function(obj) obj.ServiceItem = 0).ToList.ForEach(Sub(obj) Lines.Remove(obj))
         Finally
-            Lines.RaiseListChangedEvents = listChanged
+            Lines.RaiseListChangedEvents = oldRaiseListChangedEvents
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public NotInheritable Class MeterReading
             ' rows that failed. Example: rows A ok, B bad, C ok. A is removed at 0, B gets its
             ' error at 0, C is removed at 1. Only B remains.
             Dim rowIndex As Integer = 0
-            Dim listChanged = Lines.RaiseListChangedEvents
+            Dim oldRaiseListChangedEvents = Lines.RaiseListChangedEvents
             Try
                 ' Events stay off during the bulk add so each new line does not raise its own
                 ' change notification.
@@ -439,7 +439,7 @@ Public NotInheritable Class MeterReading
 
             Finally
                 ' Runs even if the import throws, so Lines never stays with events switched off.
-                Lines.RaiseListChangedEvents = listChanged
+                Lines.RaiseListChangedEvents = oldRaiseListChangedEvents
                 ' Raises a single Lines change for the whole import.
                 PropertyHasChanged(_LinesProperty.Name)
             End Try

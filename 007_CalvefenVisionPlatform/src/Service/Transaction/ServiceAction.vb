@@ -512,19 +512,19 @@ Namespace Service.Transaction
             ' Each line copies only the properties its line type allows to be written. Quantity,
             ' description, account and notes are always copied. ValidateNewLine runs last, once
             ' every field is set.
-            For Each doc As ServiceQuoteLine In source.Lines
-                Dim line As IServiceActionLine = Me.Lines.AddNew(doc.LineType)
+            For Each sourceLine As ServiceQuoteLine In source.Lines
+                Dim line As IServiceActionLine = Me.Lines.AddNew(sourceLine.LineType)
                 With line
-                    .LineType = doc.LineType
-                    .Account = doc.Account
+                    .LineType = sourceLine.LineType
+                    .Account = sourceLine.Account
                     .SourceId = source.Id
-                    .SourceLineId = doc.Id
+                    .SourceLineId = sourceLine.Id
                     ' This must produce the same text that HasServiceQuote compares with
                     ' SourceDocumentType. For ServiceQuote that text is "ServiceQuote".
                     .SourceDocumentType = source.TransactionType.ToString("g")
 
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("Project") Then
-                        .Project = doc.Project
+                        .Project = sourceLine.Project
                     End If
 
                     'Only by header will be implemented
@@ -532,51 +532,51 @@ Namespace Service.Transaction
                         .TransactionNumber = source.TransactionNumber
                     End If
 
-                    .Description = doc.Description
+                    .Description = sourceLine.Description
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("LabourType") Then
-                        .LabourType = doc.LabourType
+                        .LabourType = sourceLine.LabourType
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("LabourRate") Then
-                        .LabourRate = doc.LabourRate
+                        .LabourRate = sourceLine.LabourRate
                     End If
                     'Reverse copy locations here
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("Location") Then
-                        .Location = doc.Location
+                        .Location = sourceLine.Location
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("UnitOfMeasure") Then
-                        .UnitOfMeasure = doc.UnitOfMeasure
+                        .UnitOfMeasure = sourceLine.UnitOfMeasure
                     End If
-                    .Quantity = doc.Quantity
+                    .Quantity = sourceLine.Quantity
                     'Populate Costs if Possible
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("UnitCost") Then
-                        .UnitCost = doc.UnitCost
+                        .UnitCost = sourceLine.UnitCost
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("Cost") Then
-                        .Cost = doc.Cost
+                        .Cost = sourceLine.Cost
                     End If
                     'Populate charges if possible
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("UnitCharge") Then
-                        .UnitCharge = doc.UnitCharge
+                        .UnitCharge = sourceLine.UnitCharge
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("Charge") Then
-                        .Charge = doc.Charge
+                        .Charge = sourceLine.Charge
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("TaxCode") Then
-                        .TaxCode = doc.TaxCode
+                        .TaxCode = sourceLine.TaxCode
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("ExchangeRateIsFixed") Then
-                        .ExchangeRateIsFixed = doc.ExchangeRateIsFixed
+                        .ExchangeRateIsFixed = sourceLine.ExchangeRateIsFixed
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("ExchangeRate") Then
-                        .ExchangeRate = doc.ExchangeRate
+                        .ExchangeRate = sourceLine.ExchangeRate
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("SystemExchangeRate") Then
-                        .SystemExchangeRate = doc.SystemExchangeRate
+                        .SystemExchangeRate = sourceLine.SystemExchangeRate
                     End If
                     If DirectCast(line, Csla.Core.BusinessBase).CanWriteProperty("Assembly") Then
-                        .Assembly = doc.Assembly
+                        .Assembly = sourceLine.Assembly
                     End If
-                    DirectCast(line, ITransactionLine).Notes = doc.Notes
+                    DirectCast(line, ITransactionLine).Notes = sourceLine.Notes
                     .ValidateNewLine()
                 End With
             Next
