@@ -583,7 +583,7 @@ Namespace Service.Transaction
         End Sub
 
         Public Function HasServiceQuote() As Boolean
-            ' True when the request has a posted quote with status value 1 that no action line
+            ' True when the request has a posted quote with status Accepted that no action line
             ' names as its source. A quote is "used" once any line stores its id with
             ' SourceDocumentType equal to the ServiceQuote enum name.
             Dim Statement As String = String.Format("SELECT NULL   
@@ -597,7 +597,7 @@ Namespace Service.Transaction
             Dim Params As New Dictionary(Of String, Object)
             Params.Add("@ServiceRequestId", Me.ServiceRequest)
             Params.Add("@IsPosted", 1)
-            Params.Add("@SVQuoteStatus", 1)
+            Params.Add("@SVQuoteStatus", CInt(ServiceQuoteStatus.Accepted))
             Return ScalarCommand.RecordExists(Statement, Params)
         End Function
 
