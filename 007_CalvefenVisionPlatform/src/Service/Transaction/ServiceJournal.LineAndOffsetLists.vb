@@ -478,7 +478,7 @@ Namespace Service.Transaction
         End Sub
 
 
-        Public Sub Child_Update(ByVal cb As ServiceJournal, ByVal line As ServiceJournalLine)
+        Public Sub Child_Update(ByVal journal As ServiceJournal, ByVal line As ServiceJournalLine)
 
             ' Every offset is passed to UpdateChild with the journal line as its parent.
             ' ServiceOffsetLine needs that parent to supply @ServiceJournalLineId.
