@@ -192,9 +192,9 @@ Public Class ApprovalGroupLimit
 
             ' Lines are matched by Id, not by reference. New lines therefore need distinct ids
             ' from GetNextId. Without a parent list the result is Nothing and the rule passes.
-            Dim anyLargerLimits = TryCast(target.Parent, ApprovalGroupLimitList)?.Any(Function(p) p.User.Equals(target.User) AndAlso Not p.Id.Equals(target.Id))
+            Dim duplicateUser = TryCast(target.Parent, ApprovalGroupLimitList)?.Any(Function(p) p.User.Equals(target.User) AndAlso Not p.Id.Equals(target.Id))
 
-            If anyLargerLimits AndAlso anyLargerLimits.HasValue AndAlso anyLargerLimits Then
+            If duplicateUser AndAlso duplicateUser.HasValue AndAlso duplicateUser Then
 
                 e.Description = "Duplicate users are not allowed"
                 Return False

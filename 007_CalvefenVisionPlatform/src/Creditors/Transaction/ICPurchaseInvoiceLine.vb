@@ -88,7 +88,7 @@ Namespace Creditors.Transaction
 
         Protected Overrides ReadOnly Property InventoryPosting As System.Collections.Generic.IEnumerable(Of IPostICTransactionLine)
             Get
-                Dim tps As List(Of IPostICTransactionLine) = MyBase.InventoryPosting.ToList()
+                Dim postings As List(Of IPostICTransactionLine) = MyBase.InventoryPosting.ToList()
 
                 ' This line must sit in a PurchaseInvoiceLineList that has a root parent, or
                 ' building the posting fails here.
@@ -97,11 +97,11 @@ Namespace Creditors.Transaction
                 ' A positive adjustment goes in the first amount slot and a negative one in the
                 ' second, as its absolute value. At most one of the two is ever non-zero, and a
                 ' zero adjustment leaves both at zero.
-                tps.Add(ICPosting.NewObject(Account, Location, 0, 0, If(BaseInventoryOnHandAdjustment > 0,
+                postings.Add(ICPosting.NewObject(Account, Location, 0, 0, If(BaseInventoryOnHandAdjustment > 0,
                                                                       BaseInventoryOnHandAdjustment, 0D), If(BaseInventoryOnHandAdjustment < 0,
                                                                       Math.Abs(BaseInventoryOnHandAdjustment), 0D), 0, 0, Description, parent.TransactionNumber, parent.Reference, parent.TransactionDate, parent.TransactionType, Id, 0))
 
-                Return tps
+                Return postings
             End Get
         End Property
 

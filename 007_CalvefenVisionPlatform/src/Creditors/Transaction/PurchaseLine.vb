@@ -2684,9 +2684,9 @@ RegisterProperty(Of String)(Function(c) c.SourceDocumentType, "SourceDocumentTyp
       End If
 
       If Not request.Active() Then
-        Dim accRq = target.RootParent
+        Dim root = target.RootParent
         ' An inactive request is only a warning on an existing line of a processed transaction.
-        e.Severity = If(accRq.IsProcessed AndAlso Not target.IsNew, Csla.Validation.RuleSeverity.Warning, Csla.Validation.RuleSeverity.Error)
+        e.Severity = If(root.IsProcessed AndAlso Not target.IsNew, Csla.Validation.RuleSeverity.Warning, Csla.Validation.RuleSeverity.Error)
         e.Description = "This service request is inactive"
         Return False
       End If

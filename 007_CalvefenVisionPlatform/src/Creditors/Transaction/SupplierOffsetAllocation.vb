@@ -282,24 +282,24 @@ Namespace Creditors.Transaction
         ''' </summary>
         Friend Sub AddUnallocation(ByVal transaction As SupplierOffsetAllocationLine)
             If Allocations.Any(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId) Then
-                Dim CAT = Allocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
-                If transaction.ActualAdjustment + CAT.OffsetAmountAdjustment = 0 Then
-                    Allocations.Remove(CAT)
-                ElseIf Math.Abs(transaction.ActualAdjustment) > Math.Abs(CAT.ActualAdjustment) Then
-                    Allocations.Remove(CAT)
+                Dim updatedTransaction = Allocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
+                If transaction.ActualAdjustment + updatedTransaction.OffsetAmountAdjustment = 0 Then
+                    Allocations.Remove(updatedTransaction)
+                ElseIf Math.Abs(transaction.ActualAdjustment) > Math.Abs(updatedTransaction.ActualAdjustment) Then
+                    Allocations.Remove(updatedTransaction)
                     ' The entry is moved before UpdateOffsetAmount, so the new amount is applied
                     ' to the object now held in UnAllocations.
-                    UnAllocations.Add(CAT)
-                    CAT.UpdateOffsetAmount(transaction.ActualAdjustment)
+                    UnAllocations.Add(updatedTransaction)
+                    updatedTransaction.UpdateOffsetAmount(transaction.ActualAdjustment)
                 Else
-                    CAT.UpdateOffsetAmount(transaction.ActualAdjustment)
+                    updatedTransaction.UpdateOffsetAmount(transaction.ActualAdjustment)
                 End If
             ElseIf UnAllocations.Any(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId) Then
-                Dim CAT = UnAllocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
-                If transaction.ActualAdjustment + CAT.OffsetAmountAdjustment = 0 Then
-                    UnAllocations.Remove(CAT)
+                Dim updatedTransaction = UnAllocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
+                If transaction.ActualAdjustment + updatedTransaction.OffsetAmountAdjustment = 0 Then
+                    UnAllocations.Remove(updatedTransaction)
                 Else
-                    CAT.UpdateOffsetAmount(transaction.ActualAdjustment)
+                    updatedTransaction.UpdateOffsetAmount(transaction.ActualAdjustment)
                 End If
             Else
                 ' The first request for a pair is stored as passed in.
@@ -313,22 +313,22 @@ Namespace Creditors.Transaction
         ''' </summary>
         Friend Sub AddAllocation(ByVal transaction As SupplierOffsetAllocationLine)
             If UnAllocations.Any(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId) Then
-                Dim CAT = UnAllocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
-                If transaction.ActualAdjustment + CAT.OffsetAmountAdjustment = 0 Then
-                    UnAllocations.Remove(CAT)
-                ElseIf Math.Abs(transaction.ActualAdjustment) > Math.Abs(CAT.ActualAdjustment) Then
-                    UnAllocations.Remove(CAT)
-                    Allocations.Add(CAT)
-                    CAT.UpdateOffsetAmount(transaction.ActualAdjustment)
+                Dim updatedTransaction = UnAllocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
+                If transaction.ActualAdjustment + updatedTransaction.OffsetAmountAdjustment = 0 Then
+                    UnAllocations.Remove(updatedTransaction)
+                ElseIf Math.Abs(transaction.ActualAdjustment) > Math.Abs(updatedTransaction.ActualAdjustment) Then
+                    UnAllocations.Remove(updatedTransaction)
+                    Allocations.Add(updatedTransaction)
+                    updatedTransaction.UpdateOffsetAmount(transaction.ActualAdjustment)
                 Else
-                    CAT.UpdateOffsetAmount(transaction.ActualAdjustment)
+                    updatedTransaction.UpdateOffsetAmount(transaction.ActualAdjustment)
                 End If
             ElseIf Allocations.Any(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId) Then
-                Dim CAT = Allocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
-                If transaction.ActualAdjustment + CAT.OffsetAmountAdjustment = 0 Then
-                    Allocations.Remove(CAT)
+                Dim updatedTransaction = Allocations.First(Function(obj) obj.Id = transaction.Id AndAlso obj.ParentTransactionId = transaction.ParentTransactionId)
+                If transaction.ActualAdjustment + updatedTransaction.OffsetAmountAdjustment = 0 Then
+                    Allocations.Remove(updatedTransaction)
                 Else
-                    CAT.UpdateOffsetAmount(transaction.ActualAdjustment)
+                    updatedTransaction.UpdateOffsetAmount(transaction.ActualAdjustment)
                 End If
             Else
                 Allocations.Add(transaction)
