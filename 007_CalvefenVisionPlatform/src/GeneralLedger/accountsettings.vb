@@ -568,7 +568,7 @@ Namespace GeneralLedger
 
             ' The level is parsed from the property name, so "Segment3InUse" gives 3. Renaming the
             ' properties breaks this parse and the other name-based lookups in these rules.
-            Dim menuLevel As Integer = Convert.ToInt32(e.PropertyName.Replace("Segment", "").Replace("InUse", ""))
+            Dim level As Integer = Convert.ToInt32(e.PropertyName.Replace("Segment", "").Replace("InUse", ""))
             Dim sortOrderProperty = e.PropertyName.Replace("InUse", "SortOrder")
 
             ' A freshly fetched object is not dirty, so the rule does nothing while rules are
@@ -585,12 +585,12 @@ Namespace GeneralLedger
                         ' segment 4 going out of use takes sort order 4. Segments still in use are
                         ' held to 3 or less by ValidateSortOrder, so this cannot create a
                         ' duplicate.
-                        Utilities.CallByName(target, sortOrderProperty, CallType.Let, menuLevel)
+                        Utilities.CallByName(target, sortOrderProperty, CallType.Let, level)
                         target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
-                        If menuLevel <> 2 Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
-                        If menuLevel <> 3 Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
-                        If menuLevel <> 4 Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
-                        If menuLevel <> 5 Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
+                        If level <> 2 Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
+                        If level <> 3 Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
+                        If level <> 4 Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
+                        If level <> 5 Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
                     End If
                 End Using
 
@@ -645,18 +645,18 @@ Namespace GeneralLedger
         ''' </summary>
         Private Shared Function PreventDuplicateSortOrder(target As AccountSettings, e As Csla.Validation.RuleArgs) As Boolean
 
-            Dim sortOrder As Integer = Convert.ToInt32(e.PropertyName.Replace("Segment", "").Replace("SortOrder", ""))
+            Dim level As Integer = Convert.ToInt32(e.PropertyName.Replace("Segment", "").Replace("SortOrder", ""))
 
             ' This flag is held per instance. It makes only the outermost call recheck the other
             ' four sort orders. Those rechecks run this same rule again, and without the flag each
             ' one would fan out again, recursing indefinitely.
 
             For i = 1 To 5
-                If i <> sortOrder Then
+                If i <> level Then
                     ' The other segment's property name is built by swapping the digit. For
                     ' example, checking "Segment3SortOrder" against i = 1 reads
                     ' "Segment1SortOrder". Segments not in use are compared too.
-                    If Convert.ToInt32(Utilities.CallByName(target, e.PropertyName, CallType.Get)) = Convert.ToInt32(Utilities.CallByName(target, e.PropertyName.Replace(sortOrder.ToString(), i.ToString()), CallType.Get)) Then
+                    If Convert.ToInt32(Utilities.CallByName(target, e.PropertyName, CallType.Get)) = Convert.ToInt32(Utilities.CallByName(target, e.PropertyName.Replace(level.ToString(), i.ToString()), CallType.Get)) Then
                         e.Description = "Duplicate value not allowed"
                         Return False
                     End If
@@ -668,11 +668,11 @@ Namespace GeneralLedger
             If Not target._ancillaryCheck Then
                 target._ancillaryCheck = True
                 Try
-                    If sortOrder <> 1 Then target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
-                    If sortOrder <> 2 Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
-                    If sortOrder <> 3 Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
-                    If sortOrder <> 4 Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
-                    If sortOrder <> 5 Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
+                    If level <> 1 Then target.ValidationRules.CheckRules(_Segment1SortOrderProperty)
+                    If level <> 2 Then target.ValidationRules.CheckRules(_Segment2SortOrderProperty)
+                    If level <> 3 Then target.ValidationRules.CheckRules(_Segment3SortOrderProperty)
+                    If level <> 4 Then target.ValidationRules.CheckRules(_Segment4SortOrderProperty)
+                    If level <> 5 Then target.ValidationRules.CheckRules(_Segment5SortOrderProperty)
                 Finally
                     target._ancillaryCheck = False
                 End Try

@@ -27,26 +27,26 @@ Public Class AccountFilterDetailList
         RaiseListChangedEvents = False
 
         ' Loaded once and read for all five levels.
-        Dim StateSegment As SegmentOptionInfoList = SegmentOptionInfoList.GetList()
+        Dim segmentOptions As SegmentOptionInfoList = SegmentOptionInfoList.GetList()
 
-        If StateSegment.GetItem(Segment.SegmentPriorityLevel.Level1).Active Then
+        If segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level1).Active Then
             ' The segment's description is the caption. The control is named by its full type name
             ' as text, so renaming that class is not caught at compile time.
-            Me.Add(FilterDetail.GetObject(StateSegment.GetItem(Segment.SegmentPriorityLevel.Level1).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment1Filter"))
+            Me.Add(FilterDetail.GetObject(segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level1).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment1Filter"))
         End If
 
 
-        If StateSegment.GetItem(Segment.SegmentPriorityLevel.Level2).Active Then
-            Me.Add(FilterDetail.GetObject(StateSegment.GetItem(Segment.SegmentPriorityLevel.Level2).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment2Filter"))
+        If segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level2).Active Then
+            Me.Add(FilterDetail.GetObject(segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level2).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment2Filter"))
         End If
-        If StateSegment.GetItem(Segment.SegmentPriorityLevel.Level3).Active Then
-            Me.Add(FilterDetail.GetObject(StateSegment.GetItem(Segment.SegmentPriorityLevel.Level3).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment3Filter"))
+        If segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level3).Active Then
+            Me.Add(FilterDetail.GetObject(segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level3).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment3Filter"))
         End If
-        If StateSegment.GetItem(Segment.SegmentPriorityLevel.Level4).Active Then
-            Me.Add(FilterDetail.GetObject(StateSegment.GetItem(Segment.SegmentPriorityLevel.Level4).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment4Filter"))
+        If segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level4).Active Then
+            Me.Add(FilterDetail.GetObject(segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level4).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment4Filter"))
         End If
-        If StateSegment.GetItem(Segment.SegmentPriorityLevel.Level5).Active Then
-            Me.Add(FilterDetail.GetObject(StateSegment.GetItem(Segment.SegmentPriorityLevel.Level5).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment5Filter"))
+        If segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level5).Active Then
+            Me.Add(FilterDetail.GetObject(segmentOptions.GetItem(Segment.SegmentPriorityLevel.Level5).Description, "Calvefen.Vision.WinUI.Reporting.Controls.AccountSegmentCheckedComboBoxEdit", "Segment5Filter"))
         End If
         Me.Add(FilterDetail.GetObject("Sort Codes", "Calvefen.Vision.WinUI.Reporting.Controls.AccountSortCodeCheckedComboBoxEdit", "SortCodeFilter"))
         Me.Add(FilterDetail.GetObject("Tax Codes", "Calvefen.Vision.WinUI.Reporting.Controls.TaxCodeCheckedComboBoxEdit", "TaxCodeFilter"))
