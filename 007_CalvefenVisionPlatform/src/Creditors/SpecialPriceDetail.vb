@@ -291,10 +291,10 @@ Namespace Creditors
                 End If
             End If
 
-            ' Supplier lookup happens only when SupplierType is 0. Other supplier types pass
+            ' Supplier lookup happens only when SupplierType is Account. Other supplier types pass
             ' without a lookup. A SupplierId of -1 clears the cached code without an active check,
             ' while every other id, including 0, is looked up.
-            If e.PropertyName.Equals("SupplierId") AndAlso target.SupplierType = 0 Then
+            If e.PropertyName.Equals("SupplierId") AndAlso target.SupplierType = SpecialPriceAccountType.Account Then
                 If target.SupplierId <> -1 Then
                     Dim supplier = SupplierDetailInfo.GetObject(target.SupplierId)
                     If Not supplier.Active Then
@@ -307,7 +307,7 @@ Namespace Creditors
                 Else
                     target.LoadProperty(_SupplierCodeProperty, String.Empty)
                 End If
-            ElseIf e.PropertyName.Equals("ProductId") AndAlso target.ProductType = 0 Then
+            ElseIf e.PropertyName.Equals("ProductId") AndAlso target.ProductType = SpecialPriceProductType.Product Then
                 If target.ProductId <> -1 Then
                     If Not Validation.CommonRules.ValidProduct(target, e) Then
                         Return False
@@ -542,7 +542,7 @@ Namespace Creditors
                         ' ProductType, and the others are sent as 0. For example, a Structure line
                         ' with ProductId 42 sends @StructureId 42 and @ProductId 0. The group ids
                         ' are always 0.
-                        cmd.Parameters.AddWithValue("@ProductId", If(ProductType = 0, ProductId, 0))
+                        cmd.Parameters.AddWithValue("@ProductId", If(ProductType = SpecialPriceProductType.Product, ProductId, 0))
                         cmd.Parameters.AddWithValue("@ProductGroupId", 0)
                         cmd.Parameters.AddWithValue("@ProductStructureId", If(ProductType = SpecialPriceProductType.ProductStructure, ProductId, 0))
                         cmd.Parameters.AddWithValue("@StructureId", If(ProductType = SpecialPriceProductType.Structure, ProductId, 0))

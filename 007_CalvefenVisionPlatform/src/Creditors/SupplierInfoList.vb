@@ -311,7 +311,7 @@ Namespace Creditors
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandText = "[cr].[getSupplierInfo]"
                     cmd.CommandTimeout = Database.DefaultExtendedCommandTimeOut
-                    cmd.Parameters.AddWithValue("@AddressTypeId", 1)
+                    cmd.Parameters.AddWithValue("@AddressTypeId", CInt(Enumerations.AddressType.Physical))
 
                     If criteria.Value IsNot Nothing Then cmd.Parameters.AddWithValue("@LastRetrievalDate", criteria.Value)
                     ' The first result set describes the custom fields and must be consumed before

@@ -386,14 +386,14 @@ Namespace Creditors.Transaction
 
             'Project
             If propertyName.Equals(_ProjectProperty.Name) Then
-                If DefaultInfo.GetCachedObject.ProjectLevel = 0 Then
+                If DefaultInfo.GetCachedObject.ProjectLevel = Enumerations.TransactionLevelMethod.None Then
                     Return False
                 End If
             End If
 
             'Analysis Code
             If propertyName.Equals(_AnalysisCodeProperty.Name) Then
-                If DefaultInfo.GetCachedObject.AnalysisCodeLevel = 0 Then
+                If DefaultInfo.GetCachedObject.AnalysisCodeLevel = Enumerations.TransactionLevelMethod.None Then
                     Return False
                 End If
             End If

@@ -261,16 +261,16 @@ Namespace GeneralLedger.Transaction
                     Dim LOSSACCOUNTID As Integer = .GetInteger("RealisedLossAccountId")
                     Dim TXNCURRENCYRATE As Decimal
                     Dim CURRENTRATE As Decimal
-                    ' Method 1 compares buy rates, 2 compares sell rates, and 3 compares the
+                    ' Buy compares buy rates, Sell compares sell rates, and Average compares the
                     ' average rate.
                     Select Case .GetInteger("CurrencyValuationMethodId")
-                        Case 1
+                        Case BankAccount.CurrencyValuationMethod.Buy
                             CURRENTRATE = Me.CurrencyDetails.BuyRate
                             TXNCURRENCYRATE = Me.BuyRate
-                        Case 2
+                        Case BankAccount.CurrencyValuationMethod.Sell
                             TXNCURRENCYRATE = Me.SellRate
                             CURRENTRATE = Me.CurrencyDetails.SellRate
-                        Case 3 'Average of Buy and Sell
+                        Case BankAccount.CurrencyValuationMethod.Average 'Average of Buy and Sell
                             ' For example, buy 1.5 and sell 1.6 give 1.55. The new average is
                             ' rounded to 8 places before it is compared with the stored
                             ' AverageRate.
