@@ -217,37 +217,37 @@ Namespace Creditors.Transaction
 
             Else
                 Dim originalStockValue As Decimal = 0D 'hold the stock cost of the invoice
-                Dim tempMitCost As Decimal = 0D
-                Dim tempSpecificCost As Decimal = 0D
+                Dim historicalCost As Decimal = 0D
+                Dim historicalQuantity As Decimal = 0D
 
-                ' This first lookup fills tempMitCost and tempSpecificCost for the credited
+                ' This first lookup fills historicalCost and historicalQuantity for the credited
                 ' quantity against journal entries.
-                ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, Me.SourceOrderLineId, Me.QuantityCredit, tempMitCost, tempSpecificCost, TransactionType.Journal)
+                ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, Me.SourceOrderLineId, Me.QuantityCredit, historicalCost, historicalQuantity, TransactionType.Journal)
 
-                ' The value returned in tempSpecificCost is kept as the historical quantity
+                ' The value returned in historicalQuantity is kept as the historical quantity
                 ' returned. It is compared with QuantityCredit below.
-                LoadProperty(PurchaseCreditLine._HistoricalQuantityReturnedProperty, tempSpecificCost)
+                LoadProperty(PurchaseCreditLine._HistoricalQuantityReturnedProperty, historicalQuantity)
 
-                ' tempMitCost counts toward the original value only when tempSpecificCost is
+                ' historicalCost counts toward the original value only when historicalQuantity is
                 ' non-zero.
-                originalStockValue = If(tempSpecificCost <> 0, tempMitCost, originalStockValue)
+                originalStockValue = If(historicalQuantity <> 0, historicalCost, originalStockValue)
 
-                ' The part of the credit not covered above, QuantityCredit minus tempSpecificCost,
+                ' The part of the credit not covered above, QuantityCredit minus historicalQuantity,
                 ' is valued from the purchase invoice.
-                If Me.QuantityCredit > tempSpecificCost Then
-                    Dim invoicedMit As Decimal = 0D
-                    Dim invoicedSpecificCost As Decimal = 0D
+                If Me.QuantityCredit > historicalQuantity Then
+                    Dim invoicedCost As Decimal = 0D
+                    Dim invoicedQuantity As Decimal = 0D
                     ' The check compares type names as strings. A source that is an invoice is
                     ' costed by invoice line, and any other source by the order line.
                     If SourceDocumentType = GetType(PurchaseInvoice).Name Then
-                        ProductDetails.GetTransactionCost(TransactionType.PurchaseCredit, Me.SourceOrderLineId, TransactionType.PurchaseInvoice, Me.SourceLineId, Me.QuantityCredit - tempSpecificCost, invoicedMit, invoicedSpecificCost)
+                        ProductDetails.GetTransactionCost(TransactionType.PurchaseCredit, Me.SourceOrderLineId, TransactionType.PurchaseInvoice, Me.SourceLineId, Me.QuantityCredit - historicalQuantity, invoicedCost, invoicedQuantity)
                     Else
-                        ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, Me.SourceOrderLineId, Me.QuantityCredit - tempSpecificCost, invoicedMit, invoicedSpecificCost, TransactionType.PurchaseInvoice)
+                        ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, Me.SourceOrderLineId, Me.QuantityCredit - historicalQuantity, invoicedCost, invoicedQuantity, TransactionType.PurchaseInvoice)
                     End If
-                    originalStockValue = originalStockValue + invoicedMit
+                    originalStockValue = originalStockValue + invoicedCost
                 End If
 
-                If Me.QuantityCredit <= tempSpecificCost Then
+                If Me.QuantityCredit <= historicalQuantity Then
                     'all returned items were bought at a specific cost
                     LoadProperty(Of Decimal)(_BaseStockValueProperty, Decimal.Round(originalStockValue, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
                 Else
