@@ -209,28 +209,28 @@ Namespace Creditors.Transaction
       End If
 
       Dim purchaseStockValue As Decimal = 0D                 'Value to return against source lines.
-      Dim purchaseUnitCost As Decimal
+      Dim historicalCost As Decimal
       Dim returnsAlreadyMade As Decimal
 
       ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, SourceOrderLineId, QuantityCredit, _
-                                             purchaseUnitCost, returnsAlreadyMade, TransactionType.Journal)
+                                             historicalCost, returnsAlreadyMade, TransactionType.Journal)
       ' Kept so the database update can store the quantity already returned against the source
       ' line.
       LoadProperty(_HistoricalQuantityReturnedProperty, returnsAlreadyMade)
       ' The cost from earlier returns counts only when some quantity was already returned.
-      If returnsAlreadyMade <> 0 Then purchaseStockValue = purchaseUnitCost
+      If returnsAlreadyMade <> 0 Then purchaseStockValue = historicalCost
 
       ' is there a need to revert the additional quantities invoiced against the line
       If Me.QuantityCredit > returnsAlreadyMade Then
-        Dim purchaseInvoiceUnitCost, purchaseInvoiceStockValue As Decimal
+        Dim invoicedCost, invoicedQuantity As Decimal
         ' Compared by class name, so SourceDocumentType must hold the exact type name to select
         ' the invoice route.
         If SourceDocumentType = GetType(Calvefen.Vision.Platform.Creditors.Transaction.PurchaseInvoice).Name Then
-          ProductDetails.GetTransactionCost(TransactionType.PurchaseCredit, SourceOrderLineId, TransactionType.PurchaseInvoice, SourceLineId, QuantityCredit - returnsAlreadyMade, purchaseInvoiceUnitCost, purchaseInvoiceStockValue)
+          ProductDetails.GetTransactionCost(TransactionType.PurchaseCredit, SourceOrderLineId, TransactionType.PurchaseInvoice, SourceLineId, QuantityCredit - returnsAlreadyMade, invoicedCost, invoicedQuantity)
         Else
-          ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, SourceOrderLineId, QuantityCredit - returnsAlreadyMade, purchaseInvoiceUnitCost, purchaseInvoiceStockValue, TransactionType.PurchaseInvoice)
+          ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseCredit, SourceOrderLineId, QuantityCredit - returnsAlreadyMade, invoicedCost, invoicedQuantity, TransactionType.PurchaseInvoice)
         End If
-        purchaseStockValue += purchaseInvoiceUnitCost
+        purchaseStockValue += invoicedCost
       End If
 
       ' is there still an outstanding credit against the line
