@@ -146,19 +146,19 @@ Namespace Common
 
         Private Sub ValidateDataTable(lines As DataTable)
 
-            Dim validate As DataColumnCollection = lines.Columns
+            Dim cols As DataColumnCollection = lines.Columns
 
             ' All missing columns are collected, so one exception reports every one of them. The
             ' trailing comma is cut off before the message is built.
             Dim missingCols As String = ""
 
-            If (Not validate.Contains(ImportFormat.LABOUR_RATE)) Then
+            If (Not cols.Contains(ImportFormat.LABOUR_RATE)) Then
                 missingCols = String.Format("{0}{1},", missingCols, ImportFormat.LABOUR_RATE)
             End If
-            If (Not validate.Contains(ImportFormat.CHARGE_TYPE)) Then
+            If (Not cols.Contains(ImportFormat.CHARGE_TYPE)) Then
                 missingCols = String.Format("{0}{1},", missingCols, ImportFormat.CHARGE_TYPE)
             End If
-            If (Not validate.Contains(ImportFormat.CHARGE_RATE)) Then
+            If (Not cols.Contains(ImportFormat.CHARGE_RATE)) Then
                 missingCols = String.Format("{0}{1},", missingCols, ImportFormat.CHARGE_RATE)
             End If
 

@@ -123,11 +123,11 @@ Namespace Common
         Public Shared Function GetObject(ByVal code As String) As SortCodeDetailInfo
             ' The code goes in as a parameter, not into the SQL text. When no row matches, the
             ' scalar is null and becomes 0, which is then fetched as an id.
-            Dim source As Integer = ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
+            Dim sortCodeId As Integer = ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
                                                     WHERE {2} = @Code", "SortCodeId", "[cm].[SortCode]", "Code"), "@Code", code).GetValueOrDefault(0)
             ' With no match for the code, this fetches id 0; if no row has that id, the result has
             ' IsValid False.
-            Return GetObject(source)
+            Return GetObject(sortCodeId)
         End Function
 
 #End Region

@@ -481,7 +481,7 @@ Namespace Common.Enquiry
         Protected Overloads Sub DataPortal_Fetch(criteria As SingleCriteria(Of T, Integer))
             ' set read only to false to ensure that the list 
             ' items can be populated
-            Dim IsValueExists As Date
+            Dim lastClearDate As Date
             IsReadOnly = False
 
             ' prevent Notify calls on each child item
@@ -528,29 +528,29 @@ Namespace Common.Enquiry
                             ' The second result set holds the clear-history rows. When that set is
                             ' absent, ClearChangeLogHistory stays Nothing; when no row qualifies,
                             ' it becomes an empty string.
-                            Dim sbSB As String = ""
+                            Dim clearHistory As String = ""
                             While dr.Read
-                                Dim ValueExists As String = dr.GetString("ObjectDescription")
+                                Dim objectDescription As String = dr.GetString("ObjectDescription")
                                 ' ObjectDescription is read as a date only when it is exactly 10
                                 ' characters long, with the year at positions 0 to 3, the month at
                                 ' 5 and 6 and the day at 8 and 9. Other lengths are skipped, and
                                 ' Integer.Parse throws if those positions are not digits.
-                                If ValueExists.Length = 10 Then
-                                    Dim vDate As Date = New Date(Integer.Parse(ValueExists.Substring(0, 4)), Integer.Parse(ValueExists.Substring(5, 2)), Integer.Parse(ValueExists.Substring(8, 2)))
-                                    ' IsValueExists starts at Date.MinValue, so the first date
+                                If objectDescription.Length = 10 Then
+                                    Dim vDate As Date = New Date(Integer.Parse(objectDescription.Substring(0, 4)), Integer.Parse(objectDescription.Substring(5, 2)), Integer.Parse(objectDescription.Substring(8, 2)))
+                                    ' lastClearDate starts at Date.MinValue, so the first date
                                     ' passes the first test. Later rows replace the message only
                                     ' with a later date, which leaves the most recent clear. The
                                     ' date must also fall on or after the ChangeTime of the last
                                     ' change row loaded, if any.
-                                    If vDate > IsValueExists AndAlso (Me.Count = 0 OrElse vDate >= Me(Me.Count - 1).ChangeTime) Then
+                                    If vDate > lastClearDate AndAlso (Me.Count = 0 OrElse vDate >= Me(Me.Count - 1).ChangeTime) Then
                                         'Have a valid date
-                                        sbSB = String.Format("<B><FONT COLOR='Purple'>On {0:F} the change log was cleared by {1} on {2} for data before {3:dd MMM yyyy}</FONT></B></BR></BR>", dr.GetDateTime("ActionTime"), HtmlText(dr.GetString("UserName")), HtmlText(dr.GetString("MachineName")), vDate)
+                                        clearHistory = String.Format("<B><FONT COLOR='Purple'>On {0:F} the change log was cleared by {1} on {2} for data before {3:dd MMM yyyy}</FONT></B></BR></BR>", dr.GetDateTime("ActionTime"), HtmlText(dr.GetString("UserName")), HtmlText(dr.GetString("MachineName")), vDate)
                                         'Set the Last Valid Date
-                                        IsValueExists = vDate
+                                        lastClearDate = vDate
                                     End If
                                 End If
                             End While
-                            _ClearChangeLogHistory = sbSB
+                            _ClearChangeLogHistory = clearHistory
                         End If
                     End Using
                 End Using

@@ -61,7 +61,7 @@ Namespace Common.Enquiry
         <Transactional(TransactionalTypes.TransactionScope, TransactionIsolationLevel.ReadCommitted)> _
         Private Sub DataPortal_Fetch(ByVal criteria As String)
 
-            Dim strChangeID As String = String.Empty
+            Dim strSearchTerm As String = String.Empty
 
             ' The user's * wildcard becomes the SQL LIKE wildcard before the search text goes to
             ' the stored queries, so "ABC*" becomes "ABC%".
@@ -74,11 +74,11 @@ Namespace Common.Enquiry
 
 
             If m.Success Then
-                strChangeID = m.Value.Replace(":", "")
+                strSearchTerm = m.Value.Replace(":", "")
                 criteria = re.Replace(criteria, String.Empty)
 
             Else
-                strChangeID = String.Empty
+                strSearchTerm = String.Empty
 
             End If
 
@@ -86,7 +86,7 @@ Namespace Common.Enquiry
 
             ' A BATCHNO search must have a whole number after the prefix. Otherwise it fails here,
             ' before any query runs.
-            If strChangeID.Equals("BATCHNO", StringComparison.CurrentCultureIgnoreCase) AndAlso Not Int32.TryParse(criteria, batchNumber) Then
+            If strSearchTerm.Equals("BATCHNO", StringComparison.CurrentCultureIgnoreCase) AndAlso Not Int32.TryParse(criteria, batchNumber) Then
                 Throw New InvalidCastException("Unable to convert search criteria into a batch number")
             End If
 
@@ -139,13 +139,13 @@ Namespace Common.Enquiry
                                 ' StandardSearchTerm list contains the term run; the match ignores
                                 ' case and the terms are not trimmed. Without a prefix, queries
                                 ' flagged TermSearchOnly are skipped.
-                                If Not String.IsNullOrWhiteSpace(strChangeID) OrElse edr.GetBoolean("TermSearchOnly") Then
+                                If Not String.IsNullOrWhiteSpace(strSearchTerm) OrElse edr.GetBoolean("TermSearchOnly") Then
 
 
-                                    If String.IsNullOrWhiteSpace(strChangeID) Then
+                                    If String.IsNullOrWhiteSpace(strSearchTerm) Then
                                         ' exit
                                         Continue While
-                                    ElseIf searchTerms.Any(Function(o As String) o.Equals(strChangeID, StringComparison.CurrentCultureIgnoreCase)) Then
+                                    ElseIf searchTerms.Any(Function(o As String) o.Equals(strSearchTerm, StringComparison.CurrentCultureIgnoreCase)) Then
                                         ' keep going
                                     Else
                                         ' exit
