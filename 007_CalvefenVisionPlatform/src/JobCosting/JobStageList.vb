@@ -10,9 +10,9 @@ Public NotInheritable Class JobStageList
     ''' UniqueStage relies on.
     ''' </summary>
     Protected Overrides Function AddNewCore() As Object
-        Dim trans As JobStage = JobStage.NewObject
-        Me.Add(trans)
-        Return trans
+        Dim newStage As JobStage = JobStage.NewObject
+        Me.Add(newStage)
+        Return newStage
     End Function
 
 #Region " Creation "

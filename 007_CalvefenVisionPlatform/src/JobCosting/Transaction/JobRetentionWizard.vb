@@ -482,8 +482,8 @@ Namespace JobCosting.Transaction
 
       ' The procedure is called with no parameters. Reference never reaches SQL and only sets each
       ' row's starting reference.
-      Using CommandLock As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
-        Using cmd As SqlClient.SqlCommand = CommandLock.Connection.CreateCommand
+      Using ctx As Csla.Data.ConnectionManager(Of SqlClient.SqlConnection) = Core.Data.ConnectionManager.GetCompanyManager(Core.Data.ConnectionManager.ConnectionType.Platform)
+        Using cmd As SqlClient.SqlCommand = ctx.Connection.CreateCommand
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandText = "[jc].[getRetentionsWizard]"
           Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)

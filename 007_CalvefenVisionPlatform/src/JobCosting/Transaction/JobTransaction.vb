@@ -187,14 +187,14 @@ Namespace JobCosting.Transaction
         End Property
 
         Public Overrides Sub ClearNewLines()
-            Dim ctr As Boolean = Lines.RaiseListChangedEvents
+            Dim raiseEvents As Boolean = Lines.RaiseListChangedEvents
             Try
                 Lines.RaiseListChangedEvents = False
                 ' Lines with Account 0 are removed. ToList takes a copy first, so Remove does not
                 ' change the collection being enumerated.
                 Lines.Where(Function(obj) obj.Account = 0).ToList.ForEach(Sub(obj) Lines.Remove(obj))
             Finally
-                Lines.RaiseListChangedEvents = ctr
+                Lines.RaiseListChangedEvents = raiseEvents
                 ' List events are suppressed during the bulk removal and replaced by one change
                 ' notification for Lines.
                 PropertyHasChanged(_LinesProperty.Name)
@@ -278,7 +278,7 @@ Namespace JobCosting.Transaction
 
         Private Sub AddTemplateDocument(ByVal templateId As Integer) Implements IJobTransaction.AddTemplateDocument
             Dim est As JobEstimateTemplate = JobEstimateTemplate.GetObject(templateId)
-            Dim ctr As Boolean = Lines.RaiseListChangedEvents
+            Dim raiseEvents As Boolean = Lines.RaiseListChangedEvents
             ' A template with job 0 can be used on any job. Otherwise its job must equal this
             ' transaction's job.
             If est.Job <> 0 AndAlso Job <> est.Job Then Throw New ArgumentException("Template job must be the same as the transaction")
@@ -299,7 +299,7 @@ Namespace JobCosting.Transaction
                 Next
             Finally
                 CheckRules(Validation.ValidationRuleState.OnFetch)
-                Lines.RaiseListChangedEvents = ctr
+                Lines.RaiseListChangedEvents = raiseEvents
             End Try
         End Sub
 #End Region

@@ -400,11 +400,11 @@ Namespace JobCosting.Transaction
 				Dim ccg As CostCategoryLookupInfoList = CostCategoryLookupInfoList.GetList
 				Dim dicCT As Dictionary(Of String, Integer) = ccg.ToDictionary(Of String, Integer)(Function(obj) obj.Code.ToUpper, Function(obj) obj.Id)
 
-				Dim tf As New DataColumn("Error", GetType(String))
+				Dim errorColumn As New DataColumn("Error", GetType(String))
 				' This adds an Error column to the caller's table. A table that already has an
 				' Error column, for example from an earlier import call, makes Add throw before
 				' any row is read.
-				transactionLines.Columns.Add(tf)
+				transactionLines.Columns.Add(errorColumn)
 				Dim rowindex As Integer = 0
 				Dim isRaiseListChangedEvents = Lines.RaiseListChangedEvents
 				Try
@@ -503,7 +503,7 @@ Namespace JobCosting.Transaction
 								sbError.AppendLine(ex.Message)
 							End Try
 							If sbError.Length > 0 Then
-								transactionLines.Rows(rowindex).Item(tf) = sbError.ToString
+								transactionLines.Rows(rowindex).Item(errorColumn) = sbError.ToString
 								' The index moves on only past a row that stays in the table,
 								' which keeps it aligned with the surviving rows.
 								rowindex += 1

@@ -122,7 +122,7 @@ Namespace JobCosting.Transaction
                 ' Restored in Finally so events come back on even if building the new line fails.
                 ' While events are off, the remove and insert below are not passed on to bound
                 ' controls.
-                Dim busy As Boolean = Me.RaiseListChangedEvents
+                Dim raiseEvents As Boolean = Me.RaiseListChangedEvents
 
                 Try
                     Me.RaiseListChangedEvents = False
@@ -146,7 +146,7 @@ Namespace JobCosting.Transaction
                     UpdateNewLineBatchValues(Me(e.NewIndex), False)
                     Me(e.NewIndex).RunLineValidationRefreshRules()
                 Finally
-                    Me.RaiseListChangedEvents = busy
+                    Me.RaiseListChangedEvents = raiseEvents
 
                 End Try
             End If
