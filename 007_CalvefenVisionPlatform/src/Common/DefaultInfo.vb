@@ -263,7 +263,7 @@ Namespace Common
                             If Integer.TryParse(dr.GetString("QuantityPrecision"), t) Then
                                 LoadProperty(_QuantityPrecisionProperty, t)
                             Else
-                                LoadProperty(_QuantityPrecisionProperty, 4)
+                                LoadProperty(_QuantityPrecisionProperty, Common.Transaction.QUANTITY_PRECISION)
                             End If
                         End If
                     End Using

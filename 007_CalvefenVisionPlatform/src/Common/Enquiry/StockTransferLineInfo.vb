@@ -507,11 +507,12 @@ Namespace Common.Enquiry
 
                 ' Base Quantity
                 Dim factor As Integer = 1
-                ' Sign rules. For type 0 the line counts as positive only when FromLocation is 0;
-                ' every other case is negative. Types 1 and 3 are negative, types 2 and 4 are
+                ' Sign rules. For LocationToLocation the line counts as positive only when
+                ' FromLocation is 0; every other case is negative. LocationToJob and
+                ' LocationToService are negative, JobToLocation and ServiceToLocation are
                 ' positive, and any other value keeps 1.
                 Select Case TransferTypeId
-                    Case 0
+                    Case Enumerations.TransferType.LocationToLocation
                         ' FromLocation and ToLocation are read only to choose the sign and are not
                         ' stored.
                         If .GetInteger("FromLocation") = 0 Then
@@ -522,14 +523,14 @@ Namespace Common.Enquiry
                             factor = -1
                         End If
 
-                    Case 1, 3
+                    Case Enumerations.TransferType.LocationToJob, Enumerations.TransferType.LocationToService
                         factor = -1
-                    Case 2, 4
+                    Case Enumerations.TransferType.JobToLocation, Enumerations.TransferType.ServiceToLocation
                         factor = 1
                 End Select
 
                 ' The result is factor × Quantity × UnitOfMeasureFactor, rounded to 4 places away
-                ' from zero. For example, type 1 with Quantity 3 and a factor of 12 gives -36.
+                ' from zero. For example, LocationToJob with Quantity 3 and a factor of 12 gives -36.
                 ' Quantity 1.5 with a factor of 0.33333 gives 0.499995, which rounds to 0.5000.
                 ' The Quantity property reads _Quantity, so that field must be loaded before this
                 ' line.

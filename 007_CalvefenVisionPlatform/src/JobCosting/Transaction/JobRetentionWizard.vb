@@ -141,13 +141,13 @@ Namespace JobCosting.Transaction
     Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
 
 
-      ' A level of 0 makes analysis code and sales rep read-only. Project is writable only when it
-      ' is forced.
-      If propertyName.Equals(_AnalysisCodeProperty.Name) AndAlso Me.Defaults.DR.AnalysisCodeLevel = 0 Then
+      ' A level of None makes analysis code and sales rep read-only. Project is writable only when
+      ' it is forced.
+      If propertyName.Equals(_AnalysisCodeProperty.Name) AndAlso Me.Defaults.DR.AnalysisCodeLevel = Enumerations.TransactionLevelMethod.None Then
         Return False
       End If
 
-      If propertyName.Equals(_SalesRepresentativeProperty.Name) AndAlso Me.Defaults.DR.SalesRepLevel = 0 Then
+      If propertyName.Equals(_SalesRepresentativeProperty.Name) AndAlso Me.Defaults.DR.SalesRepLevel = Enumerations.TransactionLevelMethod.None Then
         Return False
       End If
 
