@@ -131,8 +131,8 @@ Namespace JobCosting
                 target.Location = If(locationDetail Is Nothing, Nothing, locationDetail.Id)
                 ' Prefers the base unit that can be sold or bought. Otherwise it uses the last
                 ' unit that can be sold or bought, and if there is none the unit is cleared.
-                Dim uOM As ProductUnitOfMeasureDetailInfo = target.ProductDetails.ProductUnitOfMeasures.FirstOrDefault(Function(obj) (obj.CanSell OrElse obj.CanBuy) AndAlso obj.Base) 'TFS 20496
-                If uOM Is Nothing Then uOM = target.ProductDetails.ProductUnitOfMeasures.LastOrDefault(Function(obj) obj.CanSell OrElse obj.CanBuy) 'TFS 20496
+                Dim uOM As ProductUnitOfMeasureDetailInfo = target.ProductDetails.ProductUnitOfMeasures.FirstOrDefault(Function(obj) (obj.CanSell OrElse obj.CanBuy) AndAlso obj.Base)
+                If uOM Is Nothing Then uOM = target.ProductDetails.ProductUnitOfMeasures.LastOrDefault(Function(obj) obj.CanSell OrElse obj.CanBuy)
                 target.UnitOfMeasure = If(uOM Is Nothing, Nothing, uOM.Id)
             End If
             Return True
@@ -172,14 +172,11 @@ Namespace JobCosting
             ' Cost is set only for new lines that have a parent, so saved lines keep their stored
             ' cost.
             If target.RuleState <> ValidationRuleState.Normal Then Return True
-            ' TFS 22582
             If target.Parent IsNot Nothing AndAlso
                 target.IsNew Then
-                'TFS 17326
                 If target.ProductDetails.CostingMethod <> InventoryCostingMethod.Standard AndAlso
                     Not target.ProductDetails.AllowUnitCostEdit AndAlso
                     target.ProductDetails.GetStockOnHand(target.Location) - target.GetStockUsedForLocation(target.Location) < 0 Then
-                    'TFS 21310
                     target.UnitCost = target.ProductDetails.GetLastCost(target.Location) * target.UnitOfMeasureFactor
                 Else
                     ' Costs BaseQuantity units from stock and divides by Quantity to get a cost
@@ -197,7 +194,6 @@ Namespace JobCosting
 #Region "Parent Load"
 
 
-        ' TFS:17106
         Private Sub Child_Create()
             ' The IC account type is loaded before the base create runs.
             LoadProperty(_AccountTypeProperty, JobLineType.IC)
