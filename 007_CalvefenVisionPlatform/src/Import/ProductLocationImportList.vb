@@ -102,35 +102,35 @@ Namespace Import
                          Me.AddAsync(result)
                          AddDuplicate(prod.Id, location.Id)
 
-                         For Each ImportItem In criteria.Mappings.SelectedMappings
+                         For Each mapping In criteria.Mappings.SelectedMappings
 
-                             If String.IsNullOrWhiteSpace(ImportItem.FileColumn) Then Continue For
-                             If item(ImportItem.FileColumn) Is Nothing Then Continue For
+                             If String.IsNullOrWhiteSpace(mapping.FileColumn) Then Continue For
+                             If item(mapping.FileColumn) Is Nothing Then Continue For
                              ' Key columns were already used to find the record, so they are not
                              ' set again.
-                             If ImportItem.FileColumn.Equals(ProductCodeField) Or ImportItem.FileColumn.Equals(LocationCodeField) Then Continue For
+                             If mapping.FileColumn.Equals(ProductCodeField) Or mapping.FileColumn.Equals(LocationCodeField) Then Continue For
 
-                             Dim value As String = Convert.ToString(item(ImportItem.FileColumn))
+                             Dim value As String = Convert.ToString(item(mapping.FileColumn))
                              Dim original = value
                              Try
 
-                                 If ImportItem.ImportClassProperty.ToFieldName = "AlternatePurchaseLocation" Then
+                                 If mapping.ImportClassProperty.ToFieldName = "AlternatePurchaseLocation" Then
                                      ' The location code is mapped through the location list. A
                                      ' blank result leaves the field unchanged.
-                                     value = ImportBase.MapValue(locations, value, invalidCallback, ImportItem.ImportClassProperty)
+                                     value = ImportBase.MapValue(locations, value, invalidCallback, mapping.ImportClassProperty)
                                      If String.IsNullOrWhiteSpace(value) Then Continue For
                                  End If
 
-                                 ImportItem.SetValue(result,
-                                                     value,
-                                                     original,
-                                                     invalidCallback,
-                                                     ImportItem.ImportClassProperty)
+                                 mapping.SetValue(result,
+                                                  value,
+                                                  original,
+                                                  invalidCallback,
+                                                  mapping.ImportClassProperty)
 
                              Catch ex As System.Exception
                                  ' A failing value is recorded against its property, and the rest
                                  ' of the row and the import carry on.
-                                 result.InvalidValues.Add(ImportItem.ImportClassProperty, ex.Message)
+                                 result.InvalidValues.Add(mapping.ImportClassProperty, ex.Message)
 
                              End Try
 
