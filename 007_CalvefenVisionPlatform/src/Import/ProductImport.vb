@@ -1334,7 +1334,7 @@ Namespace Import
         ''' matching ledger accounts are complete.
         ''' </summary>
         Private Shared Function ValidatePostByMethod(ByVal target As ProductImport, ByVal e As Csla.Validation.RuleArgs) As Boolean
-            Dim msg As String
+            Dim sql As String
             ' Location posting is refused when the defaults post by product group, and product
             ' group posting is refused when they post by location.
             If target.PostByMethod = InventoryPostByMethod.Location AndAlso DefaultInfo.GetObject.PostByMethod = InventoryPostByMethod.ProductGroup _
@@ -1344,7 +1344,7 @@ Namespace Import
             ElseIf target.PostByMethod = InventoryPostByMethod.Location Then
                 ' The location check covers the whole company. Any active, non-virtual location
                 ' missing one of the six accounts fails, not just the locations this product uses.
-                msg = String.Format("SELECT TOP 1 NULL
+                sql = String.Format("SELECT TOP 1 NULL
                        FROM {0}
                       WHERE {1} = 1 
                         AND {2} = 0
@@ -1367,7 +1367,7 @@ Namespace Import
             ElseIf target.PostByMethod = InventoryPostByMethod.ProductGroup Then
                 ' The product group check looks only at this product's own group, read through
                 ' GroupDetails.
-                msg = String.Format("SELECT TOP 1 'a' 
+                sql = String.Format("SELECT TOP 1 'a' 
                        FROM {0}
                       WHERE {1} = 1
                         AND {2} = {3}
@@ -1394,7 +1394,7 @@ Namespace Import
             End If
 
             ' Passes when no row with a missing account is found.
-            Dim result As Boolean = Not ScalarCommand.RecordExists(msg)
+            Dim result As Boolean = Not ScalarCommand.RecordExists(sql)
             ' For a stored product, keeping the stored method always passes. Changing it passes
             ' only when no outstanding transactions exist.
             If result AndAlso target.Id > 0 Then
