@@ -271,10 +271,10 @@ Namespace Debtors
         Public ReadOnly Property Discount As Decimal
             Get
                 ' The discount is taken from the total on the side the user enters prices in.
-                Dim mode = If(PriceEntryMode = TransactionPriceMode.Exclusive, ChargeExclusive, ChargeInclusive)
+                Dim charge = If(PriceEntryMode = TransactionPriceMode.Exclusive, ChargeExclusive, ChargeInclusive)
                 ' Needs the line to sit under a template; CustomerDetails is Nothing otherwise.
                 ' For example, ChargeExclusive 200.00 at 12.5% with 2 decimals gives 25.00.
-                Return Decimal.Round(mode * DiscountPercentage / 100, CustomerDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero)
+                Return Decimal.Round(charge * DiscountPercentage / 100, CustomerDetails.Group.Currency.Decimals, MidpointRounding.AwayFromZero)
             End Get
         End Property
 

@@ -1615,8 +1615,8 @@ Namespace Cashbook.Transaction
               ' For a GL line, the Account is looked up as a bank account. When it is a valid bank
               ' in the same currency as the cashbook's bank, the line currency is stored;
               ' otherwise the bank currency is stored.
-              Dim newid As GeneralLedger.BankAccountDetailInfo = DetailInfoCache.GetCache.GetObject(Of GeneralLedger.BankAccountDetailInfo)(Account)
-              .AddWithValue("@CurrencyId", If(newid.IsValid AndAlso newid.Currency.Id = BankAccountDetails.Currency.Id, CurrencyDetails.Id, BankAccountDetails.Currency.Id))
+              Dim accountBankDetails As GeneralLedger.BankAccountDetailInfo = DetailInfoCache.GetCache.GetObject(Of GeneralLedger.BankAccountDetailInfo)(Account)
+              .AddWithValue("@CurrencyId", If(accountBankDetails.IsValid AndAlso accountBankDetails.Currency.Id = BankAccountDetails.Currency.Id, CurrencyDetails.Id, BankAccountDetails.Currency.Id))
             Else
               .AddWithValue("@CurrencyId", CurrencyDetails.Id)
             End If

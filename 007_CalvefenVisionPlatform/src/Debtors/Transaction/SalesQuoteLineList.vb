@@ -89,30 +89,30 @@ Namespace Debtors.Transaction
              Optional ByVal runLineValidationRules As Boolean = True) As ISalesTransactionLine _
             Implements ISalesTransactionLineList.AddNew
 
-            Dim amount As SalesQuoteLine
+            Dim newLine As SalesQuoteLine
 
             Select Case type
                 Case Enumerations.SalesLineType.GL
-                    amount = GLSalesQuoteLine.NewObject()
+                    newLine = GLSalesQuoteLine.NewObject()
                 Case Enumerations.SalesLineType.IC
-                    amount = ICSalesQuoteLine.NewObject()
+                    newLine = ICSalesQuoteLine.NewObject()
                 Case Enumerations.SalesLineType.JC
-                    amount = JCSalesQuoteLine.NewObject()
+                    newLine = JCSalesQuoteLine.NewObject()
                 Case Enumerations.SalesLineType.SV
-                    amount = SVSalesQuoteLine.NewObject()
+                    newLine = SVSalesQuoteLine.NewObject()
                 Case Enumerations.SalesLineType.IR
-                    amount = IRSalesQuoteLine.NewObject()
+                    newLine = IRSalesQuoteLine.NewObject()
                 Case Enumerations.SalesLineType.SP
-                    amount = SPSalesQuoteLine.NewObject()
+                    newLine = SPSalesQuoteLine.NewObject()
                 Case Else
-                    amount = ICSalesQuoteLine.NewObject()
+                    newLine = ICSalesQuoteLine.NewObject()
             End Select
 
             ' Header values are pushed into the line before it joins the list, so they are already
             ' in place when the ItemAdded handling runs.
-            RootParent.UpdateNewLineValues(amount)
+            RootParent.UpdateNewLineValues(newLine)
 
-            MyBase.Add(amount)
+            MyBase.Add(newLine)
 
             'Take no responsibility for the operation of 
             'the customer list, further processing is assumed
@@ -126,9 +126,9 @@ Namespace Debtors.Transaction
 
             ' Runs last so the rules see the header defaults. Callers adding many lines can pass
             ' False and validate later.
-            If runLineValidationRules Then amount.RunLineValidationRefreshRules()
+            If runLineValidationRules Then newLine.RunLineValidationRefreshRules()
 
-            Return amount
+            Return newLine
 
         End Function
 
