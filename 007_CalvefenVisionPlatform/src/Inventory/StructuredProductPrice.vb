@@ -643,12 +643,12 @@ Namespace Inventory
 
             If target.Parent IsNot Nothing Then
 
-                For Each product As StructuredProductPrice In DirectCast(target.Parent, StructuredProductPriceList)
+                For Each price As StructuredProductPrice In DirectCast(target.Parent, StructuredProductPriceList)
 
                     ' Duplicates are matched by PriceScaleId, and the price itself is excluded by
                     ' Id. New prices get their own Id from GetNextId, so they are not mistaken for
                     ' each other.
-                    If target.PriceScaleId = product.PriceScaleId AndAlso target.Id <> product.Id Then
+                    If target.PriceScaleId = price.PriceScaleId AndAlso target.Id <> price.Id Then
                         e.Description = "Duplicate price scales are not allowed"
                         Return False
                     End If
