@@ -665,8 +665,8 @@ Namespace Service.Transaction
 
           ' The Id and LastModifiedOn parameters are input/output. The procedure returns the
           ' stored Id and timestamp, and these are read back after the command runs.
-          Dim configIdParam As SqlClient.SqlParameter = cmd.Parameters.AddWithValue("@ServiceQuoteId", Id)
-          configIdParam.Direction = ParameterDirection.InputOutput
+          Dim idParam As SqlClient.SqlParameter = cmd.Parameters.AddWithValue("@ServiceQuoteId", Id)
+          idParam.Direction = ParameterDirection.InputOutput
 
           Dim lastUpdatedParam As SqlClient.SqlParameter = cmd.Parameters.AddWithValue("@LastModifiedOn", Now())
           lastUpdatedParam.Direction = ParameterDirection.InputOutput
@@ -696,7 +696,7 @@ Namespace Service.Transaction
           cmd.Parameters.AddWithValue("@ApplicationKey", "APPLICATION_KEY_PLACEHOLDER")
           cmd.ExecuteNonQuery()
 
-          LoadProperty(_IdProperty, DirectCast(configIdParam.Value, Integer))
+          LoadProperty(_IdProperty, DirectCast(idParam.Value, Integer))
           _LastModifiedDateTime = DirectCast(lastUpdatedParam.Value, Date)
           _LastModifiedBy = Principal.CurrentPrincipal.UserName
           ' IsNew is still true at this point on an insert, so the creation fields copy the

@@ -34,11 +34,11 @@ Namespace Service.Transaction
       MyBase.RemoveItem(index)
 
       ' Renumber lines
-      For item As Integer = index To Count - 1
+      For lineNum As Integer = index To Count - 1
         ' Later lines have shifted up one place, so they are marked dirty to save their new line
         ' numbers.
-        If Not Me(item).IsDirty Then
-          DirectCast(Me(item), ITransactionLine).MarkAsDirty()
+        If Not Me(lineNum).IsDirty Then
+          DirectCast(Me(lineNum), ITransactionLine).MarkAsDirty()
         End If
       Next
 
