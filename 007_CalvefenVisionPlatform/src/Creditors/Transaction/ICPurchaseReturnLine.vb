@@ -316,28 +316,28 @@ Namespace Creditors.Transaction
                 LoadProperty(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, Decimal.Round(BaseUnitCostExclusiveWithDiscount / UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero), TrackingCommon.GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
 
             ElseIf (Me.SourceOrderLineId <> 0 AndAlso Me.ProductDetails.IsDiminishingStock) Then
-                Dim origCostExclusive As Decimal = 0, origHitsOnHand As Decimal = 0
-                ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseReturn, SourceOrderLineId, QuantityReturn, origCostExclusive, origHitsOnHand, TransactionType.Journal)
-                LoadProperty(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, If(origHitsOnHand = 0, Decimal.Round(BaseUnitCostExclusiveWithDiscount / UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero), origCostExclusive / origHitsOnHand / UnitOfMeasureFactor), TrackingCommon.GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
+                Dim origCostExclusive As Decimal = 0, origQuantity As Decimal = 0
+                ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseReturn, SourceOrderLineId, QuantityReturn, origCostExclusive, origQuantity, TransactionType.Journal)
+                LoadProperty(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, If(origQuantity = 0, Decimal.Round(BaseUnitCostExclusiveWithDiscount / UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero), origCostExclusive / origQuantity / UnitOfMeasureFactor), TrackingCommon.GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
 
-                Dim origCostExcTaxCredited As Decimal = 0, origHitsOnHandCredited As Decimal = 0
-                Me.ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseReturn, Me.SourceOrderLineId, QuantityReturn, origCostExcTaxCredited, origHitsOnHandCredited, TransactionType.PurchaseCredit)
+                Dim origCostExcTaxCredited As Decimal = 0, origQuantityCredited As Decimal = 0
+                Me.ProductDetails.GetOrderTransactionCost(TransactionType.PurchaseReturn, Me.SourceOrderLineId, QuantityReturn, origCostExcTaxCredited, origQuantityCredited, TransactionType.PurchaseCredit)
 
-                LoadProperty(Of Decimal)(PurchaseReturnLine._HistoricalQuantityCreditedProperty, origHitsOnHandCredited)
+                LoadProperty(Of Decimal)(PurchaseReturnLine._HistoricalQuantityCreditedProperty, origQuantityCredited)
 
-                If origHitsOnHandCredited <> 0 Then
+                If origQuantityCredited <> 0 Then
                     Dim StockValueCreditedExclusive As Decimal = 0
-                    Dim ProductUnitCost As Decimal = Decimal.Round(ProductDetails.GetUnitCost(Location, 0, BaseQuantity, If(origHitsOnHand = 0, Decimal.Round(UnitCostExclusiveWithDiscount / UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero), origCostExclusive / origHitsOnHand), TrackingCommon.GetSerialNumberIds(Me)), 4, MidpointRounding.AwayFromZero)
+                    Dim ProductUnitCost As Decimal = Decimal.Round(ProductDetails.GetUnitCost(Location, 0, BaseQuantity, If(origQuantity = 0, Decimal.Round(UnitCostExclusiveWithDiscount / UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero), origCostExclusive / origQuantity), TrackingCommon.GetSerialNumberIds(Me)), 4, MidpointRounding.AwayFromZero)
                     Dim originalCostExc As Decimal = 0
-                    StockValueCreditedExclusive = Math.Round((origCostExcTaxCredited + (ProductUnitCost * (QuantityReturn - origHitsOnHandCredited))) / QuantityReturn, 4, MidpointRounding.AwayFromZero)
+                    StockValueCreditedExclusive = Math.Round((origCostExcTaxCredited + (ProductUnitCost * (QuantityReturn - origQuantityCredited))) / QuantityReturn, 4, MidpointRounding.AwayFromZero)
                     LoadProperty(_BaseStockValueProperty, Decimal.Round(ProductDetails.GetStockCost(Location, 0, BaseQuantity, Decimal.Round(StockValueCreditedExclusive / UnitOfMeasureFactor, 4, MidpointRounding.AwayFromZero), TrackingCommon.GetSerialNumberIds(Me)), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
 
-                    Platform.Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseCreditStockValue](@SourceOrderLineId)", SourceOrderLineId, Me.Quantity, originalCostExc, origHitsOnHandCredited)
+                    Platform.Core.Transaction.TransactionHelper.GetCost("SELECT * FROM [cr].[getPurchaseCreditStockValue](@SourceOrderLineId)", SourceOrderLineId, Me.Quantity, originalCostExc, origQuantityCredited)
 
-                    Dim UnitCostDifferenceInCreditCurrency As Decimal = Decimal.Round((BaseStockValue / QuantityReturn) - (originalCostExc / origHitsOnHandCredited), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
+                    Dim UnitCostDifferenceInCreditCurrency As Decimal = Decimal.Round((BaseStockValue / QuantityReturn) - (originalCostExc / origQuantityCredited), BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero)
 
                     If UnitCostDifferenceInCreditCurrency <> 0 Then
-                        LoadProperty(_BaseStockValueDifferenceProperty, Decimal.Round(UnitCostDifferenceInCreditCurrency * origHitsOnHandCredited, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
+                        LoadProperty(_BaseStockValueDifferenceProperty, Decimal.Round(UnitCostDifferenceInCreditCurrency * origQuantityCredited, BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
                     End If
                 End If
             End If

@@ -424,13 +424,13 @@ Namespace Creditors.Transaction
     ''' </summary>
     Public ReadOnly Property TotalVolume As Volume
       Get
-        Dim unitManagementInfo = ProductDetails.Volume
-        If unitManagementInfo Is Nothing Then
+        Dim unitVolume = ProductDetails.Volume
+        If unitVolume Is Nothing Then
           Return New Volume With {.Value = 0,
                                   .Measure = RootParent.Defaults.IC.VolumeUnit}
         Else
-          Return New Volume With {.Value = Me.BaseQuantityToOrder * unitManagementInfo.Value,
-                                  .Measure = unitManagementInfo.Measure}
+          Return New Volume With {.Value = Me.BaseQuantityToOrder * unitVolume.Value,
+                                  .Measure = unitVolume.Measure}
         End If
 
       End Get
@@ -442,13 +442,13 @@ Namespace Creditors.Transaction
     ''' </summary>
     Public ReadOnly Property TotalWeight As Mass
       Get
-        Dim unitManagementInfo = ProductDetails.Mass
-        If unitManagementInfo Is Nothing Then
+        Dim unitMass = ProductDetails.Mass
+        If unitMass Is Nothing Then
           Return New Mass With {.Value = 0,
                                 .Measure = RootParent.Defaults.IC.MassUnit}
         Else
-          Return New Mass With {.Value = Me.BaseQuantityToOrder * unitManagementInfo.Value,
-                                .Measure = unitManagementInfo.Measure}
+          Return New Mass With {.Value = Me.BaseQuantityToOrder * unitMass.Value,
+                                .Measure = unitMass.Measure}
         End If
       End Get
     End Property

@@ -717,8 +717,8 @@ Namespace Creditors.Transaction
                         ' Custom fields are archived under the transaction type's enum name, and
                         ' lines use that name with a "Line" suffix.
                         Core.ExtendedProperties.ExtendedPropertyList.ArchiveCustomFields(Me, [Enum].GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType))
-                        For Each ordItem As PurchaseReturnLine In Lines
-                            Core.ExtendedProperties.ExtendedPropertyList.ArchiveCustomFields(ordItem, String.Format("{0}Line", [Enum].GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType)))
+                        For Each line As PurchaseReturnLine In Lines
+                            Core.ExtendedProperties.ExtendedPropertyList.ArchiveCustomFields(line, String.Format("{0}Line", [Enum].GetName(GetType(Core.Enumerations.TransactionType), Me.TransactionType)))
                         Next
                     End If
                 End Using

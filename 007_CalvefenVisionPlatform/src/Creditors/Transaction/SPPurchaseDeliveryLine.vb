@@ -204,7 +204,7 @@ Namespace Creditors.Transaction
                 'set the correct based on the percentage of the order quantity
                 'that has already been invoiced
                 If lineQty Then
-                    Dim journalOrderCost As Decimal = 0
+                    Dim creditStockValue As Decimal = 0
 
                     lineCost = Math.Round(lineCost, 4, MidpointRounding.AwayFromZero)
 
@@ -218,9 +218,9 @@ Namespace Creditors.Transaction
                     'if we are credtiting the product then we need to say that we should completely credit out all costing information
                     'up to the quantity deliver.
 
-                    TransactionHelper.GetCost(String.Format("SELECT * FROM {0}({1})", "[cr].[getPurchaseInvoiceCreditStockValue]", "@SourceOrderLineId"), Me.SourceOrderLineId, Me.Quantity, journalOrderCost, lineQty, Nothing)
+                    TransactionHelper.GetCost(String.Format("SELECT * FROM {0}({1})", "[cr].[getPurchaseInvoiceCreditStockValue]", "@SourceOrderLineId"), Me.SourceOrderLineId, Me.Quantity, creditStockValue, lineQty, Nothing)
 
-                    Dim stockValueDifferencePerUnitCost As Decimal = Math.Round((Me.BaseStockValue / Me.QuantityDeliver) - (journalOrderCost / lineQty), 4, MidpointRounding.AwayFromZero)
+                    Dim stockValueDifferencePerUnitCost As Decimal = Math.Round((Me.BaseStockValue / Me.QuantityDeliver) - (creditStockValue / lineQty), 4, MidpointRounding.AwayFromZero)
                     If stockValueDifferencePerUnitCost Then
                         Me.LoadProperty(_BaseStockValueDifferenceProperty, Math.Round(stockValueDifferencePerUnitCost * lineQty, Me.BaseCurrencyDetails.Decimals, MidpointRounding.AwayFromZero))
                     End If

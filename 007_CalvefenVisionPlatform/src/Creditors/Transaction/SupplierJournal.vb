@@ -650,11 +650,11 @@ Namespace Creditors.Transaction
 
         Public Shared Function FetchAndClone(ByVal sourceObject As ITransaction, ByVal transactionId As Integer, ByVal offsetMethod As OffsetMethod) As SupplierJournal
 
-            Dim uninvoicedReturn As SupplierJournal = SupplierJournal.GetObject(sourceObject, transactionId)
+            Dim journal As SupplierJournal = SupplierJournal.GetObject(sourceObject, transactionId)
             ' The offset method is set on the fetched object before cloning so that the clone
             ' keeps it. The fetch itself always resets it to ByOffset.
-            uninvoicedReturn.LoadProperty(Of OffsetMethod)(_OffsetMethodProperty, offsetMethod)
-            Return ObjectCloner.CloneAsNew(uninvoicedReturn)
+            journal.LoadProperty(Of OffsetMethod)(_OffsetMethodProperty, offsetMethod)
+            Return ObjectCloner.CloneAsNew(journal)
 
         End Function
 
