@@ -591,9 +591,9 @@ Namespace GeneralLedger
       ElseIf target.Segment2InUse Then
         maxSortOrder = 2
       End If
-      Dim control As String = e.PropertyName.Replace("SortOrder", "InUse")
+      Dim inUse As String = e.PropertyName.Replace("SortOrder", "InUse")
       ' Segments not in use skip the range check.
-      If Convert.ToBoolean(Csla.Utilities.CallByName(target, control, CallType.Get, Nothing)) AndAlso _
+      If Convert.ToBoolean(Csla.Utilities.CallByName(target, inUse, CallType.Get, Nothing)) AndAlso _
          Convert.ToInt32(Csla.Utilities.CallByName(target, e.PropertyName, CallType.Get, Nothing)) > maxSortOrder Then
         e.Description = String.Format("Sort order cannot be greater than {0}", maxSortOrder)
         Return False

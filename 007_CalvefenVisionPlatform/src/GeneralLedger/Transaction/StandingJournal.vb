@@ -610,11 +610,11 @@ Namespace GeneralLedger.Transaction
         Public Shared Overloads Function GetObject(ByVal sourceObject As ITransaction, ByVal transactionNumber As String) As StandingJournal
 
             ' Only fixed names are formatted into the query; the number is passed as a parameter.
-            Dim autoInvId As Integer? = ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
+            Dim journalId As Integer? = ScalarCommand.Execute(Of Integer?)(String.Format("SELECT {0} FROM {1}
                                                     WHERE {2} = @TransactionNumber", "StandingJournalId", "[gl].[StandingJournal]", "StandingJournalNumber"), "@TransactionNumber", transactionNumber)
 
             ' A number with no matching journal raises DoesNotExistException.
-            If autoInvId.HasValue Then Return GetObject(sourceObject, autoInvId.Value) Else Throw New DoesNotExistException(GetType(StandingJournal))
+            If journalId.HasValue Then Return GetObject(sourceObject, journalId.Value) Else Throw New DoesNotExistException(GetType(StandingJournal))
 
         End Function
 
