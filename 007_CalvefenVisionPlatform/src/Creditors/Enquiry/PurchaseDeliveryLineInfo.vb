@@ -207,7 +207,7 @@ Namespace Creditors.Enquiry
                 LoadProperty(_ProjectCodeProperty, .GetString("ProjectCode"))
                 LoadProperty(_ProjectDescriptionProperty, .GetString("ProjectDescription"))
 
-                'WI4840 Return Dialog
+                'Return Dialog
                 'Line from Source document is only ever negative
                 If .GetInteger("SourceOrderLineId") > 0 Then
                     ' With a source order line, the result is the back-ordered quantity minus the
