@@ -66,9 +66,9 @@ Namespace Common.Enquiry
 
                     ' One line is added per returned row, in the order the procedure returns them.
                     ' No rows leaves an empty list.
-                    Using _emptyReader = New ExtendedSafeDataReader(command.ExecuteReader)
-                        While _emptyReader.Read
-                            Add(CashbookLineInfo.GetObject(_emptyReader))
+                    Using edr = New ExtendedSafeDataReader(command.ExecuteReader)
+                        While edr.Read
+                            Add(CashbookLineInfo.GetObject(edr))
                         End While
                     End Using
 

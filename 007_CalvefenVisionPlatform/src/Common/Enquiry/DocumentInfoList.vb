@@ -106,7 +106,7 @@ Public MustInherit Class DocumentInfoList(Of T As DocumentInfoList(Of T))
                 For Each SinglePath As String In Directory.GetFiles(criteria.Value, "*.*", SearchOption.AllDirectories)
                     Me.Add(DocumentInfo.GetObject(New FileInfo(SinglePath)))
                 Next
-            Catch exec As IOException
+            Catch ex As IOException
                 ' could not find one of folders in structure, continue anyway
                 ' means have a list of properties to use that are not dependant on IO file allocations
                 ' just catch the exception and continue with mini disk read

@@ -62,26 +62,26 @@ Public Class ExtendedPropertyInfoList(Of T As ExtendedPropertyInfoList(Of T))
                 cmd.Parameters.AddWithValue("@ObjectType", criteria.ObjectType)
                 cmd.Parameters.AddWithValue("@ObjectId", criteria.ObjectId)
 
-                Using em As New ExtendedSafeDataReader(cmd.ExecuteReader)
+                Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)
 
                     ' Load the first result set and create the individual properties
-                    Do While em.Read()
+                    Do While edr.Read()
 
-                        Me.Add(Csla.DataPortal.FetchChild(Of ExtendedPropertyInfo)(criteria.ObjectType, em))
+                        Me.Add(Csla.DataPortal.FetchChild(Of ExtendedPropertyInfo)(criteria.ObjectType, edr))
 
                     Loop
 
                     ' load results into properties if applicable
-                    em.NextResult()
+                    edr.NextResult()
 
                     ' Every row is applied in turn, so when there are several rows the last one's
                     ' values remain.
-                    Do While em.Read
+                    Do While edr.Read
                         ' set values appropriately
 
 
                         For Each item As ExtendedPropertyInfo In Me
-                            Dim val = em.GetValue(item.Name)
+                            Dim val = edr.GetValue(item.Name)
                             If val IsNot Nothing Then
                                 ' load the value unbacked only sends if dirty
                                 item.InitialValue = val

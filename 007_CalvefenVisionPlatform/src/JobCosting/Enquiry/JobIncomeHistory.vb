@@ -484,11 +484,11 @@ Public Class JobIncomeLineInfoList
 
                 ' Rows are appended in the order the procedure returns them, so the list order is
                 ' whatever the procedure sorts by. An empty result leaves an empty list.
-                Using feed As New ExtendedSafeDataReader(cmd.ExecuteReader)
-                    While feed.Read
+                Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)
+                    While edr.Read
                         ' Each call reads the reader's current row, so it must run inside the Read
                         ' loop before the reader advances.
-                        Me.Add(JobIncomeLineInfo.GetObject(feed))
+                        Me.Add(JobIncomeLineInfo.GetObject(edr))
                     End While
                 End Using
             End Using

@@ -31,8 +31,8 @@ Namespace JobCosting.Enquiry
             RaiseListChangedEvents = False
 
             Using cm = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
-                Using transactionManager = cm.Connection.CreateCommand()
-                    With transactionManager
+                Using cmd = cm.Connection.CreateCommand()
+                    With cmd
                         .CommandType = CommandType.Text
                         .CommandTimeout = Database.DefaultExtendedCommandTimeOut
                         ' String.Format inserts only fixed view and column names, and the job id
@@ -59,7 +59,7 @@ Namespace JobCosting.Enquiry
                         .Parameters.AddWithValue("@StartDate", criteria.StartDate)
                         .Parameters.AddWithValue("@EndDate", criteria.EndDate)
                     End With
-                    Using edr As New ExtendedSafeDataReader(transactionManager.ExecuteReader)
+                    Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)
                         While edr.Read
                             Add(QuoteLineInfo.GetObject(edr))
                         End While
