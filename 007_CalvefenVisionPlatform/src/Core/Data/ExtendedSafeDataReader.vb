@@ -507,10 +507,10 @@ Namespace Core.Data
 
                 Return Nothing
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
                 ' Any other failure is reported with its message, and the value becomes Nothing.
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
                 Return Nothing
 
@@ -566,9 +566,9 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
             End Try
 
@@ -617,9 +617,9 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
             End Try
 
@@ -665,9 +665,9 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
             End Try
 
@@ -713,9 +713,9 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
             End Try
 
@@ -766,9 +766,9 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
             End Try
 
@@ -843,9 +843,9 @@ Namespace Core.Data
 
                 If valueRequired Then errorsText.AppendLine(String.Format("'{0}' column not found {1}", sourceColumnName, customArgumentExceptionMsg))
 
-            Catch extent As System.Exception
+            Catch ex As System.Exception
 
-                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, extent.Message))
+                errorsText.AppendLine(String.Format("Error with {0}: [{1}]", sourceColumnName.ToFriendlyName, ex.Message))
 
             End Try
 
