@@ -186,7 +186,7 @@ Namespace Core.Tracking
         ''' passes for Lot.
         ''' </summary>
         Private Shared Function ValidQuantity(target As NewLotNumbers, e As Csla.Validation.RuleArgs) As Boolean
-            'Tracking - 49894 - Allow Decimals to be used on Lots
+            'Tracking - Allow Decimals to be used on Lots
             If target.Quantity = 0 Then
                 e.Description = "Quantity must be greater than zero"
                 Return False
