@@ -85,7 +85,7 @@ Namespace Creditors.Transaction
         End Sub
 
         ' Update offsets as a child 
-        Public Overloads Sub Child_Update(ByVal cb As SupplierJournal, ByVal line As SupplierJournalLine)
+        Public Overloads Sub Child_Update(ByVal journal As SupplierJournal, ByVal line As SupplierJournalLine)
             ' Bypass property change events
             Me.RaiseListChangedEvents = False
 

@@ -415,7 +415,7 @@ Namespace Debtors.Transaction
         ''' Each offset goes through UpdateChild with the journal line as parent. CSLA calls
         ''' Child_Insert for new and Child_Update for dirty offsets, and skips unchanged ones.
         ''' </summary>
-        Public Sub Child_Update(cb As CustomerJournal, line As CustomerJournalLine)
+        Public Sub Child_Update(journal As CustomerJournal, line As CustomerJournalLine)
             RaiseListChangedEvents = False
             Try
                 For Each offset As CustomerOffsetLine In Me

@@ -788,7 +788,7 @@ Namespace JobCosting.Transaction
             End Try
         End Sub
 
-        Public Sub Child_Update(cb As JobJournal, line As JobJournalLine)
+        Public Sub Child_Update(journal As JobJournal, line As JobJournalLine)
             Me.RaiseListChangedEvents = False
             Try
                 For Each child As JobOffsetLine In Me
