@@ -285,7 +285,7 @@ Namespace BusinessActivity
 #End Region
 
 #Region " Delete Self "
-        Private Sub Child_DeleteSelf(ByVal parentAccount As TaxYear)
+        Private Sub Child_DeleteSelf(ByVal parent As TaxYear)
             ' Tax periods are never deleted. Removing one from the list makes the save fail here.
             Throw New InvalidProgramException("Cannot delete a tax period")
         End Sub
