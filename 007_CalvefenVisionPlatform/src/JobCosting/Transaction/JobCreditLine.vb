@@ -866,8 +866,6 @@ Public NotInheritable Class JobCreditLine
             Return Not (Me.RootParent IsNot Nothing AndAlso Me.RootParent.Defaults.JC.AnalysisCodeLevel = TransactionLevelMethod.ByHeader)
         ElseIf propertyName.Equals(_SalesRepresentativeProperty.Name) Then
             Return Not (Me.RootParent IsNot Nothing AndAlso Me.RootParent.Defaults.JC.SalesRepLevel = TransactionLevelMethod.ByHeader)
-        ElseIf propertyName.Equals(_LineNoProperty.Name) Then
-            Return True
         End If
 
         Return True
