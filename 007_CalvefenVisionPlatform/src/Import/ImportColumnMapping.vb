@@ -260,8 +260,6 @@ Namespace Import
                         ' String.Format here uses the current culture, so the month abbreviation
                         ' follows it.
                         sval = String.Format("'{0:dd MMM yyyy HH:mm:ss}'", DirectCast(value, Date))
-                    Case GetType(DateTime)
-                        sval = String.Format("'{0:dd MMM yyyy HH:mm:ss}'", DirectCast(value, DateTime))
                     Case GetType(Boolean)
                         ' Booleans are written as 1 or 0. Numbers fall through to ToString in the
                         ' current culture.
