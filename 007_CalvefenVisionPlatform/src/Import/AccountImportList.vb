@@ -35,7 +35,7 @@ Namespace Import
         If Not _CurrencyDetails.ContainsKey(Id) Then
           _CurrencyDetails.Add(Id, CurrencyDetailInfo.GetObject(Id))
         End If
-        Return _CurrencyDetails.FirstOrDefault(Function(c) c.Key.Equals(Id)).Value
+        Return _CurrencyDetails(Id)
       End SyncLock
     End Function
 
@@ -45,7 +45,7 @@ Namespace Import
           _AccountTypeDetails.Add(Id, AccountTypeDetailInfo.GetObject(Id))
         End If
 
-        Return _AccountTypeDetails.FirstOrDefault(Function(c) c.Key.Equals(Id)).Value
+        Return _AccountTypeDetails(Id)
       End SyncLock
     End Function
 
