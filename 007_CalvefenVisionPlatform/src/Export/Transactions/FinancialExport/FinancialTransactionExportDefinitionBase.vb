@@ -100,6 +100,14 @@ Namespace Export.Transactions.FinancialExport
 
 		End Sub
 
+		''' <summary>
+		''' Doubles the quotes inside a value written between quotes; Nothing stays Nothing.
+		''' </summary>
+		Protected Shared Function DoubleQuotes(value As String) As String
+			If value Is Nothing Then Return Nothing
+			Return value.Replace("""", """""")
+		End Function
+
 #End Region
 
 	End Class

@@ -79,7 +79,7 @@ Namespace Export.Transactions.FinancialExport.HandiSoft
 			With transaction
 				' The amount is debit minus credit, so debit 0 and credit 50 gives -50. The date
 				' follows the current culture's short format.
-				Return $"""{ .Reference?.Replace("""", """""")}"",{ .TransactionDate.ToShortDateString()},""{GetAccountNumber(.AccountNumber, .ExternalAccountNumber)}"",""{GetTransactionType(.TransactionType)}"",{.DebitAmount - .CreditAmount}"
+				Return $"""{DoubleQuotes(.Reference)}"",{ .TransactionDate.ToShortDateString()},""{GetAccountNumber(.AccountNumber, .ExternalAccountNumber)}"",""{GetTransactionType(.TransactionType)}"",{.DebitAmount - .CreditAmount}"
 			End With
 		End Function
 

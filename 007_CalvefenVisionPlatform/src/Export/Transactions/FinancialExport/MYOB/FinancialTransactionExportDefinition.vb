@@ -77,11 +77,6 @@ Namespace Export.Transactions.FinancialExport.MYOB
 			End With
 		End Function
 
-		Private Shared Function DoubleQuotes(value As String) As String
-			If value Is Nothing Then Return Nothing
-			Return value.Replace("""", """""")
-		End Function
-
 		Protected Overrides Sub WriteHeader(sw As StreamWriter)
 			' The first line of the file is the quoted client code on its own, ahead of all rows.
 			sw.WriteLine($"""{ClientCode}""")
