@@ -72,11 +72,10 @@ Public Class CustomerContactImport
             ' and a new contact with Id 0 gives "0", which is the value RecordIsNotFound checks
             ' for. Changing the Id format would change that comparison. A fetched code that is not
             ' a number is kept as it is.
-            If _FetchCode IsNot Nothing Then Return _FetchCode
+            If FetchCode IsNot Nothing Then Return FetchCode
             Return String.Format("{0}", GetProperty(_IdProperty))
         End Get
     End Property
-    Private _FetchCode As String
 
     ''' <summary>
     ''' Customer must be supplied for a new contact and is ignored on update. This matches
@@ -430,16 +429,11 @@ Public Class CustomerContactImport
                 ' explicitly here to record the state of the new object.
                 Me.CheckRules()
               Else
-                ' An unknown non-zero code is kept as the Id, or in _FetchCode when it is not a
+                ' An unknown non-zero code is kept as the Id, or in FetchCode when it is not a
                 ' number, so Code still reports the requested value. MarkNew then makes
                 ' RecordIsNotFound fail, because the code is not "0" and the object is new. The row
                 ' is returned carrying an error instead of throwing.
-                Dim fetchId As Integer
-                If Integer.TryParse(criteria.Value, fetchId) Then
-                  LoadProperty(_IdProperty, fetchId)
-                Else
-                  _FetchCode = criteria.Value
-                End If
+                KeepRequestedCode(_IdProperty, criteria.Value)
 
                 Me.MarkNew()
 

@@ -28,11 +28,10 @@ Namespace Import
         ' Code is the Id as text, so every row built by DataPortal_Create has a code of "0", which
         ' is the only code RecordIsNotFound accepts for new rows. A fetched code that is not a
         ' number is kept as it is.
-        If _FetchCode IsNot Nothing Then Return _FetchCode
+        If FetchCode IsNot Nothing Then Return FetchCode
         Return $"{GetProperty(_IdProperty)}"
       End Get
     End Property
-    Private _FetchCode As String
 
     Private Shared ReadOnly _CustomerProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Customer)
     <RequiredForNew(), IgnoreForUpdate(), ImportProperty("@CustomerId", "Calvefen.Vision.WinUI.Controls.RepositoryItemCustomerLookUpEdit", Nothing, ImportPropertyAttribute.PropertyParentType.Primary)> _
@@ -274,12 +273,7 @@ Namespace Import
               ' marked new, so RecordIsNotFound reports that the code does not exist.
               If Not result Then
                 DataPortal_Create()
-                Dim fetchId As Integer
-                If Integer.TryParse(criteria.Value, fetchId) Then
-                  LoadProperty(_IdProperty, fetchId)
-                Else
-                  _FetchCode = criteria.Value
-                End If
+                KeepRequestedCode(_IdProperty, criteria.Value)
                 MarkNew()
                 CheckRules()
                 Return

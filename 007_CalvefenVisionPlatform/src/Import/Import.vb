@@ -292,6 +292,30 @@ Namespace Import
             End Get
         End Property
 
+        ''' <summary>
+        ''' The code a fetch found no record under, when it is not a number (a number is kept as
+        ''' the Id instead); Code reports it back. Set by KeepRequestedCode.
+        ''' </summary>
+        Protected ReadOnly Property FetchCode As String
+            Get
+                Return _FetchCode
+            End Get
+        End Property
+        Private _FetchCode As String
+
+        ''' <summary>
+        ''' Keeps a requested code that matched no record: as the Id when it is a number, else in
+        ''' FetchCode, so that Code still reports the requested value.
+        ''' </summary>
+        Protected Sub KeepRequestedCode(idProperty As PropertyInfo(Of Integer), code As String)
+            Dim fetchId As Integer
+            If Integer.TryParse(code, fetchId) Then
+                LoadProperty(idProperty, fetchId)
+            Else
+                _FetchCode = code
+            End If
+        End Sub
+
 #End Region
 
 #End Region

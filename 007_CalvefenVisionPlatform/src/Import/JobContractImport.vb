@@ -35,11 +35,10 @@ Namespace Import
         <Validation.StringLength(25)>
         Public Overloads ReadOnly Property Code As String
             Get
-                If _FetchCode IsNot Nothing Then Return _FetchCode
+                If FetchCode IsNot Nothing Then Return FetchCode
                 Return String.Format("{0}", GetProperty(_IdProperty))
             End Get
         End Property
-        Private _FetchCode As String
 
 
         Private Shared ReadOnly _JobProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Job)
@@ -320,12 +319,7 @@ Namespace Import
                                 CheckRules()
                             Else
                                 DataPortal_Create()
-                                Dim fetchId As Integer
-                                If Integer.TryParse(criteria.Value, fetchId) Then
-                                    LoadProperty(_IdProperty, fetchId)
-                                Else
-                                    _FetchCode = criteria.Value
-                                End If
+                                KeepRequestedCode(_IdProperty, criteria.Value)
                                 MarkNew()
                                 CheckRules()
                             End If

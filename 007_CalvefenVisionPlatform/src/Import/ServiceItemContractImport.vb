@@ -22,7 +22,6 @@ Public Class ServiceItemContractImport
     Private Shared ReadOnly _ContractProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Contract)
     Private Shared ReadOnly _StartDateProperty As PropertyInfo(Of System.DateTime) = RegisterProperty(Of System.DateTime)(Function(c) c.StartDate)
     Private Shared ReadOnly _EndDateProperty As PropertyInfo(Of System.DateTime) = RegisterProperty(Of System.DateTime)(Function(c) c.EndDate)
-    Private _FetchCode As String
 #End Region
 
 
@@ -51,7 +50,7 @@ Public Class ServiceItemContractImport
     Public ReadOnly Property Code As String
         Get
             ' Code is the record id as text, or the fetched code when that code is not a number.
-            If _FetchCode IsNot Nothing Then Return _FetchCode
+            If FetchCode IsNot Nothing Then Return FetchCode
             Return String.Format("{0}", GetProperty(_IdProperty))
         End Get
     End Property
@@ -324,12 +323,7 @@ Public Class ServiceItemContractImport
                         ' A non-zero code with no match also gives a new record, which
                         ' RecordIsNotFound then reports as an error.
                         DataPortal_Create()
-                        Dim fetchId As Integer
-                        If Integer.TryParse(criteria.Value, fetchId) Then
-                            LoadProperty(_IdProperty, fetchId)
-                        Else
-                            _FetchCode = criteria.Value
-                        End If
+                        KeepRequestedCode(_IdProperty, criteria.Value)
 
                         MarkNew()
                         CheckRules()

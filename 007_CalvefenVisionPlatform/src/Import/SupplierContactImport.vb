@@ -39,11 +39,10 @@ Namespace Import
       Get
         ' Code is the Id as text: Id 0 gives "0" and Id 123 gives "123". It has no setter, so Id
         ' is the only way to change it. A fetched code that is not a number is kept as it is.
-        If _FetchCode IsNot Nothing Then Return _FetchCode
+        If FetchCode IsNot Nothing Then Return FetchCode
         Return String.Format("{0}", Id)
       End Get
     End Property
-    Private _FetchCode As String
 
     Private Shared ReadOnly _SupplierProperty As PropertyInfo(Of Integer) = RegisterProperty(Of Integer)(Function(c) c.Supplier)
     ''' <summary>
@@ -352,15 +351,10 @@ Namespace Import
               CheckRules()
               Exit Sub
             ElseIf Not found Then
-              ' The requested code is kept as Id, or in _FetchCode when it is not a number, so that
+              ' The requested code is kept as Id, or in FetchCode when it is not a number, so that
               ' Code echoes it back and RecordIsNotFound reports this new object as an error instead
               ' of creating a contact under that code.
-              Dim fetchId As Integer
-              If Integer.TryParse(criteria.Value, fetchId) Then
-                LoadProperty(_IdProperty, fetchId)
-              Else
-                _FetchCode = criteria.Value
-              End If
+              KeepRequestedCode(_IdProperty, criteria.Value)
               MarkNew()
               ' CheckRules must follow MarkNew because RecordIsNotFound only fails when IsNew is
               ' true.
