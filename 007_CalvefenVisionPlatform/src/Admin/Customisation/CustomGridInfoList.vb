@@ -173,17 +173,13 @@ Namespace Admin.Customisation
                 ' This is not wrapped in Using because an image from Image.FromStream needs its
                 ' stream for its whole life. A non-byte-array Icon fails the cast, and bytes that
                 ' are not an image make FromStream throw.
-                Dim _iconStream = New MemoryStream(CType(edr.GetValue("Icon"), Byte()))
-                Dim _icon = Image.FromStream(_iconStream)
+                Dim _icon = Image.FromStream(New MemoryStream(CType(edr.GetValue("Icon"), Byte())))
                 ' Scaling uses the exact size and does not keep the aspect ratio. A 20x10 icon is
                 ' stretched into new 32x32 and 16x16 bitmaps, while a 32x32 icon is reused as
                 ' LargeImage without a copy.
                 _LargeImage = If(_icon.Width = 32 AndAlso _icon.Height = 32, _icon, New Bitmap(_icon, 32, 32))
                 _Image = If(_icon.Width = 16 AndAlso _icon.Height = 16, _icon, New Bitmap(_icon, 16, 16))
-                If _icon IsNot _LargeImage AndAlso _icon IsNot _Image Then
-                    _icon.Dispose()
-                    _iconStream.Dispose()
-                End If
+                If _icon IsNot _LargeImage AndAlso _icon IsNot _Image Then _icon.Dispose()
             Else
                 ' When Icon is NULL, the built-in ReportsAnalytics pictures are used, so both
                 ' images are always set after a fetch. Dispose frees these defaults too.

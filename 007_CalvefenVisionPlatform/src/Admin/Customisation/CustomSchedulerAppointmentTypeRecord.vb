@@ -355,18 +355,14 @@ Namespace Admin.Customisation
             '--Image
             If Not edr.IsDBNull("Icon") Then
                 ' Image.FromStream needs its stream for as long as the image lives, so the
-                ' MemoryStream is closed only when neither field keeps the decoded image.
-                Dim ms = New MemoryStream(CType(edr.GetValue("Icon"), Byte()))
-                Dim t = System.Drawing.Image.FromStream(ms)
+                ' MemoryStream is not closed here.
+                Dim t = System.Drawing.Image.FromStream(New MemoryStream(CType(edr.GetValue("Icon"), Byte())))
                 ' An icon that is already 32x32 is used as it is, and any other size is scaled
                 ' into a new bitmap. A 48x48 icon gives a 32x32 copy here and a 16x16 copy below.
                 ' A 16x16 icon is kept for Image and scaled up to 32x32 for LargeImage.
                 _LargeImage = If(t.Width = 32 AndAlso t.Height = 32, t, New Bitmap(t, 32, 32))
                 _Image = If(t.Width = 16 AndAlso t.Height = 16, t, New Bitmap(t, 16, 16))
-                If _LargeImage IsNot t AndAlso _Image IsNot t Then
-                    t.Dispose()
-                    ms.Dispose()
-                End If
+                If _LargeImage IsNot t AndAlso _Image IsNot t Then t.Dispose()
             Else
                 '--Load Default Image Based On Appointment Type
                 If AppointmentTypeEnum = SchedulerAppointmentType.Job Then

@@ -333,8 +333,7 @@ Namespace Common.Customisation
                                 ' A NULL Icon column falls back to the built-in report icons.
                                 If Not sdr.IsDBNull("Icon") Then
 
-                                    Dim iconStream As New MemoryStream(CType(sdr.GetValue("Icon"), Byte()))
-                                    Dim img As Drawing.Image = Drawing.Image.FromStream(iconStream)
+                                    Dim img As Drawing.Image = Drawing.Image.FromStream(New MemoryStream(CType(sdr.GetValue("Icon"), Byte())))
 
                                     ' Images loaded from an icon never share one instance. A 32x32
                                     ' icon becomes LargeImage and gets a scaled 16x16 copy for
@@ -349,10 +348,7 @@ Namespace Common.Customisation
                                                 img,
                                                 New Bitmap(img, 16, 16))
 
-                                    If _LargeImage IsNot img AndAlso _Image IsNot img Then
-                                        img.Dispose()
-                                        iconStream.Dispose()
-                                    End If
+                                    If _LargeImage IsNot img AndAlso _Image IsNot img Then img.Dispose()
 
                                 Else
 
