@@ -341,12 +341,8 @@ Namespace Debtors.Transaction
                 ' structured product and Account2 the source product. Otherwise only the source
                 ' product is loaded, into Account2.
                 Dim tStructuredProduct As Integer = DirectCast(source, IProductDetail).ProductDetails.StructuredProduct
-                If tStructuredProduct > 0 Then
-                    LoadProperty(_AccountProperty, tStructuredProduct)
-                    LoadProperty(_Account2Property, source.Account)
-                Else
-                    LoadProperty(_Account2Property, source.Account)
-                End If
+                If tStructuredProduct > 0 Then LoadProperty(_AccountProperty, tStructuredProduct)
+                LoadProperty(_Account2Property, source.Account)
                 LoadProperty(_DescriptionProperty, source.Description)
                 LoadProperty(_LocationProperty, source.Location)
                 LoadProperty(_UnitOfMeasureProperty, source.UnitOfMeasure)

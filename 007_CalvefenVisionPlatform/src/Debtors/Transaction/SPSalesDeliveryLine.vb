@@ -266,12 +266,8 @@ Namespace Debtors.Transaction
             LoadProperty(_QuantityOrderProperty, source.QuantityOrder)
             If TypeOf source Is IProductDetail Then
                 Dim StructuredProduct = DirectCast(source, IProductDetail).ProductDetails.StructuredProduct
-                If StructuredProduct > 0 Then
-                    LoadProperty(_AccountProperty, StructuredProduct)
-                    LoadProperty(_Account2Property, source.Account)
-                Else
-                    LoadProperty(_Account2Property, source.Account)
-                End If
+                If StructuredProduct > 0 Then LoadProperty(_AccountProperty, StructuredProduct)
+                LoadProperty(_Account2Property, source.Account)
 
                 LoadProperty(_DescriptionProperty, source.Description)
                 LoadProperty(_LocationProperty, source.Location)

@@ -527,13 +527,8 @@ Namespace Debtors.Transaction
 
                 ' if using structure then pass the structured product as the account
                 ' and the source product as account 2.
-                If strPrdID > 0 Then
-                    Me.LoadProperty(_AccountProperty, strPrdID)
-                    Me.LoadProperty(_Account2Property, source.Account)
-                Else
-                    ' Only Account2 is loaded when the source product has no structured product.
-                    Me.LoadProperty(_Account2Property, source.Account)
-                End If
+                If strPrdID > 0 Then Me.LoadProperty(_AccountProperty, strPrdID)
+                Me.LoadProperty(_Account2Property, source.Account)
 
                 Me.LoadProperty(_DescriptionProperty, source.Description)
                 Me.LoadProperty(_LocationProperty, source.Location)

@@ -253,12 +253,8 @@ Namespace Debtors.Transaction
 
                 ' A positive structured product means the source product belongs to one. That goes
                 ' in Account with the product in Account2; otherwise only the product goes in Account2.
-                If intProduct > 0 Then
-                    MyBase.LoadProperty(Of Integer)(Me._AccountProperty, intProduct)
-                    MyBase.LoadProperty(Of Integer)(Me._Account2Property, source.Account)
-                Else
-                    MyBase.LoadProperty(Of Integer)(Me._Account2Property, source.Account)
-                End If
+                If intProduct > 0 Then MyBase.LoadProperty(Of Integer)(Me._AccountProperty, intProduct)
+                MyBase.LoadProperty(Of Integer)(Me._Account2Property, source.Account)
 
                 MyBase.LoadProperty(Of String)(Me._DescriptionProperty, source.Description)
                 MyBase.LoadProperty(Of Integer)(Me._LocationProperty, source.Location)

@@ -404,15 +404,10 @@ Namespace Debtors.Transaction
                 ' When the source product belongs to a structured product, that structured product
                 ' becomes Account and the source product becomes Account2. Otherwise only the source
                 ' product is loaded, into Account2.
-                If StructuredProduct > 0 Then
-                    ' Set the Structured Product as the Account
-                    ' Set the template as the account 2
-                    LoadProperty(_AccountProperty, StructuredProduct)
-                    LoadProperty(_Account2Property, source.Account)
-
-                Else
-                    LoadProperty(_Account2Property, source.Account)
-                End If
+                ' Set the Structured Product as the Account
+                ' Set the template as the account 2
+                If StructuredProduct > 0 Then LoadProperty(_AccountProperty, StructuredProduct)
+                LoadProperty(_Account2Property, source.Account)
 
                 LoadProperty(_DescriptionProperty, source.Description)
                 LoadProperty(_LocationProperty, source.Location)

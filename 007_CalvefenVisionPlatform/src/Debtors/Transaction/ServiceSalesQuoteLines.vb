@@ -101,12 +101,8 @@ Namespace Debtors.Transaction
                 ' A source product that belongs to a structured product (id above zero) fills
                 ' both; otherwise only the source product is loaded, into Account2.
                 Dim structuredProduct As Integer = detail.ProductDetails.StructuredProduct
-                If structuredProduct > 0 Then
-                    LoadProperty(_AccountProperty, structuredProduct)
-                    LoadProperty(_Account2Property, source.Account)
-                Else
-                    LoadProperty(_Account2Property, source.Account)
-                End If
+                If structuredProduct > 0 Then LoadProperty(_AccountProperty, structuredProduct)
+                LoadProperty(_Account2Property, source.Account)
                 ' Description, location, unit and tax code are copied only from product lines;
                 ' other sources keep only the quantity.
                 LoadProperty(_DescriptionProperty, source.Description)
