@@ -98,6 +98,14 @@ Namespace Common
 
         End Sub
 
+        ''' <summary>
+        ''' Every "{" becomes "{0:" so that a brace group formats the server date; "{yyMM}" turns
+        ''' into "{0:yyMM}". A prefix without braces comes back as it is.
+        ''' </summary>
+        Private Shared Function FormatDatedPrefix(prefix As String, serverDate As DateTime) As String
+            Return String.Format(prefix.Replace("{", "{0:"), serverDate)
+        End Function
+
         Private Shared Function CheckUniqueNumber(ByVal target As TransactionAutoNumber, _
                                            ByVal e As Csla.Validation.RuleArgs) As Boolean
 
@@ -111,7 +119,7 @@ Namespace Common
             Dim serverDate As DateTime = ScalarCommand.Execute(Of DateTime)("SELECT GETDATE()")
             Dim datedPrefix As String = target.Prefix
             Try
-                datedPrefix = String.Format(target.Prefix.Replace("{", "{0:"), serverDate)
+                datedPrefix = FormatDatedPrefix(target.Prefix, serverDate)
             Catch ex As System.FormatException
                 ' A half-typed brace group such as "INV{" is left to the Prefix pattern rule.
             End Try
@@ -316,11 +324,9 @@ Namespace Common
                                     Dim padding As Integer = dr.GetInteger("Padding")
                                     Dim serverDate As DateTime = dr.GetDateTime("ServerDate")
 
-                                    ' Every "{" becomes "{0:" so that a brace group formats the
-                                    ' server date; "{yyMM}" turns into "{0:yyMM}". A prefix
-                                    ' without braces is kept as is, and the number is appended
-                                    ' unpadded.
-                                    Dim datedPrefix As String = String.Format(prefix.Replace("{", "{0:"), serverDate)
+                                    ' A prefix without braces is kept as is, and the number is
+                                    ' appended unpadded.
+                                    Dim datedPrefix As String = FormatDatedPrefix(prefix, serverDate)
                                     _NextNumber = String.Format("{0}{1}", datedPrefix, nextNumberText)
 
                                     ' Count of zeros needed to reach Padding digits. It is zero or
