@@ -154,13 +154,22 @@ Namespace Debtors
 #End Region
 
         ''' <summary>
+        ''' Account, gift card and deposit payments carry no surcharge.
+        ''' </summary>
+        Private ReadOnly Property CarriesNoSurcharge As Boolean
+            Get
+                Return PaymentType = Enumerations.PayProcessDefaultAccountType.Account OrElse PaymentType = Enumerations.PayProcessDefaultAccountType.GiftCard OrElse PaymentType = Enumerations.PayProcessDefaultAccountType.Deposit
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Account, GiftCard and Deposit methods never carry a surcharge, so both surcharge
         ''' properties are read-only for them. AccountId is read-only for Account and Deposit only;
         ''' a gift card still posts to a ledger account. All other types defer to the base rules.
         ''' </summary>
         Public Overrides Function CanWriteProperty(ByVal propertyName As String) As Boolean
 
-            If PaymentType = Enumerations.PayProcessDefaultAccountType.Account OrElse PaymentType = Enumerations.PayProcessDefaultAccountType.GiftCard OrElse PaymentType = Enumerations.PayProcessDefaultAccountType.Deposit Then
+            If CarriesNoSurcharge Then
                 If propertyName.Equals(_SurchargeClearingAccountIdProperty.Name) OrElse propertyName.Equals(_SurchargePercentageProperty.Name) Then
                     Return False
 
@@ -221,7 +230,7 @@ Namespace Debtors
                 target.Description = [Enum].GetName(GetType(Enumerations.PayProcessDefaultAccountType), target.PaymentType).ToFriendlyName
             End If
 
-            If target.PaymentType <> Enumerations.PayProcessDefaultAccountType.Account AndAlso target.PaymentType <> Enumerations.PayProcessDefaultAccountType.GiftCard AndAlso target.PaymentType <> Enumerations.PayProcessDefaultAccountType.Deposit Then Return True
+            If Not target.CarriesNoSurcharge Then Return True
 
             ' clear properties for account, gift card and deposit types
             Using target.BypassPropertyChecks
