@@ -508,52 +508,11 @@ Namespace Cashbook.Transaction
     End Sub
 
     ''' <summary>
-    ''' Builds one CR line per supplier from UpdateSourceList, which the Save overloads must set
-    ''' first. It then saves the cashbook and records its Id.
+    ''' Builds the cashbook from UpdateSourceList through CreateCashbook, as the preview does; the
+    ''' Save overloads must set the list first. It then saves the cashbook and records its Id.
     ''' </summary>
     Private Sub DoInsertUpdate()
-        Dim newCashbook As Cashbook = Cashbook.NewObject(Nothing, True, False)
-        Dim offsets As New Dictionary(Of Integer, CashbookLineCR)
-
-
-        newCashbook.BankAccount = BankAccount
-        If Not TransactionAutoNumber.UseAutoGenerator(GetType(Cashbook)) Then
-            newCashbook.TransactionNumber = Me.TransactionNumber
-        End If
-        newCashbook.Description = ""
-        newCashbook.OffsetMethod = OffsetMethod.ByOffset
-
-        Dim NRN = FirstReferenceNumber.Trim
-        Dim line As CashbookLineCR = Nothing
-        For Each trn As AutomaticPaymentWizardInfo In UpdateSourceList
-            If Not offsets.ContainsKey(trn.Id) Then
-                line = newCashbook.Lines.AddNew(CashbookTransactionLineType.CR)
-                line.Account = trn.Id
-                line.Description = "Automatic Payment"
-                line.TransactionDate = Me.TransactionDate
-
-                'If incremental reference number increment
-                NRN = GetNextReferenceNumber(NRN, Me.IncrementalReference AndAlso offsets.Count > 0)
-                line.Reference = NRN
-                line.GroupReference = Me.GroupReference
-
-
-                offsets.Add(trn.Id, line)
-            Else
-                line = offsets(trn.Id)
-            End If
-            Dim offset = line.Offsets.First(Function(c) c.TransactionId = trn.TransactionId)
-            offset.Process = True
-            offset.Amount = trn.Amount
-            ' EFT is set only when the supplier has both a branch number and an account number and
-            ' the line allows EFT.
-            If line.CanWriteProperty("EFT") AndAlso UseElectronicPayment = UseElectronicPayments.Yes AndAlso _
-                Not String.IsNullOrEmpty(line.SupplierDetails.BankAccountBankBranchNumber) AndAlso _
-                Not String.IsNullOrEmpty(line.SupplierDetails.BankAccountAccountNumber) Then
-                line.EFT = True
-            End If
-        Next
-        newCashbook.SetBypassSecurityChecks(True)
+        Dim newCashbook As Cashbook = CreateCashbook(UpdateSourceList)
         newCashbook = DirectCast(newCashbook, CalvefenTransactionBase(Of Cashbook, CashbookLineList, CashbookLine)).Save
         ' Setting this also clears SourceList through OnPropertyChanged.
         SetProperty(_CashBookId, newCashbook.Id)
