@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Xml.Linq
 Imports Calvefen.Vision.Platform.Admin.Breakpoints
+Imports Calvefen.Vision.Platform.Admin.Customisation
 Imports Calvefen.Vision.Platform.Commands
 Imports Calvefen.Vision.Platform.Common
 Imports Calvefen.Vision.Platform.Common.Enquiry
@@ -135,6 +136,33 @@ Public Class CommonTests
                 Assert.IsType(listType, formatter.Deserialize(stream))
             End Using
         Next
+    End Sub
+
+    <Fact>
+    Public Sub CustomisationFileLoadsItsOwnTypesAndRefusesAnyOther()
+        Dim path = IO.Path.GetTempFileName()
+        Try
+            Dim panel = DirectCast(Activator.CreateInstance(GetType(CustomInformationPanel), True), CustomInformationPanel)
+            panel.Description = "Stock on hand"
+            panel.ObjectType = ObjectType.Product
+            panel.DefaultLayout = {1, 2, 3}
+            panel.SaveToBinaryFile(path)
+            Dim imported = DirectCast(Activator.CreateInstance(GetType(CustomInformationPanel), True), CustomInformationPanel)
+            imported.LoadFromBinaryFile(path)
+            Assert.Equal("Stock on hand", imported.Description)
+            Assert.Equal(ObjectType.Product, imported.ObjectType)
+            Assert.Equal(New Byte() {1, 2, 3}, imported.DefaultLayout)
+
+            Using stream = IO.File.Create(path)
+                Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(stream, New Collections.Hashtable From {{"Description", "Stock on hand"}})
+            End Using
+            For Each customType In {GetType(CustomInformationPanel)}
+                Dim target As Object = Activator.CreateInstance(customType, True)
+                Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() target.LoadFromBinaryFile(path))
+            Next
+        Finally
+            IO.File.Delete(path)
+        End Try
     End Sub
 
 End Class

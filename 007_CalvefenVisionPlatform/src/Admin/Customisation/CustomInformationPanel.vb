@@ -97,6 +97,7 @@ Namespace Admin.Customisation
 
         Using fs = File.Open(filePath, FileMode.Open, FileAccess.Read)
           Dim bf As New BinaryFormatter
+          bf.Binder = New CustomisationFileBinder(GetType(CustomInformationPanel))
           Dim imported As CustomInformationPanel = DirectCast(bf.Deserialize(fs), CustomInformationPanel)
 
           Using BypassPropertyChecks
