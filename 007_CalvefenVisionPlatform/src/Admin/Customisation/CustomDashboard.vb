@@ -149,6 +149,7 @@ Namespace Admin.Customisation
         Public Sub LoadFromBinaryFile(filePath As String)
             Using stream As FileStream = File.Open(filePath, FileMode.Open, FileAccess.Read)
                 Dim binaryFormatter As BinaryFormatter = New BinaryFormatter()
+                binaryFormatter.Binder = New CustomisationFileBinder(GetType(CustomDashboard))
                 Dim deserializeCustomDashboard As CustomDashboard = CType(binaryFormatter.Deserialize(stream), CustomDashboard)
                 Using (BypassPropertyChecks)
                     Dim properties() As System.Reflection.PropertyInfo = Me.GetType().GetProperties()
