@@ -217,6 +217,7 @@ Namespace Admin.Customisation
         Public Sub LoadFromBinaryFile(filePath As [String])
             Using fs As FileStream = File.Open(filePath, FileMode.Open, FileAccess.Read)
                 Dim bf As New BinaryFormatter()
+                bf.Binder = New CustomisationFileBinder(GetType(CustomGrid))
                 Dim grid As CustomGrid = DirectCast(bf.Deserialize(fs), CustomGrid)
                 Using BypassPropertyChecks
                     For Each prop As Reflection.PropertyInfo In Me.GetType().GetProperties()
