@@ -216,6 +216,7 @@ Namespace Admin.Customisation
         Public Sub LoadFromBinaryFile(ByVal filePath As String)
             Using stream As Stream = File.Open(filePath, FileMode.Open, FileAccess.Read)
                 Dim deserializer As New BinaryFormatter
+                deserializer.Binder = New CustomisationFileBinder(GetType(CustomPivot))
                 Dim newCustomPivot As CustomPivot = DirectCast(deserializer.Deserialize(stream), CustomPivot)
                 Using BypassPropertyChecks
                     For Each propInfo As PropertyInfo In Me.GetType().GetProperties
