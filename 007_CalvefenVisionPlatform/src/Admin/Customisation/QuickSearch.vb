@@ -172,6 +172,7 @@ Public NotInheritable Class CustomSearch
 
             '2) Create the serialization formatter
             Dim formatter As New BinaryFormatter
+            formatter.Binder = New CustomisationFileBinder(GetType(CustomSearch))
 
             '3) Deserialize the object from disk
             Dim obj As CustomSearch = DirectCast(formatter.Deserialize(fs),  _
