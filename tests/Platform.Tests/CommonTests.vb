@@ -156,7 +156,7 @@ Public Class CommonTests
             Using stream = IO.File.Create(path)
                 Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(stream, New Collections.Hashtable From {{"Description", "Stock on hand"}})
             End Using
-            For Each customType In {GetType(CustomInformationPanel), GetType(CustomDashboard), GetType(CustomGrid), GetType(CustomPivot), GetType(CustomSearch)}
+            For Each customType In {GetType(CustomInformationPanel), GetType(CustomDashboard), GetType(CustomGrid), GetType(CustomPivot), GetType(CustomSearch), GetType(CustomEnquiry)}
                 Dim target As Object = Activator.CreateInstance(customType, True)
                 Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() target.LoadFromBinaryFile(path))
             Next

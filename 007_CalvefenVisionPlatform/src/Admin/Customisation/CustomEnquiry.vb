@@ -212,6 +212,7 @@ Namespace Admin.Customisation
         Public Sub LoadFromBinaryFile(ByVal filePath As String)
             Using fileStream As FileStream = File.Open(filePath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
                 Dim m_BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+                m_BinaryFormatter.Binder = New CustomisationFileBinder(GetType(CustomEnquiry))
                 Dim customPanel As CustomEnquiry = DirectCast(m_BinaryFormatter.Deserialize(fileStream), CustomEnquiry)
                 Using BypassPropertyChecks
                     For Each prop As Reflection.PropertyInfo In Me.GetType().GetProperties()
