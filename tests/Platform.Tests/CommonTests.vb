@@ -165,4 +165,14 @@ Public Class CommonTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PivotAllowsExportThroughTheGridInterfaceAsItsColumnSays()
+        Dim pivot = Activator.CreateInstance(GetType(Customisation.CustomPivotDetailInfo), True)
+        Dim allowExport = GetType(Customisation.CustomPivotDetailInfo).GetField("_AllowExport", BindingFlags.Instance Or BindingFlags.NonPublic)
+        allowExport.SetValue(pivot, True)
+        Assert.True(DirectCast(pivot, Customisation.ICustomisableGridInfo).AllowExport)
+        allowExport.SetValue(pivot, False)
+        Assert.False(DirectCast(pivot, Customisation.ICustomisableGridInfo).AllowExport)
+    End Sub
+
 End Class

@@ -344,9 +344,7 @@ Public Class CustomPivotDetailInfo
 
 	Private ReadOnly Property ICustomisableGridInfo_AllowExport As Boolean Implements ICustomisableGridInfo.AllowExport
 		Get
-			' Through the interface export is always refused, whatever the AllowExport column
-			' holds.
-			Return False
+			Return AllowExport
 		End Get
 	End Property
 
