@@ -80,4 +80,16 @@ Public Class BusinessObjectTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SalesProcessStageTakingAHeldSortOrderShiftsTheOtherAndStaysValid()
+        Dim stages = Csla.DataPortal.CreateChild(Of Calvefen.Vision.Platform.ContactManagement.SalesProcessStageList)()
+        Dim first = stages.AddNew(Calvefen.Vision.Platform.Core.Enumerations.StageType.Opportunity)
+        Dim second = stages.AddNew(Calvefen.Vision.Platform.Core.Enumerations.StageType.Opportunity)
+        Assert.Equal({1, 2}, {first.SortOrder, second.SortOrder})
+
+        second.SortOrder = 1
+        Assert.Equal({2, 1}, {first.SortOrder, second.SortOrder})
+        Assert.Null(second.BrokenRulesCollection.GetFirstBrokenRule("SortOrder"))
+    End Sub
+
 End Class

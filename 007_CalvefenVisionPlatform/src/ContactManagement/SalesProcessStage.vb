@@ -86,10 +86,10 @@ Namespace ContactManagement
     Protected Overrides Sub AddBusinessRules()
 
       MyBase.AddBusinessRules()
-      ' Both rules watch SortOrder. Renumbering may change other stages, so uniqueness is judged
-      ' on the order as entered.
-      ValidationRules.AddRule(Of SalesProcessStage)(AddressOf UniqueSortOrder, SalesProcessStage._SortOrderProperty)
+      ' Both rules watch SortOrder and run in the order added. Renumbering makes room first, so
+      ' uniqueness is judged after any clash has been resolved.
       ValidationRules.AddRule(Of SalesProcessStage)(AddressOf RenumberSortOrder, SalesProcessStage._SortOrderProperty)
+      ValidationRules.AddRule(Of SalesProcessStage)(AddressOf UniqueSortOrder, SalesProcessStage._SortOrderProperty)
       ValidationRules.AddRule(Of SalesProcessStage)(AddressOf UniqueSalesStage, SalesProcessStage._SalesStageProperty)
     End Sub
 
