@@ -140,16 +140,17 @@ Public Class ActivityLink
 
                 Using dr As New Core.Data.ExtendedSafeDataReader(SPCmd.ExecuteReader)
 
-                    ' When getLinkInfo returns no row, nothing is loaded and the new link keeps
-                    ' all default values, including Id 0.
+                    LoadProperty(_ParentIdProperty, ObjectId)
+                    LoadProperty(_ParentTypeProperty, ObjectType)
+
+                    ' When getLinkInfo returns no row, only the parent id and type are loaded and
+                    ' the new link keeps all other default values, including Id 0.
                     If dr.Read Then
 
                         With dr
                             ' The Id from GetNextId holds only until the insert, which replaces it
                             ' with the stored id.
                             LoadProperty(_IdProperty, GetNextId)
-                            LoadProperty(_ParentIdProperty, ObjectId)
-                            LoadProperty(_ParentTypeProperty, ObjectType)
                             LoadProperty(_CodeProperty, .GetString("Code"))
                             LoadProperty(_DescriptionProperty, .GetString("Description"))
 
