@@ -229,8 +229,8 @@ Namespace ContactManagement.Transaction
 #Region "Data Access"
 
         ''' <summary>
-        ''' Reads display data for the linked object. If getLinkInfo returns no row, nothing is
-        ''' loaded and Id, ParentId and ParentType keep their defaults.
+        ''' Reads display data for the linked object. If getLinkInfo returns no row, only ParentId
+        ''' and ParentType are loaded and Id keeps its default.
         ''' </summary>
         Private Sub Child_Create(ObjectId As Integer, ObjectType As Type)
             Using ctx = ConnectionManager.GetCompanyManager(ConnectionManager.ConnectionType.Platform)
@@ -242,13 +242,13 @@ Namespace ContactManagement.Transaction
                     cmd.Parameters.AddWithValue("@ObjectTypeFullName", ObjectType.FullName)
 
                     Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)
+                        LoadProperty(_ParentIdProperty, ObjectId)
+                        LoadProperty(_ParentTypeProperty, ObjectType)
                         If edr.Read Then
                             With edr
                                 ' The Id is replaced on save by the value returned from
                                 ' mergeCaseFileLink.
                                 LoadProperty(_IdProperty, GetNextId())
-                                LoadProperty(_ParentIdProperty, ObjectId)
-                                LoadProperty(_ParentTypeProperty, ObjectType)
                                 LoadProperty(_CodeProperty, .GetString("Code"))
                                 LoadProperty(_DescriptionProperty, .GetString("Description"))
 
