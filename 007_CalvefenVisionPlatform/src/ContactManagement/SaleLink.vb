@@ -215,14 +215,14 @@ Namespace ContactManagement
 
           Using edr As New ExtendedSafeDataReader(cmd.ExecuteReader)
             With edr
+              ' The item being linked is stored as the parent. If getLinkInfo returns no row,
+              ' every other property keeps its default.
+              LoadProperty(_ParentIdProperty, ObjectId)
+              LoadProperty(_ParentTypeProperty, ObjectType)
               If .Read Then
                 ' GetNextId provides the id until the merge procedure returns the stored id on
                 ' save.
                 LoadProperty(_IdProperty, GetNextId())
-                ' The item being linked is stored as the parent. If getLinkInfo returns no row,
-                ' every property keeps its default.
-                LoadProperty(_ParentIdProperty, ObjectId)
-                LoadProperty(_ParentTypeProperty, ObjectType)
                 LoadProperty(_CodeProperty, .GetString("Code"))
                 LoadProperty(_DescriptionProperty, .GetString("Description"))
                 ' Exactly one of ObjectType or TransactionType is loaded, chosen by whether
