@@ -149,4 +149,13 @@ Public Class CoreTests
         Assert.Equal({150D, 0D}, {jc.Debit, jc.Credit})
     End Sub
 
+    <Fact>
+    Public Sub FirstContactAddedToAnEmptyListIsPrimary()
+        Dim contacts = Csla.DataPortal.CreateChild(Of Common.ContactList)(Common.ContactList.ContactType.Customer)
+        Dim first As Common.Contact = contacts.AddNew()
+        Dim second As Common.Contact = contacts.AddNew()
+        Assert.True(first.IsPrimary)
+        Assert.False(second.IsPrimary)
+    End Sub
+
 End Class

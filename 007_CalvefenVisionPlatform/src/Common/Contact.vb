@@ -269,13 +269,14 @@ Namespace Common
         End Function
 
         Friend Shared Function NewObject(ByVal contactType As ContactList.ContactType) As Contact
-            Return DataPortal.CreateChild(Of Contact)(contactType)
+            Return DataPortal.CreateChild(Of Contact)(contactType, Nothing)
         End Function
 
-        Protected Overloads Sub Child_Create(ByVal contactType As ContactList.ContactType)
-            ' The first contact created while the parent collection is still empty becomes
-            ' primary. Later contacts keep the default False.
-            If (Parent IsNot Nothing AndAlso (CType(Parent, Collections.ObjectModel.Collection(Of Contact))).Count = 0) Then
+        Protected Overloads Sub Child_Create(ByVal contactType As ContactList.ContactType, ByVal list As ContactList)
+            ' The first contact created for a list that is still empty becomes primary. Later
+            ' contacts keep the default False. The list is passed in, as Parent is set only when
+            ' the new contact is added to it.
+            If (list IsNot Nothing AndAlso list.Count = 0) Then
                 LoadProperty(_IsPrimaryProperty, True)
             End If
 

@@ -39,7 +39,7 @@ Public Class ContactList
     ''' </summary>
     Protected Overrides Function AddNewCore() As Object
         ' New grid rows take the list's own contact type, matching the rows that were fetched.
-        Dim child As Contact = DataPortal.CreateChild(Of Contact)(_contactType)
+        Dim child As Contact = DataPortal.CreateChild(Of Contact)(_contactType, Me)
         Me.Add(child)
         Return child
     End Function
