@@ -200,6 +200,7 @@ Namespace Common
                 _RequestType = CommonCommands.FormatCodeAndDescription(.GetString("RequestTypeCode"), .GetString("RequestTypeDescription"))
                 _Department = CommonCommands.FormatCodeAndDescription(.GetString("DepartmentCode"), .GetString("DepartmentDescription"))
                 _Area = CommonCommands.FormatCodeAndDescription(.GetString("AreaCode"), .GetString("AreaDescription"))
+                _Group = CommonCommands.FormatCodeAndDescription(.GetString("GroupCode"), .GetString("GroupDescription"))
                 _Model = CommonCommands.FormatCodeAndDescription(.GetString("ModelCode"), .GetString("ModelDescription"))
                 _HasAppointment = .GetBoolean("HasAppointment")
 
