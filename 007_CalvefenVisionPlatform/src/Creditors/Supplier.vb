@@ -1193,8 +1193,8 @@ Namespace Creditors
                         .AddWithValue("@ReferenceNumberRequired", ReferenceNumberRequired)
                         .AddWithValue("@DeliveryInstructions", DeliveryInstructions)
                         .AddWithValue("@BlockInvoicePayments", BlockInvoicePayments)
-                        .AddWithValue("MinimumOrder", MinimumOrder)
-                        .AddWithValue("MinimumFreeFreightOrder", MinimumFreeFreightOrder)
+                        .AddWithValue("@MinimumOrder", MinimumOrder)
+                        .AddWithValue("@MinimumFreeFreightOrder", MinimumFreeFreightOrder)
                         .AddWithValue("@LastModifiedBy", Principal.CurrentPrincipal().UserName)
                         .AddWithValue("@ApplicationKey", "YOUR_APPLICATION_KEY")
                     End With
