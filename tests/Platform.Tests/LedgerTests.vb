@@ -77,4 +77,23 @@ Public Class LedgerTests
         Assert.StartsWith("""R""""1"",", New Calvefen.Vision.Platform.Export.Transactions.FinancialExport.HandiSoft.FinancialTransactionExportDefinition().TransactionConverter(info))
     End Sub
 
+    <Fact>
+    Public Sub DepreciationRunWithLinesNeedsTheProjectForcedAtHeaderLevel()
+        Dim instance = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim statics = Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic
+        Dim load = GetType(Csla.Core.ManagedObjectBase).GetMethod("LoadProperty", instance, Nothing, {GetType(Csla.Core.IPropertyInfo), GetType(Object)}, Nothing)
+        Dim defaults = New Calvefen.Vision.Platform.FixedAssets.DefaultInfo
+        load.Invoke(defaults, {GetType(Calvefen.Vision.Platform.FixedAssets.DefaultInfo).GetField("_ForceProjectProperty", statics).GetValue(Nothing), True})
+        load.Invoke(defaults, {GetType(Calvefen.Vision.Platform.FixedAssets.DefaultInfo).GetField("_ProjectLevelProperty", statics).GetValue(Nothing), Calvefen.Vision.Platform.Core.Enumerations.TransactionLevelMethod.ByHeader})
+        Dim runType = GetType(Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRun)
+        Dim run = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(runType), Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRun)
+        GetType(Calvefen.Vision.Platform.Common.DefaultManager).GetField("_FADefaults", instance).SetValue(run.Defaults, defaults)
+        Dim lines = CType(Activator.CreateInstance(GetType(Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRunLineList), True), Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRunLineList)
+        lines.Add(CType(Activator.CreateInstance(GetType(Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRunLine), True), Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRunLine))
+        load.Invoke(run, {Calvefen.Vision.Platform.FixedAssets.Transaction.DepreciationRun._LinesProperty, lines})
+        Dim args As New Csla.Validation.RuleArgs("Project")
+        Assert.False(CBool(runType.GetMethod("ProjectRequired", statics).Invoke(Nothing, {run, args})))
+        Assert.Equal("A project is required", args.Description)
+    End Sub
+
 End Class

@@ -410,10 +410,10 @@ Namespace FixedAssets.Transaction
             'If force is on and level is set to Header, then if a value is not specified, it is not valid
             If target.Defaults.FA.ForceProject AndAlso _
                 target.Defaults.FA.ProjectLevel = TransactionLevelMethod.ByHeader AndAlso _
-                target.Lines.Count = 0 AndAlso _
+                target.Lines.Count > 0 AndAlso _
                 target.Project = 0 Then
-                ' This check only applies while the run has no lines; once lines exist a zero
-                ' header project does not fail here.
+                ' This check only applies once the run has lines; a run without lines is left to
+                ' AtLeastOneLineRequired.
                 e.Description = "A project is required"
                 Return False
             End If
