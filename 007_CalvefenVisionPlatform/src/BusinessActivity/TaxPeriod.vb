@@ -319,6 +319,7 @@ Namespace BusinessActivity
                             .Parameters.AddWithValue("@LastModifiedOn", LastModifiedOn).Direction = ParameterDirection.InputOutput
                             .Parameters.AddWithValue("@ApplicationKey", "APPLICATION_KEY_PLACEHOLDER")
                             .ExecuteNonQuery()
+                            _LastModifiedDateTime = DirectCast(.Parameters("@LastModifiedOn").Value, Date)
                         End With
                     End Using
                 End Using
