@@ -92,19 +92,9 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub SchedulerServiceRequestLoadsItsGroup()
-        Dim table As New DataTable
-        For Each name In ("ServiceRequestId ServiceRequestNumber Description CustomerCode CustomerName PriorityCode PriorityDescription StatusCode StatusDescription " &
-                          "RequestTypeCode RequestTypeDescription DepartmentCode DepartmentDescription AreaCode AreaDescription GroupCode GroupDescription " &
-                          "ModelCode ModelDescription HasAppointment").Split(" "c)
-            table.Columns.Add(name, GetType(Object))
-        Next
-        Dim data = table.NewRow()
-        data("ServiceRequestId") = 5
-        data("GroupCode") = "G1"
-        data("GroupDescription") = "Pumps"
-        table.Rows.Add(data)
-        Dim reader As New ExtendedSafeDataReader(table.CreateDataReader())
-        reader.Read()
+        Dim reader = JobCostingTests.Row("ServiceRequestId ServiceRequestNumber Description CustomerCode CustomerName PriorityCode PriorityDescription StatusCode StatusDescription " &
+                                         "RequestTypeCode RequestTypeDescription DepartmentCode DepartmentDescription AreaCode AreaDescription GroupCode GroupDescription " &
+                                         "ModelCode ModelDescription HasAppointment", "ServiceRequestId", 5, "GroupCode", "G1", "GroupDescription", "Pumps")
         Dim request = Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.Common.SchedulerServiceRequestInfo)(reader)
         Assert.Equal("G1 (Pumps)", request.Group)
     End Sub
