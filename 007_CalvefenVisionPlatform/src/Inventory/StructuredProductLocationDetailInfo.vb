@@ -243,8 +243,8 @@ Public NotInheritable Class StructuredProductLocationDetailInfo
   ''' <summary>
   ''' Builds one record from the current reader row. The caller positions the reader.
   ''' </summary>
-  Friend Shared Function GetObject(dr As ExtendedSafeDataReader, diminishingStock As Boolean) As StructuredProductLocationDetailInfo
-    Return Csla.DataPortal.FetchChild(Of StructuredProductLocationDetailInfo)(dr, diminishingStock)
+  Friend Shared Function GetObject(dr As ExtendedSafeDataReader, diminishingStock As Boolean, unitOfMeasureFactor As Decimal) As StructuredProductLocationDetailInfo
+    Return Csla.DataPortal.FetchChild(Of StructuredProductLocationDetailInfo)(dr, diminishingStock, unitOfMeasureFactor)
   End Function
 
   ''' <summary>
@@ -255,7 +255,7 @@ Public NotInheritable Class StructuredProductLocationDetailInfo
     Return Csla.DataPortal.CreateChild(Of StructuredProductLocationDetailInfo)()
   End Function
 
-  Private Sub Child_Fetch(edr As ExtendedSafeDataReader, diminishingStock As Boolean)
+  Private Sub Child_Fetch(edr As ExtendedSafeDataReader, diminishingStock As Boolean, unitOfMeasureFactor As Decimal)
     With edr
       ' Id is taken from LocationId, so it identifies the location, not the product-location row.
       LoadProperty(_IdProperty, .GetInteger("LocationId"))
@@ -273,6 +273,7 @@ Public NotInheritable Class StructuredProductLocationDetailInfo
       ' Diminishing stock comes from the caller, not the reader, so every row in one load shares
       ' the same value.
       LoadProperty(_DiminishingStockProperty, diminishingStock)
+      LoadProperty(_UnitOfMeasureFactorProperty, unitOfMeasureFactor)
       LoadProperty(_AlternatePurchaseLocationIdProperty, .GetInteger("AlternatePurchaseLocationId"))
       LoadProperty(_LastPurchaseCostProperty, .GetDecimal("LastPurchaseCost"))
     End With
@@ -331,6 +332,7 @@ Public NotInheritable Class StructuredProductLocationDetailInfo
 
         Using dr As New ExtendedSafeDataReader(cmd.ExecuteReader)
           While dr.Read
+            Me.Add(StructuredProductLocationDetailInfo.GetObject(dr, DiminishingStock, UnitOfMeasureFactor))
           End While
         End Using
 
