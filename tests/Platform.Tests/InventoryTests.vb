@@ -57,4 +57,9 @@ Public Class InventoryTests
         Assert.True(suppliers(1).IsValid)
     End Sub
 
+    <Fact>
+    Public Sub StructuredProductElsewhereLocationHasNoOrdersAndNeedsNoDatabase()
+        Assert.Equal(0D, StructuredProductLocationDetailInfo.GetElsewhereLocation().QuantityOnSalesOrder)
+    End Sub
+
 End Class

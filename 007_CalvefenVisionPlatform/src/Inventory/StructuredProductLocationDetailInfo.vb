@@ -255,6 +255,9 @@ Public NotInheritable Class StructuredProductLocationDetailInfo
     Return Csla.DataPortal.CreateChild(Of StructuredProductLocationDetailInfo)()
   End Function
 
+  Private Sub Child_Create()
+  End Sub
+
   Private Sub Child_Fetch(edr As ExtendedSafeDataReader, diminishingStock As Boolean, unitOfMeasureFactor As Decimal)
     With edr
       ' Id is taken from LocationId, so it identifies the location, not the product-location row.
