@@ -57,6 +57,16 @@ Public Class JobCostingTests
     End Sub
 
     <Fact>
+    Public Sub CostHistoryLineNamesItsParentSourceType()
+        Dim columns = "TransactionId TransactionDate Reference TransactionType TransactionTypeId ExternalReference Description SourceId Cost Charge " &
+            "CostOffset OrderId AuditNo LedgerType PartyId PartyName PartyCode ParentSourceTransactionTypeId ParentSourceId"
+        Dim line = Csla.DataPortal.FetchChild(Of TransactionLineInfo)(Row(columns, "TransactionId", 4, "TransactionTypeId", CInt(TransactionType.JobCost),
+                                                                          "LedgerType", 0, "ParentSourceTransactionTypeId", CInt(TransactionType.SalesInvoice)),
+                                                                      0D, 0D, 0D)
+        Assert.Equal("Sales Invoice", line.ParentSourceTransactionType)
+    End Sub
+
+    <Fact>
     Public Sub MassUpdateJobRowKeepsItsActiveState()
         Dim columns = "JobId Code Description JobGroupId SortCodeId PriorityId StatusId TaxCodeId LabourMarkUp MaterialMarkUp PurchaseMarkUp " &
             "SubContractMarkUp EquipmentMarkUp IsActive"

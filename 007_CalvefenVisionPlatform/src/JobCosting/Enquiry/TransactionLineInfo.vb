@@ -365,9 +365,11 @@ Namespace JobCosting.Enquiry
                 Me.LoadProperty(_PartyCodeProperty, .GetString("PartyCode"))
 
                 ' Same null handling as the transaction type: a missing parent type leaves
-                ' AlternateTransactionType as Nothing.
+                ' AlternateTransactionType and ParentSourceTransactionType as Nothing. The parent
+                ' type's name is made from its id.
                 If Not .IsDBNull("ParentSourceTransactionTypeId") Then
                     Me.LoadProperty(_ParentSourceTransactionTypeIdProperty, .GetNullableEnum(Of TransactionType)("ParentSourceTransactionTypeId"))
+                    Me.LoadProperty(_ParentSourceTransactionTypeProperty, Extensions.StringExtensions.ToFriendlyName(Me.ParentSourceTransactionTypeId.ToString))
                 End If
                 Me.LoadProperty(_ParentSourceIdIdProperty, .GetInteger("ParentSourceId"))
             End With
