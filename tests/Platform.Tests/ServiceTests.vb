@@ -71,6 +71,16 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub ModelMeterRowLoadsItsUnitCost()
+        Dim columns = "ServiceModelMeterId ServiceModelId MeterId IsActive ServiceExpiryMethodId ServiceMonths ServiceOccurrences ServiceUseTemplate " &
+            "ServiceRequestTemplateId ServiceRequestTypeId ServicePriorityId ServiceStatusId ServiceAreaId ServiceDepartmentId ServiceIssue ServiceWarning " &
+            "ServiceWarningLevel ServiceWarningMessage ServiceOrderReference BillingExpiryMethodId BillingMonths BillingOccurrences BillingMinimumCharge " &
+            "BillingReportingUnitCost BillingCharge BillingSalesControlId BillingUseMeterChargeBreaks BillingOrderReference BillingWarning BillingWarningLevel BillingWarningMessage"
+        Dim meter = Csla.DataPortal.FetchChild(Of ServiceModelMeterDetailInfo)(JobCostingTests.Row(columns, "ServiceModelMeterId", 4, "BillingReportingUnitCost", 2.5D))
+        Assert.Equal(2.5D, meter.UnitCost)
+    End Sub
+
+    <Fact>
     Public Sub RowsWithoutADateHaveNoDate()
         ' The saved-line row leaves DeliveryDate empty.
         Dim delivery = Csla.DataPortal.FetchChild(Of ServiceItemDeliveryLineInfo)(SavedLine(TransactionType.SalesDelivery, 7, 21))

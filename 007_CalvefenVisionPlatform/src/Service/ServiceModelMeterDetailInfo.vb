@@ -362,6 +362,7 @@ Namespace Service
                 ' Read with the non-nullable getter, unlike the warning levels. MinimumCharge and
                 ' Charge are plain Decimal values.
                 LoadProperty(_MinimumChargeProperty, .GetDecimal("BillingMinimumCharge"))
+                LoadProperty(_UnitCostProperty, .GetDecimal("BillingReportingUnitCost"))
                 LoadProperty(_ChargeProperty, .GetDecimal("BillingCharge"))
                 ' Stored as an id and resolved to an AccountDetailInfo by SalesControl on access.
                 _SalesControlId = .GetInteger("BillingSalesControlId")
