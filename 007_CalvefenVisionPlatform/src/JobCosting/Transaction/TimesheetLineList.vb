@@ -75,8 +75,8 @@ Namespace JobCosting.Transaction
             End Select
 
             Me.Add(newLine)
-            ' This must run after Add, because the previous line is taken as the batch's
-            ' second-to-last line.
+            ' This must run after Add, because the previous line is taken as the line before the
+            ' new line in the batch.
             UpdateNewLineBatchValues(newLine, True)
 
             ' Ensure Control is notified if subscribing control
@@ -153,13 +153,12 @@ Namespace JobCosting.Transaction
         End Sub
 
         ''' <summary>
-        ''' The previous line is always the batch's second-to-last line, whichever line is being
-        ''' updated. With a single line there is no previous line, and the new line keeps only
-        ''' DefaultReference.
+        ''' The previous line is the line before the one being updated. For the first line there is
+        ''' no previous line, and the new line keeps only DefaultReference.
         ''' </summary>
         Private Sub UpdateNewLineBatchValues(NewLine As TimesheetLine, FreshLine As Boolean)
             Dim batch As Timesheet = RootParent
-            Dim previousLine As TimesheetLine = batch.Lines.ElementAtOrDefault(batch.Lines.Count - 2)
+            Dim previousLine As TimesheetLine = batch.Lines.ElementAtOrDefault(batch.Lines.IndexOf(NewLine) - 1)
 
             'Verify that a global reference variable has batch header value
             NewLine.Reference = Me.RootParent.DefaultReference
