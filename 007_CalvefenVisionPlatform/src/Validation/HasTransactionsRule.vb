@@ -350,8 +350,8 @@ Namespace Validation
                             "UNION SELECT TOP 1 'Journal' AS ReferenceType, NULL AS Reference FROM [gl].[JournalLine] WHERE ProjectId = @Id " &
                             "UNION SELECT TOP 1 'Transaction' AS ReferenceType, NULL AS Reference FROM [trn].[PostGL] WHERE ProjectId = @Id " &
                             "UNION SELECT TOP 1 'Case File' AS ReferenceType, NULL FROM [crm].[CaseFile] WHERE ProjectId = @Id " &
-                            "UNION SELECT TOP 1 'Service Action' AS ReferenceType, NULL AS Reference FROM [sv].[ServiceActionLine] WHERE AccountId = @Id " &
-                            "UNION SELECT TOP 1 'Service Action Template' AS ReferenceType, NULL AS Reference FROM [sv].[ServiceActionTemplateLine] WHERE AccountId = @Id"
+                            "UNION SELECT TOP 1 'Service Action' AS ReferenceType, NULL AS Reference FROM [sv].[ServiceActionLine] WHERE ProjectId = @Id " &
+                            "UNION SELECT TOP 1 'Service Action Template' AS ReferenceType, NULL AS Reference FROM [sv].[ServiceActionTemplateLine] WHERE ProjectId = @Id"
                     ''' <summary>
                     ''' Location is checked on both line tables and header tables. Header and line
                     ''' branches with the same label, such as the two 'Sales Order' branches, merge
