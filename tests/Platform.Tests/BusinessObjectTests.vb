@@ -92,4 +92,30 @@ Public Class BusinessObjectTests
         Assert.Null(second.BrokenRulesCollection.GetFirstBrokenRule("SortOrder"))
     End Sub
 
+    <Fact>
+    Public Sub SystemUserNeedsTheAdministratorsRoleSelectedNotJustListed()
+        Dim rule = Function(selected As Boolean)
+                       Dim data As New DataSet
+                       Dim users = data.Tables.Add()
+                       For Each name In "UserId UserName IsActive IsSystemUser CanChangePassword ChangePasswordAtIntervals ChangePasswordDays ChangePassword Email CreatedBy CreatedOn LastModifiedBy LastModifiedOn".Split(" "c)
+                           users.Columns.Add(name, GetType(Object))
+                       Next
+                       users.Rows.Add(1, "admin", True, True, True, False, 0, False, "", "", Date.Today, "", Date.Today)
+                       Dim roles = data.Tables.Add()
+                       For Each name In "UserRoleId RoleId Title Active".Split(" "c)
+                           roles.Columns.Add(name, GetType(Object))
+                       Next
+                       roles.Rows.Add(5, 1, "Administrators", selected)
+                       roles.Rows.Add(6, 2, "Users", True)
+                       Dim reader As New ExtendedSafeDataReader(data.CreateDataReader())
+                       reader.Read()
+                       Dim user = Activator.CreateInstance(GetType(User), True)
+                       Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                       GetType(User).GetMethod("Fetch", flags).Invoke(user, {reader})
+                       Return CBool(GetType(User).GetMethod("SystemUsersAreAdministrators", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {user, New Csla.Validation.RuleArgs("Roles")}))
+                   End Function
+        Assert.True(rule(True))
+        Assert.False(rule(False))
+    End Sub
+
 End Class

@@ -272,9 +272,9 @@ Namespace Admin
                 hasAdministratorRole = False
 
                 For Each role As UserRole In target.Roles
-                    ' Passes as soon as the role list holds an entry with RoleId 1. Users that are
-                    ' not system users always pass.
-                    If role.RoleId = 1 Then
+                    ' Passes as soon as the role list holds a selected entry with RoleId 1. Users
+                    ' that are not system users always pass.
+                    If role.RoleId = 1 AndAlso role.Active Then
                         Return True
                     End If
                 Next
