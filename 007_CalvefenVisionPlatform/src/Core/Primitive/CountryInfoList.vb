@@ -135,8 +135,9 @@ Namespace Core.Primitive
 
         Public ReadOnly Property FinancialYearStart() As DateTime
             Get
-                ' Always uses today's calendar year, even when that start date is still ahead.
-                Return New DateTime(Today.Year, Me.FinancialYearStartMonth, Me.FinancialYearStartDay)
+                ' Uses today's calendar year, or the year before while that start date is still ahead.
+                Dim start As New DateTime(Today.Year, Me.FinancialYearStartMonth, Me.FinancialYearStartDay)
+                Return If(start > Today, start.AddYears(-1), start)
             End Get
         End Property
 
