@@ -137,8 +137,10 @@ namespace Csla
             {
                 bo?.PortalEvent(e, 0, null);
                 if (operation == DataPortalOperations.Create) portalTarget?.MarkNew();
-                if (method != null) CallMethod(target, method, args, false);
                 if (operation == DataPortalOperations.Fetch) portalTarget?.MarkOld();
+                if (method != null) CallMethod(target, method, args, false);
+                // A fetch that marked its object new (no stored row: built as a new one) leaves it new.
+                if (operation == DataPortalOperations.Fetch && !(bo != null && bo.IsNew)) portalTarget?.MarkOld();
                 if (operation == DataPortalOperations.Update && portalTarget != null)
                 {
                     if (bo != null && bo.IsDeleted) portalTarget.MarkNew(); else portalTarget.MarkOld();

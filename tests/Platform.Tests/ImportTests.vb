@@ -32,4 +32,20 @@ Public Class ImportTests
         Assert.EndsWith(" 10:30:00'", taken.GetFormattedValue(New Row With {.Taken = #3/1/2024 10:30:00 AM#}))
     End Sub
 
+    Private Class StoredOrNew
+        Inherits Csla.BusinessBase(Of StoredOrNew)
+        ' As an import row's fetch does: a code with no stored row is built as a new row.
+        Private Sub DataPortal_Fetch(criteria As Csla.SingleCriteria(Of StoredOrNew, String))
+            If criteria.Value <> "4000" Then MarkNew()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub AFetchThatBuildsANewRowLeavesItNewAndAStoredRowOldAndClean()
+        Dim fetch = Function(code As String) Csla.DataPortal.Fetch(Of StoredOrNew)(New Csla.SingleCriteria(Of StoredOrNew, String)(code))
+        Assert.True(fetch("9999").IsNew)
+        Assert.False(fetch("4000").IsNew)
+        Assert.False(fetch("4000").IsDirty)
+    End Sub
+
 End Class
