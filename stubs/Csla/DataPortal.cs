@@ -171,14 +171,15 @@ namespace Csla
             return (T)child;
         }
 
-        /// <summary>Fetches a child: marked child, loaded by its Child_Fetch for the given arguments, then marked old.</summary>
+        /// <summary>Fetches a child: marked child and old, loaded by its Child_Fetch for the given arguments, then marked old unless it marked itself new.</summary>
         public static T FetchChild<T>(params object[] parameters)
         {
             var child = Activator.CreateInstance(typeof(T), true);
             var target = child as IDataPortalTarget;
             target?.MarkAsChild();
-            RunChild(child, DataPortalOperations.Fetch, "Child_Fetch", parameters);
             target?.MarkOld();
+            RunChild(child, DataPortalOperations.Fetch, "Child_Fetch", parameters);
+            if (!(child is Core.BusinessBase bo && bo.IsNew)) target?.MarkOld();
             return (T)child;
         }
 

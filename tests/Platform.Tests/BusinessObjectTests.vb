@@ -118,4 +118,13 @@ Public Class BusinessObjectTests
         Assert.False(rule(False))
     End Sub
 
+    <Fact>
+    Public Sub TaxBoxWithNoTotalsForThePeriodYetIsFetchedAsNew()
+        Dim box = Function(taxPeriodId As Object) Csla.DataPortal.FetchChild(Of Calvefen.Vision.Platform.BusinessActivity.Transaction.TaxBox)(JobCostingTests.Row(
+            "TaxBoxId Code Description IsCalculationSheet Expression IsEditable ShowDecimal IsComparable TaxCodeActive AccountActive IsCalculatable " &
+            "CalculatedValue TransactionAmount Value TaxPeriodId", "TaxBoxId", 4, "Code", "1A", "ShowDecimal", True, "TaxPeriodId", taxPeriodId))
+        Assert.True(box(DBNull.Value).IsNew)
+        Assert.False(box(3).IsNew)
+    End Sub
+
 End Class
