@@ -700,7 +700,7 @@ Public Class InactiveDeleteRule
 
             Friend Class ACTIVE
 
-                Friend Const GL_ACCOUNT As String = "SELECT DISTINCT 'Segments' AS ObjectType, 'Segment' AS PropertyType FROM [gl].[Segment] WHERE SegmentId = @Id AND IsActive = 0"
+                Friend Const GL_ACCOUNT As String = "SELECT DISTINCT 'Segments' AS ObjectType, 'Segment' AS PropertyType FROM [gl].[Segment] S INNER JOIN [gl].[Account] A ON S.SegmentId IN (A.Segment1, A.Segment2, A.Segment3, A.Segment4, A.Segment5) WHERE A.AccountId = @Id AND S.IsActive = 0"
 
             End Class
 
