@@ -794,9 +794,9 @@ Partial Public MustInherit Class SalesLine(Of T As SalesLine(Of T))
         End Get
     End Property
 
-    Protected Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList)
-    Protected Shared ReadOnly _BaseTaxProperty As PropertyInfo(Of Decimal)
-    Protected Shared ReadOnly _PriorityProperty As PropertyInfo(Of Boolean)
+    Protected Shared ReadOnly _ExtendedPropertiesProperty As PropertyInfo(Of ExtendedPropertyList) = RegisterProperty(Of ExtendedPropertyList)(Function(p) p.ExtendedProperties)
+    Protected Shared ReadOnly _BaseTaxProperty As PropertyInfo(Of Decimal) = RegisterProperty(Of Decimal)(Function(p) p.BaseTax)
+    Protected Shared ReadOnly _PriorityProperty As PropertyInfo(Of Boolean) = RegisterProperty(Of Boolean)(Function(p) p.Priority)
 
 #Region " Taxation data "
 
