@@ -100,4 +100,12 @@ Public Class DebtorsTests
         Assert.Equal(40, action.Id)
     End Sub
 
+    <Fact>
+    Public Sub StandaloneDepositDeliveryLineTakesItsChargeAndOrderQuantity()
+        Dim line = CType(Activator.CreateInstance(GetType(Calvefen.Vision.Platform.Debtors.Transaction.DPSalesDeliveryLine), True), Calvefen.Vision.Platform.Debtors.Transaction.DPSalesDeliveryLine)
+        Assert.True(line.CanWriteProperty("UnitChargeExclusive"))
+        Assert.True(line.CanWriteProperty("QuantityOrder"))
+        Assert.False(line.CanWriteProperty("QuantityDeliver"))
+    End Sub
+
 End Class

@@ -88,10 +88,10 @@ Namespace Debtors.Transaction
                 End If
 
                 ' Contains is a substring match. Any property whose name includes "Charge" or
-                ' "Tax" is locked on lines with no source order line, so renaming such properties
+                ' "Tax" is locked on lines from a source order line, so renaming such properties
                 ' changes this.
                 If propertyName.Equals(_QuantityOrderProperty.Name) OrElse propertyName.Contains("Charge") OrElse propertyName.Contains("Tax") Then
-                    If SourceOrderLineId = 0 Then
+                    If SourceOrderLineId <> 0 Then
                         Return False
                     End If
                 End If
