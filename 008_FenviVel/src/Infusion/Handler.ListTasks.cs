@@ -177,6 +177,10 @@ namespace FenviVel.Infusion
 										connection = Connect( infusionListTask, log );
 										connection.Open( infusionListTask.Database, "a_database_get" );
 										connection.Select( "a_database_get" );
+										if( "" != infusionListTask.Locate )
+										{
+											connection.Locate( infusionListTask.Locate );
+										}
 										connection.setorder( infusionListTask.Order );
 
 										//FILTER HAS TO BE ADJUSTED WITH THE SPLIT VALUE!
